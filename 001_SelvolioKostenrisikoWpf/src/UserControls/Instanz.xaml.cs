@@ -1,0 +1,15 @@
+namespace Selvolio.Kostenrisiko.Wpf.UserControls;
+using System.Windows.Controls;
+
+
+public partial class Instanz : UserControl
+{
+
+    /// <summary>
+    /// All behaviour lives in the XAML and its bindings.
+    /// </summary>
+    public Instanz()
+    {
+        InitializeComponent();
+    }
+}

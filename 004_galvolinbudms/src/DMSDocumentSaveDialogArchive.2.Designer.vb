@@ -1,0 +1,53 @@
+Partial Class DMSDocumentSaveDialogArchive
+    Inherits galvolin.ui.XPForm
+
+    Friend WithEvents XpsAbschluss1 As galvolin.ui.XPSAbschluss
+    Friend WithEvents fraSpeichern As System.Windows.Forms.Panel
+    Friend WithEvents pnlSchlagwort As System.Windows.Forms.Panel
+    Friend WithEvents cmbSchlagwort As galvolin.ui.XPComfo
+    Friend WithEvents lblSchlagwort As System.Windows.Forms.Label
+    Friend WithEvents cmbBemerkung As galvolin.ui.XPComfo
+    Friend WithEvents lblBemerkung As System.Windows.Forms.Label
+    Friend WithEvents lblAbsenderEmpf As System.Windows.Forms.Label
+    Friend WithEvents lblAkte As System.Windows.Forms.Label
+    Friend WithEvents lblDatum As System.Windows.Forms.Label
+    Friend WithEvents DatumControl1 As galvolin.ui.XPDatum
+    Friend WithEvents pnlRubrik As System.Windows.Forms.Panel
+    Friend WithEvents cmbRubrik As galvolin.ui.XPComfo
+    Friend WithEvents lblRubrik As System.Windows.Forms.Label
+    Friend WithEvents HelpProvider1 As System.Windows.Forms.HelpProvider
+    Friend WithEvents lblAktenKurzBez As System.Windows.Forms.Label
+    Friend WithEvents chkDateiErsetzen As galvolin.ui.XPCheckButton
+    Friend WithEvents lblUnterordner As System.Windows.Forms.Label
+    Friend WithEvents AbsenderEmpfaenger1 As galvolin.bu.dms.ui.AbsenderEmpfaengerV2
+    Friend WithEvents EaTreeCombo1 As galvolin.bu.dms.ui.EATreeCombo
+    Friend WithEvents AktNummer As galvolin.stm.ui.XPAktenNr
+    Friend WithEvents fraPrintControls As System.Windows.Forms.Panel
+    Friend WithEvents chkEMailDelete As galvolin.ui.XPCheckButton
+    Friend WithEvents pnlAttachments As System.Windows.Forms.Panel
+    Friend WithEvents lblEMailAnhang As System.Windows.Forms.Label
+    Friend WithEvents lblInfo As System.Windows.Forms.Label
+    Friend WithEvents pnlFolders As System.Windows.Forms.Panel
+    Friend WithEvents panelDokStatus As System.Windows.Forms.Panel
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents cmbDokStatus As galvolin.bu.dms.ui.DMSDocumentBearbeitungsstatus2
+    Private WithEvents grdAttachments As System.Windows.Forms.DataGridView
+    Friend WithEvents DataGridViewCheckBoxColumn1 As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents flowPanelMail As System.Windows.Forms.Panel
+    Friend WithEvents pnlAkte As System.Windows.Forms.Panel
+    Friend WithEvents chkWebAkte As galvolin.ui.XPCheckButton
+    Friend WithEvents cmbBenutzer As galvolin.bu.dms.ui.MultiSelectionControl
+    Friend WithEvents chkSofortnachricht As galvolin.ui.XPCheckButton
+    Friend WithEvents picSofortNachricht As System.Windows.Forms.PictureBox
+    Friend WithEvents fraSpeichernZusatz As System.Windows.Forms.Panel
+    Friend WithEvents lblPostkorb As System.Windows.Forms.Label
+    Friend WithEvents pnlRABox As System.Windows.Forms.Panel
+    Friend WithEvents RABoxDestinations As galvolin.bu.dms.ui.MultiSelectionControl
+    Friend WithEvents pnlSofortNachricht As System.Windows.Forms.Panel
+    Friend WithEvents chkRABoxOthers As galvolin.ui.XPCheckButton
+    Friend WithEvents chkRABoxNachrichten As galvolin.ui.XPCheckButton
+    Friend WithEvents FlowLayoutPanel3 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents FlowLayoutPanel4 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents chkSaveEAkte As galvolin.bu.dms.ui.GraphicalCheckbox
+End Class

@@ -1,0 +1,25 @@
+Namespace BWA
+''' <summary>
+''' Row of a clsView, reachable back through Parent. eType holds its eRowType.
+''' </summary>
+Public Interface IViewRow
+
+    Property eType() As eRowType
+    Property iIndex() As Integer
+    Property iFirstSumIndex() As Integer
+    Property iAccounts() As Integer()
+    Property sName() As String
+    Property sFormula() As String
+    Property sSB() As String
+    Property lRef() As Integer
+    Property bPercent() As Boolean
+    Property yAE() As Byte
+    Property yVS() As Byte
+
+    Property Parent() As clsView
+
+    Sub Calculate()
+    Sub AddAccount(ByVal iAccount As Integer)
+
+End Interface
+End Namespace

@@ -1,0 +1,13 @@
+Namespace Fibu
+Public Class clsBetriebsergebnis
+    ''' <summary>
+    ''' Lists start empty rather than Nothing, so callers can add entries directly.
+    ''' </summary>
+    Public Property lstSB As New List(Of String)
+    Public Property lstAKTKZ As New List(Of String)
+    Public Property lstFiko As New List(Of String)
+
+    Public Property lstAufwand As New List(Of String)
+    Public Property lstErloes As New List(Of String)
+End Class
+End Namespace

@@ -1,0 +1,62 @@
+Imports galvolin.common.ramain
+
+Public Module modFunktionen
+
+#Region "Funktionen:  toStringN2 / toStringN2Währung / toStringN2Ohne0 / toStringDatum / RundeKaufm "
+
+    ''' <summary>
+    ''' Formatiert den Parameter in die Form: 0.00
+    ''' </summary>
+    Function toStringN2(ByVal betrag As Decimal) As String
+        ' N2 follows the current culture, so 1234.5 gives "1.234,50" under German settings and
+        ' "1,234.50" under US settings.
+        Return betrag.ToString("N2")
+    End Function
+
+    ''' <summary>
+    ''' Formatiert den Parameter in die Form:  0.00
+    ''' </summary>
+    Function toStringN2(ByVal betrag As Double) As String
+        Return betrag.ToString("N2")
+    End Function
+
+    ''' <summary>
+    ''' Formatiert den Parameter in die Form: 0.00 € 
+    ''' </summary>
+    Function toStringN2Währung(ByVal betrag As Decimal) As String
+        Return toStringN2(betrag) + RARuntime.Instance.RABenutzer.sEuroZeichen
+    End Function
+
+    ''' <summary>
+    ''' Formatiert den Parameter in die Form: 0.00 (Keine Null)
+    ''' </summary>
+    Function toStringN2Ohne0(ByVal betrag As Decimal) As String
+        ' Only an exact zero is blanked, so 0.004 still shows as "0.00".
+        If betrag = 0 Then
+            Return ""
+        Else
+            Return toStringN2(betrag)
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Formatiert den Parameter in die Form: dd.MM.yyyy
+    ''' </summary>
+    Function toStringDatum(ByVal dtDatum As Date) As String
+        ' Dots in this format are literal, so they stay the same under every culture.
+        Return dtDatum.ToString("dd.MM.yyyy")
+    End Function
+
+    ''' <summary>
+    ''' Rundet kaufmännisch auf zwei Stellen nach dem Komma
+    ''' </summary>
+    Function RundeKaufm(ByVal betrag As Decimal) As Decimal
+        ' Rounding goes through Double, which keeps only about 15 significant digits, so very
+        ' large or very fine amounts may change before they are rounded.
+        Return CDec(RARuntime.Instance.RARundeKaufm(CDbl(betrag)))
+    End Function
+
+
+#End Region
+
+End Module

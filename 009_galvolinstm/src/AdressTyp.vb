@@ -1,0 +1,22 @@
+''' <summary>
+''' Adresstyp.
+''' </summary>
+<Flags>
+Public Enum AdressTyp
+
+    ''' <summary>
+    ''' Adresstyp - Undefiniert
+    ''' </summary>
+    Undefiniert = 0
+
+    ''' <summary>
+    ''' Adresstyp - Normale Adresse
+    ''' </summary>
+    Normal = 1
+
+    ''' <summary>
+    ''' Adresstyp - Gerichtsort
+    ''' </summary>
+    Gerichtsort = 2
+
+End Enum

@@ -1,0 +1,9 @@
+Module Enums
+	''' <summary>
+	''' ReThrow is 0, so an unset value of this type means ReThrow.
+	''' </summary>
+	Friend Enum ExceptionHandling
+		ReThrow = 0
+		CatchWithDisplayingErrorMsg
+	End Enum
+End Module

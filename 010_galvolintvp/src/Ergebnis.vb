@@ -1,0 +1,20 @@
+Imports System.Xml.Serialization
+
+''' <summary>
+''' Has no members, so every instance serializes as an empty element.
+''' </summary>
+<System.Serializable(), _
+XmlTypeAttribute( _
+TypeName:="Ergebnis", _
+[Namespace]:="http://www.xjustiz.de" _
+)> _
+Public Class Ergebnis
+
+    Public Sub New()
+
+    End Sub
+
+    Public Sub MakeSchemaCompliant()
+
+    End Sub
+End Class

@@ -1,0 +1,54 @@
+Partial Class frmDrucken2017
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents txtDruckbereichBis As System.Windows.Forms.TextBox
+    Public WithEvents txtDruckbereichVon As System.Windows.Forms.TextBox
+    Public WithEvents lblVon As System.Windows.Forms.Label
+    Friend WithEvents panAnlagen As System.Windows.Forms.Panel
+    Friend WithEvents lblPanAnlagen As System.Windows.Forms.Label
+    Public WithEvents chkAnlagestempelBemerkung As galvolin.ui.XPCheckButton
+    Public WithEvents chkAnlageGesammelt As galvolin.ui.XPCheckButton
+    Public WithEvents radAnlageAbschrift As galvolin.ui.XPRadioButton
+    Public WithEvents radAnlageOriginal As galvolin.ui.XPRadioButton
+    Friend WithEvents panOriginal As System.Windows.Forms.Panel
+    Public WithEvents chkBeA As galvolin.ui.XPCheckButton
+    Public WithEvents chkEBrief As galvolin.ui.XPCheckButton
+    Public WithEvents chkSignaturmappe As galvolin.ui.XPCheckButton
+    Friend WithEvents lblPanOrig As System.Windows.Forms.Label
+    Public WithEvents chkEMailKB As galvolin.ui.XPCheckButton
+    Public WithEvents chkEMailPDF As galvolin.ui.XPCheckButton
+    Public WithEvents chkEMailText As galvolin.ui.XPCheckButton
+    Public WithEvents chkKBdruck As galvolin.ui.XPCheckButton
+    Friend WithEvents panLine As System.Windows.Forms.Panel
+    Friend WithEvents panTitle As System.Windows.Forms.Panel
+    Friend WithEvents picCancel As System.Windows.Forms.PictureBox
+    Friend WithEvents lblTitle As System.Windows.Forms.Label
+    Friend WithEvents picTitle As System.Windows.Forms.PictureBox
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents ZeichnungenUndTextfelderBeiAbschriftAusblendenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolTip2 As System.Windows.Forms.ToolTip
+    Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Public WithEvents chkDruck As galvolin.ui.XPCheckButton
+    Public WithEvents chkFax As galvolin.ui.XPCheckButton
+    Friend WithEvents panSaveAll As System.Windows.Forms.Panel
+    Friend WithEvents panZoom As System.Windows.Forms.Panel
+    Public WithEvents lblZoomA As System.Windows.Forms.Label
+    Public WithEvents lblZoomO As System.Windows.Forms.Label
+    Public WithEvents chkRASaveEAkte As galvolin.tvp.SaveControls.RASaveCheckBox
+    Friend WithEvents chkRASaveELO As galvolin.tvp.SaveControls.RASaveCheckBox
+    Public WithEvents lblSaveAkte As System.Windows.Forms.Label
+    Friend WithEvents AktenNr As galvolin.stm.ui.XPAktenNr
+    Friend WithEvents XpDatumN1 As galvolin.ui.XPDatumN
+    Public WithEvents lblAktenbezeichnung As System.Windows.Forms.Label
+    Public WithEvents lblSaveDK As System.Windows.Forms.Label
+    Friend WithEvents CtrlDKSVonAn1 As galvolin.bu.dms.ui.ctrlDKSVonAn
+    Public WithEvents lblSaveBet As System.Windows.Forms.Label
+    Friend WithEvents cboAbsenderEmpfaenger As galvolin.bu.dms.ui.AbsenderEmpfaengerV2
+    Friend WithEvents DdNummerAuswahl1 As galvolin.tvp.SaveControls.DDNummerAuswahl
+    Public WithEvents txtSave As System.Windows.Forms.TextBox
+    Public WithEvents lblSaveBemerk As System.Windows.Forms.Label
+    Friend WithEvents cboBemerkung As galvolin.ui.XPComfo
+    Friend WithEvents cboSchlagwort As galvolin.ui.XPComfo
+    Public WithEvents lblSaveSW As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,9 @@
+Namespace common.contracts
+Public Enum RAAppearance As Integer
+    ''' <summary>
+    ''' Starts at 1; 0 has no name, so an unset field is neither appearance.
+    ''' </summary>
+    RAStandard = 1
+    RAXP = 2
+End Enum
+End Namespace

@@ -1,0 +1,12 @@
+Namespace common.contracts
+<Flags()>
+Public Enum RAChangeProperties As Short
+    ''' <summary>
+    ''' A zero member in a flags enum, so HasFlag with it is always true.
+    ''' </summary>
+    RANOT_ALLOW_CHANGE_PROPERTIES = &H0
+    RAALLOW_CHANGE_PROPERTIES = &H1
+    RAUSE_DISKFREESPACE_FROM_DIRECTORY = &H2
+    RAIGNORE_SLIDER_OPTION = &H4
+End Enum
+End Namespace

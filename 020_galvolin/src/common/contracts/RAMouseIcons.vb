@@ -1,0 +1,10 @@
+Namespace common.contracts
+Public Enum RAMouseIcons As Integer
+    ''' <summary>
+    ''' Values are not contiguous; 0 has no name.
+    ''' </summary>
+    RAMouseLink = 1
+    RAMouseDragDrop = 102
+End Enum
+
+End Namespace

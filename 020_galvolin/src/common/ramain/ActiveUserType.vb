@@ -1,0 +1,11 @@
+Namespace common.ramain
+Public Enum ActiveUserType
+    ''' <summary>
+    ''' Starts at 1; 0 has no name.
+    ''' </summary>
+    SELVOLIO = 1
+    DICTANET = 2
+    WW_INTERFACE = 3
+    DRAGON_DICTATE = 4
+End Enum
+End Namespace

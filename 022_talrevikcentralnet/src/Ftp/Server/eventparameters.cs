@@ -1,0 +1,4 @@
+namespace talrevik.central.net.Ftp.Server
+{
+    using System.Net.Sockets;
+}

@@ -1,0 +1,3 @@
+namespace talrevik.central.net.Ftp
+{
+}

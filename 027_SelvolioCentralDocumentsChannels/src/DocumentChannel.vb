@@ -1,0 +1,42 @@
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' Kanal, über welchen ein Dokument verschickt (gesendet oder geschrieben)
+''' wurde.
+''' </summary>
+<ComVisible(True)>
+Public Enum DocumentChannel
+    ''' <summary>
+    ''' Zero means no channel was recorded; OR-ing it into a combined value changes nothing.
+    ''' </summary>
+    None = 0
+    ''' <summary>
+    ''' Email
+    ''' </summary>
+    EMail = 1
+    ''' <summary>
+    ''' E-Brief
+    ''' </summary>
+    ELetter = 2
+    ''' <summary>
+    ''' E-Brief decrypted
+    ''' </summary>
+    ELetterDecrypted = 32
+    ''' <summary>
+    ''' Webspace
+    ''' </summary>
+    WebFile = 4
+    ''' <summary>
+    ''' Printed
+    ''' </summary>
+    Printer = 8
+    ''' <summary>
+    ''' Copied to (not using other channels)
+    ''' </summary>
+    Other = 16
+    ''' <summary>
+    ''' Each value must be its own unused power of two. Values are listed out of numeric order,
+    ''' so the next free bit is 128.
+    ''' </summary>
+    GoApp = 64
+End Enum

@@ -1,0 +1,2 @@
+Partial Class DialogControlResources
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+'''     Interaktionslogik für UserControl1.xaml
+''' </summary>
+Partial Public Class UserControl1
+End Class

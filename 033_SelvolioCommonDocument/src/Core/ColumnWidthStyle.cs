@@ -1,0 +1,16 @@
+namespace Selvolio.Common.Document.Core
+{
+    /// <summary>
+    /// None = 0 is what an unset value defaults to.
+    /// </summary>
+    public enum ColumnWidthStyle
+    {
+        None = 0,
+
+        Absolute,
+
+        Relative,
+
+        Auto
+    }
+}

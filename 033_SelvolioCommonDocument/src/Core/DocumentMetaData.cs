@@ -1,0 +1,12 @@
+namespace Selvolio.Common.Document.Core
+{
+    /// <summary>
+    /// Holds no state.
+    /// </summary>
+    class DocumentMetaData
+    {
+        public DocumentMetaData()
+        {
+        }
+    }
+}

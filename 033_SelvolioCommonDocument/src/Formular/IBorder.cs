@@ -1,0 +1,10 @@
+namespace Selvolio.Common.Document.Formular
+{
+    public interface IBorder
+    {
+        /// <summary>
+        /// Border drawn around the container element.
+        /// </summary>
+        ContainerBorder Border { get; }
+    }
+}

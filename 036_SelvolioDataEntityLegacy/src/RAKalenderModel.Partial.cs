@@ -1,0 +1,3 @@
+namespace Selvolio.Data.Entity.Legacy
+{
+}

@@ -1,0 +1,15 @@
+using Selvolio.Central.Routines.Basic;
+using Selvolio.Common.IOC;
+using Selvolio.Common.Mhtml;
+using Selvolio.Routines.Flow;
+using System;
+
+namespace Selvolio.Kostenrisiko.Data
+{
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("ClassGeneratorForNotification", "19.9.3.0")]
+    public interface IBeforePropertyChanging
+    {
+        
+        event System.EventHandler<BeforePropertyChangingEventArgs> BeforePropertyChanging;
+    }
+}

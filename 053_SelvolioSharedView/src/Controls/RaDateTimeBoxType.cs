@@ -1,0 +1,9 @@
+namespace Selvolio.Shared.View.Controls
+{
+    public enum RaDateTimeBoxType
+    {
+        Date,
+        Time,
+        DateTime,
+    }
+}

@@ -1,0 +1,9 @@
+namespace Selvolio.Shared.View.Enums
+{
+    public enum PasswordRevealMode
+    {
+        Automatic,
+        Always,
+        Never,
+    }
+}

@@ -1,0 +1,9 @@
+namespace Selvolio.Shared.View.Types
+{
+    // ReSharper disable once UnusedMember.Global
+    public enum InteractionType
+    {
+        Mouse,
+        Touch,
+    }
+}
