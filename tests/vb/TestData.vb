@@ -1,0 +1,16 @@
+Imports System.IO
+
+''' <summary>A fresh copy of the start's data folder (start/data) for a test to change.</summary>
+Public Module TestData
+
+    Public Function CopyOfStartData() As String
+        Dim source = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "start", "data")
+        Dim target = Path.Combine(Path.GetTempPath(), "enterprise-test-" & Guid.NewGuid().ToString("N"))
+        For Each f In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim dest = Path.Combine(target, f.Substring(source.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(dest))
+            File.Copy(f, dest)
+        Next
+        Return target
+    End Function
+End Module
