@@ -104,7 +104,7 @@ namespace galvolin.common.logging
 
             // Returns the logger even when its configuration failed; the success flag stays inside
             // Helper.
-            return LogManager.GetLogger(repositoryName, loggerName);
+            return Helper.GetLoggerInternal(repositoryName, loggerName);
         }
 
         /// <summary>

@@ -110,14 +110,17 @@ namespace galvolin.common.logging
             }
         }
 
-        private static ILog GetLoggerInternal(string repositoryName, string loggerName)
+        /// <summary>
+        /// The templates configure the logger "galvolin." + loggerName.
+        /// </summary>
+        internal static ILog GetLoggerInternal(string repositoryName, string loggerName)
         {
             if (!string.IsNullOrEmpty(repositoryName))
             {
-                return LogManager.GetLogger(repositoryName, loggerName);
+                return LogManager.GetLogger(repositoryName, "galvolin." + loggerName);
             }
 
-            return LogManager.GetLogger(loggerName);
+            return LogManager.GetLogger("galvolin." + loggerName);
         }
 
         /// <summary>

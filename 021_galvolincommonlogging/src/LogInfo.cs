@@ -26,9 +26,6 @@ namespace galvolin.common.logging
             catch
             {
                 this.userNr = "0";
-                // The fallback user number is assigned but the exception is rethrown, so
-                // construction still fails.
-                throw;
             }
 
             string filePath;

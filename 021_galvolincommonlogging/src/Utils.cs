@@ -67,7 +67,7 @@ namespace galvolin.common.logging
             if (name.EndsWith("."))
                 name.Remove(name.Length - 1);
 
-            name = name.Replace('.', '\\');
+            name = name.Replace('.', Path.DirectorySeparatorChar);
 
             name = name.Replace("&", "&amp;");
             // The redirection test sees the name as passed in, before dots are turned into
@@ -158,7 +158,9 @@ namespace galvolin.common.logging
             try
             {
                 XmlDocument doc = new XmlDocument();
-                doc.LoadXml(xmlconfig);
+                // The templates hold an appender and a logger side by side; log4net reads them
+                // inside a <log4net> element.
+                doc.LoadXml("<log4net>" + xmlconfig + "</log4net>");
                 return doc;
             }
             catch (Exception)
@@ -251,6 +253,10 @@ namespace galvolin.common.logging
         {
             if (logger == null)
                 throw new ArgumentNullException("logger");
+
+            logger.Info("OS: " + GetOSVersion());
+            logger.Info("Application: " + GetAppName() + " " + GetAppVersion());
+            logger.Info("Caller: " + GetCallerName() + " " + GetCallerVersion());
         }
 
         /// <summary>

@@ -2,6 +2,7 @@ using log4net.Appender;
 using log4net.Core;
 using galvolin.common.xptrace;
 using System;
+using System.Linq;
 using System.Reflection;
 using System.Text;
 using log4net;
@@ -15,7 +16,7 @@ namespace galvolin.common.logging
 	/// </summary>
 	public class XPTraceAppender : AppenderSkeleton
 	{
-		private readonly string myName = Assembly.GetCallingAssembly().FullName.Split(".".ToCharArray())[Assembly.GetCallingAssembly().FullName.Split(",".ToCharArray()).Length - 1];
+		private readonly string myName = Assembly.GetCallingAssembly().FullName.Split(',')[0].Split('.').Last();
 
 		private XPtraceAssemblyDebug _Modul = XPtraceAssemblyDebug.Log4Net;
 
