@@ -5,7 +5,6 @@ using System.IO;
 using ICSharpCode.SharpZipLib.Core;
 using ICSharpCode.SharpZipLib.Encryption;
 using ICSharpCode.SharpZipLib;
-using Selvolio.Central;
 using SharpZipCompressionMethod = ICSharpCode.SharpZipLib.Zip.CompressionMethod;
 
 namespace galvolin.common.razip.SharpZip

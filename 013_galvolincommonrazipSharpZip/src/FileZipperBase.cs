@@ -1,8 +1,7 @@
 using System;
 using System.ComponentModel;
 using System.IO;
-using Selvolio.Central;
-using Selvolio.Central.ComponentModel;
+using talrevik.central.Core;
 
 namespace galvolin.common.razip.SharpZip
 {

@@ -5,10 +5,7 @@ using System.Linq;
 using ICSharpCode.SharpZipLib.Core;
 using ICSharpCode.SharpZipLib.Zip;
 using ICSharpCode.SharpZipLib.Zip.Compression.Streams;
-using galvolin.common.ramain;
-using Selvolio.Central.ComponentModel;
-using Selvolio.Central.Exceptions;
-using Selvolio.Central.Diagnostics;
+using talrevik.central.Core;
 
 namespace galvolin.common.razip.SharpZip
 {
@@ -280,6 +277,7 @@ namespace galvolin.common.razip.SharpZip
 		{
 			ZipFile zf = new ZipFile(zipFilePath);
 			zf.Password = password;
+			zf.BeginUpdate();
 			
 			foreach (string name in fileNames)
 			{
@@ -354,6 +352,7 @@ namespace galvolin.common.razip.SharpZip
 					EventHelper.FireEvent(ProgressChanged, this, new ZipProgressEventArgs(zf.Name, unzippedSize, totalSize));
 					EventHelper.FireEvent(FileProgressChanged, this, new ZipProgressEventArgs(entry.Name, entryUnzippedSize, entrySize));
 					
+					unzipped.Add(outEntryPath);
 					using (FileStream destination = File.Create(outEntryPath, BUFFER_SIZE))
 					{
 						using (Stream source = zf.GetInputStream(entry))
@@ -375,7 +374,6 @@ namespace galvolin.common.razip.SharpZip
 							
 						destination.Flush();
 						destination.Close();
-						unzipped.Add(outEntryPath);
 					}
 					
 					EventHelper.FireEvent(ProgressChanged, this, new ZipProgressEventArgs(zf.Name, unzippedSize, totalSize));
