@@ -33,5 +33,20 @@ namespace talrevik.business.datenexport.crypt
             }
 
         }
+
+        // CryptoStream.FlushFinalBlock is not virtual, so the base Dispose would flush past the
+        // marker; disposing therefore flushes through the method above.
+        protected override void Dispose(bool disposing)
+        {
+            try
+            {
+                if (disposing && !HasFlushedFinalBlock)
+                    FlushFinalBlock();
+            }
+            finally
+            {
+                base.Dispose(disposing);
+            }
+        }
     }
 }

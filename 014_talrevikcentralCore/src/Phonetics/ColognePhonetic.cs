@@ -102,12 +102,12 @@ namespace talrevik.central.Core.Phonetics
         }
       }
 
-      // Collapses repeated digits and drops every 0 except at the start of the key or of a word,
-      // e.g. "MÜLLER" 6057 becomes 657.
+      // Collapses adjacent repeated digits, then drops every 0 except at the start of the key or
+      // of a word, e.g. "MÜLLER" 6057 becomes 657 and "NONNE" 60660 becomes 66.
       StringBuilder result = new StringBuilder(sb.Length);
       for (int i = 0; i < sb.Length; i++)
       {
-        char c1 = result.Length > 0 ? result[result.Length - 1] : ' ';
+        char c1 = i > 0 ? sb[i - 1] : ' ';
         if (c1 != sb[i])
         {
           if (sb[i] == '0' && c1 == ' ' || sb[i] != '0')

@@ -77,7 +77,8 @@ namespace  talrevik.central.Core.Winapi
       }
 
       // Answer the substitution path (trim the \??\ prefix, if any)
-      return sb.ToString().Substring(4);
+      string mapping = sb.ToString();
+      return mapping.StartsWith(@"\??\") ? mapping.Substring(4) : mapping;
     }
 
     /// <summary>Queries all defined drive substitutions</summary>
