@@ -10,5 +10,13 @@ Public Enum WelcheChiffre As Integer
     ChiffreNotar = 5
     ChiffreVerwalter = 6
     ChiffreProgramm = 7
+    ' Named by callers in other parts.
+    Notarprogramm
+    Programm
+    RABuch
+    RAeinrech
+    RAEnter
+    RALohn
+    Verwalter
 End Enum
 End Namespace

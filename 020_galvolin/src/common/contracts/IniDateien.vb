@@ -23,5 +23,26 @@ Public Enum IniDateien As Integer
     INI_ADRESS = 17
     INI_AKTE = 18
     INI_32GEB = 19
+    ' Named by callers in other parts.
+    [Global]
+    rd32GebINI
+    rd32StammINI
+    rdADRESSINI
+    rdAKTEINI
+    rdDISKMBINI
+    rdGLOBALALGEMEININI
+    rdGLOBALINI
+    rdGLOBALINI_PA
+    rdGLOBALINIDRFRMT
+    rdGLOBALSMS
+    rdGLOBALTELENOINI
+    rdMAILINI
+    rdRAFAXINI
+    rdRAGEBINI
+    rdRAUSERINI
+    rdRAWORDINI
+    rdRECHTEINI
+    rdTEXTINI
+    rdZVEXTINI
 End Enum
 End Namespace

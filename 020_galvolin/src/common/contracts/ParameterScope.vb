@@ -10,5 +10,10 @@ Public Enum ParameterScope
     Auto
     Central
     Local
+    ' Named by callers in other parts.
+    _Default
+    NotSet
+    ps_Undefined
+    UserAndGlobal
 End Enum
 End Namespace

@@ -6,5 +6,23 @@ Public Enum PreviewType As Integer
     Standard = 0
     Tiff = 1
     PDF = 2
+    ' Named by callers in other parts.
+    [Default]
+    EinzeldateiPDF
+    Grafik
+    Graphics
+    ImagePrintDocument
+    none
+    Normal
+    Null
+    OnlyHashRequest
+    PdfPrintdocument
+    Preview
+    PreviewPDF
+    ptPDF
+    Text
+    Thumbnail
+    tif
+    TypeTIFF
 End Enum
 End Namespace

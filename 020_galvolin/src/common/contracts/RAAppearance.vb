@@ -5,5 +5,8 @@ Public Enum RAAppearance As Integer
     ''' </summary>
     RAStandard = 1
     RAXP = 2
+    ' Named by callers in other parts.
+    LotusNotes
+    MSWindows
 End Enum
 End Namespace

@@ -8,5 +8,23 @@ Public Enum RAChangeProperties As Short
     RAALLOW_CHANGE_PROPERTIES = &H1
     RAUSE_DISKFREESPACE_FROM_DIRECTORY = &H2
     RAIGNORE_SLIDER_OPTION = &H4
+    ' Named by callers in other parts.
+    AllChanges
+    change
+    ChangeOff
+    ChangeOn
+    Finished
+    Locked
+    NotChange
+    Pending
+    PlatzIniDat
+    ProjectConfig
+    RAChangePropert_Clear
+    RAChangePropertiesNone
+    RAChgGlobalRADAT
+    RAChgNULL
+    reset
+    rpAllowed
+    Unlocked
 End Enum
 End Namespace

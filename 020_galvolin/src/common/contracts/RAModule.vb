@@ -13,5 +13,8 @@ Public Enum RAModule As Integer
     App_RAMehrwertsteuerrechner = 6
     App_RATilgungsplan = 7
     App_RAWW2007 = 8
+    ' Named by callers in other parts.
+    Keine
+    Zentral_Definitionen
 End Enum
 End Namespace

@@ -5,6 +5,8 @@ Public Enum RAMouseIcons As Integer
     ''' </summary>
     RAMouseLink = 1
     RAMouseDragDrop = 102
+    ' Named by callers in other parts.
+    raInformationIcon
 End Enum
 
 End Namespace

@@ -8,5 +8,11 @@ Public Enum RAPlatform
     WINDOWS_NT = 3
     WINDOWS_98 = 4
     WINDOWS_NT_5 = 5
+    ' Named by callers in other parts.
+    WIN2003
+    WIN32s
+    WIN95
+    WIN98
+    WINNT
 End Enum
 End Namespace

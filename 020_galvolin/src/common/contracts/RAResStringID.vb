@@ -33,6 +33,29 @@ Public Enum RAResStringID
     RASUBTITLETEXT_SELVOLIO_S09 = 151
     RATITLETEXT_SELVOLIO_VERSION = 153
     RATEXT_EU_LAENDER = 154                                 ' Alle Länder der Europäischen Union
+    ' Named by callers in other parts.
+    Auslandskennzeichen_EU_nicht_erfassen
+    LaenderLists
+    Maximale_Anzahl_von_Akten_erreicht
+    ra_resstrHAUPTMENUE_KLASSENNAME
+    ra_resstrHAUPTMENUE_TITEL
+    ra_resstrVERSION_RAMAIN
+    raAppTitleMicroWRTxt
+    raAppTitleTxt
+    raBranchenname_EIG
+    raBranchenname_FieldService
+    raDerzeitigerStand_ldStrich
+    raKFZ_Nutzfahrzeuge
+    raKMDS_KM_8KM_SepTxt
+    raKMDS_KM_8Txt
+    raKopfdaten_KaAuListe
+    raKopfdaten_Kauflistensystem
+    raMIKRO_DMS
+    raMIKRO_FiBu
+    raNoID
+    RASQLAKte_Gefüllt
+    raWartezimmersystem
+    stm163313_Meldung_Alle_Akten_angelegt
 End Enum
 
 End Namespace

@@ -7,6 +7,11 @@ Public Enum RARessouceID
     RASORTBITMAP_DESCENDING = 202                           'Grafik für Liste ist nach unten sortiert
     RASORTICON_ASCENDING = 301                              'Grafik für Liste ist nach oben sortiert
     RASORTICON_DESCENDING = 302                             'Grafik für Liste ist nach unten sortiert
+    ' Named by callers in other parts.
+    raBratatroLogo
+    raMouseInfo1
+    raMouseInfo2
+    raSelektierenSymbol
 End Enum
 
 End Namespace

@@ -8,5 +8,19 @@ Public Enum RASQLAuthentifizierung
     ''' </summary>
     RASQLServer
     RANTServer
+    ' Named by callers in other parts.
+    Integrated
+    IntegratedSecurity
+    NTAuth
+    nur_Integrated
+    RAAUTH_SQL
+    rasqlauTrustedConnection
+    SERVER
+    SQLAuthentifizierung
+    SQLServer
+    Windows
+    Windows_Authentifizierung
+    windows_sicherheit
+    WindowsAuthentifizierung
 End Enum
 End Namespace

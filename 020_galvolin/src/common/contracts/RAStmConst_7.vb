@@ -40,6 +40,26 @@ Public Enum Rechtvariable
     FLAG_JURISTISCHER_BROWSER = 134217728 ' Akten zum Download verfügbar machen
     FLAG_VW = 268435456 ' Verwaltungsmodul
     FLAG_PERSONAL_DESKTOP = 536870912 ' Personal-Desktop
+    ' Named by callers in other parts.
+    AlleAktenInVertrauensstellung = 1073741825
+    bVerwalter
+    eOPTRAEndbenutzer
+    eOPTRAGrund
+    FreigabeTVSchemenverwaltung
+    KZ_BKKB
+    KZ_PLATZ
+    KZ_SETUP
+    KZ_VW
+    RACOP_RmtPostbenutzer
+    rav_9R5
+    RECHT_GRUNDEINSTELLUNGEN
+    RECHT_SYSADMINISTRATION
+    Schreiben_VW_oder_GBO
+    Tresor
+    VERWALTER
+    VerwalterRecht
+    VW_Schemaverwaltung
+    WebAkte_Einstellungen
 End Enum
 <Flags()>
 Public Enum RARechteII As Integer
@@ -56,6 +76,17 @@ Public Enum RARechteII As Integer
     RECHT_DIENSTPROGRAMME = 1024
     RECHT_DATENEXPORTE = 2048
     RECHT_SUPPORTMELDUNG_PROGRAMMSTOERUNG = 4096
+    ' Named by callers in other parts.
+    EPostfach
+    essential
+    Modul
+    RAEPost
+    RARecht_Anwendung_M_Rechte_Aendern
+    RARecht_Extern_Referenz_HinzufügenBearbeiten
+    RARecht_Funktions_OBJK_starten
+    RARecht_Matchcode_Erweitert
+    RARecht_Shell_Layout_DLL
+    RARecht_Textklassen_Aendern
 End Enum
 ''' <summary>
 ''' Values after the first count up by one, as the = 10 and = 15 notes confirm. Inserting a member
@@ -89,6 +120,32 @@ Public Enum Zusatzmodule As Integer
     AFA_Nicht_lizenziert
     Urlaubsplanung_Nicht_lizenziert
     Dispo_Nicht_lizenziert
+    ' Named by callers in other parts.
+    Adressverwaltung
+    Billing
+    BRZ
+    Chfile
+    Communication
+    Controlling
+    demand
+    Dokumente
+    Eigentumergemein
+    EUR
+    Handel
+    Hauptbuch
+    Immobilien
+    Internet
+    Mahnverfahren
+    RAçDATA
+    Reisekosten
+    Scaniface
+    Schriftgutverwaltung
+    Shuttle
+    Urkundenrolle
+    Winview
+    Wohnungsverwaltung
+    Zeiterfassung
+    Zwangsversteigerung
 End Enum
 Public Enum Konvertierungsstand As Integer
 
@@ -116,6 +173,93 @@ Public Enum Konvertierungsstand As Integer
     RMX_Mode = 20
     SELVOLIO_8_KALENDER = 21
     RM_HTML5_CALENDAR = 22
-
+    ' Named by callers in other parts.
+    _4_1_16_VereinheitlichungAkteUkto
+    ac_nv
+    ac_sAk
+    ADR_GM_Passworte
+    ADR_SQL
+    ADR_STM_CHANGE20100327JUE
+    Adressen
+    Adressen3Postanschriften
+    Adressen_Auf_SQL
+    ADRESSEN_MSSQL_Umstellung
+    AdressenAufSQL
+    AdrRel
+    Advoware8All
+    AkteAuf6Stellen
+    AKTEN_2021
+    Akten_Auf_SQL
+    AktenAufSql
+    AktenDatenAufSqlServer
+    Aktentypen
+    Aktnr_2010
+    BEREICH_BTKANZLEIEN
+    BeteiligtenAufneuebeteiligtenverwaltungumgestellt
+    BeteiligtenstrukturGeaendert
+    Beteiligungsmodell
+    braextract
+    Bundesbankenliste
+    Dat307
+    DMS_ext
+    Einheitswert2020
+    FC_SELVOLIO_100
+    Finanzbuchhaltung_auf_SQL_Server_
+    Generic
+    GxAkte
+    Haendler20220101
+    Indexfiles
+    Insert_dataadapters
+    iSQL
+    iWDMklassen
+    K_7_25_00
+    K_SQL
+    Katalog_der_Mitgliedsnummern_Gliederung_der_Kanzlei_der_DomRae_Paramter_der_Waechteranzeige_03_11_98
+    klSBinBetreffzeile3
+    klSozietaetAdr
+    Konv_SQL
+    konvAdresssenvertrag
+    konvertierungsstand1
+    KS_7_0_22_22
+    ktsSQL_EAKTE
+    LInPlaceSql
+    Login_und_Passwort_aktiv_
+    LädtCspoolLex
+    mdb_300
+    MSSQL
+    NACH_SQL_VERSETZT
+    Neue_Beteiligtenstammdatei
+    NeueVerwaltungVonGläubigerSchuldnerUnterFoko
+    NeueVolltextsuche
+    NL
+    NR16
+    OPinSQL
+    Pfade_verlassen_und_SQL_verwenden
+    PoolPfadKorrektur
+    rak107
+    rakonvEbV130ProziSp
+    Ralf
+    raqlstorage
+    rmAnwaltsaktenMitSQL
+    RuntimeV8
+    sql
+    SQL_Aktennummer
+    SQLAkten
+    SQLDAO
+    SQLDB
+    Stamm_30400
+    Stand_17
+    Ste_DMS_Konvertierung6425
+    SteuerdateienNeu
+    TAPI3ProzedurenEntfernt
+    TblSQLAdressen
+    TVMNET
+    v6_7_1
+    v7_1_0
+    Version05LauffähigSQL
+    VERSION_14_0
+    Welche710Version
+    WvFelderErweitert
+    ZV9_Vorkehrungen_2018_10_30
 End Enum
 End Namespace

@@ -10,5 +10,9 @@ Public Enum RAUI As Short
     RAUISTANDARD = &H1                          'Klassisches 3-Spalten-Menue-UI
     RAUIALTERNATIVE_TILES = &H2                 'Tilesmenue UI
     RAUIMENUE_3COLUMNS = &H4                    '3-Spalten-Menue
+    ' Named by callers in other parts.
+    Anwendungsmodul
+    Euro
+    EuroInaktiv
 End Enum
 End Namespace

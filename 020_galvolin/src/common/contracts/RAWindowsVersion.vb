@@ -17,5 +17,23 @@ Public Enum RAWindowsVersion
     VERSION_WINDOWS_7
     VERSION_WINDOWS_8
     VERSION_WINDOWS_10
+    ' Named by callers in other parts.
+    OS_WIN8_SERVER
+    WIN10
+    WIN2000
+    WIN64
+    WIN7
+    WIN70
+    WIN8
+    WIN95
+    WIN98
+    WIN98_SE
+    WIN_ME
+    Windows10
+    Windows7
+    WINNT4
+    WINVISTA
+    WINXP
+    WINXP_x64
 End Enum
 End Namespace

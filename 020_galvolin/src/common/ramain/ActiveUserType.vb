@@ -7,5 +7,10 @@ Public Enum ActiveUserType
     DICTANET = 2
     WW_INTERFACE = 3
     DRAGON_DICTATE = 4
+    ' Named by callers in other parts.
+    eAUTypeDD
+    eAUTypeDNT
+    eAUTypeRA
+    eAUTypeWW
 End Enum
 End Namespace

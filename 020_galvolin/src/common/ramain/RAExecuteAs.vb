@@ -9,5 +9,9 @@ Public Enum RaExecuteAs
     Auto = &H1
     NonVirtual = &H2
     Virtual = &H3
+    ' Named by callers in other parts.
+    NativeApp
+    Process
+    RuntimeController
 End Enum
 End Namespace

@@ -25,6 +25,13 @@ Public Enum RAPROGRAMSTARTRESULTS As Integer
     RAPROGRAM_START_SUCCESS = 0     'Alles bestens
     RAPROGRAM_START_FAILED = 1      'SELVOLIO konnte nicht gestartet werden.
     RAPROGRAM_ALREADY_RUNS = 2      'Verweis auf die laufende SELVOLIO-Sitzung
+    ' Named by callers in other parts.
+    Already_Exist
+    C_SUCCESS
+    Ok
+    RA_ProgramStartFailed
+    RAPSR6_FILENICHTGEFUNDEN
+    Start_Error
 End Enum
 
 End Namespace

@@ -13,6 +13,26 @@ Public Enum RARMXStatus
     RARMXSELVOLIO_8_KM = &H80
     RARMXMY_SELVOLIO = &H100
     RARMXSELVOLIO_1 = &H200
+    ' Named by callers in other parts.
+    AddRMXStatus
+    cInstallKeine
+    cPDFEmailExport
+    cSelvoLio2000RunningInRMX
+    cTouchByRMX
+    GCLRMXSELVOLIO_6_KM_7_KM
+    GCLRMXSELVOLIO_6_KM_8_KM
+    GCLRMXSELVOLIO_6_KM_NET
+    GCLRMXSELVOLIO_7_KM_8_KM
+    GCLRMXSELVOLIO_7_KM_NET
+    InitOK
+    None
+    RARMXSTATUS_Erledigt
+    RAStart
+    RIC_Main
+    RM1Junior
+    Rmx_1
+    Server
+    [Shared]
 End Enum
 
 End Namespace

@@ -10,6 +10,8 @@ Public Enum ZipCompressionLevel
     Lowest = 1                  'am schlechtesten komprimiert.
     Normal = 6                  'Ausgewogenes Veh'ltnis
     Highest = 9                 'Am besten komprimiert.
+    ' Named by callers in other parts.
+    Compress_Level_High
 End Enum
 
 End Namespace

@@ -10,5 +10,10 @@ Public Enum RAPrinterExceptionsType
     CanNotInitilizeAppException
     CanNotSetAppPrinterException
     CanNotAppLoadFileException
+    ' Named by callers in other parts.
+    ERR_RAPRINT_CANTSETPRINTER
+    ERR_RAPRINT_OPENDOC
+    PRINTDOCFAILED
+    PRINTFILENOTFOUND
 End Enum
 End Namespace
