@@ -134,8 +134,10 @@ namespace Tests.Cs
             var output = Path.GetTempFileName();
             var option = XPTrace.TraceOutputOption;
             var outputFile = XPTrace.OutputFile;
+            var only = XPTrace.TraceOnlySysDebug;
             XPTrace.TraceOutputOption = XPTraceOutput.ToFile;
             XPTrace.OutputFile = output;
+            XPTrace.TraceOnlySysDebug = XPtraceSysDebug.SysErr;
             try
             {
                 var repository = LogManager.CreateRepository("Part021-" + Guid.NewGuid());
@@ -154,6 +156,7 @@ namespace Tests.Cs
             {
                 XPTrace.TraceOutputOption = option;
                 XPTrace.OutputFile = outputFile;
+                XPTrace.TraceOnlySysDebug = only;
             }
         }
 
