@@ -14,7 +14,7 @@ Public Interface IRundung
     ''' <returns>Der gerundete Wert.</returns>
     ''' <exception cref="System.ArgumentException">Unbekannte Rundungsmethode.
     ''' Tritt in Debug-Versionen auf.</exception>
-    Function Runde(wert As Double, nachkommastellen As Byte,
-                   methode As TRundungsmethode) As Double
+    Function Runde(wert As Double, Optional nachkommastellen As Byte = 2,
+                   Optional methode As TRundungsmethode = TRundungsmethode.rmKaufmaennisch) As Double
 End Interface
 End Namespace

@@ -23,6 +23,10 @@ Namespace Financial
         zzQuartal
         zzMonat
         zzTag
+        ' Names of the callers (012 Forderungskonto): day-count conventions whose rates are yearly.
+        Taeglich = zzJahr
+        T30_360 = zzJahr
+        ActActAbBGB212 = zzJahr
     End Enum
 
     Public Enum TZinsmethode
@@ -48,6 +52,24 @@ Namespace Financial
         ''' <summary>Die "Deutsche Bankenmethode" gilt ohne Februar 30 Tage</summary>
         zmBankenmethodeOhneFebruar30Tage
 
+        ' Names of the callers (007 clsFunktionen, 012 Interest and Forderungskonto). Without the
+        ' bank method the callers count actual days over 360 ("a365_360"), with it 30/360.
+        Deutschland = zmEurozinsmethode
+        Bankenmethode_Februar_mit_30_Tage = zmBankenmethodeFebruar30Tage
+        Bankenmethode_Februar_mit_28_und_29_Tage = zmBankenmethodeOhneFebruar30Tage
+        Kalender = zmEffektivzinsmethode
+        EuroMethodeTaggenau360 = zmEurozinsmethode
+        Bankenmethode30Per360 = zmBankenmethodeFebruar30Tage
+        Bankenmethode5Per360 = zmBankenmethodeOhneFebruar30Tage
+        Amerikanische = zmAmerikanischeZinsmethode
+        Deutsche = zmDeutscheZinsmethode
+        Englische = zmEnglischeZinsmethode
+        Zinsjahr = zmDeutscheZinsmethode
+        Tagzinsmethode = zmEurozinsmethode
+        a365_360 = zmEurozinsmethode
+        Bankenmethode = zmDeutscheZinsmethode
+        GermanBanksMethod = zmDeutscheZinsmethode
+
     End Enum
 
     Public Enum TIntervalltyp
@@ -60,6 +82,8 @@ Namespace Financial
         rmMathematisch
         rmKaufmaennisch
         rm10Cent
+        kaufmaennisch = rmKaufmaennisch
+        kfm = rmKaufmaennisch
     End Enum
 
     ''' <summary>

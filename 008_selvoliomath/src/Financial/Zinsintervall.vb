@@ -12,6 +12,8 @@ Namespace Financial
         Tag
         Monat
         Jahr
+        ''' <summary>The name 007 uses: a yearly rate over the days of the year.</summary>
+        Tag_im_Jahr = Jahr
     End Enum
 
 End Namespace

@@ -122,8 +122,8 @@ Friend Class Zinsrechner
                 ' maximum is applied last, so it wins if the bounds cross. Example: base 3,
                 ' surcharge 2, max 4 gives 4.
                 _ZinsSatz = _We.Zinssatz + dZinssatz
-                _ZinsSatz = Math.Max(dZinssatzMin, _ZinsSatz)
-                _ZinsSatz = Math.Min(dZinssatzMax, _ZinsSatz)
+                _ZinsSatz = System.Math.Max(dZinssatzMin, _ZinsSatz)
+                _ZinsSatz = System.Math.Min(dZinssatzMax, _ZinsSatz)
                 ' A sub-interval ends the day before the next entry takes effect, or at dtEnd if
                 ' that comes first.
                 _LetzterTagIntervall = _WeNext.ErsterTag.AddDays(-1.0)
@@ -205,7 +205,7 @@ Friend Class Zinsrechner
 
         Dim result As Zinsergebnis = Nothing
         If sonderzinsTabelle Is Nothing Then
-            result = BerechneLineareVerzinsung(dtStart, dtEnd, dStartKapital, dZinssatz, bZusaetzlicherZinstag, methode, zeitraum, True)
+            result = BerechneLineareVerzinsung(dtStart, dtEnd, dStartKapital, dZinssatz, bZusaetzlicherZinstag, methode, zeitraum, bRunden)
         Else
             result = BerechneLineareVerzinsung(dtStart, dtEnd, dStartKapital, dZinssatz, dZinssatzMin, dZinssatzMax, bZusaetzlicherZinstag, sonderzinsTabelle, methode, zeitraum, bRunden)
         End If
@@ -383,27 +383,27 @@ Friend Class Zinsrechner
             nOffset = If(intervalltyp = TIntervalltyp.itErsterLetzerTag, 1, 0)
             Dim nVon As Integer = dtEnd.Day - dtStart.Day
             ' Capping at 29 makes a 31st behave like a 30th inside one month.
-            Dim _t2 As Integer = Math.Min(nVon, 29)
+            Dim _t2 As Integer = System.Math.Min(nVon, 29)
             _t1 = nOffset + _t2
         Else
             ' A start on the 31st counts like the 30th. Example: 15 Jan to 10 Mar 2023, last day
             ' counted: 15 + 10 + one month of 30 = 55 days.
-            Dim nVon As Integer = Math.Min(dtStart.Day, 30)
+            Dim nVon As Integer = System.Math.Min(dtStart.Day, 30)
             nOffset = If(intervalltyp = TIntervalltyp.itErsterTag OrElse intervalltyp = TIntervalltyp.itErsterLetzerTag, 1, 0)
             Dim _tStart As Integer = 30 - nVon + nOffset
-            nVon = Math.Min(dtEnd.Day - 1, 29)
+            nVon = System.Math.Min(dtEnd.Day - 1, 29)
             nOffset = If(intervalltyp = TIntervalltyp.itErsterLetzerTag OrElse intervalltyp = TIntervalltyp.itLetzterTag, 1, 0)
             Dim _t2 As Integer = nVon + nOffset
             _t1 = _t2 + _tStart
             If dtStart.Year = dtEnd.Year Then
-                _t1 = _t1 + Math.Max(0, dtEnd.Month - dtStart.Month - 1) * 30
+                _t1 = _t1 + System.Math.Max(0, dtEnd.Month - dtStart.Month - 1) * 30
             Else
                 ' Across years this counts the remaining months of the start year and the months
                 ' before the end month in the end year. Each full year between adds 360.
-                _t1 = _t1 + Math.Max(0, 12 - dtStart.Month) * 30 + Math.Max(0, dtEnd.Month - 1) * 30
+                _t1 = _t1 + System.Math.Max(0, 12 - dtStart.Month) * 30 + System.Math.Max(0, dtEnd.Month - 1) * 30
             End If
 
-            _t1 = _t1 + Math.Max(0, dtEnd.Year - dtStart.Year - 1) * 360
+            _t1 = _t1 + System.Math.Max(0, dtEnd.Year - dtStart.Year - 1) * 360
         End If
 
         _Zinsergebnis.Zinstage = _t1
@@ -461,8 +461,9 @@ Friend Class Zinsrechner
         Dim nK2 As Integer = nN2 + nOffset
 
         ' Partial years use actual days, and each full year between counts 360. Example: 31 Dec
-        ' 2023 to 1 Jan 2024, last day counted: 0 + 1 + 0 = 1.
-        Dim nTage As Integer = nK1 + nK2 + nY * 360
+        ' 2023 to 1 Jan 2024, last day counted: 0 + 1 + 0 = 1. Within one year both parts cover
+        ' that year, so its real length comes off.
+        Dim nTage As Integer = nK1 + nK2 + If(nY < 0, -GetDaysOfYear(dtStart.Year), nY * 360)
 
         _Zinsergebnis.Zinstage = nTage
         _Zinsergebnis.Zeitintervall = New KeyValuePair(Of DateTime, DateTime)(dtStart, dtEnd)
@@ -515,21 +516,27 @@ Friend Class Zinsrechner
         Dim nK2 As Integer = nN2 + nOffset
 
         ' Same structure as the Euro method, but full years count 365 and the divisor is 365.
-        Dim nTage As Integer = nK1 + nK2 + nY * 365
+        Dim nTage As Integer = nK1 + nK2 + If(nY < 0, -GetDaysOfYear(dtStart.Year), nY * 365)
 
         _Zinsergebnis.Zinstage = nTage
         _Zinsergebnis.Zeitintervall = New KeyValuePair(Of DateTime, DateTime)(dtStart, dtEnd)
 
+        Dim zs As Double
         Select Case zeitraum
             Case TZeitraum.zzJahr
+                zs = dZinssatz
             Case TZeitraum.zzHalbjahr
+                zs = dZinssatz * 2.0
             Case TZeitraum.zzQuartal
+                zs = dZinssatz * 4.0
             Case TZeitraum.zzMonat
+                zs = dZinssatz * 12.0
             Case TZeitraum.zzTag
+                zs = dZinssatz * 365.0
         End Select
 
         _Zinsergebnis.Zinssatz = dZinssatz
-        _Zinsergebnis.Ergebnis = dStartKapital * (dZinssatz / 100.0) * (nTage / 365.0)
+        _Zinsergebnis.Ergebnis = dStartKapital * (zs / 100.0) * (nTage / 365.0)
         _Zinsergebnis.Tageszins = _Zinsergebnis.Ergebnis / _Zinsergebnis.Zinstage
 
         If bRunden Then
@@ -558,7 +565,7 @@ Friend Class Zinsrechner
         If dtStart.Year = dtEnd.Year AndAlso dtStart.Month = dtEnd.Month Then
             nOffset = If(intervalltyp = TIntervalltyp.itErsterLetzerTag, 1, 0)
             Dim nVon As Integer = dtEnd.Day - dtStart.Day
-            Dim _t2 As Integer = Math.Min(nVon, 29)
+            Dim _t2 As Integer = System.Math.Min(nVon, 29)
             _t1 = nOffset + _t2
         Else
             ' A start in February measures the rest of the month against 28 or 29 days instead of
@@ -566,21 +573,21 @@ Friend Class Zinsrechner
             If dtStart.Month = 2 Then
                 nMonatstage = If(DateTime.IsLeapYear(dtStart.Year), 29, 28)
             End If
-            Dim nVon As Integer = nMonatstage - Math.Min(dtStart.Day, 30)
+            Dim nVon As Integer = nMonatstage - System.Math.Min(dtStart.Day, 30)
             nOffset = If(intervalltyp = TIntervalltyp.itErsterTag OrElse intervalltyp = TIntervalltyp.itErsterLetzerTag, 1, 0)
             Dim _tStart As Integer = nVon + nOffset
 
-            nVon = Math.Min(dtEnd.Day - 1, 29)
+            nVon = System.Math.Min(dtEnd.Day - 1, 29)
             nOffset = If(intervalltyp = TIntervalltyp.itErsterLetzerTag OrElse intervalltyp = TIntervalltyp.itLetzterTag, 1, 0)
             Dim _t2 As Integer = nVon + nOffset
             _t1 = _t2 + _tStart
             If dtStart.Year = dtEnd.Year Then
-                _t1 = _t1 + Math.Max(0, dtEnd.Month - dtStart.Month - 1) * 30
+                _t1 = _t1 + System.Math.Max(0, dtEnd.Month - dtStart.Month - 1) * 30
             Else
-                _t1 = _t1 + Math.Max(0, 12 - dtStart.Month) * 30 + Math.Max(0, dtEnd.Month - 1) * 30
+                _t1 = _t1 + System.Math.Max(0, 12 - dtStart.Month) * 30 + System.Math.Max(0, dtEnd.Month - 1) * 30
             End If
 
-            _t1 = _t1 + Math.Max(0, dtEnd.Year - dtStart.Year - 1) * 360
+            _t1 = _t1 + System.Math.Max(0, dtEnd.Year - dtStart.Year - 1) * 360
         End If
 
         ' Every February lying fully inside the range is reduced from 30 days to 28, or 29 in a

@@ -38,7 +38,7 @@ Friend Class ZinsrechnerAlternative
                     If _rand = RandtageBeruecksichtigen.Beide Then
                         _inDays = totalDaysHelper
                     ElseIf _rand = RandtageBeruecksichtigen.None Then
-                        _inDays = Math.Max(totalDaysHelper - 2, 0)
+                        _inDays = System.Math.Max(totalDaysHelper - 2, 0)
                     Else
                         _inDays = totalDaysHelper - 1
                     End If
@@ -272,7 +272,7 @@ Friend Class ZinsrechnerAlternative
         ' Ergebnisse runden
         If bRunden Then
             For Each teilErgebnis In teilErgebnisse
-                teilErgebnis.Zinsbetrag = Math.Round(teilErgebnis.Zinsbetrag, 2)
+                teilErgebnis.Zinsbetrag = System.Math.Round(teilErgebnis.Zinsbetrag, 2)
             Next teilErgebnis
         End If
 
@@ -372,7 +372,7 @@ Friend Class ZinsrechnerAlternative
         End If
 
         ' Nicht übermäßig negativ:
-        Return Math.Max(result, 0D)
+        Return System.Math.Max(result, 0D)
     End Function
 
     Private Function GetZinsergebnis(zeitraumHelper As ZeitraumZinssatz, betrag As Decimal, intervall As Zinsintervall, methode As TZinsmethode) As ZinsergebnisAlternative

@@ -895,7 +895,7 @@ Friend Class ZinsrechnerSelvoLio
         Dim anzTage As Integer = dtEnd.Year - dtStart.Year - 1
         Dim anzTageJahrStart As Integer = zuschaetzlicherZinstag + letzterTagVomJahr.Date.Subtract(dtStart.Date).Days
         Dim anzTageJahrEnd As Integer = dtEnd.Date.Subtract(ersterTagVomJahr.Date).Days
-        Return dStartKapital * (dZinssatz / 100) * ((anzTageJahrStart + anzTageJahrEnd + anzTage * 360) / CDbl(360))
+        Return dStartKapital * (dZinssatz / 100) * ((anzTageJahrStart + anzTageJahrEnd + If(anzTage < 0, -GetDaysPerYear(dtStart.Year), anzTage * 360)) / CDbl(360))
     End Function
 
     Private Function BerechneLineareVerzinsungEnglischeZinsmethode(dtStart As Date, dtEnd As Date, dStartKapital As Double, dZinssatz As Double, bZusaetzlicherZinstag As Boolean) As Double
@@ -910,7 +910,7 @@ Friend Class ZinsrechnerSelvoLio
         Dim anzTage As Integer = dtEnd.Year - dtStart.Year - 1
         Dim anzTageJahrStart As Integer = zuschaetzlicherZinstag + letzterTagVomJahr.Date.Subtract(dtStart.Date).Days
         Dim anzTageJahrEnd As Integer = dtEnd.Date.Subtract(ersterTagVomJahr.Date).Days
-        Return dStartKapital * (dZinssatz / 100) * ((anzTageJahrStart + anzTageJahrEnd + anzTage * 365) / 365)
+        Return dStartKapital * (dZinssatz / 100) * ((anzTageJahrStart + anzTageJahrEnd + If(anzTage < 0, -GetDaysPerYear(dtStart.Year), anzTage * 365)) / 365)
     End Function
 
     ''' <summary>
