@@ -8,9 +8,9 @@ Public Module Cmd008
     Private ReadOnly De As New CultureInfo("de-DE")
     Private ReadOnly Inv As CultureInfo = CultureInfo.InvariantCulture
 
-    <Command("zins-periode", "<von> <bis> <kapital> <satz> <methode> <zeitraum> [zusatztag] [feb30] [runden]  interest (SelvoLio engine)")>
+    <Command("zins-periode", "<von> <bis> <kapital> <satz> <methode> <zeitraum> [zusatztag] [feb30] [ungerundet]  interest (SelvoLio engine)")>
     Public Function Periode(args As String()) As Integer
-        Need(args, 6, "zins-periode 15.01.2024 20.03.2024 10000 3.6 zmDeutscheZinsmethode zzJahr [zusatztag] [feb30] [runden]")
+        Need(args, 6, "zins-periode 15.01.2024 20.03.2024 10000 3.6 zmDeutscheZinsmethode zzJahr [zusatztag] [feb30] [ungerundet]")
         Dim engine = Factory.GetZinsberechnerSelvoLio(Flag(args, 7), Flag(args, 6))
         Dim r = engine.BerechneLineareVerzinsung(D(args(0)), D(args(1)), N(args(2)), N(args(3)), Flag(args, 6), M(args(4)), Z(args(5)), Not Flag(args, 8))
         Show(r)
