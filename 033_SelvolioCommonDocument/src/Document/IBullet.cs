@@ -1,5 +1,4 @@
 using Selvolio.Common.Document.Core;
-using Selvolio.Common.Document.Utilities;
 using System;
 
 namespace Selvolio.Common.Document.Document

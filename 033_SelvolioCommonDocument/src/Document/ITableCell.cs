@@ -18,4 +18,9 @@ namespace Selvolio.Common.Document.Document
         /// </summary>
         Core.BorderLocations? Border { get; set; }
     }
+
+    public interface ITableCell<out TContent> : ITableCell, ICell<TContent>
+            where TContent : IDocumentPart
+    {
+    }
 }

@@ -2,6 +2,7 @@ using System.Drawing;
 using Selvolio.Common.Document.Core;
 using Selvolio.Common.Document.Formular.Extensions;
 using Color = Selvolio.Common.Document.Core.Color;
+using FontStyle = System.Drawing.FontStyle;
 
 namespace Selvolio.Common.Document.Formular
 {
@@ -178,10 +179,10 @@ namespace Selvolio.Common.Document.Formular
         public Color CheckBoxColor { get; set; } = Color.Black;
         public Margins CheckBoxLabelPadding { get; }
             = new Margins(
-                l: Length.Zero,
-                t: Length.Millimeter * 0.7,
-                r: Length.Millimeter * 1.3,
-                b: Length.Millimeter * 0.7
+                left: Length.Zero,
+                top: Length.Millimeter * 0.7,
+                right: Length.Millimeter * 1.3,
+                bottom: Length.Millimeter * 0.7
               );
         /// <summary>
         /// Larger top and bottom padding than for labels, because text boxes have a larger minimum
@@ -189,10 +190,10 @@ namespace Selvolio.Common.Document.Formular
         /// </summary>
         public Margins CheckBoxTextBoxPadding { get; }
             = new Margins(
-                l: Length.Zero,
-                t: Length.Millimeter * 1.25,
-                r: Length.Millimeter * 1.3,
-                b: Length.Millimeter * 1.25
+                left: Length.Zero,
+                top: Length.Millimeter * 1.25,
+                right: Length.Millimeter * 1.3,
+                bottom: Length.Millimeter * 1.25
               );
         public Margins CheckBoxTextElementPadding { get; } = new Margins(Length.Zero);
         public Alignment CheckBoxVerticalAlignment { get; set; } = Alignment.Near;

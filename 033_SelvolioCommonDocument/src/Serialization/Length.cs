@@ -28,7 +28,7 @@ namespace Selvolio.Common.Document.Serialization
 
         public Length(Core.Length length)
         {
-            InMilliMeter = length.InMillimeter;
+            InMilliMeter = (double)length.InMillimeter;
         }
 
         public override string ToString()

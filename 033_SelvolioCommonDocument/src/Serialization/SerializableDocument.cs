@@ -55,14 +55,14 @@ namespace Selvolio.Common.Document.Serialization
         #endregion
 
         public Doc.IImage AddSignet(string file, Core.Length2D desiredSize) => this.Document.AddSignet(file, desiredSize);
-        public Doc.IImage AddSignet(Image image, Core.Length2D desiredSize) => this.Document.AddSignet(image, desiredSize);
+        public Doc.IImage AddSignet(System.Drawing.Image image, Core.Length2D desiredSize) => this.Document.AddSignet(image, desiredSize);
         public void AddSignet(Doc.IImage image) => this.Document.AddSignet(image);
         public void RemoveSignet() => this.Document.RemoveSignet();
 
         public Doc.IParagraph AddParagraph() => this.Document.AddParagraph();
         public Doc.ITable AddTable(int columnCount) => this.Document.AddTable(columnCount);
         public Doc.IImage AddImage(string file, Core.Length2D desiredSize) => this.Document.AddImage(file, desiredSize);
-        public Doc.IImage AddImage(Image image, Core.Length2D desiredSize) => this.Document.AddImage(image, desiredSize);
+        public Doc.IImage AddImage(System.Drawing.Image image, Core.Length2D desiredSize) => this.Document.AddImage(image, desiredSize);
         public Doc.IPageBreak AddPageBreak() => this.Document.AddPageBreak();
         public void Add(Doc.IDocumentPart documentPart) => this.Document.Add(documentPart);
 

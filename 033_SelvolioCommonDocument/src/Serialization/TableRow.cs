@@ -34,7 +34,7 @@ namespace Selvolio.Common.Document.Serialization
         /// </summary>
         public void ApplyTo(Doc.ITableRow tableRow)
         {
-            this.ApplyTo((Doc.IDocumentPart)tableRow);
+            this.ApplyTo((Doc.IWriteableDocumentPart)tableRow);
             // Throws if Cells is null, as in data that has no cells member.
             foreach (TableCell tableCell in this.Cells)
             {

@@ -40,7 +40,7 @@ namespace Selvolio.Common.Document.Serialization
 
         public void ApplyTo(Doc.ITextContainer textContainer)
         {
-            this.ApplyTo((Doc.IDocumentPart)textContainer);
+            this.ApplyTo((Doc.IWriteableDocumentPart)textContainer);
             // Tab stops are added before the texts, in stored order.
             Tabstops?.ForEach(t => textContainer.AddTabStop(t.Build()));
             // Throws if Texts is null, as in data without a texts member.

@@ -570,7 +570,7 @@ namespace Selvolio.Common.Document.Document.Implementation
                 {
                     using (Graphics graphics = Graphics.FromImage(result))
                     {
-                        graphics.DrawImage(image, new Rectangle(0, 0, image.Width, image.Height));
+                        graphics.DrawImage(image, new System.Drawing.Rectangle(0, 0, image.Width, image.Height));
                         using (MemoryStream stream = new MemoryStream())
                         {
                             result.Save(stream, ImageFormat.Png);
