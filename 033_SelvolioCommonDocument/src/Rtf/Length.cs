@@ -66,7 +66,7 @@ namespace Selvolio.Common.Document.Rtf
 
         public override string ToString()
         {
-            return $"{this.InTwips} twips ({this.InCm:0.0000} cm";
+            return $"{this.InTwips} twips ({this.InCm:0.0000} cm)";
         }
 
         /// <summary>

@@ -52,8 +52,8 @@ namespace Selvolio.Common.Document.Rtf
 
 
         /// <summary>
-        /// With no style set, each read returns a fresh Style, so reads never return the same
-        /// instance twice and changes to it are lost.
+        /// With no style set, the first read creates a plain Style that later reads return, so the
+        /// measured fonts and the rows look up the same instance.
         /// </summary>
         public Style DefaultCellStyle
         {
@@ -61,7 +61,7 @@ namespace Selvolio.Common.Document.Rtf
             {
                 if (_defaultCellStyle == null)
                 {
-                    return new Style();
+                    _defaultCellStyle = new Style();
                 }
                 return _defaultCellStyle;
             }
@@ -457,8 +457,6 @@ namespace Selvolio.Common.Document.Rtf
             Dictionary<Style, Font> resultingDict = new Dictionary<Style, Font>();
             foreach (var cell in this.Rows)
             {
-                // A fresh default Style on every call means rows without a style can each add
-                // their own entry if Style uses reference equality.
                 var theStyle = cell.Style ?? this.DefaultCellStyle;
                 if (!resultingDict.ContainsKey(theStyle))
                 {

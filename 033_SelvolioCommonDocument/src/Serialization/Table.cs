@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.Serialization;
 
 using Doc = Selvolio.Common.Document.Document;
@@ -68,20 +69,56 @@ namespace Selvolio.Common.Document.Serialization
         {
         }
 
-        /// <summary>
-        /// Always throws, so a document containing a table cannot be serialized yet.
-        /// </summary>
+        [DataMember(Name = "columnSetup", EmitDefaultValue = false)]
+        public List<ColumnSetup> ColumnSetup { get; set; }
+
         public Table(Doc.ITable table) : base(table)
         {
-            throw new System.NotImplementedException("Implement ColumnSetup Serialization!");
+            ColumnCount = table.ColumnCount;
+            ShowHeader = table.ShowHeader;
+            Border = table.Border;
+            BorderColor = new Color(table.BorderColor);
+            BorderThickness = new Length(table.BorderThickness);
+            Header = new TableRow(table.Header);
+            Rows = table.Rows.Select(r => new TableRow(r)).ToList();
+            TableAlignment = table.TableAlignment;
+            StretchToFullWidth = table.StretchToFullWidth;
+            ColumnWidthStyle = table.ColumnWidthStyle;
+            ColumnWidthsProperties = table.ColumnWidthsProperties;
+            DefaultVerticalContentAlignment = table.DefaultVerticalContentAlignment;
+            DefaultHorizontalContentAlignment = table.DefaultHorizontalContentAlignment;
+            DefaultCellMargins = new Margins(table.DefaultCellMargins);
+            DefaultCellPadding = new Margins(table.DefaultCellPadding);
+            ColumnSetup = table.ColumnSetup.Select(c => new ColumnSetup(c)).ToList();
         }
 
         /// <summary>
-        /// Always throws, so tables cannot be rebuilt from serialized data.
+        /// The table defaults are set before the rows, because the rows restore the cell margins
+        /// and padding that were left out as equal to them.
         /// </summary>
         public Doc.ITable Build()
         {
-            throw new System.NotImplementedException("Implement ColumnSetup Serialization!");
+            Doc.ITable table = Doc.Implementation.DocumentFactory.CreateTable(ColumnCount);
+            this.ApplyTo(table);
+            table.ShowHeader = ShowHeader;
+            table.Border = Border;
+            table.BorderColor = BorderColor.AsCoreColor();
+            table.BorderThickness = BorderThickness.AsCoreLength();
+            table.TableAlignment = TableAlignment;
+            table.StretchToFullWidth = StretchToFullWidth;
+            table.ColumnWidthStyle = ColumnWidthStyle;
+            ColumnWidthsProperties?.CopyTo(table.ColumnWidthsProperties, 0);
+            table.DefaultVerticalContentAlignment = DefaultVerticalContentAlignment;
+            table.DefaultHorizontalContentAlignment = DefaultHorizontalContentAlignment;
+            DefaultCellMargins.ApplyTo(table.DefaultCellMargins);
+            DefaultCellPadding.ApplyTo(table.DefaultCellPadding);
+            for (int i = 0; i < (ColumnSetup?.Count ?? 0); i++)
+            {
+                ColumnSetup[i].ApplyTo(table.ColumnSetup[i]);
+            }
+            Header?.ApplyTo(table.Header);
+            Rows?.ForEach(r => r.ApplyTo(table.AddRow()));
+            return table;
         }
     }
 }
