@@ -104,13 +104,13 @@ namespace SELVOLIO.SA.Core
             // dann die Optimierungsdatei loeschen.
             if (string.IsNullOrEmpty(accFoundFile) == false)
             {
-                if (Util.IsFileOutOfDate(accFileWithPath, numberOfDaysUntilExpired) == true)
+                if (Util.IsFileOutOfDate(accFoundFile, numberOfDaysUntilExpired) == true)
                 {
-                    Util.DeleteFile(accFileWithPath);
+                    Util.DeleteFile(accFoundFile);
                 }
                 else if (Util.IsSameFileVersion(exeFile, GetVersionStringFromAcceleratorFileName(exeFile, accFoundFile), false) == false)
                 {
-                    Util.DeleteFile(accFileWithPath);
+                    Util.DeleteFile(accFoundFile);
                 }
             }
             // SetProfileRoot has to come before StartProfile, otherwise StartProfile does nothing.

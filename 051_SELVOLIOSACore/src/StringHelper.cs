@@ -27,6 +27,14 @@ namespace SELVOLIO.SA.Core
         }
 
         /// <summary>
+        /// Extrahiert den String zwischen den Begrenzungsstrings (ohne diese); ein leerer Begrenzer steht für Anfang bzw. Ende.
+        /// </summary>
+        static public string ExtractString(string value, string startDelimiter, string endDelimiter)
+        {
+            return ExtractString(value, startDelimiter, endDelimiter, 0, false, false, false);
+        }
+
+        /// <summary>
         /// Extrahiert einen String anhand der übergebenen Begrenzungsstrings.
         /// </summary>
         static public string ExtractString(string value, string startDelimiter, string endDelimiter, int startIndex)

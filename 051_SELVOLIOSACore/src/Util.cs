@@ -2489,6 +2489,11 @@ namespace SELVOLIO.SA.Core
             }
         }
 
+        public static string GetTempDirectory()
+        {
+            return GetTempDirectory("", false);
+        }
+
         public static string GetTempDirectory(string tempSubDirectory, bool createTempSubDirectory)
         {
             // The result always ends with a backslash. When creation was requested but failed, ""

@@ -194,8 +194,8 @@ namespace SELVOLIO.SA.Core
 			userName = "";
 
 			try {
-				domain = Helpers.StringHelper.ExtractString(account, "", "\\");
-				userName = Helpers.StringHelper.ExtractString(account, @"\", "");
+				domain = StringHelper.ExtractString(account, "", "\\");
+				userName = StringHelper.ExtractString(account, @"\", "");
 
 				// An account without a backslash leaves both parts empty, so the whole account
 				// becomes the user name. A null account becomes "".
