@@ -1,5 +1,5 @@
 using System;
-using Selvolio.Central.ComponentModel;
+using talrevik.central.Core;
 using System.Net;
 using System.IO;
 

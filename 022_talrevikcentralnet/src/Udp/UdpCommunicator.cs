@@ -5,7 +5,7 @@ using System.Threading;
 using System.Collections;
 using System.Collections.Generic;
 
-using Selvolio.Central.ComponentModel;
+using talrevik.central.Core;
 
 namespace talrevik.central.net.Udp
 {

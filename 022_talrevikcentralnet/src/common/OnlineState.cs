@@ -1,6 +1,7 @@
 namespace talrevik.central.net.common
 {
     using System;
+    using System.Configuration;
     using System.Net;
     using System.Net.Sockets;
 
@@ -8,11 +9,18 @@ namespace talrevik.central.net.common
 
     public class OnlineState
     {
+        // The hosts the checks ask: app settings "online.Url", "online.TcpHost", "online.TcpPort" and
+        // "online.WebUrl", else the named ones (the start and the tests point them at this machine).
+        public static string IsOnlineUrl = ConfigurationManager.AppSettings["online.Url"] ?? "http://www.online-service.example/scripts/isonline.asp";
+        public static string TcpHost = ConfigurationManager.AppSettings["online.TcpHost"] ?? "google.com";
+        public static int TcpPort = int.Parse(ConfigurationManager.AppSettings["online.TcpPort"] ?? "80");
+        public static string WebRequestUrl = ConfigurationManager.AppSettings["online.WebUrl"] ?? "http://www.google.de";
+
         public static bool Is_Online()
         {
             HttpHandler handler = new HttpHandler();
             NavigateParams @params = new NavigateParams();
-            @params.RequestURL = "http://www.online-service.example/scripts/isonline.asp";
+            @params.RequestURL = IsOnlineUrl;
 
             bool result = false;
             try
@@ -40,7 +48,7 @@ namespace talrevik.central.net.common
             {
                 using (TcpClient _tcpclient = new TcpClient())
                 {
-                    var result = _tcpclient.BeginConnect("google.com", 80, null, null);
+                    var result = _tcpclient.BeginConnect(TcpHost, TcpPort, null, null);
                     // The wait result is ignored. A connect still pending after one second reads
                     // as not connected and counts as offline.
                     result.AsyncWaitHandle.WaitOne(TimeSpan.FromSeconds(1));
@@ -72,7 +80,7 @@ namespace talrevik.central.net.common
             {
                 bool is_online = false;
 
-                var _request = (HttpWebRequest)WebRequest.Create(new Uri("http://www.google.de"));
+                var _request = (HttpWebRequest)WebRequest.Create(new Uri(WebRequestUrl));
                 // 20000 ms is 20 seconds each for the connect/response and the stream read.
                 _request.Timeout = 20000;
                 _request.ReadWriteTimeout = 20000;

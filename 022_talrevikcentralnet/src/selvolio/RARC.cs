@@ -72,15 +72,24 @@ namespace talrevik.central.net.selvolio
 
 
 
-            // Throws NullReferenceException if the response has no KDNR element. That exception is
-            // not caught in this method.
-            string kdNr = xmlDoc.GetElementsByTagName("KDNR")[0].InnerText;
-
-            // An empty KDNR is the service's way of signalling rejection. The reason is read from
-            // FEHLERTEXT.
-            if (kdNr == "")
+            // An answer without KDNR (or FEHLERTEXT) is a failure like the others: empty result,
+            // the exception text in errorText.
+            string kdNr;
+            try
             {
-                errorText = xmlDoc.GetElementsByTagName("FEHLERTEXT")[0].InnerText;
+                kdNr = xmlDoc.GetElementsByTagName("KDNR")[0].InnerText;
+
+                // An empty KDNR is the service's way of signalling rejection. The reason is read from
+                // FEHLERTEXT.
+                if (kdNr == "")
+                {
+                    errorText = xmlDoc.GetElementsByTagName("FEHLERTEXT")[0].InnerText;
+                }
+            }
+            catch (Exception e)
+            {
+                errorText = e.ToString();
+                return "";
             }
 
             return kdNr;

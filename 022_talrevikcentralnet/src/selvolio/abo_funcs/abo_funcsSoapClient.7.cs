@@ -1,6 +1,4 @@
 namespace talrevik.central.net.selvolio.abo_funcs {
-    [System.Diagnostics.DebuggerStepThroughAttribute()]
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
     public partial class abo_funcsSoapClient : System.ServiceModel.ClientBase<abo_funcsSoap>, abo_funcsSoap {
         public void AlleNutzerInfosOhneBilddatenAsync(int nutzerkennung, string pw, string produktKuerzel, object userState) {
             if ((this.onBeginAlleNutzerInfosOhneBilddatenDelegate == null)) {

@@ -41,11 +41,11 @@ namespace talrevik.central.net.selvolio.rarckdnr {
         
         private System.Threading.SendOrPostCallback ongetRaeUserNameKdNrCompletedDelegate;
         
-        private BeginOperationDelegate onBeginJaldeliaNeuregistrierungDelegate;
+        private BeginOperationDelegate onBeginJurasoftNeuregistrierungDelegate;
         
-        private EndOperationDelegate onEndJaldeliaNeuregistrierungDelegate;
+        private EndOperationDelegate onEndJurasoftNeuregistrierungDelegate;
         
-        private System.Threading.SendOrPostCallback onJaldeliaNeuregistrierungCompletedDelegate;
+        private System.Threading.SendOrPostCallback onJurasoftNeuregistrierungCompletedDelegate;
         
         private BeginOperationDelegate onBeginsetMediathekCounterDelegate;
         
@@ -253,7 +253,7 @@ namespace talrevik.central.net.selvolio.rarckdnr {
         
         public event System.EventHandler<getRaeUserNameKdNrCompletedEventArgs> getRaeUserNameKdNrCompleted;
         
-        public event System.EventHandler<JaldeliaNeuregistrierungCompletedEventArgs> JaldeliaNeuregistrierungCompleted;
+        public event System.EventHandler<JurasoftNeuregistrierungCompletedEventArgs> JurasoftNeuregistrierungCompleted;
         
         public event System.EventHandler<setMediathekCounterCompletedEventArgs> setMediathekCounterCompleted;
         
@@ -515,23 +515,23 @@ namespace talrevik.central.net.selvolio.rarckdnr {
         /// Nine positional string and bool arguments of similar type. Swapping two strings compiles
         /// and sends the wrong fields, so check call sites against this order.
         /// </summary>
-        public string JaldeliaNeuregistrierung(string sFirmenname, string sVorname, string sNachname, string sStrasse, string sPlz, string sOrt, string sEMailAdresse, bool bMailVersenden, string sWebservicePWD) {
-            return base.Channel.JaldeliaNeuregistrierung(sFirmenname, sVorname, sNachname, sStrasse, sPlz, sOrt, sEMailAdresse, bMailVersenden, sWebservicePWD);
+        public string JurasoftNeuregistrierung(string sFirmenname, string sVorname, string sNachname, string sStrasse, string sPlz, string sOrt, string sEMailAdresse, bool bMailVersenden, string sWebservicePWD) {
+            return base.Channel.JurasoftNeuregistrierung(sFirmenname, sVorname, sNachname, sStrasse, sPlz, sOrt, sEMailAdresse, bMailVersenden, sWebservicePWD);
         }
         
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
-        public System.IAsyncResult BeginJaldeliaNeuregistrierung(string sFirmenname, string sVorname, string sNachname, string sStrasse, string sPlz, string sOrt, string sEMailAdresse, bool bMailVersenden, string sWebservicePWD, System.AsyncCallback callback, object asyncState) {
-            return base.Channel.BeginJaldeliaNeuregistrierung(sFirmenname, sVorname, sNachname, sStrasse, sPlz, sOrt, sEMailAdresse, bMailVersenden, sWebservicePWD, callback, asyncState);
+        public System.IAsyncResult BeginJurasoftNeuregistrierung(string sFirmenname, string sVorname, string sNachname, string sStrasse, string sPlz, string sOrt, string sEMailAdresse, bool bMailVersenden, string sWebservicePWD, System.AsyncCallback callback, object asyncState) {
+            return base.Channel.BeginJurasoftNeuregistrierung(sFirmenname, sVorname, sNachname, sStrasse, sPlz, sOrt, sEMailAdresse, bMailVersenden, sWebservicePWD, callback, asyncState);
         }
         
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
-        public string EndJaldeliaNeuregistrierung(System.IAsyncResult result) {
-            return base.Channel.EndJaldeliaNeuregistrierung(result);
+        public string EndJurasoftNeuregistrierung(System.IAsyncResult result) {
+            return base.Channel.EndJurasoftNeuregistrierung(result);
         }
         
-        private System.IAsyncResult OnBeginJaldeliaNeuregistrierung(object[] inValues, System.AsyncCallback callback, object asyncState) {
+        private System.IAsyncResult OnBeginJurasoftNeuregistrierung(object[] inValues, System.AsyncCallback callback, object asyncState) {
             // Indexes 0 to 8 must match the order of the array built in
-            // JaldeliaNeuregistrierungAsync. Index 7 is the only bool.
+            // JurasoftNeuregistrierungAsync. Index 7 is the only bool.
             string sFirmenname = ((string)(inValues[0]));
             string sVorname = ((string)(inValues[1]));
             string sNachname = ((string)(inValues[2]));
@@ -541,38 +541,38 @@ namespace talrevik.central.net.selvolio.rarckdnr {
             string sEMailAdresse = ((string)(inValues[6]));
             bool bMailVersenden = ((bool)(inValues[7]));
             string sWebservicePWD = ((string)(inValues[8]));
-            return this.BeginJaldeliaNeuregistrierung(sFirmenname, sVorname, sNachname, sStrasse, sPlz, sOrt, sEMailAdresse, bMailVersenden, sWebservicePWD, callback, asyncState);
+            return this.BeginJurasoftNeuregistrierung(sFirmenname, sVorname, sNachname, sStrasse, sPlz, sOrt, sEMailAdresse, bMailVersenden, sWebservicePWD, callback, asyncState);
         }
         
-        private object[] OnEndJaldeliaNeuregistrierung(System.IAsyncResult result) {
-            string retVal = this.EndJaldeliaNeuregistrierung(result);
+        private object[] OnEndJurasoftNeuregistrierung(System.IAsyncResult result) {
+            string retVal = this.EndJurasoftNeuregistrierung(result);
             return new object[] {
                     retVal};
         }
         
-        private void OnJaldeliaNeuregistrierungCompleted(object state) {
-            if ((this.JaldeliaNeuregistrierungCompleted != null)) {
+        private void OnJurasoftNeuregistrierungCompleted(object state) {
+            if ((this.JurasoftNeuregistrierungCompleted != null)) {
                 InvokeAsyncCompletedEventArgs e = ((InvokeAsyncCompletedEventArgs)(state));
-                this.JaldeliaNeuregistrierungCompleted(this, new JaldeliaNeuregistrierungCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
+                this.JurasoftNeuregistrierungCompleted(this, new JurasoftNeuregistrierungCompletedEventArgs(e.Results, e.Error, e.Cancelled, e.UserState));
             }
         }
         
-        public void JaldeliaNeuregistrierungAsync(string sFirmenname, string sVorname, string sNachname, string sStrasse, string sPlz, string sOrt, string sEMailAdresse, bool bMailVersenden, string sWebservicePWD) {
-            this.JaldeliaNeuregistrierungAsync(sFirmenname, sVorname, sNachname, sStrasse, sPlz, sOrt, sEMailAdresse, bMailVersenden, sWebservicePWD, null);
+        public void JurasoftNeuregistrierungAsync(string sFirmenname, string sVorname, string sNachname, string sStrasse, string sPlz, string sOrt, string sEMailAdresse, bool bMailVersenden, string sWebservicePWD) {
+            this.JurasoftNeuregistrierungAsync(sFirmenname, sVorname, sNachname, sStrasse, sPlz, sOrt, sEMailAdresse, bMailVersenden, sWebservicePWD, null);
         }
         
-        public void JaldeliaNeuregistrierungAsync(string sFirmenname, string sVorname, string sNachname, string sStrasse, string sPlz, string sOrt, string sEMailAdresse, bool bMailVersenden, string sWebservicePWD, object userState) {
-            if ((this.onBeginJaldeliaNeuregistrierungDelegate == null)) {
-                this.onBeginJaldeliaNeuregistrierungDelegate = new BeginOperationDelegate(this.OnBeginJaldeliaNeuregistrierung);
+        public void JurasoftNeuregistrierungAsync(string sFirmenname, string sVorname, string sNachname, string sStrasse, string sPlz, string sOrt, string sEMailAdresse, bool bMailVersenden, string sWebservicePWD, object userState) {
+            if ((this.onBeginJurasoftNeuregistrierungDelegate == null)) {
+                this.onBeginJurasoftNeuregistrierungDelegate = new BeginOperationDelegate(this.OnBeginJurasoftNeuregistrierung);
             }
-            if ((this.onEndJaldeliaNeuregistrierungDelegate == null)) {
-                this.onEndJaldeliaNeuregistrierungDelegate = new EndOperationDelegate(this.OnEndJaldeliaNeuregistrierung);
+            if ((this.onEndJurasoftNeuregistrierungDelegate == null)) {
+                this.onEndJurasoftNeuregistrierungDelegate = new EndOperationDelegate(this.OnEndJurasoftNeuregistrierung);
             }
-            if ((this.onJaldeliaNeuregistrierungCompletedDelegate == null)) {
-                this.onJaldeliaNeuregistrierungCompletedDelegate = new System.Threading.SendOrPostCallback(this.OnJaldeliaNeuregistrierungCompleted);
+            if ((this.onJurasoftNeuregistrierungCompletedDelegate == null)) {
+                this.onJurasoftNeuregistrierungCompletedDelegate = new System.Threading.SendOrPostCallback(this.OnJurasoftNeuregistrierungCompleted);
             }
-            // Keep in step with the index reads in OnBeginJaldeliaNeuregistrierung.
-            base.InvokeAsync(this.onBeginJaldeliaNeuregistrierungDelegate, new object[] {
+            // Keep in step with the index reads in OnBeginJurasoftNeuregistrierung.
+            base.InvokeAsync(this.onBeginJurasoftNeuregistrierungDelegate, new object[] {
                         sFirmenname,
                         sVorname,
                         sNachname,
@@ -581,7 +581,7 @@ namespace talrevik.central.net.selvolio.rarckdnr {
                         sOrt,
                         sEMailAdresse,
                         bMailVersenden,
-                        sWebservicePWD}, this.onEndJaldeliaNeuregistrierungDelegate, this.onJaldeliaNeuregistrierungCompletedDelegate, userState);
+                        sWebservicePWD}, this.onEndJurasoftNeuregistrierungDelegate, this.onJurasoftNeuregistrierungCompletedDelegate, userState);
         }
         
         /// <summary>

@@ -1,3 +1,4 @@
+using System.Configuration;
 using System.ServiceModel;
 using System.ServiceModel.Channels;
 using System.ServiceModel.Configuration;
@@ -11,6 +12,11 @@ namespace talrevik.central.net.selvolio.rarckdnr
     /// </summary>
     public class rarckdnr_ClientFactory
     {
+        /// <summary>
+        /// The service's address: app setting "rarckdnr.Url", else the vendor's (the start and the tests point it at this machine).
+        /// </summary>
+        public static string EndpointUrl = ConfigurationManager.AppSettings["rarckdnr.Url"] ?? @"https://www.kanzlei-portal.example/WS/rarckdnr/rarckdnr.asmx";
+
         public static rarckdnrSoapClient CreateClient()
         {
             // Add some binding and address.
@@ -18,7 +24,7 @@ namespace talrevik.central.net.selvolio.rarckdnr
             var binding = new BasicHttpBinding(BasicHttpSecurityMode.Transport);
 
             // Transport security requires this address to use https, or the binding rejects it.
-            var endpointAddress = new EndpointAddress(@"https://www.kanzlei-portal.example/WS/rarckdnr/rarckdnr.asmx");
+            var endpointAddress = new EndpointAddress(EndpointUrl);
 
             var myClient = new rarckdnrSoapClient(binding, endpointAddress);
 
