@@ -18,17 +18,23 @@ namespace Tests.Cs
 
         static Part021Tests()
         {
-            // Points the suite's registry at a temporary data folder where the start has set none.
-            var created = Registry.CurrentUser.OpenSubKey(@"Software\SELVOLIO") == null;
+            // Points the suite's registry at a temporary data folder where the start has set none,
+            // and puts the old values back when the tests end.
             var datPath = Registry.GetValue(GlobalKey, "Datpath", null) as string;
-            if (datPath == null || !Directory.Exists(datPath))
+            if (datPath == null || !Directory.Exists(datPath) || Registry.GetValue(GlobalKey, "Exera", null) == null)
             {
+                var names = new[] { "Datpath", "Benutzernummer", "Exera" };
+                var old = names.Select(n => Registry.GetValue(GlobalKey, n, null)).ToArray();
                 var dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "part021-" + Guid.NewGuid().ToString("N"))).FullName;
                 Registry.SetValue(GlobalKey, "Datpath", dir);
                 Registry.SetValue(GlobalKey, "Benutzernummer", "1");
                 Registry.SetValue(GlobalKey, "Exera", dir);
-                if (created)
-                    AppDomain.CurrentDomain.DomainUnload += (s, e) => Registry.CurrentUser.DeleteSubKeyTree(@"Software\SELVOLIO", false);
+                AppDomain.CurrentDomain.DomainUnload += (s, e) =>
+                {
+                    using (var key = Registry.CurrentUser.OpenSubKey(@"Software\SELVOLIO\SELVOLIO\Global", true))
+                        for (int i = 0; i < names.Length; i++)
+                            if (old[i] == null) key.DeleteValue(names[i], false); else key.SetValue(names[i], old[i]);
+                };
             }
         }
 
