@@ -63,7 +63,7 @@ Public Class XPTrace
             If (target And (XPTraceOutput.ToFile Or XPTraceOutput.FILE_SYNCHRONOUS Or XPTraceOutput.Text)) <> 0 AndAlso Not String.IsNullOrEmpty(OutputFile) Then
                 Dim share = If(ShareOutputFileWithOtherProcesses, FileShare.ReadWrite, FileShare.Read)
                 Using stream As New FileStream(OutputFile, FileMode.Append, FileAccess.Write, share),
-                      writer As New StreamWriter(stream, Encoding.UTF8)
+                      writer As New StreamWriter(stream, New UTF8Encoding(False))
                     writer.WriteLine(line)
                 End Using
             End If
