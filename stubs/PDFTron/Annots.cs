@@ -63,7 +63,7 @@ namespace pdftron.PDF
         public void SetBorderStyle(BorderStyle bs) { var d = new PdfDictionary(); d.Elements.SetReal("/W", bs.Width); d.Elements.SetName("/S", "/" + "SDBIU"[(int)bs.S]); A.Elements["/BS"] = d; }
         public void SetBorderStyle(BorderStyle bs, bool oldStyleOnly) => SetBorderStyle(bs);
         public BorderStyle GetBorderStyle() { var d = A.Elements.GetDictionary("/BS"); return new BorderStyle(BorderStyle.Style.e_solid, d?.Elements.GetReal("/W") ?? 1); }
-        public void SetColor(ColorPt c, int components) { A.Color = XColor.FromArgb(c.ToColor()); }
+        public void SetColor(ColorPt c, int components) { var k = c.ToColor(); A.Color = XColor.FromArgb(k.R, k.G, k.B); }
         public void SetColor(ColorPt c) => SetColor(c, 3);
         public ColorPt GetColorAsRGB() { var c = A.Color; return new ColorPt(c.R / 255.0, c.G / 255.0, c.B / 255.0); }
         public void SetCustomData(string key, string value)
@@ -100,6 +100,7 @@ namespace pdftron.PDF
                     var type = a.GetType();
                     if (type == Type.e_Circle) g.DrawEllipse(pen, box);
                     else if (type == Type.e_Square || type == Type.e_FreeText) g.DrawRectangle(pen, box);
+                    SystemFonts.Install();
                     if (!string.IsNullOrEmpty(a.GetContents()))
                         g.DrawString(a.GetContents(), new XFont("Arial", a.A.Elements.GetReal("/FontSize") > 0 ? a.A.Elements.GetReal("/FontSize") : 12), XBrushes.Black, box, XStringFormats.Center);
                     page.Pg.Annotations.Remove(a.A);

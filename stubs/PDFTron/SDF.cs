@@ -25,12 +25,12 @@ namespace pdftron.SDF
         public void Save(string path, SaveOptions flags) => Pdf.Save(path, flags);
         public byte[] Save(SaveOptions flags, object progress, string header) => Pdf.Save(flags);
         public Obj GetTrailer() => Pdf.GetTrailer();
-        public Obj GetObj(int objNum) => new Obj(Pdf.D.Internals.GetAllObjects().FirstOrDefault(o => o.ObjectNumber == objNum));
+        public Obj GetObj(int objNum) => new Obj(Pdf.D.Internals.GetAllObjects().FirstOrDefault(o => o.Internals.ObjectNumber == objNum));
         /// <summary>Exchanges what two object numbers stand for.</summary>
         public void Swap(int objNum1, int objNum2)
         {
-            var a = Pdf.D.Internals.GetAllObjects().FirstOrDefault(o => o.ObjectNumber == objNum1);
-            var b = Pdf.D.Internals.GetAllObjects().FirstOrDefault(o => o.ObjectNumber == objNum2);
+            var a = Pdf.D.Internals.GetAllObjects().FirstOrDefault(o => o.Internals.ObjectNumber == objNum1);
+            var b = Pdf.D.Internals.GetAllObjects().FirstOrDefault(o => o.Internals.ObjectNumber == objNum2);
             if (a is PdfDictionary da && b is PdfDictionary db)
             {
                 var ka = da.Elements.ToList(); var kb = db.Elements.ToList();
@@ -58,7 +58,7 @@ namespace pdftron.SDF
         public bool IsString() => Item is PdfString;
         public bool IsNumber() => Item is PdfInteger || Item is PdfReal;
         public bool IsStream() => Dict?.Stream != null;
-        public int GetObjNum() => (Item as PdfObject)?.ObjectNumber ?? 0;
+        public int GetObjNum() => (Item as PdfObject)?.Internals.ObjectNumber ?? 0;
         public string GetName() => (Item as PdfName)?.Value.TrimStart('/') ?? "";
         public double GetNumber() => Item is PdfInteger i ? i.Value : Item is PdfReal r ? r.Value : 0;
         public string GetAsPDFText() => (Item as PdfString)?.Value ?? Item?.ToString() ?? "";
@@ -114,20 +114,21 @@ namespace pdftron.SDF
         public void ChangeMasterPassword(string password) { OwnerPassword = password; }
         public void SetPermission(Permission perm, bool value) { Permissions[perm] = value; }
         bool P(Permission p) => !Permissions.TryGetValue(p, out var v) || v;
-        internal void ApplyTo(PdfDocument d)
+        internal string ApplyTo(PdfDocument d)
         {
             var s = d.SecuritySettings;
             s.UserPassword = UserPassword;
             // Without a master password a random one keeps the permissions in force.
-            s.OwnerPassword = string.IsNullOrEmpty(OwnerPassword) ? Guid.NewGuid().ToString("N") : OwnerPassword;
+            var owner = string.IsNullOrEmpty(OwnerPassword) ? Guid.NewGuid().ToString("N") : OwnerPassword;
+            s.OwnerPassword = owner;
             s.PermitPrint = P(Permission.e_print);
             s.PermitFullQualityPrint = P(Permission.e_print_high) && P(Permission.e_print);
             s.PermitExtractContent = P(Permission.e_extract_content);
             s.PermitModifyDocument = P(Permission.e_doc_modify);
             s.PermitAnnotations = P(Permission.e_mod_annot);
             s.PermitFormsFill = P(Permission.e_fill_forms);
-            s.PermitAccessibilityExtractContent = P(Permission.e_access_support);
             s.PermitAssembleDocument = P(Permission.e_assemble_doc);
+            return owner;
         }
     }
 
