@@ -15,7 +15,7 @@ namespace pdftron.PDF
     public class Annot : IDisposable
     {
         public enum Type { e_Text, e_Link, e_FreeText, e_Line, e_Square, e_Circle, e_Polygon, e_Polyline, e_Highlight, e_Underline, e_Squiggly, e_StrikeOut, e_Stamp, e_Caret, e_Ink, e_Popup, e_FileAttachment, e_Sound, e_Movie, e_Widget, e_Screen, e_PrinterMark, e_TrapNet, e_Watermark, e_3D, e_Redact, e_Projection, e_RichMedia, e_Unknown }
-        [Flags] public enum Flag { e_invisible = 0, e_hidden = 1, e_print = 2, e_no_zoom = 3, e_no_rotate = 4, e_no_view = 5, e_annot_read_only = 6, e_locked = 7, e_toggle_no_view = 8, e_locked_contents = 9 }
+        [Flags] public enum Flag { e_invisible = 0, e_hidden = 1, e_print = 2, e_no_zoom = 3, e_no_rotate = 4, e_no_view = 5, e_read_only = 6, e_locked = 7, e_toggle_no_view = 8, e_locked_contents = 9 }
 
         public class BorderStyle : IDisposable
         {
@@ -53,7 +53,7 @@ namespace pdftron.PDF
         public void SetRect(Rect r) { var n = new Rect(r.x1, r.y1, r.x2, r.y2); n.Normalize(); A.Rectangle = new PdfRectangle(new XPoint(n.x1, n.y1), new XPoint(n.x2, n.y2)); }
         public string GetContents() => A.Contents ?? "";
         public void SetContents(string contents) { A.Contents = contents; }
-        public string GetUniqueID() => A.Elements.GetString("/NM");
+        public SDF.Obj GetUniqueID() => A.Elements.ContainsKey("/NM") ? new SDF.Obj(A.Elements["/NM"]) : null;
         public void SetUniqueID(string id) { A.Elements.SetString("/NM", id); }
         public void SetUniqueID(string id, int length) => SetUniqueID(id);
         public bool GetFlag(Flag f) => ((int)A.Flags & (1 << (int)f)) != 0;
@@ -227,7 +227,7 @@ namespace pdftron.FDF
                 var e = new XElement(X + PDF.Annot.Subtypes[(int)a.GetType() % PDF.Annot.Subtypes.Length].ToLowerInvariant(),
                     new XAttribute("page", (a.Pg?.GetIndex() ?? 1) - 1),
                     new XAttribute("rect", string.Join(",", new[] { r.x1, r.y1, r.x2, r.y2 }.Select(Num))),
-                    new XAttribute("name", a.GetUniqueID()),
+                    new XAttribute("name", a.GetUniqueID()?.GetAsPDFText() ?? ""),
                     new XAttribute("flags", ((int)a.A.Flags).ToString()));
                 if (!string.IsNullOrEmpty(a.A.Title)) e.Add(new XAttribute("title", a.A.Title));
                 if (!a.A.Color.IsEmpty) e.Add(new XAttribute("color", Hex(a.A.Color)));

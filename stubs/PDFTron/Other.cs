@@ -22,6 +22,7 @@ namespace pdftron.PDF
         public void SetRotate(Page.Rotate r) { rotate = (int)r; }
         public void SetAntiAliasing(bool v) { }
         public void SetImageSmoothing(bool v) { }
+        public void SetImageSmoothing(bool smoothing, bool highQuality) { }
         public void SetPageTransparent(bool v) { }
         public void SetPrintMode(bool v) { }
         public void SetRasterizerType(PDFRasterizer.Type t) { }
@@ -33,6 +34,7 @@ namespace pdftron.PDF
         }
         public void DrawInRect(Page page, System.Drawing.Graphics g, System.Drawing.Rectangle rect) { g.FillRectangle(System.Drawing.Brushes.White, rect); }
         public void DrawInRect(Page page, System.Drawing.Graphics g, System.Drawing.RectangleF rect) { g.FillRectangle(System.Drawing.Brushes.White, rect); }
+        public void DrawInRect(Page page, System.Drawing.Graphics g, Rect rect) { g.FillRectangle(System.Drawing.Brushes.White, (float)Math.Min(rect.x1, rect.x2), (float)Math.Min(rect.y1, rect.y2), (float)rect.Width(), (float)rect.Height()); }
         public void Dispose() { }
     }
 
@@ -49,6 +51,8 @@ namespace pdftron.PDF
             public void SetJavaScriptDelay(int ms) { }
             public void SetLoadErrorHandling(int mode) { }
             public void SetPrintBackground(bool v) { }
+            public void SetSmartShrinking(bool v) { }
+            public void SetZoom(double z) { }
             public void Dispose() { }
         }
         string log = "";
@@ -81,11 +85,16 @@ namespace pdftron.PDF
         public static void Optimize(PDFDoc doc, OptimizerSettings settings) { }
     }
 
-    public class XPSOutputOptions { internal uint Dpi = 600; public void SetDPI(uint dpi) { Dpi = dpi; } }
-
     /// <summary>Conversions that need a renderer are not here; images and PDFs become PDF pages.</summary>
     public static class Convert
     {
+        // Callers that import pdftron.PDF (or live in it) reach System.Convert under this name.
+        public static int ToInt32(object value) => System.Convert.ToInt32(value);
+        public static uint ToUInt32(object value) => System.Convert.ToUInt32(value);
+        public static double ToDouble(object value) => System.Convert.ToDouble(value);
+        public static bool ToBoolean(object value) => System.Convert.ToBoolean(value);
+        public static DateTime ToDateTime(object value) => System.Convert.ToDateTime(value);
+        public class XPSOutputOptions { internal uint Dpi = 600; public void SetDPI(uint dpi) { Dpi = dpi; } }
         public static void ToPdf(PDFDoc doc, string inFile)
         {
             if (Path.GetExtension(inFile).Equals(".pdf", StringComparison.OrdinalIgnoreCase))

@@ -43,7 +43,7 @@ namespace pdftron.SDF
     }
 
     /// <summary>A PDF object (dictionary, array, name, number, string).</summary>
-    public class Obj
+    public class Obj : IDisposable
     {
         internal readonly PdfItem Item;
         internal Obj(PdfItem item) { Item = item is PdfReference r ? r.Value : item; }
@@ -63,11 +63,13 @@ namespace pdftron.SDF
         public double GetNumber() => Item is PdfInteger i ? i.Value : Item is PdfReal r ? r.Value : 0;
         public string GetAsPDFText() => (Item as PdfString)?.Value ?? Item?.ToString() ?? "";
         public Obj FindObj(string key) => Dict != null && Dict.Elements.ContainsKey(Key(key)) ? Of(Dict.Elements[Key(key)]) : null;
-        public Obj Get(string key) => FindObj(key);
+        /// <summary>An iterator standing at the key (at the end when the key is missing).</summary>
+        public DictIterator Get(string key) => new DictIterator(Dict, Key(key));
+        public void Dispose() { }
         public int Size() => Arr?.Elements.Count ?? Dict?.Elements.Count ?? 0;
         public Obj GetAt(int index) => Of(Arr.Elements[index]);
         public DictIterator GetDictIterator() => new DictIterator(Dict);
-        public byte[] GetDecodedStream() => Dict?.Stream?.UnfilteredValue ?? new byte[0];
+        public Filters.Filter GetDecodedStream() => new Filters.Filter(Dict?.Stream?.UnfilteredValue ?? new byte[0]);
 
         public Obj PutName(string key, string name) { Dict.Elements.SetName(Key(key), Key(name)); return FindObj(key); }
         public Obj PutString(string key, string value) { Dict.Elements.SetString(Key(key), value); return FindObj(key); }
@@ -85,11 +87,13 @@ namespace pdftron.SDF
         public override int GetHashCode() => Item?.GetHashCode() ?? 0;
     }
 
-    public class DictIterator
+    public class DictIterator : IDisposable
     {
         readonly List<KeyValuePair<string, PdfItem>> items;
         int pos;
         internal DictIterator(PdfDictionary d) { items = d?.Elements.ToList() ?? new List<KeyValuePair<string, PdfItem>>(); }
+        internal DictIterator(PdfDictionary d, string key) : this(d) { pos = items.FindIndex(kv => kv.Key == key); if (pos < 0) pos = items.Count; }
+        public void Dispose() { }
         public bool HasNext() => pos < items.Count;
         public void Next() { pos++; }
         public Obj Key() => new Obj(new PdfName(items[pos].Key));
@@ -136,5 +140,24 @@ namespace pdftron.SDF
     {
         public StdSecurityHandler() { }
         public StdSecurityHandler(int keyLength, int revision) { }
+    }
+}
+
+namespace pdftron.Filters
+{
+    /// <summary>Decoded stream data.</summary>
+    public class Filter : IDisposable
+    {
+        internal readonly System.IO.MemoryStream Data;
+        internal Filter(byte[] data) { Data = new System.IO.MemoryStream(data); }
+        public void Dispose() { }
+    }
+
+    public class FilterReader : IDisposable
+    {
+        readonly Filter f;
+        public FilterReader(Filter filter) { f = filter; }
+        public int Read(byte[] buf) => f.Data.Read(buf, 0, buf.Length);
+        public void Dispose() { }
     }
 }

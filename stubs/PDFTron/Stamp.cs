@@ -12,7 +12,7 @@ namespace pdftron.PDF
 {
     public class Font : IDisposable
     {
-        public enum StandardType1Font { e_times_roman, e_times_bold, e_times_italic, e_times_bolditalic, e_helvetica, e_helvetica_bold, e_helvetica_oblique, e_helvetica_boldoblique, e_courier, e_courier_bold, e_courier_oblique, e_courier_boldoblique, e_symbol, e_zapf_dingbats, e_null }
+        public enum StandardType1Font { e_times_roman, e_times_bold, e_times_italic, e_times_bold_italic, e_helvetica, e_helvetica_bold, e_helvetica_oblique, e_helvetica_bold_oblique, e_courier, e_courier_bold, e_courier_oblique, e_courier_bold_oblique, e_symbol, e_zapf_dingbats, e_null }
         public enum Type { e_Type1, e_TrueType, e_MMType1, e_Type3, e_Type0, e_CIDType0, e_CIDType2 }
         internal string Family = "Arial"; internal XFontStyleEx Style = XFontStyleEx.Regular; internal bool Embedded;
         StandardType1Font std = StandardType1Font.e_null;
@@ -41,7 +41,8 @@ namespace pdftron.PDF
         public StandardType1Font GetStandardType1FontType() => std;
         public new Type GetType() => std != StandardType1Font.e_null ? Type.e_Type1 : Type.e_TrueType;
         public Obj GetSDFObj() => Sdf;
-        public string MapToUnicode(int charCode) => ((char)charCode).ToString();
+        /// <summary>The Unicode value of a code (the code itself for a simple font).</summary>
+        public void MapToUnicode(int charCode, int[] unicode, int size, ref int count) { count = 0; if (size > 0 && charCode > 0) { unicode[0] = charCode; count = 1; } }
         public FontCharCodeIterator GetCharCodeIterator() => new FontCharCodeIterator();
         internal XFont X(double size) { SystemFonts.Install(); return XFontOf(size); }
         XFont XFontOf(double size) => new XFont(Family, size <= 0 ? 12 : size, Style);
@@ -49,8 +50,9 @@ namespace pdftron.PDF
     }
 
     /// <summary>Walks the character codes 32..255 of a simple font.</summary>
-    public class FontCharCodeIterator
+    public class FontCharCodeIterator : IDisposable
     {
+        public void Dispose() { }
         int code = 32;
         public bool HasNext() => code < 256;
         public void Next() { code++; }
