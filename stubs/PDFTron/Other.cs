@@ -49,7 +49,8 @@ namespace pdftron.PDF
             public void SetExternalLinks(bool v) { }
             public void SetInternalLinks(bool v) { }
             public void SetJavaScriptDelay(int ms) { }
-            public void SetLoadErrorHandling(int mode) { }
+            public enum ErrorHandling { e_abort, e_skip, e_ignore }
+            public void SetLoadErrorHandling(ErrorHandling mode) { }
             public void SetPrintBackground(bool v) { }
             public void SetSmartShrinking(bool v) { }
             public void SetZoom(double z) { }

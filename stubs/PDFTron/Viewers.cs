@@ -10,6 +10,7 @@ namespace pdftron.PDF
         public enum PagePresentationMode { e_single_page = 1, e_single_continuous, e_facing, e_facing_continuous, e_facing_cover, e_facing_continuous_cover }
         PDFDoc doc; int page = 1; double zoom = 1, hScroll, vScroll; PageViewMode viewMode = PageViewMode.e_fit_width; PagePresentationMode presentation = PagePresentationMode.e_single_continuous;
         public PDFViewCtrl() { BackColor = System.Drawing.Color.Gray; }
+        public PDFViewCtrl(bool compatibility) : this() { }
         public bool SetDoc(PDFDoc d) { doc = d; page = 1; Invalidate(); return true; }
         public PDFDoc GetDoc() => doc;
         public void CloseDoc() { doc = null; Invalidate(); }
@@ -42,7 +43,7 @@ namespace pdftron.PDF
         public void SetUrlExtraction(bool v) { }
         public void EnableLinkActivation(bool v) { }
         public void SetFocus() { Focus(); }
-        public System.Drawing.Rectangle GetChildWindowPosition() => ClientRectangle;
+        public Rect GetChildWindowPosition() => new Rect(ClientRectangle.Left, ClientRectangle.Top, ClientRectangle.Right, ClientRectangle.Bottom);
         public void Update(bool all) { Invalidate(); }
 
         protected override void OnPaint(System.Windows.Forms.PaintEventArgs e)
