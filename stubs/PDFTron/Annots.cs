@@ -40,7 +40,6 @@ namespace pdftron.PDF
         internal static T Make<T>(PDFDoc doc, string subtype, Rect r) where T : Annot, new()
         {
             var a = new T { A = new Dict(doc.D, subtype) };
-            doc.D.Internals.AddObject(a.A);
             a.SetRect(r);
             a.A.Elements.SetString("/NM", Guid.NewGuid().ToString());
             a.A.Elements.SetString("/M", "D:" + DateTime.Now.ToString("yyyyMMddHHmmss"));
@@ -74,6 +73,12 @@ namespace pdftron.PDF
         public string GetCustomData(string key) => A.Elements.GetDictionary("/PieceInfo")?.Elements.GetString("/" + key) ?? "";
         internal IEnumerable<KeyValuePair<string, string>> CustomData() =>
             (A.Elements.GetDictionary("/PieceInfo")?.Elements.Select(kv => new KeyValuePair<string, string>(kv.Key.TrimStart('/'), (kv.Value as PdfString)?.Value ?? kv.Value.ToString()))) ?? Enumerable.Empty<KeyValuePair<string, string>>();
+        internal string DateString()
+        {
+            var m = A.Elements["/M"];
+            if (m is PdfDate pd) return "D:" + pd.Value.ToString("yyyyMMddHHmmss");
+            return (m as PdfString)?.Value ?? m?.ToString() ?? "";
+        }
         public void SetDate(Date d) { A.Elements.SetString("/M", string.Format("D:{0:0000}{1:00}{2:00}{3:00}{4:00}{5:00}", d.year, d.month, d.day, d.hour, d.minute, d.second)); }
         public void SetRotation(int angle) { A.Elements.SetInteger("/Rotate", angle); }
         public int GetRotation() => A.Elements.GetInteger("/Rotate");
@@ -122,7 +127,7 @@ namespace pdftron.PDF.Annots
         public Date GetCreationDates() => GetDate();
         public Date GetDate()
         {
-            var s = A.Elements.GetString("/M");
+            var s = DateString();
             return s.Length >= 16 && DateTime.TryParseExact(s.Substring(2, 14), "yyyyMMddHHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, out var d) ? Date.From(d) : new Date();
         }
         public void SetOpacity(double o) { A.Opacity = o; }
@@ -136,7 +141,7 @@ namespace pdftron.PDF.Annots
     {
         public FreeText() { }
         public FreeText(Annot a) : base(a) { }
-        public static FreeText Create(PDFDoc doc, Rect pos) => Make<FreeText>(doc, "FreeText", pos);
+        public static FreeText Create(PDFDoc doc, Rect pos) { var f = Make<FreeText>(doc, "FreeText", pos); f.SetDefaultAppearance("0 0 0 rg /Helv 12 Tf"); return f; }
         public static FreeText Create(SDF.SDFDoc doc, Rect pos) => Create(doc.Pdf, pos);
         public void SetDefaultAppearance(string da) { A.Elements.SetString("/DA", da); }
         public string GetDefaultAppearance() => A.Elements.GetString("/DA");
@@ -234,7 +239,7 @@ namespace pdftron.FDF
                 var w = a.A.Elements.GetDictionary("/BS")?.Elements.GetReal("/W"); if (w.HasValue) e.Add(new XAttribute("width", Num(w.Value)));
                 var rot = a.GetRotation(); if (rot != 0) e.Add(new XAttribute("rotation", rot));
                 var q = a.A.Elements.GetInteger("/Q"); if (q != 0) e.Add(new XAttribute("justification", q == 1 ? "centered" : "right"));
-                if (a.A.Elements.ContainsKey("/M")) e.Add(new XAttribute("date", a.A.Elements.GetString("/M")));
+                if (a.A.Elements.ContainsKey("/M")) e.Add(new XAttribute("date", a.DateString()));
                 var custom = a.CustomData().ToList();
                 if (custom.Count > 0) e.Add(new XElement(X + "trn-custom-data", new XAttribute("bytes", "{" + string.Join(",", custom.Select(kv => "\"" + kv.Key + "\":\"" + kv.Value + "\"")) + "}")));
                 e.Add(new XElement(X + "contents", a.GetContents()));
