@@ -9,7 +9,6 @@ using System.Windows.Input;
 using System.Linq;
 using System.Windows.Controls;
 using System.Drawing.Drawing2D;
-using talrevik.central.routines;
 using System.IO;
 using Selvolio.Shared.Properties;
 

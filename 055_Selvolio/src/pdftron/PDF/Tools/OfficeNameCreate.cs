@@ -25,7 +25,7 @@ namespace pdftron.PDF.Tools
 
         public OfficeNameCreate(PDFViewWPF view, ToolManager manager) : base(view, manager)
         {
-            using (var ms = new MemoryStream(Resources.Stamp_cursor))
+            using (var ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
             {
                 // Set custom cursor for this tool type.
                 Mouse.OverrideCursor = new Cursor(ms);
@@ -119,7 +119,7 @@ namespace pdftron.PDF.Tools
             // Raise the annotation added event.
             mToolManager.RaiseAnnotationAddedEvent(annot);
 
-            using (var ms = new MemoryStream(Resources.Stamp_cursor))
+            using (var ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
             {
                 // Set custom cursor for this tool type.
                 Mouse.OverrideCursor = new Cursor(ms);
@@ -237,7 +237,7 @@ namespace pdftron.PDF.Tools
                 // Raise the annotation added event.
                 mToolManager.RaiseAnnotationAddedEvent(annot);
 
-                using (var ms = new MemoryStream(Resources.Stamp_cursor))
+                using (var ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
                 {
                     // Set custom cursor for this tool type.
                     Mouse.OverrideCursor = new Cursor(ms);

@@ -43,7 +43,7 @@ namespace pdftron.PDF.Tools
         /// </summary>
         public ReceiptCreate(PDFViewWPF view, ToolManager manager) : base(view, manager)
         {
-            using (MemoryStream ms = new MemoryStream(Resources.Stamp_cursor))
+            using (MemoryStream ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
             {
                 Mouse.OverrideCursor = new System.Windows.Input.Cursor(ms);
             }
@@ -192,7 +192,7 @@ namespace pdftron.PDF.Tools
             mToolManager.IsStampMode = false;
 
             mToolManager.RaiseAnnotationAddedEvent(Receipt);
-            using (MemoryStream ms = new MemoryStream(Resources.Stamp_cursor))
+            using (MemoryStream ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
             {
                 Mouse.OverrideCursor = new System.Windows.Input.Cursor(ms);
             }
@@ -421,7 +421,7 @@ namespace pdftron.PDF.Tools
                 mPDFView.Update(Receipt, pageNum);
 
                 mToolManager.RaiseAnnotationAddedEvent(Receipt);
-                using (MemoryStream ms = new MemoryStream(Resources.Stamp_cursor))
+                using (MemoryStream ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
                 {
                     Mouse.OverrideCursor = new System.Windows.Input.Cursor(ms);
                 }

@@ -40,7 +40,7 @@ namespace pdftron.PDF.Tools
 
         public ReceiptCreateOld(PDFViewWPF view, ToolManager manager) : base(view, manager)
 		{
-            using (MemoryStream ms = new MemoryStream(Resources.Stamp_cursor))
+            using (MemoryStream ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
             {
                 Mouse.OverrideCursor = new System.Windows.Input.Cursor(ms);
             }
@@ -114,7 +114,7 @@ namespace pdftron.PDF.Tools
                 mPDFView.Update(Receipt, pageNum);
 
                 mToolManager.RaiseAnnotationAddedEvent(Receipt);
-                using (MemoryStream ms = new MemoryStream(Resources.Stamp_cursor))
+                using (MemoryStream ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
                 {
                     Mouse.OverrideCursor = new System.Windows.Input.Cursor(ms);
                 }
@@ -255,7 +255,7 @@ namespace pdftron.PDF.Tools
             mToolManager.IsStampMode = false;
 
             mToolManager.RaiseAnnotationAddedEvent(Receipt);
-            using (MemoryStream ms = new MemoryStream(Resources.Stamp_cursor))
+            using (MemoryStream ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
             {
                 Mouse.OverrideCursor = new System.Windows.Input.Cursor(ms);
             }
@@ -325,7 +325,7 @@ namespace pdftron.PDF.Tools
             mToolManager.IsStampMode = false;
 
             mToolManager.RaiseAnnotationAddedEvent(Receipt);
-            using (MemoryStream ms = new MemoryStream(Resources.Stamp_cursor))
+            using (MemoryStream ms = new MemoryStream(Selvolio.Shared.Properties.Resources.Stamp_cursor))
             {
                 Mouse.OverrideCursor = new System.Windows.Input.Cursor(ms);
             }

@@ -1564,7 +1564,7 @@ namespace Selvolio.Shared.View.Controls
 
         protected virtual ReceiptStampEventArgs OnReceiptStampChanged(bool stampExists)
         {
-            var eventArgs = new ReceiptStampEventArgs(stampExists);
+            var eventArgs = new ReceiptStampEventArgs(stampExists, _currentFileName);
             ReceiptStampChanged?.Invoke(this, eventArgs);
             return eventArgs;
         }

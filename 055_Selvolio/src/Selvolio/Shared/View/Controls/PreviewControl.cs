@@ -2,8 +2,6 @@ using pdftron;
 using pdftron.PDF;
 using pdftron.PDF.Tools;
 
-using Selvolio.Common.Attributes;
-using Selvolio.Cons;
 using Selvolio.Shared.View.Controller;
 using Selvolio.Shared.View.Controls.Enums;
 using Selvolio.Shared.View.Controls.EventArgs;
@@ -964,7 +962,7 @@ namespace Selvolio.Shared.View.Controls
                     // the viewer already shows.
                     PdfControl.CurrentView.CurrentPageNumberChanged += (viewer, currentPage, totalPages) =>
                     {
-                        Dispatcher.BeginInvoke(new Action(() =>
+                        Dispatcher.BeginInvoke(new System.Action(() =>
                                                {
                                                    CurrentPage = currentPage;
                                                    UpdateValidActions();
@@ -2270,7 +2268,7 @@ namespace Selvolio.Shared.View.Controls
             IsDecryptingDocumentFailed = (control.CurrentViewMode == PdfViewUserControl.ViewMode.DecryptionFailed);
             IsRequestingDocumentPassword = control.CurrentViewMode == PdfViewUserControl.ViewMode.RequestPassword;
 
-            control.SetPageViewMode(PageViewMode);
+            control.SetPageViewMode((PDFViewWPF.PageViewMode)PageViewMode);
             control.SetPageBorderVisibility(PageBorderVisibility);
 
             if (PageViewMode == PdfPageViewMode.Zoom)

@@ -2721,7 +2721,7 @@ namespace Selvolio.Shared.View.Controls
         {
             // Page changes from the viewer are posted to the dispatcher. Writing CurrentPage then
             // calls GotoPage with the page already shown.
-            Dispatcher.BeginInvoke(new Action(() =>
+            Dispatcher.BeginInvoke(new System.Action(() =>
             {
                 CurrentPage = currentPage;
                 UpdateValidActions();
@@ -2996,7 +2996,7 @@ namespace Selvolio.Shared.View.Controls
             // CanExecute treat the file as invalid.
             IsInvalidDocument = !isValid;
             // Each newly opened file gets the configured view mode and border setting.
-            control.SetPageViewMode(PageViewMode);
+            control.SetPageViewMode((PDFViewWPF.PageViewMode)PageViewMode);
             control.SetPageBorderVisibility(PageBorderVisibility);
             // Restores the zoom read before opening.
             control.SetZoom(currentZoom);

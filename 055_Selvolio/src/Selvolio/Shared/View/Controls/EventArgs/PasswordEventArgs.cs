@@ -160,11 +160,11 @@ namespace Selvolio.Shared.View.Controls.EventArgs
         /// Initializes a new instance of the <see cref="ReceiptStampEventArgs"/> class.
         /// </summary>
         /// <param name="stampExists">if set to <c>true</c> [stamp exists].</param>
-        public ReceiptStampEventArgs(bool stampExists)
+        /// <param name="fileName">Name of the file.</param>
+        public ReceiptStampEventArgs(bool stampExists, string fileName)
         {
-            // FileName is never assigned by this constructor, so it stays null for every instance
-            // built here.
             StampExists = stampExists;
+            FileName = fileName;
         }
 
         #endregion
