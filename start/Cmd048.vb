@@ -10,7 +10,7 @@ Public Module Cmd048
         Select Case args(0)
             Case "bytes"
                 Dim data = PDFHelper.HtmlFileToPDFBytes(args(1))
-                Console.WriteLine("HtmlFileToPDFBytes: " & data.Length & " bytes, " & Text.Encoding.ASCII.GetString(data, 0, 8))
+                Console.WriteLine("HtmlFileToPDFBytes: " & data.Length & " bytes, " & System.Text.Encoding.ASCII.GetString(data, 0, 8))
                 Return 0
             Case "text"
                 Need(args, 3, "pdf-html text <html-text> <out.pdf>")

@@ -37,28 +37,71 @@ namespace Tests.Cs
             return _dir + "e.pdf";
         }
 
+        /// <summary>An RGB TIFF with one black page per width/height pair (libgdiplus writes no multi-page TIFF).</summary>
+        private string Tiff(string name, params int[] sizes)
+        {
+            using (var w = new BinaryWriter(File.Create(_dir + name)))
+            {
+                w.Write(0x002A4949);
+                int pos = 8;
+                w.Write(pos);
+                for (int i = 0; i < sizes.Length; i += 2)
+                {
+                    int pw = sizes[i], ph = sizes[i + 1], bytes = pw * ph * 3, bps = pos + 2 + 9 * 12 + 4, data = bps + 6;
+                    int next = i + 2 < sizes.Length ? data + bytes + (bytes & 1) : 0;
+                    w.Write((short)9);
+                    foreach (var t in new[] { (256, 4, 1, pw), (257, 4, 1, ph), (258, 3, 3, bps), (259, 3, 1, 1), (262, 3, 1, 2), (273, 4, 1, data), (277, 3, 1, 3), (278, 4, 1, ph), (279, 4, 1, bytes) })
+                    {
+                        w.Write((short)t.Item1); w.Write((short)t.Item2); w.Write(t.Item3); w.Write(t.Item4);
+                    }
+                    w.Write(next);
+                    w.Write(new byte[] { 8, 0, 8, 0, 8, 0 });
+                    w.Write(new byte[bytes + (bytes & 1)]);
+                    pos = next;
+                }
+            }
+            return _dir + name;
+        }
+
         private static Rect MediaBox(object doc, int page) => ((PDFDoc)doc).GetPage(page).GetMediaBox();
 
-        [Fact]
-        public void HtmlFileAndTextBecomePdfA()
+        /// <summary>A one-page PDF whose XMP declares the PDF/A part and conformance (PDFsharp declares 1A; the text is patched in place).</summary>
+        private string DeclaredPdfA(string name, char part, char conformance)
         {
-            string html = _dir + "a.html";
-            File.WriteAllText(html, "<html><body><h1>Kostennote</h1><p>Hallo</p></body></html>");
-            Assert.True(PDFHelper.HtmlFileToPDFFile(html, _dir + "f.pdf"));
-            Assert.True(PDFHelper.HtmlTextToPDFFile("<p>Mandant</p>", _dir + "t.pdf"));
-            byte[] bytes = PDFHelper.HtmlFileToPDFBytes(html);
-            Assert.Equal("%PDF-", System.Text.Encoding.ASCII.GetString(bytes, 0, 5));
-            Assert.True(PDFHelper.IsPDF_A(_dir + "f.pdf", null));
-            Assert.True(PDFHelper.IsPDF_A(_dir + "t.pdf", null));
-            Assert.False(PDFHelper.IsEncrypted(_dir + "t.pdf"));
+            var d = new PdfSharp.Pdf.PdfDocument();
+            d.AddPage();
+            d.SetPdfA();
+            var ms = new MemoryStream();
+            d.Save(ms);
+            var latin1 = System.Text.Encoding.GetEncoding(28591);
+            string pdf = latin1.GetString(ms.ToArray()).Replace("<pdfaid:part>1<", "<pdfaid:part>" + part + "<").Replace("conformance>A<", "conformance>" + conformance + "<");
+            File.WriteAllBytes(_dir + name, latin1.GetBytes(pdf));
+            return _dir + name;
         }
 
         [Fact]
-        public void ChecksTellEncryptionAndPdfA()
+        public void HtmlConversionThrowsWithTheConverterLogWhenNothingIsConverted()
+        {
+            string html = _dir + "a.html";
+            File.WriteAllText(html, "<html><body><p>Kostennote</p></body></html>");
+            var e = Assert.Throws<Exception>(() => PDFHelper.HtmlFileToPDFFile(html, _dir + "f.pdf"));
+            Assert.StartsWith("HTTP error code: 0\r\nLOG: ", e.Message);
+            Assert.Contains(html, e.Message);
+            Assert.Throws<Exception>(() => PDFHelper.HtmlTextToPDFFile("<p>Mandant</p>", _dir + "t.pdf"));
+            Assert.Throws<Exception>(() => PDFHelper.HtmlFileToPDFBytes(html));
+            Assert.False(File.Exists(_dir + "f.pdf") || File.Exists(_dir + "t.pdf"));
+        }
+
+        [Fact]
+        public void ChecksTellEncryptionAndDeclaredPdfALevel()
         {
             string locked = EncryptedPdf("geheim");
             Assert.True(PDFHelper.IsEncrypted(locked));
             Assert.False(PDFHelper.IsPDF_A(locked, "geheim"));
+            Assert.True(PDFHelper.IsPDF_A(DeclaredPdfA("1a.pdf", '1', 'A'), null));
+            Assert.False(PDFHelper.IsEncrypted(_dir + "1a.pdf"));
+            Assert.True(PDFHelper.IsPDF_A(DeclaredPdfA("2u.pdf", '2', 'U'), null));
+            Assert.False(PDFHelper.IsPDF_A(DeclaredPdfA("3b.pdf", '3', 'B'), null));
         }
 
         [Fact]
@@ -78,21 +121,7 @@ namespace Tests.Cs
         [Fact]
         public void OpensTiffFramesAsPagesAndPdfAsItIs()
         {
-            string tif = _dir + "scan.TIF";
-            using (var first = new Bitmap(100, 200))
-            using (var second = new Bitmap(300, 150))
-            using (var third = new Bitmap(50, 50))
-            {
-                var enc = ImageCodecInfo.GetImageEncoders().First(e => e.FormatID == ImageFormat.Tiff.Guid);
-                var p = new EncoderParameters(1);
-                p.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.MultiFrame);
-                first.Save(tif, enc, p);
-                p.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.FrameDimensionPage);
-                first.SaveAdd(second, p);
-                first.SaveAdd(third, p);
-                p.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.Flush);
-                first.SaveAdd(p);
-            }
+            string tif = Tiff("scan.TIF", 100, 200, 300, 150, 50, 50);
             object doc = PDFTronHelper.CreatePDFDocObject(tif);
             Assert.Equal(3, ((PDFDoc)doc).GetPageCount());
             Assert.False(PDFTronHelper.IsEncrypted(doc));

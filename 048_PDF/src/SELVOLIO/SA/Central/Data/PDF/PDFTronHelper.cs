@@ -307,7 +307,9 @@ namespace SELVOLIO.SA.Central.Data.PDF {
 						an_image.SelectActiveFrame ( System.Drawing.Imaging.FrameDimension.Page , i );
 						// save the tiff out as a stream
 						using ( MemoryStream tempStream = new MemoryStream () ) {
-							an_image.Save ( tempStream , System.Drawing.Imaging.ImageFormat.Tiff );
+							// A copy holds the active frame only: Mono's libgdiplus saves every frame of a
+							// multi-page bitmap and cannot read that stream back.
+							new System.Drawing.Bitmap ( an_image ).Save ( tempStream , System.Drawing.Imaging.ImageFormat.Tiff );
 							theImage [i] = System.Drawing.Image.FromStream ( tempStream );
 						}
 
