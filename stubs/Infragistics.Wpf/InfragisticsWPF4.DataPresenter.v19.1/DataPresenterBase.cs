@@ -28,6 +28,7 @@ namespace Infragistics.Windows.DataPresenter
         private bool _syncing;
         private Field _sortField;
         private bool _sortDescending;
+        private bool _rebuilding;
 
         public DataPresenterBase()
         {
@@ -36,7 +37,7 @@ namespace Infragistics.Windows.DataPresenter
             FieldLayouts.CollectionChanged += (s, e) =>
             {
                 if (e.NewItems != null)
-                    foreach (FieldLayout layout in e.NewItems) layout.Changed += (ls, le) => RebuildView();
+                    foreach (FieldLayout layout in e.NewItems) layout.Changed += (ls, le) => RebuildRecords();
                 RebuildRecords();
             };
             SelectedItems = new SelectedItemsHolder();
@@ -229,7 +230,7 @@ namespace Infragistics.Windows.DataPresenter
             RecordsDeleting?.Invoke(this, args);
             if (args.Cancel) return false;
             if (args.DisplayPromptMessage &&
-                MessageBox.Show(Window.GetWindow(this), records.Count + " record(s) will be deleted.", "Delete", MessageBoxButton.OKCancel) != MessageBoxResult.OK)
+                MessageBox.Show(records.Count + " Datensatz/Datensätze löschen?", "Löschen", MessageBoxButton.OKCancel) != MessageBoxResult.OK)
                 return false;
             var list = SourceList();
             foreach (var record in records)
@@ -268,26 +269,30 @@ namespace Infragistics.Windows.DataPresenter
         /// <summary>Makes one record per data item, and the fields from the data when they are to be generated.</summary>
         private void RebuildRecords()
         {
-            var source = (IEnumerable)SourceList() ?? DataSource;
-            var items = source == null ? new List<object>() : source.Cast<object>().ToList();
-            var layout = FieldLayouts.FirstOrDefault();
-            if (FieldLayoutSettings?.AutoGenerateFields != false && (layout == null || layout.Fields.Count == 0) && items.Count > 0)
+            if (_rebuilding) return;
+            _rebuilding = true;
+            try
             {
-                var properties = source is ITypedList typed ? typed.GetItemProperties(null) : TypeDescriptor.GetProperties(items[0]);
-                if (layout == null)
+                var source = (IEnumerable)SourceList() ?? DataSource;
+                var items = source == null ? new List<object>() : source.Cast<object>().ToList();
+                var layout = FieldLayouts.FirstOrDefault();
+                if (FieldLayoutSettings?.AutoGenerateFields != false && (layout == null || layout.Fields.Count == 0) && items.Count > 0)
                 {
-                    layout = new FieldLayout();
+                    var properties = source is ITypedList typed ? typed.GetItemProperties(null) : TypeDescriptor.GetProperties(items[0]);
+                    if (layout == null)
+                    {
+                        layout = new FieldLayout();
+                        FieldLayouts.Add(layout);
+                    }
                     foreach (PropertyDescriptor p in properties) layout.Fields.Add(new Field { Name = p.Name });
-                    FieldLayouts.Add(layout);
-                    return;
                 }
-                foreach (PropertyDescriptor p in properties) layout.Fields.Add(new Field { Name = p.Name });
+                var active = ActiveDataItem;
+                Records.Clear();
+                for (int i = 0; i < items.Count; i++) Records.Add(new DataRecord(this, items[i], i, layout));
+                if (active != null) ActiveDataItem = active;
+                RebuildView();
             }
-            var active = ActiveDataItem;
-            Records.Clear();
-            for (int i = 0; i < items.Count; i++) Records.Add(new DataRecord(this, items[i], i, layout));
-            if (active != null) ActiveDataItem = active;
-            RebuildView();
+            finally { _rebuilding = false; }
         }
 
         /// <summary>One GridView column per visible field: its label as header, a CellValuePresenter as cell.</summary>

@@ -94,6 +94,8 @@ namespace Infragistics.Windows.DataPresenter
             {
                 var prop = Property;
                 if (prop == null || prop.IsReadOnly) return;
+                if (value is string text && prop.PropertyType != typeof(string) && prop.PropertyType != typeof(object))
+                    value = text.Length == 0 ? null : prop.Converter.ConvertFromString(text);
                 prop.SetValue(Record.DataItem, value);
                 PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(Value)));
             }

@@ -217,7 +217,7 @@ namespace Infragistics.Controls.Editors
         /// <summary>Raised when data items join or leave the selection.</summary>
         public new event EventHandler<SelectionChangedEventArgs> SelectionChanged;
 
-        /// <summary>Makes the wrapper of a data item; a derived editor may return null to refuse it.</summary>
+        /// <summary>Makes the item for a typed value that matches no data item; a derived editor may return null to refuse it.</summary>
         protected virtual T CreateItem()
         {
             return new T();
@@ -282,7 +282,7 @@ namespace Infragistics.Controls.Editors
             _items.Clear();
             foreach (var data in base.Items.SourceCollection)
             {
-                var item = CreateItem() ?? new T();
+                var item = new T();
                 Attach(item, data);
                 item.IsSelected = SelectedItems.Contains(data);
                 _items.Add(item);
