@@ -1,3 +1,5 @@
+using System.Collections;
+using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
@@ -6,24 +8,46 @@ using Selvolio.Shared.View.Controls.Enums;
 namespace Selvolio.Shared.View.Controls
 {
     /// <summary>
-    /// Shows one item of its ItemsSource at a time, each in its own container laid over the others
-    /// by an AnimationViewPanel. Changing SelectedIndex while SwipeDirection is Left or Right slides
-    /// the new item in (from the right for Left, from the left for Right); otherwise it is shown at
-    /// once. The neighbouring containers stay in the layout, hidden, so their viewers exist.
+    /// Shows the item of ItemsSource at SelectedIndex in the current slot, with the items before
+    /// and after it (wrapping around) in two hidden slots, all three laid over one another by an
+    /// AnimationViewPanel and built from ItemTemplate. The slots keep their elements when the items
+    /// move, so the current slot's viewer stays the same. Changing SelectedIndex while
+    /// SwipeDirection is Left or Right slides the current slot in from the right or the left.
     /// </summary>
-    internal class AnimationView : ItemsControl
+    internal class AnimationView : FrameworkElement
     {
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperty.Register("ItemsSource", typeof(IEnumerable), typeof(AnimationView), new PropertyMetadata(null, (d, e) => ((AnimationView)d).UpdateSlots()));
+
+        public static readonly DependencyProperty ItemTemplateProperty = DependencyProperty.Register("ItemTemplate", typeof(DataTemplate), typeof(AnimationView), new PropertyMetadata(null, (d, e) => ((AnimationView)d).UpdateSlots()));
+
         public static readonly DependencyProperty SelectedIndexProperty = DependencyProperty.Register("SelectedIndex", typeof(int), typeof(AnimationView), new PropertyMetadata(0, OnSelectedIndexChanged));
 
         public static readonly DependencyProperty SwipeDirectionProperty = DependencyProperty.Register("SwipeDirection", typeof(PreviewSwipeDirections), typeof(AnimationView), new PropertyMetadata(PreviewSwipeDirections.None));
 
+        private readonly AnimationViewPanel _panel = new AnimationViewPanel { ClipToBounds = true };
+        private readonly ContentPresenter _previous = new ContentPresenter { Visibility = Visibility.Hidden };
+        private readonly ContentPresenter _next = new ContentPresenter { Visibility = Visibility.Hidden };
+        private readonly ContentPresenter _current = new ContentPresenter();
         private int _runningAnimations;
 
         public AnimationView()
         {
-            ItemsPanel = new ItemsPanelTemplate(new FrameworkElementFactory(typeof(AnimationViewPanel)));
-            ClipToBounds = true;
-            ItemContainerGenerator.StatusChanged += (o, e) => UpdateVisibility();
+            _panel.Children.Add(_previous);
+            _panel.Children.Add(_next);
+            _panel.Children.Add(_current);
+            AddVisualChild(_panel);
+        }
+
+        public IEnumerable ItemsSource
+        {
+            get { return (IEnumerable)GetValue(ItemsSourceProperty); }
+            set { SetValue(ItemsSourceProperty, value); }
+        }
+
+        public DataTemplate ItemTemplate
+        {
+            get { return (DataTemplate)GetValue(ItemTemplateProperty); }
+            set { SetValue(ItemTemplateProperty, value); }
         }
 
         public int SelectedIndex
@@ -40,83 +64,85 @@ namespace Selvolio.Shared.View.Controls
 
         public bool IsAnimating => _runningAnimations > 0;
 
-        public DependencyObject CurrentDocumentControl => ContainerAt(SelectedIndex);
+        public DependencyObject CurrentDocumentControl => _current;
 
-        public DependencyObject NextDocumentControl => ContainerAt(SelectedIndex + 1);
+        public DependencyObject NextDocumentControl => _next;
 
-        public DependencyObject PreviousDocumentControl => ContainerAt(SelectedIndex - 1);
+        public DependencyObject PreviousDocumentControl => _previous;
 
-        /// <summary>
-        /// The panel that holds the containers, once they are generated.
-        /// </summary>
-        public UIElement RootVisual => CurrentDocumentControl == null ? null : VisualTreeHelper.GetParent(CurrentDocumentControl) as UIElement;
+        public UIElement RootVisual => _panel;
 
-        private DependencyObject ContainerAt(int index)
+        protected override int VisualChildrenCount => 1;
+
+        protected override Visual GetVisualChild(int index) => _panel;
+
+        protected override Size MeasureOverride(Size availableSize)
         {
-            int count = Items.Count;
-            return count == 0 ? null : ItemContainerGenerator.ContainerFromIndex(((index % count) + count) % count);
+            _panel.Measure(availableSize);
+            return _panel.DesiredSize;
+        }
+
+        protected override Size ArrangeOverride(Size finalSize)
+        {
+            _panel.Arrange(new Rect(finalSize));
+            return finalSize;
         }
 
         private static void OnSelectedIndexChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
         {
             var view = (AnimationView)d;
-            var oldContainer = view.ContainerAt((int)e.OldValue) as UIElement;
-            var newContainer = view.CurrentDocumentControl as UIElement;
+            view.UpdateSlots();
 
-            view.UpdateVisibility();
+            double width = view.ActualWidth;
 
-            if (oldContainer == null || newContainer == null || ReferenceEquals(oldContainer, newContainer) || view.ActualWidth <= 0)
+            if (width <= 0)
             {
                 return;
             }
 
-            double width = view.ActualWidth;
-
             switch (view.SwipeDirection)
             {
                 case PreviewSwipeDirections.Left:
-                    view.Slide(oldContainer, 0, -width, true);
-                    view.Slide(newContainer, width, 0, false);
+                    view.SlideIn(width);
                     break;
                 case PreviewSwipeDirections.Right:
-                    view.Slide(oldContainer, 0, width, true);
-                    view.Slide(newContainer, -width, 0, false);
+                    view.SlideIn(-width);
                     break;
             }
         }
 
-        private void Slide(UIElement container, double from, double to, bool hideWhenDone)
+        private void SlideIn(double from)
         {
-            container.RenderTransform = new TranslateTransform(from, 0);
-            container.Visibility = Visibility.Visible;
+            _current.RenderTransform = new TranslateTransform(from, 0);
 
-            var storyboard = AnimationFactory.Instance.GetAnimation(container, to, from);
+            var storyboard = AnimationFactory.Instance.GetAnimation(_current, 0, from);
             _runningAnimations++;
-            storyboard.Completed += (o, e) =>
-            {
-                _runningAnimations--;
-                if (hideWhenDone && !ReferenceEquals(container, CurrentDocumentControl))
-                {
-                    container.Visibility = Visibility.Hidden;
-                }
-            };
+            storyboard.Completed += (o, e) => _runningAnimations--;
             storyboard.Begin();
         }
 
         /// <summary>
-        /// The selected container is visible, the others are hidden (but still measured).
+        /// The slots show the items at SelectedIndex - 1, SelectedIndex and SelectedIndex + 1
+        /// (modulo the item count).
         /// </summary>
-        private void UpdateVisibility()
+        private void UpdateSlots()
         {
-            var current = CurrentDocumentControl;
+            var items = ItemsSource?.Cast<object>().ToList();
 
-            for (int i = 0; i < Items.Count; i++)
+            foreach (var slot in new[] { _previous, _current, _next })
             {
-                if (ItemContainerGenerator.ContainerFromIndex(i) is UIElement container)
-                {
-                    container.Visibility = ReferenceEquals(container, current) ? Visibility.Visible : Visibility.Hidden;
-                }
+                slot.ContentTemplate = ItemTemplate;
             }
+
+            if (items == null || items.Count == 0)
+            {
+                return;
+            }
+
+            int count = items.Count;
+            _previous.Content = items[((SelectedIndex - 1) % count + count) % count];
+            _current.Content = items[(SelectedIndex % count + count) % count];
+            _next.Content = items[((SelectedIndex + 1) % count + count) % count];
         }
     }
 }
