@@ -85,6 +85,7 @@ namespace Infragistics.Win.UltraWinEditors
         public bool UseAppStyling { get; set; }
         public DefaultableBoolean UseOsThemes { get; set; }
         public object Value { get => Text; set => Text = value?.ToString() ?? ""; }
+        public bool AlwaysInEditMode { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
 

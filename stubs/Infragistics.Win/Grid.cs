@@ -37,6 +37,7 @@ namespace Infragistics.Win.UltraWinGrid
     public enum SortIndicator { None, Ascending, Descending, Disabled }
     public enum UpdateMode { Default, OnCellChange, OnUpdate }
     public enum ViewStyle { SingleBand, MultiBand }
+    public enum RowLayoutStyle { None, ColumnLayout, GroupLayout }
     public enum UltraGridAction { AboveRow, BelowRow, FirstRowInGrid, LastRowInGrid, EnterEditMode, ExitEditMode, NextRow, PrevRow }
 
     [Flags]
@@ -126,6 +127,23 @@ namespace Infragistics.Win.UltraWinGrid
         public bool UseFixedHeaders { get; set; }
         public ViewStyle ViewStyle { get; set; }
         public UIElement UIElement { get; }
+
+        /// <summary>Writes the chosen categories of the layout; the one column scroll region is its horizontal offset.</summary>
+        public void SaveAsXml(string fileName, int propertyCategories)
+        {
+            var doc = new System.Xml.Linq.XElement("Layout");
+            if ((propertyCategories & PropertyCategories.ColScrollRegions) != 0)
+                doc.Add(new System.Xml.Linq.XElement("ColScrollRegion", new System.Xml.Linq.XAttribute("Position", Grid.HorizontalScrollingOffset)));
+            doc.Save(fileName);
+        }
+
+        public void LoadFromXml(string fileName, int propertyCategories)
+        {
+            var doc = System.Xml.Linq.XElement.Load(fileName);
+            var region = doc.Element("ColScrollRegion");
+            if ((propertyCategories & PropertyCategories.ColScrollRegions) != 0 && region != null)
+                Grid.HorizontalScrollingOffset = Math.Max(0, (int)region.Attribute("Position"));
+        }
     }
 
     /// <summary>The grid's element: hit tests find the row and cell under a point.</summary>
@@ -160,6 +178,7 @@ namespace Infragistics.Win.UltraWinGrid
             ItemType = itemType;
             ParentBand = parentBand;
             Columns = new ColumnsCollection(this);
+            SortedColumns = new SortedColumnsCollection(this);
             Depth = parentBand == null ? 1 : parentBand.Depth + 1;
             foreach (PropertyDescriptor pd in TypeDescriptor.GetProperties(itemType))
             {
@@ -176,6 +195,8 @@ namespace Infragistics.Win.UltraWinGrid
         public UltraGridOverride Override { get; } = new UltraGridOverride();
         public bool ColHeadersVisible { get; set; } = true;
         public bool Hidden { get; set; }
+        public RowLayoutStyle RowLayoutStyle { get; set; }
+        public SortedColumnsCollection SortedColumns { get; }
         internal Type ItemType { get; }
         internal int Depth { get; }
         internal List<PropertyDescriptor> ChildListProperties { get; } = new List<PropertyDescriptor>();
@@ -191,6 +212,36 @@ namespace Infragistics.Win.UltraWinGrid
             }
             return band;
         }
+    }
+
+    /// <summary>The columns a band's rows are sorted by; changing it sorts the band's rows at once.</summary>
+    public class SortedColumnsCollection : IEnumerable<UltraGridColumn>
+    {
+        private readonly UltraGridBand _band;
+        private readonly List<UltraGridColumn> _columns = new List<UltraGridColumn>();
+        internal SortedColumnsCollection(UltraGridBand band) { _band = band; }
+
+        public int Count => _columns.Count;
+
+        public void Clear()
+        {
+            foreach (UltraGridColumn column in _columns) column.ClearSort();
+            _columns.Clear();
+            _band.Layout.Grid.SyncColumns();
+        }
+
+        public UltraGridColumn Add(string key, bool descending)
+        {
+            UltraGridColumn column = _band.Columns[key];
+            if (!_columns.Contains(column)) _columns.Add(column);
+            column.SortIndicator = descending ? SortIndicator.Descending : SortIndicator.Ascending;
+            return column;
+        }
+
+        internal void Remove(UltraGridColumn column) => _columns.Remove(column);
+
+        public IEnumerator<UltraGridColumn> GetEnumerator() => _columns.GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => _columns.GetEnumerator();
     }
 
     public class ColumnHeader
@@ -329,6 +380,8 @@ namespace Infragistics.Win.UltraWinGrid
         public bool Hidden { get; set; }
         public object Tag { get; set; }
         public bool HasChild() => ChildBands.Any(b => b.Rows.Count > 0);
+        public bool IsDataRow => true;
+        public bool IsExpandable => ChildBands.Count > 0;
 
         private UltraGrid Grid => Band.Layout.Grid;
 
@@ -927,7 +980,7 @@ namespace Infragistics.Win.UltraWinGrid
         {
             if (column.SortIndicator != SortIndicator.Ascending && column.SortIndicator != SortIndicator.Descending) { SyncColumns(); return; }
             foreach (UltraGridColumn other in column.Band.Columns)
-                if (other != column && other.SortIndicator != SortIndicator.Disabled) other.ClearSort();
+                if (other != column && other.SortIndicator != SortIndicator.Disabled) { other.ClearSort(); column.Band.SortedColumns.Remove(other); }
             SortRows(_rows, column);
             RefreshView();
         }

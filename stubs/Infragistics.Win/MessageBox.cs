@@ -2,6 +2,7 @@
 // The message box is a plain modal WinForms dialog with the header, the text and one button per result.
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Drawing;
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
@@ -90,24 +91,68 @@ namespace Infragistics.Win.UltraMessageBox
                 if (!string.IsNullOrEmpty(header))
                     box.Controls.Add(new Label { Dock = DockStyle.Top, Text = header, Height = 28, Padding = new Padding(10, 6, 10, 0),
                         Font = new Font(form.Font, FontStyle.Bold), BackColor = info.HeaderAppearance.BackColor.IsEmpty ? SystemColors.Control : info.HeaderAppearance.BackColor });
-                var buttons = new FlowLayoutPanel { Dock = DockStyle.Bottom, Height = 40, FlowDirection = FlowDirection.RightToLeft, Padding = new Padding(6) };
-                DialogResult[] results = ResultsOf(info.Buttons);
-                int defaultIndex = Math.Min((int)info.DefaultButton / 0x100, results.Length - 1);
-                for (int i = results.Length - 1; i >= 0; i--)
+                var buttons = new FlowLayoutPanel { Dock = DockStyle.Bottom, Height = 44, FlowDirection = FlowDirection.RightToLeft, Padding = new Padding(6) };
+                form.Controls.Add(box);
+                if (!ShowFilterButtons(form, box, buttons, info))
                 {
-                    var b = new Button { Text = results[i].ToString(), DialogResult = results[i] };
-                    buttons.Controls.Add(b);
-                    if (i == defaultIndex) form.AcceptButton = b;
-                    if (results[i] == DialogResult.Cancel || results.Length == 1) form.CancelButton = b;
+                    DialogResult[] results = ResultsOf(info.Buttons);
+                    int defaultIndex = Math.Min((int)info.DefaultButton / 0x100, results.Length - 1);
+                    for (int i = results.Length - 1; i >= 0; i--)
+                    {
+                        var b = new Button { Text = results[i].ToString(), DialogResult = results[i] };
+                        buttons.Controls.Add(b);
+                        if (i == defaultIndex) form.AcceptButton = b;
+                        if (results[i] == DialogResult.Cancel || results.Length == 1) form.CancelButton = b;
+                    }
                 }
                 box.Controls.Add(buttons);
-                form.Controls.Add(box);
                 Size textSize = TextRenderer.MeasureText(text ?? "", form.Font, new Size(form.Width - 40, 0), TextFormatFlags.WordBreak);
                 form.ClientSize = new Size(form.ClientSize.Width, Math.Min(600, textSize.Height + 110));
                 form.Shown += (s, e) => (form.AcceptButton as Control)?.Focus();
                 DialogResult result = form.ShowDialog(info.Owner);
                 return result;
             }
+        }
+
+        /// <summary>
+        /// Lets the creation filter fill the button area, as the callers' filters do, and shows the elements it made:
+        /// a ButtonUIElement as a Button that runs the element's click, a CheckBoxUIElement as a CheckBox.
+        /// False when there is no filter or it made no buttons.
+        /// </summary>
+        private bool ShowFilterButtons(Form form, MessageBoxControl box, FlowLayoutPanel panel, UltraMessageBoxInfo info)
+        {
+            if (CreationFilter == null) return false;
+            var root = new MessageBoxUIElement(box) { Rect = new Rectangle(Point.Empty, form.ClientSize) };
+            var icon = new ImageAndFormattedTextUIElementEx(root);
+            var area = new ButtonAreaUIElement(root) { Rect = new Rectangle(0, 0, form.ClientSize.Width - 12, 32) };
+            root.ChildElements.Add(icon);
+            root.ChildElements.Add(area);
+            CreationFilter.AfterCreateChildElements(root);
+            CreationFilter.AfterCreateChildElements(icon);
+            CreationFilter.AfterCreateChildElements(area);
+            foreach (UIElement child in area.ChildElements.ToArray()) CreationFilter.AfterCreateChildElements(child);
+            if (!area.ChildElements.OfType<ButtonUIElement>().Any()) return false;
+
+            if (icon.Image is Image image)
+                box.Controls.Add(new PictureBox { Dock = DockStyle.Left, Width = image.Width + 16, Image = image, SizeMode = PictureBoxSizeMode.CenterImage });
+            foreach (UIElement element in area.ChildElements.ToArray().Reverse())
+            {
+                if (element is ButtonUIElement be)
+                {
+                    var b = new Button { Text = be.Text ?? "", Image = be.Appearance?.Image as Image, Size = new Size(Math.Max(80, be.Rect.Width), 32),
+                        TextImageRelation = TextImageRelation.ImageBeforeText };
+                    b.Click += (s, e) => be.PerformClick();
+                    panel.Controls.Add(b);
+                    if (be.IsDefaultButton) form.AcceptButton = b;
+                }
+                else if (element is CheckBoxUIElement ce)
+                {
+                    var c = new CheckBox { Text = ce.Text ?? "", CheckState = ce.CheckState, AutoSize = true, Margin = new Padding(6, 8, 24, 0) };
+                    c.CheckStateChanged += (s, e) => ce.CheckState = c.CheckState;
+                    panel.Controls.Add(c);
+                }
+            }
+            return true;
         }
 
         private static DialogResult[] ResultsOf(MessageBoxButtons buttons)
@@ -137,6 +182,7 @@ namespace Infragistics.Win.UltraMessageBox
     public class MessageBoxUIElement : UIElement
     {
         public MessageBoxUIElement(UIElement parent) : base(parent) { }
+        internal MessageBoxUIElement(MessageBoxControl control) : base(control, null) { }
     }
 
     public class ButtonAreaUIElement : UIElement

@@ -14,11 +14,17 @@ namespace Infragistics.Win.Misc
 
     public class UltraButton : Button, ISupportInitialize
     {
+        private Appearance _appearance = new Appearance();
         public UltraButton()
         {
             ControlUIElement = new UltraButtonControlUIElement(this);
         }
-        public new Appearance Appearance { get; set; } = new Appearance();
+        public new Appearance Appearance
+        {
+            get => _appearance;
+            set { _appearance = value ?? new Appearance(); _appearance.ApplyTo(this, ImageSize); }
+        }
+        public Size ImageSize { get; set; }
         public Appearance HotTrackAppearance { get; set; } = new Appearance();
         public Appearance PressedAppearance { get; set; } = new Appearance();
         public UIElementButtonStyle ButtonStyle { get; set; }
@@ -29,9 +35,8 @@ namespace Infragistics.Win.Misc
         public DefaultableBoolean UseOsThemes { get; set; }
         public bool ShowFocusRect { get; set; } = true;
         public bool ShowOutline { get; set; } = true;
-        public DefaultableBoolean WrapText { get; set; }
         public void BeginInit() { }
-        public void EndInit() { }
+        public void EndInit() { _appearance.ApplyTo(this, ImageSize); }
     }
 
     public class UltraButtonControlUIElement : UIElement
@@ -46,13 +51,17 @@ namespace Infragistics.Win.Misc
 
     public class UltraLabel : Label, ISupportInitialize
     {
-        public new Appearance Appearance { get; set; } = new Appearance();
-        public Appearance HotTrackAppearance { get; set; } = new Appearance();
-        public UIElementBorderStyle BorderStyleOuter { get; set; }
+        private Appearance _appearance = new Appearance();
+        public new Appearance Appearance
+        {
+            get => _appearance;
+            set { _appearance = value ?? new Appearance(); _appearance.ApplyTo(this, ImageSize); }
+        }
+        public Size ImageSize { get; set; }
         public bool UseAppStyling { get; set; }
-        public DefaultableBoolean WrapText { get; set; }
+        public bool WrapText { get; set; } = true;
         public void BeginInit() { }
-        public void EndInit() { }
+        public void EndInit() { _appearance.ApplyTo(this, ImageSize); }
     }
 
     public class UltraGroupBox : GroupBox, ISupportInitialize
@@ -67,13 +76,18 @@ namespace Infragistics.Win.Misc
     /// <summary>A panel whose child controls go into its ClientArea.</summary>
     public class UltraPanel : Panel, ISupportInitialize
     {
+        private Appearance _appearance = new Appearance();
         public UltraPanel()
         {
             ClientArea = new Panel { Dock = DockStyle.Fill };
             Controls.Add(ClientArea);
         }
         public Panel ClientArea { get; }
-        public Appearance Appearance { get; set; } = new Appearance();
+        public Appearance Appearance
+        {
+            get => _appearance;
+            set { _appearance = value ?? new Appearance(); _appearance.ApplyTo(this, Size.Empty); }
+        }
         public new UIElementBorderStyle BorderStyle { get; set; }
         public bool UseAppStyling { get; set; }
         public void BeginInit() { }

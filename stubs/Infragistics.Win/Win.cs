@@ -17,6 +17,8 @@ namespace Infragistics.Win
     public enum ScaleImage { Default, Never, Always, OnlyWhenNeeded }
     public enum UIElementBorderStyle { Default, None, Solid, Inset, Raised }
     public enum UIElementButtonStyle { Default, Button3D, FlatBorderless, FlatButtonBorderless }
+    [Flags]
+    public enum UIElementButtonState { StateButtonUp = 0, StateButtonDown = 1, MouseOver = 2 }
     public enum UIElementInputType { MouseEnterExit, ToolTip }
     public enum ToolTipDisplayStyle { Default, Standard, Office2007, Office2013 }
     public enum ToolTipTextStyle { Default, Formatted }
@@ -27,7 +29,7 @@ namespace Infragistics.Win
     public enum AppearancePropFlags : long { None = 0, BackColor = 1, ForeColor = 2, Image = 4, TextHAlign = 8, TextVAlign = 16 }
 
     [Flags]
-    public enum DrawPhase { None = 0, BeforeDrawElement = 1, BeforeDrawBackColor = 2, BeforeDrawText = 4, AfterDrawElement = 8 }
+    public enum DrawPhase { None = 0, BeforeDrawElement = 1, BeforeDrawBackColor = 2, BeforeDrawText = 4, AfterDrawElement = 8, BeforeDrawBorders = 16 }
 
     public class FontData
     {
@@ -36,6 +38,11 @@ namespace Infragistics.Win
         public DefaultableBoolean Underline { get; set; }
         public string Name { get; set; }
         public float SizeInPoints { get; set; }
+        public string BoldAsString
+        {
+            get => Bold.ToString();
+            set => Bold = (DefaultableBoolean)Enum.Parse(typeof(DefaultableBoolean), value, true);
+        }
     }
 
     /// <summary>Looks of an element: what callers set is kept and read back.</summary>
@@ -53,6 +60,28 @@ namespace Infragistics.Win
         public VAlign TextVAlign { get; set; }
         public TextTrimming TextTrimming { get; set; }
         public FontData FontData { get; } = new FontData();
+        public string TextHAlignAsString
+        {
+            get => TextHAlign.ToString();
+            set => TextHAlign = (HAlign)Enum.Parse(typeof(HAlign), value, true);
+        }
+        public string TextVAlignAsString
+        {
+            get => TextVAlign.ToString();
+            set => TextVAlign = (VAlign)Enum.Parse(typeof(VAlign), value, true);
+        }
+
+        /// <summary>Puts the colours, image and bold font that were set onto a WinForms control.</summary>
+        internal void ApplyTo(Control control, Size imageSize)
+        {
+            if (!BackColor.IsEmpty) control.BackColor = BackColor;
+            if (!ForeColor.IsEmpty) control.ForeColor = ForeColor;
+            if (FontData.Bold == DefaultableBoolean.True) control.Font = new Font(control.Font, control.Font.Style | FontStyle.Bold);
+            Image image = Image as Image;
+            if (image != null && !imageSize.IsEmpty && image.Size != imageSize) image = new Bitmap(image, imageSize);
+            if (control is ButtonBase button) button.Image = image;
+            else if (control is Label label) label.Image = image;
+        }
     }
 
     public abstract class AppearanceBase : AppearanceData { }
@@ -270,6 +299,8 @@ namespace Infragistics.Win
         public Appearance Appearance { get; set; }
         public bool IsDefaultButton { get; set; }
         public bool IsMouseOver { get; internal set; }
+        public bool IsMouseDown { get; internal set; }
+        public UIElementButtonState ButtonState { get; set; }
         public virtual UIElementButtonStyle ButtonStyle => UIElementButtonStyle.Default;
         public Rectangle RectInsideButtonBorders => Rect;
         public ImageRegionInfo ImageRegion { get; set; }
@@ -317,6 +348,9 @@ namespace Infragistics.Win
             if (image == null) return;
             Graphics.DrawImage(image, rect, 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, attributes);
         }
+
+        public void DrawButtonBorders(UIElementButtonStyle buttonStyle, UIElementButtonState buttonState, Border3DSide sides)
+            => DrawBorders(UIElementBorderStyle.Solid, sides);
 
         public void DrawFocusRectangle(Rectangle rect)
         {
@@ -366,6 +400,8 @@ namespace Infragistics.Win
         public static ResourceCustomizer Customizer { get; } = new ResourceCustomizer();
     }
 
+    public enum ValueListDisplayStyle { Default, DisplayText, Picture, DisplayTextAndPicture }
+
     public class ValueListItem
     {
         public ValueListItem(object dataValue, string displayText) { DataValue = dataValue; DisplayText = displayText; }
@@ -393,6 +429,8 @@ namespace Infragistics.Win
         public ValueListItemsCollection ValueListItems { get; } = new ValueListItemsCollection();
         public int ItemCount => ValueListItems.Count;
         public int SelectedItemIndex { get; set; } = -1;
+        public ValueListDisplayStyle DisplayStyle { get; set; }
+        public ScaleImage ScaleItemImage { get; set; }
         public object GetValue(int index) => index >= 0 && index < ValueListItems.Count ? ValueListItems[index].DataValue : null;
         public string GetText(object dataValue)
         {
