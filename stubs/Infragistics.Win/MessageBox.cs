@@ -148,7 +148,7 @@ namespace Infragistics.Win.UltraMessageBox
                 else if (element is CheckBoxUIElement ce)
                 {
                     var c = new CheckBox { Text = ce.Text ?? "", CheckState = ce.CheckState, AutoSize = true, Margin = new Padding(6, 8, 24, 0) };
-                    c.CheckStateChanged += (s, e) => ce.CheckState = c.CheckState;
+                    c.CheckedChanged += (s, e) => ce.CheckState = c.CheckState;
                     panel.Controls.Add(c);
                 }
             }
