@@ -24,7 +24,6 @@ namespace Infragistics.Win.UltraWinEditors
         public int Width { get; set; } = 20;
         public Appearance Appearance { get; set; } = new Appearance();
         public UIElementButtonStyle ButtonStyle { get; set; }
-        public object Tag { get; set; }
         public EditorButtonEditor Editor { get; internal set; }
         internal Button ButtonControl { get; set; }
         protected virtual UIElement CreateUIElement(UIElement previousElement, UIElement parentElement)
@@ -78,13 +77,7 @@ namespace Infragistics.Win.UltraWinEditors
         }
         public event EventHandler ValueChanged;
         public EditorButtonsCollection ButtonsRight { get; }
-        public new Appearance Appearance { get; set; } = new Appearance();
-        public IUIElementCreationFilter CreationFilter { get; set; }
-        public IUIElementDrawFilter DrawFilter { get; set; }
-        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
         public bool UseAppStyling { get; set; }
-        public DefaultableBoolean UseOsThemes { get; set; }
-        public object Value { get => Text; set => Text = value?.ToString() ?? ""; }
         public bool AlwaysInEditMode { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
@@ -114,7 +107,6 @@ namespace Infragistics.Win.UltraWinEditors
 
     public class UltraCheckEditor : CheckBox, ISupportInitialize
     {
-        public new Appearance Appearance { get; set; } = new Appearance();
         public GlyphInfoBase GlyphInfo { get; set; }
         public bool UseAppStyling { get; set; }
         public DefaultableBoolean UseOsThemes { get; set; }
@@ -128,16 +120,6 @@ namespace Infragistics.Win.UltraWinEditors
         public GlyphInfoBase GlyphInfo { get; set; }
         public bool UseAppStyling { get; set; }
         public DefaultableBoolean UseOsThemes { get; set; }
-        public void BeginInit() { }
-        public void EndInit() { }
-    }
-
-    public class UltraComboEditor : ComboBox, ISupportInitialize
-    {
-        public Appearance Appearance { get; set; } = new Appearance();
-        public IUIElementCreationFilter CreationFilter { get; set; }
-        public IUIElementDrawFilter DrawFilter { get; set; }
-        public bool UseAppStyling { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
     }

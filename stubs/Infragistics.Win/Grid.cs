@@ -13,38 +13,38 @@ using Infragistics.Shared;
 
 namespace Infragistics.Win.UltraWinGrid
 {
-    public enum Activation { AllowEdit, ActivateOnly, NoEdit, Disabled }
+    public enum Activation { AllowEdit, ActivateOnly, Disabled }
     public enum AllowAddNew { Default, No, Yes }
-    public enum AllowColMoving { Default, NotAllowed, WithinBand }
-    public enum AllowColSizing { Default, None, Free, Synchronized }
-    public enum AutoFitStyle { None, ResizeAllColumns, ExtendLastColumn }
-    public enum AutoResizeColumnWidthOptions { Default, IncludeCells, IncludeHeader }
-    public enum ButtonDisplayStyle { Default, Always, OnMouseEnter }
-    public enum CellClickAction { Default, Edit, EditAndSelectText, RowSelect, CellSelect }
-    public enum CellDisplayStyle { Default, PlainText, FormattedText, FullEditorDisplay }
-    public enum ColumnAutoSizeMode { Default, None, VisibleRows, AllRowsInBand }
+    public enum AllowColMoving { Default, NotAllowed }
+    public enum AllowColSizing { Default, None, Synchronized }
+    public enum AutoFitStyle { None, ExtendLastColumn }
+    public enum AutoResizeColumnWidthOptions { Default, IncludeCells }
+    public enum ButtonDisplayStyle { Default, Always }
+    public enum CellClickAction { Default, EditAndSelectText, RowSelect }
+    public enum CellDisplayStyle { Default, PlainText, FormattedText }
+    public enum ColumnAutoSizeMode { Default, VisibleRows, AllRowsInBand }
     public enum ColumnStyle { Default, Edit, DropDownList, DateWithoutDropDown }
     public enum FilterOperandStyle { Default, DateTimePicker }
     public enum FilterOperatorDefaultValue { Default, Equals }
     public enum FixedHeaderIndicator { Default, None, Button }
     public enum HeaderClickAction { Default, Select, SortSingle, SortMulti }
-    public enum Nullable { Automatic, Null, EmptyString, Nothing }
-    public enum RowLayoutSizing { Default, None, Horizontal, Vertical }
-    public enum RowSizing { Default, Fixed, AutoFixed, Free }
-    public enum ScrollStyle { Default, Immediate, Deferred }
+    public enum Nullable { Automatic, EmptyString, Nothing }
+    public enum RowLayoutSizing { Default, Horizontal }
+    public enum RowSizing { Default, Fixed, AutoFixed }
+    public enum ScrollStyle { Default, Immediate }
     public enum SelectType { Default, None, Single, Extended }
-    public enum ShowExpansionIndicator { Default, Never, Always, CheckOnExpand }
+    public enum ShowExpansionIndicator { Default, Never, CheckOnExpand }
     public enum SortIndicator { None, Ascending, Descending, Disabled }
     public enum UpdateMode { Default, OnCellChange, OnUpdate }
     public enum ViewStyle { SingleBand, MultiBand }
-    public enum RowLayoutStyle { None, ColumnLayout, GroupLayout }
-    public enum UltraGridAction { AboveRow, BelowRow, FirstRowInGrid, LastRowInGrid, EnterEditMode, ExitEditMode, NextRow, PrevRow }
+    public enum RowLayoutStyle { None, ColumnLayout }
+    public enum UltraGridAction { AboveRow, BelowRow, FirstRowInGrid, EnterEditMode }
 
     [Flags]
-    public enum UltraGridState { None = 0, InEdit = 1, Row = 2, Cell = 4 }
+    public enum UltraGridState { None = 0 }
 
     [Flags]
-    public enum SpecialKeys { None = 0, Shift = 1, Ctrl = 2, Alt = 4 }
+    public enum SpecialKeys { None = 0 }
 
     public static class PropertyCategories
     {
@@ -83,7 +83,6 @@ namespace Infragistics.Win.UltraWinGrid
         public Appearance RowAppearance { get; set; } = new Appearance();
         public DefaultableBoolean RowSelectors { get; set; }
         public RowSizing RowSizing { get; set; }
-        public Appearance SelectedRowAppearance { get; set; } = new Appearance();
         public SelectType SelectTypeCell { get; set; }
         public SelectType SelectTypeCol { get; set; }
         public SelectType SelectTypeRow { get; set; }
@@ -113,7 +112,6 @@ namespace Infragistics.Win.UltraWinGrid
         public BandsCollection Bands { get; } = new BandsCollection();
         public UltraGridOverride Override { get; } = new UltraGridOverride();
         public GroupByBox GroupByBox { get; } = new GroupByBox();
-        public Appearance Appearance { get; set; } = new Appearance();
         public AutoFitStyle AutoFitStyle { get; set; }
         public UIElementBorderStyle BorderStyle { get; set; }
         public DefaultableBoolean CaptionVisible { get; set; }
@@ -170,17 +168,17 @@ namespace Infragistics.Win.UltraWinGrid
     public class UltraGridBand
     {
         private readonly Dictionary<string, UltraGridBand> _childBands = new Dictionary<string, UltraGridBand>();
+        private bool _hidden;
 
-        internal UltraGridBand(UltraGridLayout layout, string key, Type itemType, UltraGridBand parentBand)
+        internal UltraGridBand(UltraGridLayout layout, string key, PropertyDescriptorCollection properties, UltraGridBand parentBand)
         {
             Layout = layout;
             Key = key;
-            ItemType = itemType;
             ParentBand = parentBand;
             Columns = new ColumnsCollection(this);
             SortedColumns = new SortedColumnsCollection(this);
             Depth = parentBand == null ? 1 : parentBand.Depth + 1;
-            foreach (PropertyDescriptor pd in TypeDescriptor.GetProperties(itemType))
+            foreach (PropertyDescriptor pd in properties)
             {
                 if (UltraGrid.IsChildList(pd.PropertyType)) ChildListProperties.Add(pd);
                 else Columns.AddBound(pd);
@@ -190,23 +188,25 @@ namespace Infragistics.Win.UltraWinGrid
         public string Key { get; }
         public int Index { get; internal set; }
         public UltraGridLayout Layout { get; }
-        public UltraGridBand ParentBand { get; }
+        internal UltraGridBand ParentBand { get; }
         public ColumnsCollection Columns { get; }
         public UltraGridOverride Override { get; } = new UltraGridOverride();
         public bool ColHeadersVisible { get; set; } = true;
-        public bool Hidden { get; set; }
+        public bool Hidden { get => _hidden; set { _hidden = value; Layout.Grid.RefreshView(); } }
         public RowLayoutStyle RowLayoutStyle { get; set; }
         public SortedColumnsCollection SortedColumns { get; }
-        internal Type ItemType { get; }
         internal int Depth { get; }
         internal List<PropertyDescriptor> ChildListProperties { get; } = new List<PropertyDescriptor>();
 
-        internal UltraGridBand ChildBand(PropertyDescriptor property)
+        /// <summary>The band of a list-valued property; its columns come from the first list met, or from the property's type.</summary>
+        internal UltraGridBand ChildBand(PropertyDescriptor property, object list)
         {
             if (!_childBands.TryGetValue(property.Name, out UltraGridBand band))
             {
                 if (Depth >= Layout.MaxBandDepth) return null;
-                band = new UltraGridBand(Layout, property.Name, UltraGrid.ItemTypeOf(property.PropertyType), this);
+                PropertyDescriptorCollection properties = list != null ? ListBindingHelper.GetListItemProperties(list)
+                    : TypeDescriptor.GetProperties(UltraGrid.ItemTypeOf(property.PropertyType));
+                band = new UltraGridBand(Layout, property.Name, properties, this);
                 Layout.Bands.Add(band);
                 _childBands[property.Name] = band;
             }
@@ -256,7 +256,6 @@ namespace Infragistics.Win.UltraWinGrid
         }
         public string ToolTipText { get; set; }
         public Appearance Appearance { get; set; } = new Appearance();
-        public int VisiblePosition { get; set; }
     }
 
     public class UltraGridColumn
@@ -279,7 +278,6 @@ namespace Infragistics.Win.UltraWinGrid
         public int Index => Band.Columns.IndexOf(this);
         public ColumnHeader Header { get; }
         public Type DataType { get; set; }
-        public bool IsBound => Property != null;
         internal PropertyDescriptor Property { get; }
         public int Width { get => _width; set { _width = Math.Max(MinWidth, MaxWidth > 0 ? Math.Min(MaxWidth, value) : value); Changed(); } }
         public int MinWidth { get; set; }
@@ -372,14 +370,12 @@ namespace Infragistics.Win.UltraWinGrid
 
         public UltraGridBand Band { get; }
         public object ListObject { get; }
-        public UltraGridRow ParentRow { get; }
+        internal UltraGridRow ParentRow { get; }
         public int Index { get; }
         public CellsCollection Cells { get; }
         public ChildBandsCollection ChildBands { get; } = new ChildBandsCollection();
         public Appearance Appearance { get; set; } = new Appearance();
-        public bool Hidden { get; set; }
-        public object Tag { get; set; }
-        public bool HasChild() => ChildBands.Any(b => b.Rows.Count > 0);
+        internal bool HasChild() => ChildBands.Any(b => b.Rows.Count > 0);
         public bool IsDataRow => true;
         public bool IsExpandable => ChildBands.Count > 0;
 
@@ -450,7 +446,6 @@ namespace Infragistics.Win.UltraWinGrid
         public UltraGridBand Band => Row.Band;
         public Appearance Appearance { get; set; } = new Appearance();
         public Activation Activation { get; set; }
-        public object Tag { get; set; }
 
         public object Value
         {
@@ -491,7 +486,7 @@ namespace Infragistics.Win.UltraWinGrid
         public bool IsInEditMode => Grid.IsCurrentCellInEditMode && Grid.ActiveCell == this;
 
         public bool CanEnterEditMode
-            => !Column.Hidden && Activation != Activation.Disabled && Activation != Activation.NoEdit
+            => !Column.Hidden && Activation != Activation.Disabled
                && Column.CellActivation == Activation.AllowEdit && (Column.Property == null || !Column.Property.IsReadOnly);
 
         public bool Selected
@@ -514,7 +509,7 @@ namespace Infragistics.Win.UltraWinGrid
         internal void Add(UltraGridRow row) => _rows.Add(row);
         internal void Clear() => _rows.Clear();
 
-        public UltraGridRow[] GetFilteredInNonGroupByRows() => _rows.Where(r => !r.Hidden).ToArray();
+        public UltraGridRow[] GetFilteredInNonGroupByRows() => _rows.ToArray();
 
         public UltraGridRow[] GetAllNonGroupByRows()
         {
@@ -625,9 +620,8 @@ namespace Infragistics.Win.UltraWinGrid
 
     public class InitializeRowEventArgs : EventArgs
     {
-        internal InitializeRowEventArgs(UltraGridRow row, bool reInitialize) { Row = row; ReInitialize = reInitialize; }
+        internal InitializeRowEventArgs(UltraGridRow row) { Row = row; }
         public UltraGridRow Row { get; }
-        public bool ReInitialize { get; }
     }
 
     public class CellEventArgs : EventArgs
@@ -694,7 +688,6 @@ namespace Infragistics.Win.UltraWinGrid
         public event BeforeRowsDeletedEventHandler BeforeRowsDeleted;
         public event CellEventHandler AfterCellListCloseUp;
         public event CellEventHandler CellListSelect;
-        public event CellEventHandler AfterCellUpdate;
 
         public UltraGridLayout DisplayLayout { get; }
         public new RowsCollection Rows => _rows;
@@ -763,17 +756,13 @@ namespace Infragistics.Win.UltraWinGrid
             switch (action)
             {
                 case UltraGridAction.FirstRowInGrid: return MoveTo(0);
-                case UltraGridAction.LastRowInGrid: return MoveTo(_viewRows.Count - 1);
-                case UltraGridAction.AboveRow:
-                case UltraGridAction.PrevRow: return current > 0 && MoveTo(current - 1);
-                case UltraGridAction.BelowRow:
-                case UltraGridAction.NextRow: return MoveTo(current + 1);
+                case UltraGridAction.AboveRow: return current > 0 && MoveTo(current - 1);
+                case UltraGridAction.BelowRow: return MoveTo(current + 1);
                 case UltraGridAction.EnterEditMode:
                     UltraGridCell cell = ActiveCell;
                     if (cell == null || !cell.CanEnterEditMode) return false;
                     ReadOnly = false;
                     return BeginEdit(true);
-                case UltraGridAction.ExitEditMode: return EndEdit();
             }
             return false;
         }
@@ -824,14 +813,12 @@ namespace Infragistics.Win.UltraWinGrid
             IEnumerable list = ListOf(_dataSource);
             if (list != null)
             {
-                object listObject = _dataSource is IListSource ls ? ls.GetList() : _dataSource;
-                Type itemType = _dataSource is BindingSource bs && bs.Count > 0 ? bs[0].GetType() : ItemTypeOf(listObject.GetType());
-                var root = new UltraGridBand(DisplayLayout, listObject.GetType().Name, itemType, null);
+                var root = new UltraGridBand(DisplayLayout, list.GetType().Name, ListBindingHelper.GetListItemProperties(list), null);
                 DisplayLayout.Bands.Add(root);
                 FillRows(_rows, root, list, null);
                 InitializeLayout?.Invoke(this, new InitializeLayoutEventArgs(DisplayLayout));
                 if (InitializeRow != null)
-                    foreach (UltraGridRow row in _rows.GetAllNonGroupByRows()) InitializeRow(this, new InitializeRowEventArgs(row, false));
+                    foreach (UltraGridRow row in _rows.GetAllNonGroupByRows()) InitializeRow(this, new InitializeRowEventArgs(row));
             }
             RefreshView();
         }
@@ -845,10 +832,11 @@ namespace Infragistics.Win.UltraWinGrid
                 rows.Add(row);
                 foreach (PropertyDescriptor pd in band.ChildListProperties)
                 {
-                    UltraGridBand childBand = band.ChildBand(pd);
+                    IEnumerable childItems = item == null ? null : ListOf(pd.GetValue(item));
+                    UltraGridBand childBand = band.ChildBand(pd, childItems);
                     if (childBand == null) continue;
                     var childRows = new RowsCollection(this);
-                    if (item != null && pd.GetValue(item) is IEnumerable childItems) FillRows(childRows, childBand, childItems, row);
+                    if (childItems != null) FillRows(childRows, childBand, childItems, row);
                     row.ChildBands.Add(new UltraGridChildBand(childBand, childRows));
                 }
             }
@@ -922,7 +910,7 @@ namespace Infragistics.Win.UltraWinGrid
         {
             foreach (UltraGridRow row in rows)
             {
-                if (row.Hidden) continue;
+                if (row.Band.Hidden) continue;
                 var viewRow = new DataGridViewRow();
                 viewRow.CreateCells(this);
                 foreach (DataGridViewColumn viewColumn in Columns)
@@ -1074,7 +1062,6 @@ namespace Infragistics.Win.UltraWinGrid
                 CellListSelect?.Invoke(this, new CellEventArgs(cell));
                 AfterCellListCloseUp?.Invoke(this, new CellEventArgs(cell));
             }
-            AfterCellUpdate?.Invoke(this, new CellEventArgs(cell));
         }
 
         protected override void OnUserDeletingRow(DataGridViewRowCancelEventArgs e)

@@ -12,11 +12,7 @@ namespace Infragistics.Win.UltraMessageBox
     public enum MessageBoxStyle { Default, Standard, Vista }
     public enum MessageBoxButtonType { OK, Cancel, Abort, Retry, Ignore, Yes, No, Help }
 
-    public class HelpInfo
-    {
-        public string HelpFilePath { get; set; }
-        public string Keyword { get; set; }
-    }
+    public class HelpInfo { }
 
     public class UltraMessageBoxInfo
     {

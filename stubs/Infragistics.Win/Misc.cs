@@ -25,16 +25,12 @@ namespace Infragistics.Win.Misc
             set { _appearance = value ?? new Appearance(); _appearance.ApplyTo(this, ImageSize); }
         }
         public Size ImageSize { get; set; }
-        public Appearance HotTrackAppearance { get; set; } = new Appearance();
-        public Appearance PressedAppearance { get; set; } = new Appearance();
         public UIElementButtonStyle ButtonStyle { get; set; }
         public IUIElementCreationFilter CreationFilter { get; set; }
         public IUIElementDrawFilter DrawFilter { get; set; }
         public UltraButtonControlUIElement ControlUIElement { get; }
         public bool UseAppStyling { get; set; }
         public DefaultableBoolean UseOsThemes { get; set; }
-        public bool ShowFocusRect { get; set; } = true;
-        public bool ShowOutline { get; set; } = true;
         public void BeginInit() { }
         public void EndInit() { _appearance.ApplyTo(this, ImageSize); }
     }
@@ -66,9 +62,6 @@ namespace Infragistics.Win.Misc
 
     public class UltraGroupBox : GroupBox, ISupportInitialize
     {
-        public Appearance Appearance { get; set; } = new Appearance();
-        public Appearance HeaderAppearance { get; set; } = new Appearance();
-        public bool UseAppStyling { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
     }
@@ -94,10 +87,10 @@ namespace Infragistics.Win.Misc
         public void EndInit() { }
     }
 
-    public enum ScreenPosition { DynamicResolver, BottomRight, BottomLeft, TopRight, TopLeft }
+    public enum ScreenPosition { DynamicResolver, BottomRight }
     public enum AnimationScrollDirection { Default, Vertical, Horizontal }
-    public enum AnimationStyle { Default, None, Fade, EaseOut }
-    public enum MultipleWindowDisplayStyle { Default, Cascade, Tiled }
+    public enum AnimationStyle { Default, EaseOut }
+    public enum MultipleWindowDisplayStyle { Default, Cascade }
 
     public class UltraDesktopAlertShowWindowInfo
     {
@@ -145,7 +138,7 @@ namespace Infragistics.Win.Misc
         public Appearance TextAppearance { get; set; } = new Appearance();
         public DefaultableBoolean TreatTextAsLink { get; set; }
         public MultipleWindowDisplayStyle MultipleWindowDisplayStyle { get; set; }
-        public int AutoCloseDelay { get; set; } = 5000;
+        private const int AutoCloseDelay = 5000;
 
         public void Show(UltraDesktopAlertShowWindowInfo info)
         {
@@ -174,7 +167,7 @@ namespace Infragistics.Win.Misc
                 form.Controls.Add(new Label { Dock = DockStyle.Bottom, Text = info.FooterText });
             Rectangle area = Screen.PrimaryScreen.WorkingArea;
             form.Location = new Point(area.Right - form.Width - 8, area.Bottom - form.Height - 8);
-            if (!info.Pinned && AutoCloseDelay > 0)
+            if (!info.Pinned)
             {
                 var timer = new Timer { Interval = AutoCloseDelay };
                 timer.Tick += (s, e) => { timer.Dispose(); form.Close(); };

@@ -65,19 +65,6 @@ namespace Infragistics.Win
 
 namespace Infragistics.Win.UltraWinToolTip
 {
-    public class UltraToolTipInfo
-    {
-        public UltraToolTipInfo() { }
-        public UltraToolTipInfo(string toolTipText, ToolTipImage image, string title, DefaultableBoolean enabled)
-        {
-            ToolTipText = toolTipText; ToolTipImage = image; ToolTipTitle = title; Enabled = enabled;
-        }
-        public string ToolTipText { get; set; }
-        public string ToolTipTitle { get; set; }
-        public ToolTipImage ToolTipImage { get; set; }
-        public DefaultableBoolean Enabled { get; set; }
-    }
-
     /// <summary>Tool tips for controls, on a WinForms ToolTip.</summary>
     public class UltraToolTipManager : System.Windows.Forms.ToolTip
     {
@@ -120,9 +107,8 @@ namespace Infragistics.Win.UltraActivityIndicator
         public bool UseAppStyling { get; set; }
         public DefaultableBoolean UseFlatMode { get; set; }
         public ActivityIndicatorViewStyle ViewStyle { get; set; }
-        public bool AnimationEnabled { get; set; }
-        public void Start(bool resetPosition) { AnimationEnabled = true; Style = ProgressBarStyle.Marquee; MarqueeAnimationSpeed = Math.Max(1, MarqueeAnimationSpeed); }
-        public void Stop(bool resetPosition) { AnimationEnabled = false; MarqueeAnimationSpeed = 0; }
+        public void Start(bool resetPosition) { Style = ProgressBarStyle.Marquee; MarqueeAnimationSpeed = Math.Max(1, MarqueeAnimationSpeed); }
+        public void Stop(bool resetPosition) { MarqueeAnimationSpeed = 0; }
         public void BeginInit() { }
         public void EndInit() { }
     }

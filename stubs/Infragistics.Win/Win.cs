@@ -12,17 +12,16 @@ namespace Infragistics.Win
     public enum DefaultableBoolean { Default, True, False }
     public enum HAlign { Default, Left, Center, Right }
     public enum VAlign { Default, Top, Middle, Bottom }
-    public enum TextTrimming { Default, None, Character, Word, EllipsisCharacter, EllipsisWord, EllipsisPath }
+    public enum TextTrimming { Default, Word, EllipsisCharacter, EllipsisWord }
     public enum TextPlacement { Default, Above, Below, Left, Right, Center }
-    public enum ScaleImage { Default, Never, Always, OnlyWhenNeeded }
+    public enum ScaleImage { Default, Never, Always }
     public enum UIElementBorderStyle { Default, None, Solid, Inset, Raised }
     public enum UIElementButtonStyle { Default, Button3D, FlatBorderless, FlatButtonBorderless }
-    [Flags]
-    public enum UIElementButtonState { StateButtonUp = 0, StateButtonDown = 1, MouseOver = 2 }
-    public enum UIElementInputType { MouseEnterExit, ToolTip }
+    public enum UIElementButtonState { StateButtonUp }
+    public enum UIElementInputType { ToolTip }
     public enum ToolTipDisplayStyle { Default, Standard, Office2007, Office2013 }
     public enum ToolTipTextStyle { Default, Formatted }
-    public enum ToolTipImage { Default, None, Info, Error, Warning, Custom }
+    public enum ToolTipImage { Default, Custom }
     public enum EmbeddableElementDisplayStyle { Default, Standard, Office2013 }
 
     [Flags]
@@ -49,7 +48,6 @@ namespace Infragistics.Win
     public class AppearanceData
     {
         public Color BackColor { get; set; }
-        public Color BackColor2 { get; set; }
         public Color ForeColor { get; set; }
         public Color BorderColor { get; set; }
         public Color BorderColor3DBase { get; set; }
@@ -376,7 +374,6 @@ namespace Infragistics.Win
     /// <summary>How check boxes and option buttons draw their glyph; kept as set.</summary>
     public class GlyphInfoBase
     {
-        public Size GlyphSize { get; set; } = new Size(13, 13);
     }
 
     public static class Office2013ColorTable
@@ -392,7 +389,6 @@ namespace Infragistics.Win
     {
         private readonly Dictionary<string, string> _strings = new Dictionary<string, string>();
         public void SetCustomizedString(string name, string value) { _strings[name] = value; }
-        public string GetCustomizedString(string name) => _strings.TryGetValue(name, out string v) ? v : null;
     }
 
     public static class Resources
@@ -400,7 +396,7 @@ namespace Infragistics.Win
         public static ResourceCustomizer Customizer { get; } = new ResourceCustomizer();
     }
 
-    public enum ValueListDisplayStyle { Default, DisplayText, Picture, DisplayTextAndPicture }
+    public enum ValueListDisplayStyle { Default, DisplayTextAndPicture }
 
     public class ValueListItem
     {
