@@ -375,7 +375,7 @@ namespace Infragistics.Win.UltraWinGrid
         public CellsCollection Cells { get; }
         public ChildBandsCollection ChildBands { get; } = new ChildBandsCollection();
         public Appearance Appearance { get; set; } = new Appearance();
-        internal bool HasChild() => ChildBands.Any(b => b.Rows.Count > 0);
+        internal bool HasChild() => ChildBands.Any(b => !b.Band.Hidden && b.Rows.Count > 0);
         public bool IsDataRow => true;
         public bool IsExpandable => ChildBands.Count > 0;
 
@@ -486,7 +486,7 @@ namespace Infragistics.Win.UltraWinGrid
         public bool IsInEditMode => Grid.IsCurrentCellInEditMode && Grid.ActiveCell == this;
 
         public bool CanEnterEditMode
-            => !Column.Hidden && Activation != Activation.Disabled
+            => !Column.Hidden && Activation == Activation.AllowEdit
                && Column.CellActivation == Activation.AllowEdit && (Column.Property == null || !Column.Property.IsReadOnly);
 
         public bool Selected
@@ -675,7 +675,9 @@ namespace Infragistics.Win.UltraWinGrid
             CurrentCellChanged += (s, e) => OnViewCurrentCellChanged();
             SelectionChanged += (s, e) => OnViewSelectionChanged();
             CellValueChanged += (s, e) => OnViewCellValueChanged(e);
-            CellDoubleClick += (s, e) => { UltraGridRow row = RowOfView(e.RowIndex); if (row != null && e.ColumnIndex < 0 && row.HasChild()) row.Expanded = !row.Expanded; };
+            CellMouseClick += (s, e) => OnExpansionClick(e);
+            CurrentCellDirtyStateChanged += (s, e) => { if (IsCurrentCellDirty && CurrentCell is DataGridViewComboBoxCell) CommitEdit(DataGridViewDataErrorContexts.Commit); };
+            DataError += (s, e) => e.ThrowException = false;
             UserDeletingRow += (s, e) => e.Cancel = true;
             ColumnHeaderMouseClick += (s, e) => OnHeaderClick(e.ColumnIndex);
             KeyDown += (s, e) => OnExpandKeys(e);
@@ -911,11 +913,18 @@ namespace Infragistics.Win.UltraWinGrid
             foreach (UltraGridRow row in rows)
             {
                 if (row.Band.Hidden) continue;
-                var viewRow = new DataGridViewRow();
-                viewRow.CreateCells(this);
+                var viewRow = base.Rows[base.Rows.Add()];
                 foreach (DataGridViewColumn viewColumn in Columns)
                 {
                     UltraGridCell cell = row.CellOfViewColumn(viewColumn.Name);
+                    if (cell != null && cell.ValueList != null && cell.Column.Style == ColumnStyle.DropDownList)
+                    {
+                        // A drop-down cell offers the display texts of its own value list.
+                        var combo = new DataGridViewComboBoxCell { FlatStyle = FlatStyle.Flat };
+                        combo.Items.AddRange(cell.ValueList.ValueListItems.Select(i => (object)i.DisplayText).ToArray());
+                        if (!combo.Items.Contains(cell.Text)) combo.Items.Add(cell.Text);
+                        viewRow.Cells[viewColumn.Index] = combo;
+                    }
                     viewRow.Cells[viewColumn.Index].Value = cell?.Text ?? "";
                     if (cell != null) viewRow.Cells[viewColumn.Index].ReadOnly = !cell.CanEnterEditMode;
                 }
@@ -930,7 +939,6 @@ namespace Infragistics.Win.UltraWinGrid
                 if (!fore.IsEmpty) viewRow.DefaultCellStyle.ForeColor = fore;
                 if (row.Band.Override.DefaultRowHeight > 0) viewRow.Height = row.Band.Override.DefaultRowHeight;
                 viewRow.Tag = row;
-                base.Rows.Add(viewRow);
                 _viewRows.Add(row);
                 if (row.Expanded)
                     foreach (UltraGridChildBand child in row.ChildBands) AddViewRows(child.Rows, depth + 1);
@@ -1002,6 +1010,16 @@ namespace Infragistics.Win.UltraWinGrid
             UltraGridColumn column = ViewColumns().FirstOrDefault(c => c.Key == Columns[columnIndex].Name);
             if (column == null || column.SortIndicator == SortIndicator.Disabled) return;
             column.SortIndicator = column.SortIndicator == SortIndicator.Ascending ? SortIndicator.Descending : SortIndicator.Ascending;
+        }
+
+        /// <summary>A click on the +/- mark before a row's first cell expands or collapses the row.</summary>
+        private void OnExpansionClick(DataGridViewCellMouseEventArgs e)
+        {
+            UltraGridRow row = RowOfView(e.RowIndex);
+            if (row == null || e.ColumnIndex != 0 || !row.HasChild()) return;
+            int depth = 0;
+            for (UltraGridRow p = row.ParentRow; p != null; p = p.ParentRow) depth++;
+            if (e.X < depth * 16 + 16) row.Expanded = !row.Expanded;
         }
 
         private void OnExpandKeys(KeyEventArgs e)
