@@ -97,7 +97,7 @@ namespace Infragistics.Controls.Editors
         public bool IsFocused
         {
             get { return _isFocused; }
-            internal set { _isFocused = value; OnPropertyChanged(nameof(IsFocused)); }
+            set { _isFocused = value; OnPropertyChanged(nameof(IsFocused)); }
         }
 
         public event PropertyChangedEventHandler PropertyChanged;

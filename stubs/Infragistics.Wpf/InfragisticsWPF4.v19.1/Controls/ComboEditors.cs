@@ -1,8 +1,11 @@
 // Stand-in for the Infragistics WPF combo editors (XamComboEditor, XamMultiColumnComboEditor): own
 // code, written from what the callers use.
+using System;
 using System.Collections.ObjectModel;
+using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
+using System.Windows.Data;
 using Infragistics.Controls.Editors.Primitives;
 
 namespace Infragistics.Controls.Editors
@@ -45,11 +48,26 @@ namespace Infragistics.Controls.Editors
         public Style CellStyle { get; set; }
         public ComboColumnWidth? Width { get; set; }
         public double MinimumWidth { get; set; }
+
+        internal abstract ComboColumnContentProviderBase GenerateContentProvider();
     }
 
-    public class TextComboColumn : ComboColumn { }
+    public class TextComboColumn : ComboColumn
+    {
+        internal override ComboColumnContentProviderBase GenerateContentProvider() => new TextComboColumnContentProvider();
+    }
 
-    public class ImageComboColumn : ComboColumn { }
+    public class ImageComboColumn : ComboColumn
+    {
+        internal override ComboColumnContentProviderBase GenerateContentProvider() => new ImageComboColumnContentProvider();
+    }
+
+    /// <summary>What a combo cell shows its value with; one kind per kind of column.</summary>
+    public abstract class ComboColumnContentProviderBase { }
+
+    public class TextComboColumnContentProvider : ComboColumnContentProviderBase { }
+
+    public class ImageComboColumnContentProvider : ComboColumnContentProviderBase { }
 
     /// <summary>Combo box whose drop-down shows the data items in columns.</summary>
     public class XamMultiColumnComboEditor : ComboEditorBase<ComboRow, ComboCellsPanel>
@@ -64,6 +82,27 @@ namespace Infragistics.Controls.Editors
         {
             get { return (FilterMode)GetValue(FilterModeProperty); }
             set { SetValue(FilterModeProperty, value); }
+        }
+
+        /// <summary>Before the drop-down shows, each row gets one cell per visible column.</summary>
+        protected override void OnDropDownOpened(EventArgs e)
+        {
+            var row = new FrameworkElementFactory(typeof(ComboCellsPanel));
+            row.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal);
+            foreach (var column in Columns.Where(c => c.Visibility == Visibility.Visible))
+            {
+                var cell = new FrameworkElementFactory(typeof(ComboCellControl));
+                cell.SetValue(ComboCellControl.ColumnProperty, column);
+                if (column.Key != null) cell.SetBinding(ContentControl.ContentProperty, new Binding(column.Key));
+                if (column.CellStyle != null) cell.SetValue(StyleProperty, column.CellStyle);
+                if (column.Width?.WidthType == ComboColumnWidthType.Pixel) cell.SetValue(WidthProperty, column.Width.Value.Value);
+                cell.SetValue(MinWidthProperty, column.MinimumWidth);
+                row.AppendChild(cell);
+            }
+            var style = new Style(typeof(ComboBoxItem), ItemContainerStyle);
+            style.Setters.Add(new Setter(ContentControl.ContentTemplateProperty, new DataTemplate { VisualTree = row }));
+            ItemContainerStyle = style;
+            base.OnDropDownOpened(e);
         }
     }
 }

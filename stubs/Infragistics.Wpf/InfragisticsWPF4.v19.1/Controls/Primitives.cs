@@ -4,6 +4,8 @@ using System.Windows.Controls;
 
 namespace Infragistics.Controls.Editors.Primitives
 {
+    using Infragistics.Controls.Editors;
+
     /// <summary>The text box in an editor's template.</summary>
     public class SpecializedTextBox : TextBox { }
 
@@ -17,7 +19,20 @@ namespace Infragistics.Controls.Editors.Primitives
     public class ComboCellsPanel : StackPanel { }
 
     /// <summary>One cell of a multi-column combo row.</summary>
-    public class ComboCellControl : ContentControl { }
+    public class ComboCellControl : ContentControl
+    {
+        public static readonly System.Windows.DependencyProperty ColumnProperty = System.Windows.DependencyProperty.Register(
+            nameof(Column), typeof(ComboColumn), typeof(ComboCellControl));
+
+        public ComboColumn Column
+        {
+            get { return (ComboColumn)GetValue(ColumnProperty); }
+            set { SetValue(ColumnProperty, value); }
+        }
+
+        /// <summary>What the cell shows its value with, after the kind of its column.</summary>
+        public ComboColumnContentProviderBase ContentProvider => Column?.GenerateContentProvider();
+    }
 }
 
 namespace Infragistics.Controls.Primitives

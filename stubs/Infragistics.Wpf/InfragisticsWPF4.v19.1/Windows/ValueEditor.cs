@@ -29,6 +29,8 @@ namespace Infragistics.Windows.Editors
 
         public bool IsInEditMode => !IsReadOnly;
 
+        public event System.EventHandler<Events.EditModeEndedEventArgs> EditModeEnded;
+
         public bool StartEditMode()
         {
             if (!IsEditingAllowed) return false;
@@ -45,6 +47,7 @@ namespace Infragistics.Windows.Editors
             if (acceptChanges) Value = Text;
             else Text = System.Convert.ToString(Value);
             IsReadOnly = true;
+            EditModeEnded?.Invoke(this, new Events.EditModeEndedEventArgs());
         }
 
         protected override void OnLostFocus(RoutedEventArgs e)
