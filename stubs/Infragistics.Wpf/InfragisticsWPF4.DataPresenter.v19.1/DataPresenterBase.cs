@@ -42,6 +42,7 @@ namespace Infragistics.Windows.DataPresenter
             };
             SelectedItems = new SelectedItemsHolder();
             SelectedItems.Records.CollectionChanged += (s, e) => SelectRecords();
+            SelectionMode = SelectionMode.Extended;
             base.ItemsSource = Records;
         }
 

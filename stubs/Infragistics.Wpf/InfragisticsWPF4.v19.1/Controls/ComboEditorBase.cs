@@ -207,7 +207,7 @@ namespace Infragistics.Controls.Editors
         protected override void OnPropertyChanged(DependencyPropertyChangedEventArgs e)
         {
             base.OnPropertyChanged(e);
-            if (e.Property.OwnerType.IsAssignableFrom(GetType()) || e.Property == TextProperty || e.Property == SelectedItemProperty)
+            if (e.Property.OwnerType.IsSubclassOf(typeof(ComboBox)) || e.Property == TextProperty || e.Property == SelectedItemProperty)
                 OnPropertyChanged(e.Property.Name);
         }
 
@@ -321,6 +321,7 @@ namespace Infragistics.Controls.Editors
         private void ApplyFilters(string text)
         {
             var view = base.Items;
+            if (!view.CanFilter) return;
             if (!AllowFiltering || ItemFilters.Count == 0 || string.IsNullOrEmpty(text) || SelectedItem != null && GetDisplayText(SelectedItem) == text)
             {
                 if (view.Filter != null) view.Filter = null;
