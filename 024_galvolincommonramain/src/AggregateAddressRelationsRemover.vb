@@ -12,7 +12,7 @@ Imports talrevik.central.logging
 ''' The three GUIDs below fix this class's COM identity, so registered COM callers depend on
 ''' them staying the same.
 ''' </summary>
-<ComClass(ClassId, InterfaceId, EventsId)>
+<ComClass(AggregateAddressRelationsRemover.ClassId, AggregateAddressRelationsRemover.InterfaceId, AggregateAddressRelationsRemover.EventsId)>
 <ProgId("galvolin.common.ramain.AggregateAddressRelationsRemover")>
 Public Class AggregateAddressRelationsRemover
     Implements IAddressRelationsRemover
@@ -198,7 +198,7 @@ Public Class AggregateAddressRelationsRemover
     End Sub
 End Class
 
-<ComClass(ClassId, InterfaceId, EventsId)>
+<ComClass(RemoveAddressRelationsParams.ClassId, RemoveAddressRelationsParams.InterfaceId, RemoveAddressRelationsParams.EventsId)>
 <ProgId("galvolin.common.ramain.RemoveAddressRelationsParams")>
 Public Class RemoveAddressRelationsParams
 

@@ -15,7 +15,7 @@ Friend NotInheritable Class Logging
 
 #Region "Members"
     Private Shared _logger As Log4NetAdapter = Nothing
-    Private Shared _xpTrace As XPTrace
+    Private Shared _xpTrace As xptrace.XPTrace
     Private Shared _configPath As String = String.Empty
 
     Private Shared ReadOnly InitLockObject As New Object
@@ -47,7 +47,7 @@ Friend NotInheritable Class Logging
                     Return _logger
                 End If
 
-                _xpTrace = New XPTrace(Logname:="RAMAIN", AssemblyDebug:=XPtraceAssemblyDebug.Global)
+                _xpTrace = New xptrace.XPTrace(Logname:="RAMAIN", AssemblyDebug:=XPtraceAssemblyDebug.Global)
                 If _xpTrace IsNot Nothing Then
                     If _xpTrace.RADebugFlag(XPtraceSysDebug.Params) Then
                         _xpTrace.Monitor("Logging", "Logger", "Initialisierung", "Log4NetAdapter")

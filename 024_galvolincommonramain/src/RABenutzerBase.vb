@@ -41,7 +41,7 @@ Public Class RABenutzerBase
 
     Private m_IPPruefung As Boolean
 
-    Friend WriteOnly Property IPPruefung() As Boolean
+    Friend WriteOnly Property IPPruefung() As Boolean Implements IRABenutzer.IPPruefung
         Set(value As Boolean)
             m_IPPruefung = value
         End Set
@@ -129,14 +129,14 @@ Public Class RABenutzerBase
     End Property
 
     Private _isKuerzelChanged As Boolean
-    Friend ReadOnly Property _KuerzelChanged() As Boolean
+    Friend ReadOnly Property _KuerzelChanged() As Boolean Implements IRABenutzer._KuerzelChanged
         Get
             Return _isKuerzelChanged
         End Get
     End Property
 
     Private _isAdded As Boolean
-    Friend Property _Added() As Boolean
+    Friend Property _Added() As Boolean Implements IRABenutzer._Added
         Get
             Return _isAdded
         End Get
@@ -147,7 +147,7 @@ Public Class RABenutzerBase
     End Property
 
     Private _isChanged As Boolean
-    Friend Property _Changed() As Boolean
+    Friend Property _Changed() As Boolean Implements IRABenutzer._Changed
         Get
             Return _isChanged
         End Get
@@ -270,7 +270,7 @@ Public Class RABenutzerBase
 
     Private _mRaoc2Coar As String = String.Empty
 
-    Friend Property _RAOC2COAR() As String
+    Friend Property _RAOC2COAR() As String Implements IRABenutzer._RAOC2COAR
         Get
             ' When nothing is stored, this returns the coded form of an empty string, so
             ' callers of this property always get a coded value. RAOC2COAR shares the same
@@ -349,7 +349,7 @@ Public Class RABenutzerBase
         End Get
     End Property
 
-    Public Overloads ReadOnly Property IsClipperOnline(path As String) As Boolean
+    Public Overloads ReadOnly Property IsClipperOnline(path As String) As Boolean Implements IRABenutzer.IsClipperOnline
         Get
             ' The user counts as online when the lock file "KURZ" plus the user number, e.g.
             ' "KURZ7", exists in the given path.
@@ -440,7 +440,7 @@ Public Class RABenutzerBase
 
 #Region "Passwort"
     Private _startPassword As String = String.Empty
-    Friend Property _Passwort() As String
+    Friend Property _Passwort() As String Implements IRABenutzer._Passwort
         Get
             ' Same rule as _RAOC2COAR: an empty stored password is reported as the coded empty
             ' string.
@@ -457,7 +457,7 @@ Public Class RABenutzerBase
         End Set
     End Property
 
-    Public Property Passwort() As String
+    Public Property Passwort() As String Implements IRABenutzer.Passwort
         Get
             ' The getter decodes the stored value. _Passwort returns the coded form, so the
             ' two must not be mixed up when copying passwords between records.
@@ -539,7 +539,7 @@ Public Class RABenutzerBase
 
 #Region "OCP101PCP"
     Private _mOCP101PCP As String = String.Empty
-    Friend Property _OCP101PCP() As String
+    Friend Property _OCP101PCP() As String Implements IRABenutzer._OCP101PCP
         Get
             If String.IsNullOrEmpty(_mOCP101PCP) Then
                 Return RARuntime.Instance.RACodier(String.Empty)
@@ -933,7 +933,7 @@ Public Class RABenutzerBase
     ''' Initialized with this instance before the constructor body runs, so before the
     ''' PropertyChanged handler is attached.
     ''' </summary>
-    Public Property RmoServiceSettings As Model.RmoServiceSettings = New Model.RmoServiceSettings(Me)
+    Public Property RmoServiceSettings As Model.RmoServiceSettings = New Model.RmoServiceSettings(Me) Implements IRABenutzer.RmoServiceSettings
 #End Region
 
 #Region "Rechtemanagement"
@@ -1019,7 +1019,7 @@ Public Class RABenutzerBase
     End Function
 #End Region
 
-    Public Overrides Function ToString() As String
+    Public Overrides Function ToString() As String Implements IRABenutzer.ToString
         ' Numbers below 1 give an empty string. Otherwise the format is number, colon, tab,
         ' SName, tab, e.g. "5: " + vbTab + SName + vbTab.
         If _userNumber < 1 Then Return String.Empty

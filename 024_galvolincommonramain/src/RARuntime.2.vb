@@ -8,7 +8,6 @@ Imports galvolin.common.contracts.Exceptions
 Imports RaInfrastructure.Utility.Extensions
 Imports RaInfrastructure.Utility.Logging
 Partial Public NotInheritable Class RARuntime
-    Public Const GCLRMXSELVOLIO_8_KM As Long = &H80
     Public ReadOnly Property RALowByte(iWord As Short) As Byte
         Get
             ' Keeps bits 0 to 7, so &H1234 gives &H34 and -1 gives 255.

@@ -8,16 +8,6 @@ Imports galvolin.logging
 
 Partial Public NotInheritable Class RARuntime
 
-    Private Const RAREADPLATZBENUTZERINI_NAME As String = "RAReadPlatz_Benutzerini"
-    Private Const RATEXT_E_POSTFACH As Integer = 140
-    Public Const GCLRMXSELVOLIO_1 As Long = &H200
-
-    Private msError As String
-
-    Private m_tempData As TempData
-
-    Private pclsPublic As RAclsPublic
-
     Private Function AssignUseRACrypto() As Boolean
 
         Dim sBenutzerINI As String

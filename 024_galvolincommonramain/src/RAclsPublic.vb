@@ -23,7 +23,7 @@ Friend NotInheritable Class RAclsPublic
 
 #Region "public instantiations"
 
-    Friend pclsTrace As New XPTrace("RAMAIN", XPtraceAssemblyDebug.NotSet)
+    Friend pclsTrace As New xptrace.XPTrace("RAMAIN", XPtraceAssemblyDebug.NotSet)
 
     Private _specialOperationLogger As SpecialOperationLogger = Nothing
 

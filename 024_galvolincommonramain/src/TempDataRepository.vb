@@ -8,7 +8,7 @@ Imports System.Text
 ''' <summary>
 ''' Holds one encrypted JSON TempData record in a file, and Dispose deletes that file.
 ''' </summary>
-<ComClass(ClassId, InterfaceId, EventsId)>
+<ComClass(TempDataRepository.ClassId, TempDataRepository.InterfaceId, TempDataRepository.EventsId)>
 <ProgId("galvolin.common.ramain.TempDataRepository")>
 Public Class TempDataRepository
     Implements IDisposable
