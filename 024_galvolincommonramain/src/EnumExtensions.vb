@@ -3,6 +3,7 @@ Public Module EnumExtensions
     ''' Contains
     ''' </summary>
     ''' <returns>Gibt feststellen ob die mitgegebene Eigenschaft dabei ist</returns>
+    <Runtime.CompilerServices.Extension>
     Function Contains(en1 As System.Enum, en2 As System.Enum) As Boolean
         ' True when every bit of en2 is set in en1, so an en2 of 0 is always contained. Values
         ' outside the Int32 range throw OverflowException.

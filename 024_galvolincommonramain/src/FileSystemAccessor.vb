@@ -19,9 +19,15 @@ Friend NotInheritable Class FileSystemAccessor
         Next
     End Sub
 
-    Public Shared Sub TryAccess(access As Action(Of String), fileName As String, attempts As Integer)
-        TryAccess(Sub() access(fileName), attempts)
+    Public Shared Sub TryAccess(access As Action(Of Object), argument As Object, attempts As Integer)
+        TryAccess(Sub() access(argument), attempts)
     End Sub
+
+    Public Shared Function TryAccess(access As Func(Of Object, Object), argument As Object, attempts As Integer) As Object
+        Dim result As Object = Nothing
+        TryAccess(Sub() result = access(argument), attempts)
+        Return result
+    End Function
 
     Public Shared Sub TryAccess(access As Action(Of MemoryStream, String), fileName As String, content As MemoryStream, attempts As Integer)
         TryAccess(Sub() access(content, fileName), attempts)

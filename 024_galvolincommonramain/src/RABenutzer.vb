@@ -433,7 +433,7 @@ Public NotInheritable Class RABenutzer
 	End Sub
 
 	Public Overrides Function ToString() As String
-		Dim sb As New Text.StringBuilder()
+		Dim sb As New System.Text.StringBuilder()
 		' User 7 gives "007". A first name is shown only together with the last name.
 		sb.AppendFormat("{0:000}", Benutzernummer)
 		If Not String.IsNullOrEmpty(Vorname) AndAlso Not String.IsNullOrEmpty(Nachname) Then

@@ -39,7 +39,7 @@ Public Class RABenutzerBase
         End Set
     End Property
 
-    Private m_IPPruefung As Boolean
+    Protected m_IPPruefung As Boolean
 
     Friend WriteOnly Property IPPruefung() As Boolean Implements IRABenutzer.IPPruefung
         Set(value As Boolean)
@@ -88,7 +88,7 @@ Public Class RABenutzerBase
         End Set
     End Property
 
-    Private mRAFileInfo As IO.FileInfo() = {}
+    Protected mRAFileInfo As IO.FileInfo() = {}
 
     Friend WriteOnly Property DatenPools() As DatenPoolCollection
         Set(value As DatenPoolCollection)

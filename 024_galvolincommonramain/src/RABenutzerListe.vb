@@ -5,7 +5,7 @@ Imports System.IO
 Imports galvolin.common.contracts
 Imports talrevik.central.wsadapter
 Imports System.Diagnostics.CodeAnalysis
-Imports Logging
+Imports galvolin.common.ramain.Logging
 Imports galvolin.common.ramain.Controller
 
 Public Class RABenutzerListe

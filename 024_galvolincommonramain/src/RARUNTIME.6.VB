@@ -179,7 +179,7 @@ Partial Public NotInheritable Class RARuntime
             ElseIf (RABetween(CInt(i(1)), 1, 12) = False) Then
                 RAIsDatum = False
             Else
-                i(2) = Me((i(2)), 0, " ")
+                i(2) = Fragment((i(2)), 0, " ")
                 If (i(2).length = 2) Then
                     If CInt(i(2)) < 70 Then
                         i(2) = "20" + i(2)

@@ -470,7 +470,7 @@ Public Function RADecodier(ByVal sText As String) As String
         ' values outside 0..255 are dropped and leave the key unchanged.
         lZ = Val(mcsHEXID & Left$(sText, 3)) - (i ^ 2 + &H21 + lKey + (i Mod 2) * &H100)
         If lZ >= &H0 And lZ < &H100 Then
-          sReturn = sReturn & Chr$(lZ)
+          sReturn = sReturn & Chr(lZ)
           lKey = lZ
         End If
         sText = Mid$(sText, 4)

@@ -430,7 +430,7 @@ Partial Public NotInheritable Class RARuntime
             ' The existence check comes first because Entry returns the default for a missing key,
             ' and the value alone cannot tell a missing entry from an empty one. Entry names are
             ' looked up upper-cased, and section names as given.
-            bEntryExistiert = objIniReader.HasEntry(sSection, sEntry.ToUpper)
+            bEntryExistiert = objIniReader.EntryExists(sSection, sEntry.ToUpper)
 
             RAGetProfile = objIniReader.Entry(sSection, sEntry.ToUpper, sDefaultWert).Value
 

@@ -544,13 +544,13 @@ Partial Public NotInheritable Class RARuntime
     End Sub
 
     Private Sub AssignGlobalIniFileName()
-        gsGlobalINIFileName = IO.Path.Combine(Me.mvarsDatPath, "benutzer", "global.ini")
+        gsGlobalINIFileName = IO.Path.Combine(mvarsDatPath, "benutzer", "global.ini")
     End Sub
 
     Private Sub AssignIsMobileBoxIntern()
         Try
             ' Any IO error counts as no mobile box.
-            IsMobileBoxIntern = (IO.File.Exists(IO.Path.Combine(Me.mvarsDatPath, "m-box.flg")))
+            IsMobileBoxIntern = (IO.File.Exists(IO.Path.Combine(mvarsDatPath, "m-box.flg")))
         Catch
             IsMobileBoxIntern = False
         End Try

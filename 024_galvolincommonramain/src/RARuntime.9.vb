@@ -345,7 +345,7 @@ Partial Public NotInheritable Class RARuntime
         End If
     End Function
 
-    Public Sub RARund(ByRef dValue As Double, ByRef sValue As String)
+    Public Sub RARund(ByRef dValue As Double, Optional ByRef sValue As String = Nothing)
         Dim lPos As Integer
         Dim sMinus As String
 

@@ -404,7 +404,7 @@ DatDollar_Err:
     ''' DBNull matches only DBNull and Nothing matches only Nothing. Other values match by equality,
     ''' or by Like against a string pattern. An empty list returns False.
     ''' </summary>
-    Public ReadOnly Property InListe(ByVal vWert As Object, ByVal ParamArray vaListe() As Object) As Boolean
+    Default Public ReadOnly Property InListe(ByVal vWert As Object, ByVal ParamArray vaListe() As Object) As Boolean
         Get
             Dim bResult As Boolean
             Dim vCode As Object

@@ -22,8 +22,8 @@ Public Class RechtNew
         mRAEncrypted = raEncrypted
         ' Both INI values are read once here, so later changes to the files are not seen by this
         ' instance.
-        mUserRightsEncrypted = Global.galvolin.RARuntime.Instance.RAGetProfileBoolean(userNr, "RechteChiffriert", False, "32PA.INI")
-        mUserPasswort = Global.galvolin.RARuntime.Instance.RADecodier(Global.galvolin.RARuntime.Instance.RAGetProfile(userNr, "Passwort", String.Empty, "BENUTZER.INI"))
+        mUserRightsEncrypted = RARuntime.Instance.RAGetProfileBoolean(userNr, "RechteChiffriert", False, "32PA.INI")
+        mUserPasswort = RARuntime.Instance.RADecodier(RARuntime.Instance.RAGetProfile(userNr, "Passwort", String.Empty, "BENUTZER.INI"))
     End Sub
 
     Public Property Bezeichnung() As String

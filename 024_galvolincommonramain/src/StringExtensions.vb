@@ -12,6 +12,7 @@ Public Module StringExtensions
 		OneOrMore
 	End Enum
 
+	<System.Runtime.CompilerServices.Extension> _
 	Friend Function BuildRegistryPath(ByVal sSubKey As String, ByVal sSubRoot As String, ByRef reg As RAclsRegistry) As String
 		' A subkey that already holds a backslash counts as a full path and is returned
 		' without the root, company or product prefix.
