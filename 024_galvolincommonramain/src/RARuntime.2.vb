@@ -97,7 +97,7 @@ Partial Public NotInheritable Class RARuntime
         Get
             Trace(XPtraceSysDebug.GCLTRACE_SUB_IN, "RATempPath", My.Resources.str125)
             Dim ret = System.IO.Path.GetTempPath()
-            Trace(XPtraceSysDebug.GCLTRACE_SUB_OUT + XPtraceSysDebug.GCLTRACE_PRINTRESULT, "RATempPath", My.Resources.str125, ret)
+            Trace(XPtraceSysDebug.GCLTRACE_SUB_OUT Or XPtraceSysDebug.GCLTRACE_PRINTRESULT, "RATempPath", My.Resources.str125, ret)
             Return ret
         End Get
     End Property
@@ -456,7 +456,7 @@ Partial Public NotInheritable Class RARuntime
         Next
 
         IniReadData = True
-        Trace(XPtraceSysDebug.GCLTRACE_SUB_OUT + XPtraceSysDebug.GCLTRACE_PRINTRESULT, "IniReadData", sFileName, sSection)
+        Trace(XPtraceSysDebug.GCLTRACE_SUB_OUT Or XPtraceSysDebug.GCLTRACE_PRINTRESULT, "IniReadData", sFileName, sSection)
         Exit Function
 
 ReadIni_Error:
@@ -611,7 +611,7 @@ ReadIni_Error:
                     End If
                 End If
             Loop
-            Trace(XPtraceSysDebug.GCLTRACE_SUB_OUT + XPtraceSysDebug.GCLTRACE_PRINTRESULT, "RAAktiviereFenster")
+            Trace(XPtraceSysDebug.GCLTRACE_SUB_OUT Or XPtraceSysDebug.GCLTRACE_PRINTRESULT, "RAAktiviereFenster")
         Catch ex As Exception
             Trace(XPtraceSysDebug.GCLTRACE_TRACE_FEHLER, "RAAktiviereFenster", Err.Description)
         End Try
