@@ -91,7 +91,7 @@ Public Class IniReader
     ''' </summary>
     Public Sub New(fileName As String, encoding As System.Text.Encoding, Optional keyToUpper As Boolean = False, Optional valueToUpper As Boolean = False)
         MyBase.New(_keyAndValueComparer)
-        _file = fileName
+        _file = RAclsPublic.ResolvePath(fileName)
         _keyToUpper = keyToUpper
         _valueToUpper = valueToUpper
         If encoding IsNot Nothing Then

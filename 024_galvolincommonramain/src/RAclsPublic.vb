@@ -238,7 +238,7 @@ Friend NotInheritable Class RAclsPublic
         End If
 
         newKanal = CShort(FreeFile())
-        FileOpen(newKanal, datPath, OpenMode.Random, OpenAccess.Read, OpenShare.Shared, 20)
+        FileOpen(newKanal, ResolvePath(datPath), OpenMode.Random, OpenAccess.Read, OpenShare.Shared, 20)
 
         If Err.Number = 0 Then
             open = True
@@ -485,7 +485,7 @@ DatDollar_Err:
                 ' opened.
                 iAnzahlLokalesDatum = 1
                 Kanal = CShort(FreeFile())
-                FileOpen(Kanal, benutzerDatum, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
+                FileOpen(Kanal, ResolvePath(benutzerDatum), OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
                 dat_opened = True 'Ja
                 imax1 = CInt(LOF(Kanal))
 
@@ -542,7 +542,7 @@ DatDollar_Err:
                     iAnzahlLokalesDatum = 1
                     dat_opened = False 'Nein
                     Kanal = CShort(FreeFile())
-                    FileOpen(Kanal, benutzerDatum, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
+                    FileOpen(Kanal, ResolvePath(benutzerDatum), OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
                     dat_opened = True 'Ja
 
                     imax1 = CInt(LOF(Kanal))
@@ -1122,7 +1122,7 @@ WriteDatSatz_Err:
         Err.Clear()
         ' 4.  Neuen Wert schreiben, wenn geändert
         Kanal = CShort(FreeFile())
-        FileOpen(Kanal, str_0, OpenMode.Random, OpenAccess.Write, OpenShare.Shared, 20)
+        FileOpen(Kanal, ResolvePath(str_0), OpenMode.Random, OpenAccess.Write, OpenShare.Shared, 20)
         If Err.Number = 0 Then
 
             ' The file is read in 20-byte records, so LOF \ 20 is the number of complete records.
@@ -1252,13 +1252,35 @@ WriteDatSatz_Err:
             If sPath.IndexOf("*") > -1 OrElse sPath.IndexOf("?") > -1 Then
                 bTemp = If(FilesFound(sPath), True, False)
             Else
-                bTemp = If(File.Exists(sPath), True, False)
+                bTemp = If(File.Exists(ResolvePath(sPath)), True, False)
             End If
         Catch
             bTemp = False
         End Try
 
         Return bTemp
+    End Function
+
+    ''' <summary>
+    ''' On a file system that tells case apart (Mono), the existing file or folder whose path differs
+    ''' only in case or in its backslashes; else the path as given.
+    ''' </summary>
+    Friend Shared Function ResolvePath(ByVal sPath As String) As String
+        If String.IsNullOrEmpty(sPath) OrElse Path.DirectorySeparatorChar = "\"c Then Return sPath
+        Dim sCurrent As String = If(sPath.StartsWith("\") OrElse sPath.StartsWith("/"), "/", ".")
+        Dim sParts As String() = sPath.Split({"\"c, "/"c}, StringSplitOptions.RemoveEmptyEntries)
+        For i As Integer = 0 To sParts.Length - 1
+            Dim sPart As String = sParts(i)
+            Dim sNext As String = Path.Combine(sCurrent, sPart)
+            If Not File.Exists(sNext) AndAlso Not Directory.Exists(sNext) Then
+                If Not Directory.Exists(sCurrent) Then Return sPath
+                sNext = Directory.EnumerateFileSystemEntries(sCurrent).FirstOrDefault(Function(e) String.Equals(Path.GetFileName(e), sPart, StringComparison.OrdinalIgnoreCase))
+                ' A missing file in an existing folder keeps its name, so it can be created.
+                If sNext Is Nothing Then Return If(i = sParts.Length - 1, Path.Combine(sCurrent, sPart), sPath)
+            End If
+            sCurrent = sNext
+        Next
+        Return sCurrent
     End Function
 
     Private Function FilesFound(ByVal sPath As String) As Boolean
