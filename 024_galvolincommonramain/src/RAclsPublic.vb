@@ -1384,7 +1384,7 @@ WriteDatSatz_Err:
         ' swaps below rely on it.
         iniPath = Path.Combine(mvarsDatPath, "Benutzer\Benutzer.INI").ToUpper()
 
-        While Not File.Exists(iniPath)
+        While Not FileExist(iniPath)
 
             iTmp = iTmp + 1
 
@@ -1401,19 +1401,19 @@ WriteDatSatz_Err:
 
         End While
 
-        If (File.Exists(iniPath)) Then
+        If (FileExist(iniPath)) Then
             Select Case iTmp
                 Case 1
                     ' The backup is copied to .INI only when .INI is still missing, since
                     ' File.Copy without overwrite fails on an existing target. The .INI path is
                     ' returned.
-                    If Not File.Exists(iniPath.Replace(".BAK", ".INI")) Then
+                    If Not FileExist(iniPath.Replace(".BAK", ".INI")) Then
                         TryMonitorInLogFile("RestoreBenutzerINI", "benutzer.ini fehlt", iniPath & " -> .INI", "Benutzer " & RARuntime.Instance.RABenutzer.lNummer)
                         File.Copy(iniPath, iniPath.Replace(".BAK", ".INI"))
                         iniPath = iniPath.Replace(".BAK", ".INI")
                     End If
                 Case 2
-                    If Not File.Exists(iniPath.Replace(".SIC", ".INI")) Then
+                    If Not FileExist(iniPath.Replace(".SIC", ".INI")) Then
                         TryMonitorInLogFile("RestoreBenutzerINI", "benutzer.ini fehlt", iniPath & " -> .INI", "Benutzer " & RARuntime.Instance.RABenutzer.lNummer)
                         File.Copy(iniPath, iniPath.Replace(".SIC", ".INI"))
                         iniPath = iniPath.Replace(".SIC", ".INI")
