@@ -163,7 +163,7 @@ Public Class MSSQLFunktionen
     End Function
 
     Public Function ExecuteScript(ByVal Datenbank As String, ByVal Script As String) As Boolean
-        Dim aScripts() As String = Regex.Split(Script, "^[ ,\t]{0,}GO", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+        Dim aScripts() As String = Regex.Split(Script, "^[ ,\t]{0,}GO\b", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
         Dim i As Integer
         Dim retVal As Boolean = True
 
