@@ -23,7 +23,7 @@ Friend NotInheritable Class RAclsPublic
 
 #Region "public instantiations"
 
-    Friend pclsTrace As New XPTrace("RAMAIN", XPtraceAssemblyDebug.NotSet)
+    Friend pclsTrace As New xptrace.XPTrace("RAMAIN", XPtraceAssemblyDebug.NotSet)
 
     Private _specialOperationLogger As SpecialOperationLogger = Nothing
 
@@ -238,7 +238,7 @@ Friend NotInheritable Class RAclsPublic
         End If
 
         newKanal = CShort(FreeFile())
-        FileOpen(newKanal, datPath, OpenMode.Random, OpenAccess.Read, OpenShare.Shared, 20)
+        FileOpen(newKanal, ResolvePath(datPath), OpenMode.Random, OpenAccess.Read, OpenShare.Shared, 20)
 
         If Err.Number = 0 Then
             open = True
@@ -404,7 +404,7 @@ DatDollar_Err:
     ''' DBNull matches only DBNull and Nothing matches only Nothing. Other values match by equality,
     ''' or by Like against a string pattern. An empty list returns False.
     ''' </summary>
-    Public ReadOnly Property InListe(ByVal vWert As Object, ByVal ParamArray vaListe() As Object) As Boolean
+    Default Public ReadOnly Property InListe(ByVal vWert As Object, ByVal ParamArray vaListe() As Object) As Boolean
         Get
             Dim bResult As Boolean
             Dim vCode As Object
@@ -485,7 +485,7 @@ DatDollar_Err:
                 ' opened.
                 iAnzahlLokalesDatum = 1
                 Kanal = CShort(FreeFile())
-                FileOpen(Kanal, benutzerDatum, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
+                FileOpen(Kanal, ResolvePath(benutzerDatum), OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
                 dat_opened = True 'Ja
                 imax1 = CInt(LOF(Kanal))
 
@@ -542,7 +542,7 @@ DatDollar_Err:
                     iAnzahlLokalesDatum = 1
                     dat_opened = False 'Nein
                     Kanal = CShort(FreeFile())
-                    FileOpen(Kanal, benutzerDatum, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
+                    FileOpen(Kanal, ResolvePath(benutzerDatum), OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
                     dat_opened = True 'Ja
 
                     imax1 = CInt(LOF(Kanal))
@@ -1122,7 +1122,7 @@ WriteDatSatz_Err:
         Err.Clear()
         ' 4.  Neuen Wert schreiben, wenn geändert
         Kanal = CShort(FreeFile())
-        FileOpen(Kanal, str_0, OpenMode.Random, OpenAccess.Write, OpenShare.Shared, 20)
+        FileOpen(Kanal, ResolvePath(str_0), OpenMode.Random, OpenAccess.Write, OpenShare.Shared, 20)
         If Err.Number = 0 Then
 
             ' The file is read in 20-byte records, so LOF \ 20 is the number of complete records.
@@ -1252,13 +1252,35 @@ WriteDatSatz_Err:
             If sPath.IndexOf("*") > -1 OrElse sPath.IndexOf("?") > -1 Then
                 bTemp = If(FilesFound(sPath), True, False)
             Else
-                bTemp = If(File.Exists(sPath), True, False)
+                bTemp = If(File.Exists(ResolvePath(sPath)), True, False)
             End If
         Catch
             bTemp = False
         End Try
 
         Return bTemp
+    End Function
+
+    ''' <summary>
+    ''' On a file system that tells case apart (Mono), the existing file or folder whose path differs
+    ''' only in case or in its backslashes; else the path as given.
+    ''' </summary>
+    Friend Shared Function ResolvePath(ByVal sPath As String) As String
+        If String.IsNullOrEmpty(sPath) OrElse Path.DirectorySeparatorChar = "\"c Then Return sPath
+        Dim sCurrent As String = If(sPath.StartsWith("\") OrElse sPath.StartsWith("/"), "/", ".")
+        Dim sParts As String() = sPath.Split({"\"c, "/"c}, StringSplitOptions.RemoveEmptyEntries)
+        For i As Integer = 0 To sParts.Length - 1
+            Dim sPart As String = sParts(i)
+            Dim sNext As String = Path.Combine(sCurrent, sPart)
+            If Not File.Exists(sNext) AndAlso Not Directory.Exists(sNext) Then
+                If Not Directory.Exists(sCurrent) Then Return sPath
+                sNext = Directory.EnumerateFileSystemEntries(sCurrent).FirstOrDefault(Function(e) String.Equals(Path.GetFileName(e), sPart, StringComparison.OrdinalIgnoreCase))
+                ' A missing file in an existing folder keeps its name, so it can be created.
+                If sNext Is Nothing Then Return If(i = sParts.Length - 1, Path.Combine(sCurrent, sPart), sPath)
+            End If
+            sCurrent = sNext
+        Next
+        Return sCurrent
     End Function
 
     Private Function FilesFound(ByVal sPath As String) As Boolean
@@ -1362,7 +1384,7 @@ WriteDatSatz_Err:
         ' swaps below rely on it.
         iniPath = Path.Combine(mvarsDatPath, "Benutzer\Benutzer.INI").ToUpper()
 
-        While Not File.Exists(iniPath)
+        While Not FileExist(iniPath)
 
             iTmp = iTmp + 1
 
@@ -1379,19 +1401,19 @@ WriteDatSatz_Err:
 
         End While
 
-        If (File.Exists(iniPath)) Then
+        If (FileExist(iniPath)) Then
             Select Case iTmp
                 Case 1
                     ' The backup is copied to .INI only when .INI is still missing, since
                     ' File.Copy without overwrite fails on an existing target. The .INI path is
                     ' returned.
-                    If Not File.Exists(iniPath.Replace(".BAK", ".INI")) Then
+                    If Not FileExist(iniPath.Replace(".BAK", ".INI")) Then
                         TryMonitorInLogFile("RestoreBenutzerINI", "benutzer.ini fehlt", iniPath & " -> .INI", "Benutzer " & RARuntime.Instance.RABenutzer.lNummer)
                         File.Copy(iniPath, iniPath.Replace(".BAK", ".INI"))
                         iniPath = iniPath.Replace(".BAK", ".INI")
                     End If
                 Case 2
-                    If Not File.Exists(iniPath.Replace(".SIC", ".INI")) Then
+                    If Not FileExist(iniPath.Replace(".SIC", ".INI")) Then
                         TryMonitorInLogFile("RestoreBenutzerINI", "benutzer.ini fehlt", iniPath & " -> .INI", "Benutzer " & RARuntime.Instance.RABenutzer.lNummer)
                         File.Copy(iniPath, iniPath.Replace(".SIC", ".INI"))
                         iniPath = iniPath.Replace(".SIC", ".INI")
