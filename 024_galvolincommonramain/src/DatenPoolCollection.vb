@@ -207,9 +207,9 @@ Public Class DatenPoolCollection
     Public Function WritePoolTXT() As Boolean
         Dim sb As New StringBuilder
         Dim str As String
-        Dim sDat As String = (mDatPath & "\").ToUpper
+        Dim sDat As String = IO.Path.Combine(mDatPath, M_CSASCII_032).Trim.ToUpper
         ' Upper-cased so that the Replace(".TXT", ...) calls below match.
-        Dim sPoolDat As String = IO.Path.Combine(mDatPath, "standard\pool.txt").ToUpper
+        Dim sPoolDat As String = RAclsPublic.ResolvePath(IO.Path.Combine(mDatPath, "standard\pool.txt").ToUpper)
         Dim item As DatenPoolInfo
         For i As Integer = 0 To Count - 1
             item = Me.Item(i)
@@ -272,7 +272,7 @@ Public Class DatenPoolCollection
 
         Try
             'Datenpool im Dat Pfad
-            sPoolDat = IO.Path.Combine(mDatPath, "standard\pool.txt")
+            sPoolDat = RAclsPublic.ResolvePath(IO.Path.Combine(mDatPath, "standard\pool.txt"))
             If Not IO.File.Exists(sPoolDat) Then
                 oPoolItem = New DatenPoolInfo
                 oPoolItem.bAktiv = True
@@ -351,7 +351,7 @@ Public Class DatenPoolCollection
                                     End If
                                     ' Lines whose folder does not exist are skipped, so the next
                                     ' WritePoolTXT removes them from the file.
-                                    If IO.Directory.Exists(sPfad) Then
+                                    If IO.Directory.Exists(RAclsPublic.ResolvePath(sPfad)) Then
                                         oPoolItem = New DatenPoolInfo
                                         oPoolItem.bAktiv = False
                                         oPoolItem.sPath = sPfad

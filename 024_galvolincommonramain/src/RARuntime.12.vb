@@ -19,9 +19,11 @@ Partial Public NotInheritable Class RARuntime
         RMX_Definitions.glRMX = CType(lRMX, RARMXStatus)
     End Sub
 
-    ''' <summary>Trace with numbers and other values among the arguments: they are traced as text.</summary>
+    ''' <summary>Trace with numbers and other values among the arguments (or one Object array of them): they are traced as text.</summary>
     Friend Sub Trace(debugFlag As XPtraceSysDebug, functionName As String, firstArg As Object, ParamArray args() As Object)
-        Trace(debugFlag, functionName, (From a In {firstArg}.Concat(args) Select CStr(a)).ToArray())
+        ' An array handed as the only argument holds the arguments themselves.
+        Dim values As IEnumerable(Of Object) = If(TypeOf firstArg Is Object() AndAlso args.Length = 0, DirectCast(firstArg, Object()), {firstArg}.Concat(args))
+        Trace(debugFlag, functionName, (From a In values Select CStr(a)).ToArray())
     End Sub
 
     ''' <summary>Adds a module letter to the module list dat(106) (RMX workstations without licence 2001).</summary>
