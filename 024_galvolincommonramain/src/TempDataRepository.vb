@@ -131,7 +131,8 @@ Public Class TempDataRepository
 
     Private Shared Function GetJsonAssembly() As Assembly
         Dim jsonFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86), "SELVOLIO\selvolionet", "Newtonsoft.Json.dll")
-        Dim asm = System.Reflection.Assembly.LoadFrom(jsonFile)
+        ' Without the installation folder (as under Mono) the program's own Newtonsoft.Json serves.
+        Dim asm = If(File.Exists(jsonFile), System.Reflection.Assembly.LoadFrom(jsonFile), GetType(Newtonsoft.Json.JsonConvert).Assembly)
 
         If asm Is Nothing Then
             Throw New Exception("json assembly not found in " & jsonFile)

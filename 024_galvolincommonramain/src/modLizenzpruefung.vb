@@ -314,7 +314,7 @@ Friend Module modLizenzpruefung
                 If Val(sNr) > 0 Then
                     fNr = 0
                     For iI = 1 To 10
-                        fNr = fNr + Asc(Mid(sNam, Len(sNam) - iI, 1))
+                        fNr = fNr + Asc(Mid(sNam, Len(sNam) - iI + 1, 1))
                         ' The result depends on Single precision and on rounding to six
                         ' decimals. Changing the type or iGenau changes every checksum.
                         fNr = Math.Round(fNr + fNr * 19458991.0, iGenau) - Asc(Mid(sNam, 2, 1))
