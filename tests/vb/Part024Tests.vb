@@ -14,15 +14,20 @@ Public Class Part024Tests
     Private Shared Function StartRuntime() As String
         Dim ra = Path.Combine(CopyOfStartData(), "ra")
         Dim reg As New RAclsRegistry()
-        For Each v In {"DatPath", "NetRAPath", "Datpath"}
-            reg.WriteUserInformationString("Global", v, Path.Combine(ra, "dat"))
+        Dim values As New Dictionary(Of String, String) From {
+            {"DatPath", "dat"}, {"NetRAPath", "dat"}, {"Datpath", "dat"}, {"ExePath", "exe"}, {"ExeRA", "exe"}, {"Exera", "exe"}}
+        Dim before As New Dictionary(Of String, String)
+        For Each name In values.Keys.Concat({"BenutzerNummer", "Benutzernummer"})
+            Dim old As String = Nothing
+            reg.QueryUserInformationString("Global", name, old)
+            before(name) = old
+            reg.WriteUserInformationString("Global", name, If(values.ContainsKey(name), Path.Combine(ra, values(name)), "1"))
         Next
-        For Each v In {"ExePath", "ExeRA", "Exera"}
-            reg.WriteUserInformationString("Global", v, Path.Combine(ra, "exe"))
-        Next
-        reg.WriteUserInformationString("Global", "BenutzerNummer", "1")
-        reg.WriteUserInformationString("Global", "Benutzernummer", "1")
         Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini(), RARuntime.Instance.RAErrorString)
+        ' The runtime keeps what it read; the workstation's values go back for the other tests.
+        For Each v In before
+            If String.IsNullOrEmpty(v.Value) Then reg.DeleteUserInformationValue("Global", v.Key) Else reg.WriteUserInformationString("Global", v.Key, v.Value)
+        Next
         Return Path.Combine(ra, "dat")
     End Function
 
