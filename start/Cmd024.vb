@@ -102,7 +102,8 @@ Public Module Cmd024
         Dim lizenz = rt.RALizenz
         Console.WriteLine("Licence: " & Trim(lizenz.Nam) & ", demo=" & lizenz.Demo & ", seats=" & lizenz.Anzahl & ", files=" & lizenz.Akten)
         Console.WriteLine("RAlLizenz2001: " & rt.RAlLizenz2001 & ", seats licensed: " & rt.RAlLizensierteArbeitsplaetze)
-        Console.WriteLine("Module 12 licensed: " & rt.RAb_ModulIstLizenziert(12))
+        Console.WriteLine("Module bits set: " & (From c In If(lizenz.Modul, "") Select Convert.ToString(AscW(c), 2).Count(Function(b) b = "1"c)).Sum())
+        Console.WriteLine("RAb_ModulIstLizenziert(12): " & rt.RAb_ModulIstLizenziert(12))
         If args.Length > 0 Then Console.WriteLine("RACheckKndNr(" & args(0) & "): " & rt.RACheckKndNr(args(0)))
         Return 0
     End Function
