@@ -109,7 +109,6 @@ namespace Selvolio.Data.Entity.Legacy
             }
 
             conn.AppendFormat("Initial Catalog='{0}';Data Source='{1}';", dbName, serverName);
-            conn.Append("Asynchronous Processing=True;");
             // MARS stays off unless a caller asks for it.
             conn.AppendFormat("MultipleActiveResultSets={0}", (enablingMars ? "True" : "False"));
             return conn;
