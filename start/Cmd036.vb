@@ -9,9 +9,9 @@ Public Module Cmd036
         Return If(args.Length > index AndAlso args(index) <> "-", args(index), Nothing)
     End Function
 
-    <Command("db-connstr", "<selvolio|selvolio-sql|eloakte|kalender> [pool|-] [mars] [admin]  connection string from the workstation's SQL settings (LibFactory)")>
+    <Command("ef-connstr", "<selvolio|selvolio-sql|eloakte|kalender> [pool|-] [mars] [admin]  connection string from the workstation's SQL settings (LibFactory)")>
     Public Function ConnStr(args As String()) As Integer
-        Need(args, 1, "db-connstr <selvolio|selvolio-sql|eloakte|kalender> [pool|-] [mars] [admin]")
+        Need(args, 1, "ef-connstr <selvolio|selvolio-sql|eloakte|kalender> [pool|-] [mars] [admin]")
         Cmd024.SetupSuite(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"))
         Dim mars = args.Contains("mars"), admin = args.Contains("admin")
         Select Case args(0)
@@ -24,9 +24,9 @@ Public Module Cmd036
         Return 0
     End Function
 
-    <Command("db-query", "<selvolio|eloakte|kalender> [pool|-]  open the context and count tblAkten / tblElo__Knoten / Calendars")>
+    <Command("ef-query", "<selvolio|eloakte|kalender> [pool|-]  open the context and count tblAkten / tblElo__Knoten / Calendars")>
     Public Function Query(args As String()) As Integer
-        Need(args, 1, "db-query <selvolio|eloakte|kalender> [pool|-]")
+        Need(args, 1, "ef-query <selvolio|eloakte|kalender> [pool|-]")
         Cmd024.SetupSuite(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"))
         Try
             Select Case args(0)
