@@ -33,6 +33,8 @@ Public Module Program
             Next
             Return If(args.Length = 0, 0, 2)
         End If
+        ' The suite is set up as its main program does (024's runtime on start/data), licence check included.
+        If Not Cmd024.SetupSuite(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")) Then Return 1
         Try
             Return CInt(found.m.Invoke(Nothing, New Object() {args.Skip(1).ToArray()}))
         Catch ex As TargetInvocationException

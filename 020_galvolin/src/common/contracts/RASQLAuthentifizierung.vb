@@ -8,19 +8,19 @@ Public Enum RASQLAuthentifizierung
     ''' </summary>
     RASQLServer
     RANTServer
-    ' Named by callers in other parts.
-    Integrated
-    IntegratedSecurity
-    NTAuth
-    nur_Integrated
-    RAAUTH_SQL
-    rasqlauTrustedConnection
-    SERVER
-    SQLAuthentifizierung
-    SQLServer
-    Windows
-    Windows_Authentifizierung
-    windows_sicherheit
-    WindowsAuthentifizierung
+    ' Names other parts use for the two kinds (the values 024 stores).
+    Integrated = RANTServer
+    IntegratedSecurity = RANTServer
+    NTAuth = RANTServer
+    nur_Integrated = RANTServer
+    RAAUTH_SQL = RASQLServer
+    rasqlauTrustedConnection = RANTServer
+    SERVER = RASQLServer
+    SQLAuthentifizierung = RASQLServer
+    SQLServer = RASQLServer
+    Windows = RANTServer
+    Windows_Authentifizierung = RANTServer
+    windows_sicherheit = RANTServer
+    WindowsAuthentifizierung = RANTServer
 End Enum
 End Namespace
