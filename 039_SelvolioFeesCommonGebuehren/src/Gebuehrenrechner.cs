@@ -310,7 +310,7 @@ namespace Selvolio.Fees.Common.Gebuehren
                 new Entry(300, 300, 25),
                 new Entry(1500, 300, 20),
 
-                new Entry(5000, 500, 27),
+                new Entry(5000, 500, 28),
                 new Entry(10000, 1000, 37),
                 new Entry(25000, 3000, 40),
                 new Entry(50000, 5000, 72),
