@@ -1,6 +1,10 @@
 using System;
+using System.IO;
 using System.Linq;
+using System.Text;
+using galvolin.common.ramain;
 using Selvolio.Fees.Common.Gebuehren;
+using Selvolio.Fees.Common.Vat;
 using Xunit;
 
 namespace Tests.Cs
@@ -33,6 +37,56 @@ namespace Tests.Cs
             Assert.Equal(Grundgebuehrenart.Gkg, Converter.AsGrundGebuehrenart(Gebuehrenart.Gkg2004));
             Assert.Equal(Grundgebuehrenart.GNotKG, Converter.AsGrundGebuehrenart(Gebuehrenart.GNotKG2021));
             Assert.Equal(Grundgebuehrenart.None, Converter.AsGrundGebuehrenart((Gebuehrenart)99));
+        }
+
+        [Fact]
+        public void ReadsTheVatRateFromParameterTwoElseNineteen()
+        {
+            string datum = Path.Combine(StartRuntimeOnCopyOfStartData(), "datum");
+            WriteParameter(datum, 2, "16");
+            Assert.Equal(16m, VatProvider.GetVatInPercentFromSettings());
+            WriteParameter(datum, 2, "");
+            Assert.Equal(19m, VatProvider.GetVatInPercentFromSettings());
+        }
+
+        /// <summary>The runtime on a copy of start/data/ra, as Cmd024.SetupSuite sets it; the registry values are restored once read. Returns the data path.</summary>
+        private static string StartRuntimeOnCopyOfStartData()
+        {
+            string source = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "start", "data", "ra");
+            string ra = Path.Combine(Path.GetTempPath(), "enterprise-test-" + Guid.NewGuid().ToString("N"));
+            foreach (string f in Directory.GetFiles(source, "*", SearchOption.AllDirectories))
+            {
+                string dest = Path.Combine(ra, f.Substring(source.Length + 1));
+                Directory.CreateDirectory(Path.GetDirectoryName(dest));
+                File.Copy(f, dest);
+            }
+            var reg = new RAclsRegistry();
+            string[] names = { "DatPath", "ExePath", "NetRAPath", "BenutzerNummer" };
+            string[] values = { Path.Combine(ra, "dat"), Path.Combine(ra, "exe"), Path.Combine(ra, "dat"), "1" };
+            var old = new string[names.Length];
+            for (int i = 0; i < names.Length; i++)
+            {
+                reg.QueryUserInformationString("Global", names[i], ref old[i]);
+                reg.WriteUserInformationString("Global", names[i], values[i]);
+            }
+            try
+            {
+                Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini(), RARuntime.Instance.RAErrorString);
+            }
+            finally
+            {
+                for (int i = 0; i < names.Length; i++) reg.WriteUserInformationString("Global", names[i], old[i] ?? "");
+            }
+            return values[0];
+        }
+
+        private static void WriteParameter(string datum, int number, string value)
+        {
+            using (var stream = new FileStream(datum, FileMode.Open, FileAccess.Write))
+            {
+                stream.Position = (number - 1) * 20;
+                stream.Write(Encoding.ASCII.GetBytes(value.PadRight(20)), 0, 20);
+            }
         }
 
         [Fact]

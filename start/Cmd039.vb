@@ -1,7 +1,9 @@
 Imports System.Globalization
+Imports System.IO
 Imports Selvolio.Fees.Common.Gebuehren
+Imports Selvolio.Fees.Common.Vat
 
-''' <summary>Commands of 039_SelvolioFeesCommonGebuehren: statutory fee tables (RVG, GKG, GNotKG), step thresholds, fee kinds.</summary>
+''' <summary>Commands of 039_SelvolioFeesCommonGebuehren: statutory fee tables (RVG, GKG, GNotKG), step thresholds, fee kinds, VAT rate.</summary>
 Public Module Cmd039
 
     Private ReadOnly Inv As CultureInfo = CultureInfo.InvariantCulture
@@ -32,6 +34,13 @@ Public Module Cmd039
         Need(args, 1, "fee-kind Rvg2013Pkh")
         Dim art = DirectCast([Enum].Parse(GetType(Gebuehrenart), args(0)), Gebuehrenart)
         Console.WriteLine(art.ToString() & " -> " & Converter.AsGrundGebuehrenart(art).ToString())
+        Return 0
+    End Function
+
+    <Command("fee-vat", "[data-dir]  VAT rate in percent: parameter 2 of the parameter file (datum) read by the runtime, 19 when it can't be read")>
+    Public Function Vat(args As String()) As Integer
+        If Not SetupSuite(If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"))) Then Return 1
+        Console.WriteLine("MwSt: " & VatProvider.GetVatInPercentFromSettings().ToString(Inv) & " %")
         Return 0
     End Function
 
