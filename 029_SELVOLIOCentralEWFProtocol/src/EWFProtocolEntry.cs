@@ -166,7 +166,7 @@ namespace SELVOLIO.Central.EWF.Protocol
           rmUserNumber = MiniUtil.ToInt(args[1]);
           // The pipe format has a different field order: index 3 is the destination and index 7
           // the action.
-          return new EWFProtocolEntry(date, rmUserNumber, args[2], args[7], args[4], args[5], args[6], args[3], args[8]);
+          return new EWFProtocolEntry(date, rmUserNumber, args[2], args[7], args[4], args[5], args[3], args[6], args[8]);
         }
       }
       // SEPARATOR (älter)
@@ -196,7 +196,7 @@ namespace SELVOLIO.Central.EWF.Protocol
     public override string ToString()
     {
       // The format has five fraction digits and is read back by DateTime.TryParse under the
-      // current culture, so a change to either side can make dates read back as MinValue.
+      // German culture, so a change to either side can make dates read back as MinValue.
       string isoDate = this.Date.ToString("dd.MM.yyyy HH:mm:ss.fffff");
       string template = "{0}\0{1}\0{2}\0{3}\0{4}\0{5}\0{6}\0{7}\0{8}\0{9}\0{10}".Replace("\0", SEPARATOR);
       string text = string.Format(template, isoDate, this.RMUserNumber, this.RMUserName, this.Action, this.Application, this.GroupID, this.Source, this.Way, this.Destination, this.InfoText, this.State);

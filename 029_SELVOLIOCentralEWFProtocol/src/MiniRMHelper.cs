@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using System;
 using galvolin.common.ramain;
-using galvolin.common.routines;
 using Microsoft.Win32;
 using System.IO;
 

@@ -5,7 +5,6 @@ namespace SELVOLIO.Central.EWF.Protocol
   using System;
   using System.IO;
 
-  using galvolin.common.routines;
 
   // Minimalimplementierung einzelner Funktionen aus dem galvolin.common.routines.CMiniUtil
   // Warum Central.Routines verwenden, wenn nur 96 KB genutzt werden ...
@@ -40,9 +39,9 @@ namespace SELVOLIO.Central.EWF.Protocol
     {
       if (String.IsNullOrEmpty(value)) return DateTime.MinValue;
       DateTime result = DateTime.MinValue;
-      // Parsing uses the current culture; any unparseable value yields DateTime.MinValue instead
-      // of an exception.
-      if (DateTime.TryParse(value, out result)) return result;
+      // Parsing uses the German culture the protocol writes its dates in (dd.MM.yyyy); any
+      // unparseable value yields DateTime.MinValue instead of an exception.
+      if (DateTime.TryParse(value, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out result)) return result;
       return DateTime.MinValue;
     }
 
