@@ -47,7 +47,7 @@ Public Module Cmd029
         Setup()
         EWFProtocol.DeleteOutdatedProtocolFilesAsync(CInt(args(0))).Wait()
         For Each f In Directory.GetFiles(EWFProtocol.GetProtocolPath(CInt(args(0))), "EWFProtocol*")
-            Console.WriteLine("left: " & f)
+            Console.WriteLine("left: " & Path.GetFileName(f))
         Next
         Return 0
     End Function
