@@ -15,7 +15,7 @@ namespace Selvolio.RaComfoBox.DataProvider.Model
 	/// Der gesamte Inhalt einer Comfobox als .NET Type.
 	/// Erstellt aus einer .rmo-Datei
 	/// </summary>
-	[ImplementPropertyChanged]
+	[AddINotifyPropertyChangedInterface]
 	public class RaComfoBoxDefinition
 	{
 		/// <summary>

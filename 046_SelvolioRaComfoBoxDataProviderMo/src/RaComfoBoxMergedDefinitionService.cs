@@ -156,7 +156,7 @@ namespace Selvolio.RaComfoBox.DataProvider.Model
 				MaskIdToDataRows.FirstOrDefault().Value, new EnumerableComparer<string>()
 				).ToList();
 
-			var rowsToSave = definition.Rows.Except(uneditableRows, new EnumerableComparer<string>()).ToList();
+			var rowsToSave = definition.Rows.Except(uneditableRows, new EnumerableComparer<string>()).Cast<string[]>().ToList();
 
 			Debug.WriteLine("Originals: " + MaskIdToDataRows.First().Value.Count.ToString());
 			Debug.WriteLine("ToSave: " + rowsToSave.Count.ToString());
