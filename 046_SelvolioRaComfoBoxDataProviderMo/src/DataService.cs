@@ -61,7 +61,7 @@ namespace Selvolio.RaComfoBox.DataProvider.Model
         private string[] ReadMaskDefinitions()
         {
             RARuntime R = RARuntime.Instance;
-            string sPath = Path.Combine(R.RAPlatz.sDatPath, @"mas\masken.dat");
+            string sPath = Path.Combine(R.RAPlatz.sDatPath, "mas", "masken.dat");
             // Read as code page 1252; the same encoding is used for writing mask files.
             return File.ReadAllLines(sPath, Encoding.GetEncoding(DefaultCodePage));
         }

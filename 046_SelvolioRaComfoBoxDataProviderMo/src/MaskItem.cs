@@ -77,14 +77,14 @@ namespace Selvolio.RaComfoBox.DataProvider.Model
         {
             // Pool masks use the pool copy only if it exists, otherwise the data-path copy. A
             // missing pool copy therefore falls back silently.
-            string pPath = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, @"mas\" + Filename);
-            return (IsPoolMask(Id) && File.Exists(pPath)) ? pPath : Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, @"mas\" + Filename);
+            string pPath = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "mas", Filename);
+            return (IsPoolMask(Id) && File.Exists(pPath)) ? pPath : Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "mas", Filename);
         }
 
         private string GetMaskFileReadOnly()
         {
-            string pPath = Path.Combine(RARuntime.Instance.RAPlatz.WorkingPoolPath, @"mas\" + Filename);
-            return (IsPoolMask(Id) && File.Exists(pPath)) ? pPath : Path.Combine(RARuntime.Instance.RAPlatz.WorkingDatPath, @"mas\" + Filename);
+            string pPath = Path.Combine(RARuntime.Instance.RAPlatz.WorkingPoolPath, "mas", Filename);
+            return (IsPoolMask(Id) && File.Exists(pPath)) ? pPath : Path.Combine(RARuntime.Instance.RAPlatz.WorkingDatPath, "mas", Filename);
         }
 
         public bool Check(string[] data, out string errorText)

@@ -187,7 +187,7 @@ namespace Selvolio.RaComfoBox.DataProvider.Model
 		/// </summary>
 		internal void AssignAsUpdate(ColumnFormat source)
 		{
-			if (string.IsNullOrEmpty(source.Name))
+			if (!string.IsNullOrEmpty(source.Name))
 				Title = source.Name;
 
 			MaxRows = source.MaxRows ?? MaxRows;
