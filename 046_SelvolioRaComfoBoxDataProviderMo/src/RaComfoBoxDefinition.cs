@@ -15,7 +15,7 @@ namespace Selvolio.RaComfoBox.DataProvider.Model
 	/// Der gesamte Inhalt einer Comfobox als .NET Type.
 	/// Erstellt aus einer .rmo-Datei
 	/// </summary>
-	[ImplementPropertyChanged]
+	[AddINotifyPropertyChangedInterface]
 	public class RaComfoBoxDefinition
 	{
 		/// <summary>
@@ -187,7 +187,7 @@ namespace Selvolio.RaComfoBox.DataProvider.Model
 		/// </summary>
 		internal void AssignAsUpdate(ColumnFormat source)
 		{
-			if (string.IsNullOrEmpty(source.Name))
+			if (!string.IsNullOrEmpty(source.Name))
 				Title = source.Name;
 
 			MaxRows = source.MaxRows ?? MaxRows;
