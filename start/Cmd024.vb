@@ -17,10 +17,11 @@ Public Module Cmd024
         reg.WriteUserInformationString("Global", "NetRAPath", Path.Combine(ra, "dat"))
         reg.WriteUserInformationString("Global", "ExeRA", Path.Combine(ra, "exe"))
         reg.WriteUserInformationString("Global", "BenutzerNummer", "1")
-        ' The logging part (021) reads these names in this spelling; Mono's registry tells case apart.
+        ' The logging part (021) and 029 read these names in this spelling; Mono's registry tells case apart.
         reg.WriteUserInformationString("Global", "Datpath", Path.Combine(ra, "dat"))
         reg.WriteUserInformationString("Global", "Exera", Path.Combine(ra, "exe"))
         reg.WriteUserInformationString("Global", "Benutzernummer", "1")
+        reg.WriteUserInformationString("Global", "Netrapath", Path.Combine(ra, "dat"))
         Dim ok = RARuntime.Instance.RAReadPlatz_Benutzerini()
         If Not ok Then Console.WriteLine("Setup failed: " & RARuntime.Instance.RAErrorString)
         Return ok

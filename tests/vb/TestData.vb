@@ -1,5 +1,8 @@
 Imports System.IO
 
+' The suite's runtime (RARuntime) is one per process: test classes that set it up run one after another.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>A fresh copy of the start's data folder (start/data) for a test to change.</summary>
 Public Module TestData
 

@@ -72,8 +72,9 @@ namespace galvolin.common.razip
 				}
 				return true;
 			}
-			catch (ZipException)
+			catch (Exception ex) when (ex is ZipException || ex is Ionic.Zlib.ZlibException)
 			{
+				// A wrong password passes ZipCrypto's one-byte check now and then; inflating then fails.
 				return false;
 			}
 		}
