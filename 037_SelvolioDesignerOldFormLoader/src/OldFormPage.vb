@@ -88,7 +88,8 @@ Public Class OldFormPage
     End Function
     Friend Shared Function CombinePath(ByVal source As String, ByVal additionalPath As String)
         ' The suffix test ignores case, so a pool path such as "C:\Pool\formular" is returned as
-        ' it is for "formular".
+        ' it is for "formular". "ims\frm" takes the system's separator.
+        additionalPath = additionalPath.Replace("\"c, Path.DirectorySeparatorChar)
         If (Not source.EndsWith(additionalPath, StringComparison.OrdinalIgnoreCase)) Then
             CombinePath = source.CombinePath(additionalPath)
         Else
@@ -103,11 +104,11 @@ Public Class OldFormPage
     Friend Function Load(ByVal PoolPath As String, ByVal FileName As String, ByVal formularTyp As Integer, ByVal currentPage As Integer) As Boolean
         m_pool_path = PoolPath
         If FileName.Length > 0 Then
-            ' Lower-cased because EndsWith below compares case-sensitively; Option Compare Text
-            ' does not reach it.
-            m_file_name = FileName.ToLower
+            ' The name keeps its case, so it opens on a case-sensitive file system; the EndsWith
+            ' tests below compare a lower-cased copy, as Option Compare Text does not reach them.
+            m_file_name = FileName
             If currentPage > 0 Then
-                If m_file_name.EndsWith(".eue") OrElse m_file_name.EndsWith(".al1") OrElse m_file_name.EndsWith(".rka") Then
+                If m_file_name.ToLower.EndsWith(".eue") OrElse m_file_name.ToLower.EndsWith(".al1") OrElse m_file_name.ToLower.EndsWith(".rka") Then
                     ' Overwrites as many leading characters as the decimal page number has digits.
                     ' Page 2 turns "1abc.eue" into "2abc.eue"; page 12 replaces the first two
                     ' characters.
@@ -373,11 +374,11 @@ Public Class OldFormPage
                                         ' with CRLF. The Formular folder is tried first. Otherwise
                                         ' the Grafik path is stored even if that file does not
                                         ' exist either.
-                                        FileNameX = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath & "\Formular", .Text.Replace(vbCr, "").Replace(vbLf, "").Trim)
+                                        FileNameX = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "Formular", .Text.Replace(vbCr, "").Replace(vbLf, "").Trim)
                                         If File.Exists(FileNameX) Then
                                             .Text = FileNameX
                                         Else
-                                            FileNameX = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath & "\Formular\Grafik", .Text.Replace(vbCr, "").Replace(vbLf, "").Trim)
+                                            FileNameX = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "Formular", "Grafik", .Text.Replace(vbCr, "").Replace(vbLf, "").Trim)
                                             .Text = FileNameX
                                         End If
                                     Case enumType.CheckBox
@@ -569,15 +570,15 @@ Public Class OldFormPage
     ''' </summary>
     Private Shared Function get_user_entry(ByVal user As Integer, ByVal index As Integer) As String
         Dim UserEntry As String = ""
-        Dim sFullName As String = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath & "\Benutzer", "userentr.bin")
+        Dim sFullName As String = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer", "userentr.bin")
         If File.Exists(sFullName) Then
             Dim d As Byte() = File.ReadAllBytes(sFullName)
             Dim j As Integer = d.Length - 1
             For inp As Integer = 0 To j
-                Dim nr As Byte = d(inp) + (d(inp + 1) << 8) + (d(inp + 2) << 16) + (d(inp + 3) << 24)
+                Dim nr As Integer = BitConverter.ToInt32(d, inp)
                 inp += 4
                 If nr = index Then
-                    Dim user_nr As Byte = CByte(d(inp) + (d(inp + 1) << 8) + (d(inp + 2) << 16) + (d(inp + 3) << 24))
+                    Dim user_nr As Integer = BitConverter.ToInt32(d, inp)
                     If user_nr = user Then
                         UserEntry = Encoding.Default.GetString(d, inp + 4, 120).Trim(ChrW(0))
                     End If
