@@ -88,7 +88,7 @@ Public Class OldFormPage
     End Function
     Friend Shared Function CombinePath(ByVal source As String, ByVal additionalPath As String)
         ' The suffix test ignores case, so a pool path such as "C:\Pool\formular" is returned as
-        ' it is for "formular". "ims\frm" takes the system's separator.
+        ' it is for "formular". "ims\frm" takes the system's separator, so the test holds on Linux too.
         additionalPath = additionalPath.Replace("\"c, Path.DirectorySeparatorChar)
         If (Not source.EndsWith(additionalPath, StringComparison.OrdinalIgnoreCase)) Then
             CombinePath = source.CombinePath(additionalPath)
@@ -374,11 +374,11 @@ Public Class OldFormPage
                                         ' with CRLF. The Formular folder is tried first. Otherwise
                                         ' the Grafik path is stored even if that file does not
                                         ' exist either.
-                                        FileNameX = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "Formular", .Text.Replace(vbCr, "").Replace(vbLf, "").Trim)
+                                        FileNameX = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath & "\Formular", .Text.Replace(vbCr, "").Replace(vbLf, "").Trim)
                                         If File.Exists(FileNameX) Then
                                             .Text = FileNameX
                                         Else
-                                            FileNameX = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "Formular", "Grafik", .Text.Replace(vbCr, "").Replace(vbLf, "").Trim)
+                                            FileNameX = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath & "\Formular\Grafik", .Text.Replace(vbCr, "").Replace(vbLf, "").Trim)
                                             .Text = FileNameX
                                         End If
                                     Case enumType.CheckBox
@@ -570,7 +570,7 @@ Public Class OldFormPage
     ''' </summary>
     Private Shared Function get_user_entry(ByVal user As Integer, ByVal index As Integer) As String
         Dim UserEntry As String = ""
-        Dim sFullName As String = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer", "userentr.bin")
+        Dim sFullName As String = Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath & "\Benutzer", "userentr.bin")
         If File.Exists(sFullName) Then
             Dim d As Byte() = File.ReadAllBytes(sFullName)
             Dim j As Integer = d.Length - 1
