@@ -26,7 +26,7 @@ Public Module Cmd037
         If args.Length = 1 Then
             form.Load(args(0))
         Else
-            form.Load(If(args(0) = "-", pool, Path.GetFullPath(args(0))), args(1), If(args.Length > 2, CInt(args(2)), 0))
+            form.Load(If(args(0) = "-", pool, args(0)), args(1), If(args.Length > 2, CInt(args(2)), 0))
         End If
         PrintForm(form)
         Return 0
