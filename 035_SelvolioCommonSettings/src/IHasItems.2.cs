@@ -6,7 +6,7 @@ namespace Selvolio.Common.Settings
     /// Defines Add, Remove and Clear-Methods for a generic list.
     /// </summary>
     /// <typeparam name="T"></typeparam>
-    public interface IHasItems <T>
+    public interface IHasItems <T> : IHasItems
     {
         /// <summary>
         /// The items the setting contains.
