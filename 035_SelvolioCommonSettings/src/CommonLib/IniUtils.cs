@@ -69,7 +69,7 @@ namespace Selvolio.CommonLib
                 else if (m.Groups["entry"].Success && Same(current, section) && Same(m.Groups["key"].Value.Trim(), key))
                 {
                     if (value == null) lines.RemoveAt(i);
-                    else lines[i] = key + "=" + value;
+                    else lines[i] = m.Groups["key"].Value.Trim() + "=" + value;
                     file.WriteAllLines(iniFile, lines, Encoding);
                     return true;
                 }

@@ -1,6 +1,6 @@
 using System.IO.Abstractions;
 
-namespace Selvolio.CommonLib
+namespace Selvolio.Common.Settings.IO
 {
     /// <summary>
     /// The file system that the settings' file work goes through (File, Path, Directory).
