@@ -13,6 +13,7 @@ using Xunit;
 namespace Tests.Cs
 {
     /// <summary>035_SelvolioCommonSettings: settings, selections, INI and DAT parameters, container trees, masks, printers.</summary>
+    [Collection("RARuntime")]
     public class Part035Tests
     {
         /// <summary>The runtime started once on a copy of start/data, as the program's start does.</summary>
@@ -29,7 +30,8 @@ namespace Tests.Cs
                 File.Copy(f, dest);
             }
             var reg = new RAclsRegistry();
-            var values = new Dictionary<string, string> { { "DatPath", "dat" }, { "NetRAPath", "dat" }, { "ExePath", "exe" }, { "BenutzerNummer", null } };
+            var values = new Dictionary<string, string> { { "DatPath", "dat" }, { "Datpath", "dat" }, { "NetRAPath", "dat" }, { "ExePath", "exe" },
+                                                          { "ExeRA", "exe" }, { "Exera", "exe" }, { "BenutzerNummer", null }, { "Benutzernummer", null } };
             var before = new Dictionary<string, string>();
             foreach (var v in values)
             {
@@ -210,7 +212,7 @@ namespace Tests.Cs
             Assert.Equal(2, byId.Load().Count());
 
             Assert.Throws<InvalidOperationException>(() => new MaskLoader<string[]>("Fehlt"));
-            string masken = Path.Combine(Dat, "mas", "masken.dat");
+            string masken = Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "mas", "masken.dat");
             File.Move(masken, masken + ".weg");
             try
             {
