@@ -12,7 +12,7 @@ namespace SELVOLIO.SA.Core.UI {
 	/// </summary>
 	[Description("Exposes properties which facilitate the generation of glyph images for a CheckBox or RadioButton.")]
 	[DefaultProperty("About")]
-	public class GlyphSettings {
+	public partial class GlyphSettings {
 
 		/// <summary>
 		/// Used only as the description of the About property, so it appears in the property grid.

@@ -975,7 +975,7 @@ namespace SELVOLIO.SA.Core.UI
                                 column.FilterOperatorDefaultValue = FilterOperatorDefaultValue.Equals;
                                 column.FilterOperandStyle = FilterOperandStyle.DateTimePicker;
                                 column.Format = dateTimeFormat;
-                                column.Style = ColumnStyle.Edit;
+                                column.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.Edit;
                                 column.ValueList = vlDateDefault;
 
                                 column.MinWidth = 115;

@@ -557,7 +557,7 @@ namespace SELVOLIO.SA.Core.UI
                 // The active button is shown by its border and appearance, not by a focus
                 // rectangle.
                 element.AllowFocusRect = false; // Don't show focus rect in list. It is committed with border and appearance.
-                element.Appearance = new Appearance();
+                element.Appearance = new Infragistics.Win.Appearance();
                 element.Appearance.TextHAlign = HAlign.Left;
                 element.Appearance.TextVAlign = VAlign.Middle;
                 element.Appearance.Image = GetImageFromButtonType(button.MessageBoxButtonType);

@@ -21,7 +21,7 @@ namespace SELVOLIO.SA.Core.UI
         private UltraActivityIndicator ultraActivityIndicator;
         private UltraProgressBar progressBar1;
         private System.Windows.Forms.Label lblProgress;
-        private ToolTip toolTip1;
+        private System.Windows.Forms.ToolTip toolTip1;
         private bool _initialized = false;
         private System.ComponentModel.IContainer components = null;
 

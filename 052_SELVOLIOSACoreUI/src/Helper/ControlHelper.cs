@@ -26,7 +26,7 @@ namespace SELVOLIO.SA.Core.UI.Helper {
             // cbSize must hold the structure size before the call; the result is IntPtr.Zero when
             // the call fails.
             info.cbSize = Marshal.SizeOf(info);
-            return NativeMethods.GetComboBoxInfo(comboBoxHandle, out info) ? info.hwndEdit : IntPtr.Zero;
+            return NativeMethods.GetComboBoxInfo(comboBoxHandle, ref info) ? info.hwndEdit : IntPtr.Zero;
         }
     }
 }
