@@ -207,7 +207,6 @@ namespace SELVOLIO.SA.Core.UI
             info.ScreenPosition = ScreenPosition.BottomRight;
             _desktopAlert.AnimationScrollDirectionShow = AnimationScrollDirection.Vertical;
             _desktopAlert.AnimationStyleShow = AnimationStyle.EaseOut;
-            info.Data = null;
             _desktopAlert.Appearance.TextTrimming = Infragistics.Win.TextTrimming.EllipsisWord;
             _desktopAlert.TextAppearance.TextTrimming = Infragistics.Win.TextTrimming.EllipsisWord;
             _desktopAlert.TreatTextAsLink = treatTextAsLink ? Infragistics.Win.DefaultableBoolean.True : Infragistics.Win.DefaultableBoolean.False;
