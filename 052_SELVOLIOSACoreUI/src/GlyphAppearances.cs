@@ -92,6 +92,11 @@ namespace SELVOLIO.SA.Core.UI {
 			return checkState == CheckState.Indeterminate ? IndeterminateAppearances : base.GetAppearances(checkState);
 		}
 
+		/// <summary>A changed colour or size makes the cached images be painted anew.</summary>
+		protected override void OnPropChange(object sender, EventArgs e) {
+			DisposeImages();
+		}
+
 		public override GlyphInfoBase ToGlyphInfo() {
 			return new CheckBoxImageGlyphInfo(CombineImages(CheckState.Unchecked, CheckState.Checked, CheckState.Indeterminate), "CheckBoxGlyphSettings");
 		}
@@ -103,6 +108,11 @@ namespace SELVOLIO.SA.Core.UI {
 	/// </summary>
 	public class RadioButtonGlyphSettings : GlyphSettings {
 		public RadioButtonGlyphSettings() : base(GlyphType.RadioButton) {
+		}
+
+		/// <summary>A changed colour or size makes the cached images be painted anew.</summary>
+		protected override void OnPropChange(object sender, EventArgs e) {
+			DisposeImages();
 		}
 
 		public override GlyphInfoBase ToGlyphInfo() {
