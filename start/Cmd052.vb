@@ -184,6 +184,8 @@ Public Module Cmd052
             AddHandler form.Shown, Sub()
                                        InfragisticsHelper.UToolTip.ShowInfoToolTip(text, If(args.Length > 1 AndAlso Not IsNumeric(args(1)), args(1), "Hinweis"))
                                        Console.WriteLine("Tooltip visible: " & InfragisticsHelper.UToolTip.IsVisible())
+                                       InfragisticsHelper.UToolTip.ShowImageToolTip(form.PointToScreen(Point.Empty), New Bitmap(1200, 600), "Bild", 2000)
+                                       Console.WriteLine("Image tooltip shown (1200x600, thumbnail of at most 1000)")
                                    End Sub
             RunAfter(If(CloseMs(args, 1) > 0, CloseMs(args, 1), 3000), Sub()
                                                                   InfragisticsHelper.UToolTip.Hide()
