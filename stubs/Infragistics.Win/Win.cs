@@ -374,6 +374,33 @@ namespace Infragistics.Win
     /// <summary>How check boxes and option buttons draw their glyph; kept as set.</summary>
     public class GlyphInfoBase
     {
+        public GlyphInfoBase() { }
+
+        protected GlyphInfoBase(Bitmap combinedGlyphImage, int rows, string description)
+        {
+            CombinedImage = combinedGlyphImage;
+            GlyphSize = new Size(combinedGlyphImage.Width / 5, combinedGlyphImage.Height / rows);
+            Description = description;
+        }
+
+        public Bitmap CombinedImage { get; }
+        public Size GlyphSize { get; }
+        public string Description { get; }
+    }
+
+    /// <summary>Check box glyphs cut from one combined image: rows Unchecked, Checked, Indeterminate;
+    /// columns Disabled, Normal, MouseOver, Pressed, PressedAndOver; all cells one size.</summary>
+    public class CheckBoxImageGlyphInfo : GlyphInfoBase
+    {
+        public CheckBoxImageGlyphInfo(Bitmap combinedGlyphImage, string description)
+            : base(combinedGlyphImage, 3, description) { }
+    }
+
+    /// <summary>Option button glyphs: rows Unchecked, Checked; columns as CheckBoxImageGlyphInfo.</summary>
+    public class RadioButtonImageGlyphInfo : GlyphInfoBase
+    {
+        public RadioButtonImageGlyphInfo(Bitmap combinedGlyphImage, string description)
+            : base(combinedGlyphImage, 2, description) { }
     }
 
     public static class Office2013ColorTable

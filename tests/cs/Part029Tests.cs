@@ -32,6 +32,7 @@ namespace Tests.Cs
             }
             try
             {
+                RARuntime.Instance.RARefresh();
                 RARuntime.Instance.RAReadPlatz_Benutzerini();
                 EWFProtocolHelper.GetRMCurrentUserNumber(); // the install check runs once, now
             }

@@ -17,7 +17,10 @@ namespace Tests.Cs
     public class Part035Tests
     {
         /// <summary>The runtime started once on a copy of start/data, as the program's start does.</summary>
-        private static readonly string Dat = StartRuntime();
+        private static readonly string Dat;
+
+        /// <summary>Starts the runtime when the class's tests begin (test classes run one at a time).</summary>
+        static Part035Tests() { Dat = StartRuntime(); }
 
         private static string StartRuntime()
         {
@@ -40,6 +43,7 @@ namespace Tests.Cs
                 before[v.Key] = old;
                 reg.WriteUserInformationString("Global", v.Key, v.Value == null ? "1" : Path.Combine(ra, v.Value));
             }
+            RARuntime.Instance.RARefresh();
             Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini(), RARuntime.Instance.RAErrorString);
             foreach (var v in before)
             {

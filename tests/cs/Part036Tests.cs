@@ -31,6 +31,7 @@ namespace Tests.Cs
             foreach (var name in new[] { "DatPath", "NetRAPath", "Datpath" }) reg.WriteUserInformationString("Global", name, Path.Combine(ra, "dat"));
             foreach (var name in new[] { "ExePath", "ExeRA", "Exera" }) reg.WriteUserInformationString("Global", name, Path.Combine(ra, "exe"));
             foreach (var name in new[] { "BenutzerNummer", "Benutzernummer" }) reg.WriteUserInformationString("Global", name, "1");
+            RARuntime.Instance.RARefresh();
             Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini(), RARuntime.Instance.RAErrorString);
         }
 

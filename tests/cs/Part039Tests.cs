@@ -71,6 +71,7 @@ namespace Tests.Cs
             }
             try
             {
+                RARuntime.Instance.RARefresh();
                 Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini(), RARuntime.Instance.RAErrorString);
             }
             finally

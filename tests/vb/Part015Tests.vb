@@ -20,6 +20,7 @@ Public Class Part015Tests
             reg.WriteUserInformationString("Global", names(i), values(i))
         Next
         Try
+            RARuntime.Instance.RARefresh()
             RARuntime.Instance.RAReadPlatz_Benutzerini()
         Finally
             For i = 0 To 3

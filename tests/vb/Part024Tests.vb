@@ -9,7 +9,12 @@ Imports Xunit
 ''' </summary>
 Public Class Part024Tests
 
-    Private Shared ReadOnly Dat As String = StartRuntime()
+    Private Shared ReadOnly Dat As String
+
+    ''' <summary>Starts the runtime when the class's tests begin (test classes run one at a time).</summary>
+    Shared Sub New()
+        Dat = StartRuntime()
+    End Sub
 
     Private Shared Function StartRuntime() As String
         Dim ra = Path.Combine(CopyOfStartData(), "ra")
@@ -23,6 +28,7 @@ Public Class Part024Tests
             before(name) = old
             reg.WriteUserInformationString("Global", name, If(values.ContainsKey(name), Path.Combine(ra, values(name)), "1"))
         Next
+        RARuntime.Instance.RARefresh()
         Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini(), RARuntime.Instance.RAErrorString)
         ' The runtime keeps what it read; the workstation's values go back for the other tests.
         For Each v In before

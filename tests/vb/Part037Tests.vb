@@ -8,7 +8,12 @@ Imports Xunit
 Public Class Part037Tests
 
     ''' <summary>The pool (ra/dat) of a copy of start/data, on which the runtime is started as the program does.</summary>
-    Private Shared ReadOnly Pool As String = StartRuntime()
+    Private Shared ReadOnly Pool As String
+
+    ''' <summary>Starts the runtime when the class's tests begin (test classes run one at a time).</summary>
+    Shared Sub New()
+        Pool = StartRuntime()
+    End Sub
 
     Private Shared Function StartRuntime() As String
         Dim ra = Path.Combine(CopyOfStartData(), "ra")
@@ -17,6 +22,7 @@ Public Class Part037Tests
             reg.WriteUserInformationString("Global", v.Split("="c)(0), Path.Combine(ra, v.Split("="c)(1)))
         Next
         reg.WriteUserInformationString("Global", "BenutzerNummer", "1")
+        RARuntime.Instance.RARefresh()
         Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini())
         Return RARuntime.Instance.RAPlatz.sPoolPath
     End Function
