@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
-using talrevik.central.routines;
 using galvolin.common.ramain;
 using Selvolio.Fees.Common.Gebuehren;
 
@@ -130,8 +129,8 @@ namespace Selvolio.Kostenrisiko
 			Basis.MitAussergerichtlichenKosten = true;
 			Basis.MitGerichtlicherVertretung = true;
 			Basis.MitErsterInstanz = true;
-			Basis.GerichtskostenBasis = Gerichtskostengrundlage.Vierfach;
-			Basis.Grundlage = RaGebuehrengrundlage.Junge;
+			Basis.GerichtskostenBasis = Gerichtskostengrundlage.Gkg2021;
+			Basis.Grundlage = RaGebuehrengrundlage.Rvg2021;
 
 			Quotentabelle.Quotelung = 10;
             Quotentabelle.StreitwertIstKlageforderung = true;
@@ -472,7 +471,7 @@ namespace Selvolio.Kostenrisiko
 					Aussergerichtlich, nameof(Aussergerichtlich.Einigungsgebuehr)));
 			AddUpdateHandler(UpdateAuslagenAussergerichtlich,
 				GetPropertyDictionary(
-					Aussergerichtlich, nameof(Aussergerichtlich.Geschaeftsgebuehr), nameof(Aussergerichtlich.EinfacheGebuehr)),
+					Aussergerichtlich, nameof(Aussergerichtlich.Geschaeftsgebuehr), nameof(Aussergerichtlich.Einigungsgebuehr), nameof(Aussergerichtlich.EinfacheGebuehr)),
 				GetPropertyDictionary(
 					Aussergerichtlich, nameof(Aussergerichtlich.Auslagen)));
 			AddUpdateHandler(UpdateUmsatzsteuerUndSummeAussergerichtlich,
@@ -558,7 +557,7 @@ namespace Selvolio.Kostenrisiko
 			AddUpdateHandler(() => UpdateZusatzegebuehr(anwaltskostenDaten, instanzDaten),
 				GetPropertyDictionary(
 					instanzDaten, nameof(instanzDaten.MitZusatzgebuehr),
-					anwaltskostenDaten, nameof(anwaltskostenDaten.EinfacheGebuehr)
+					anwaltskostenDaten, nameof(anwaltskostenDaten.QuoteZusatzgebuehr), nameof(anwaltskostenDaten.EinfacheGebuehr)
 					),
 				GetPropertyDictionary(
 					anwaltskostenDaten, nameof(anwaltskostenDaten.Zusatzgebuehr)

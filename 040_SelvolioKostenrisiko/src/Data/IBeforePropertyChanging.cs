@@ -1,7 +1,3 @@
-using Selvolio.Central.Routines.Basic;
-using Selvolio.Common.IOC;
-using Selvolio.Common.Mhtml;
-using Selvolio.Routines.Flow;
 using System;
 
 namespace Selvolio.Kostenrisiko.Data

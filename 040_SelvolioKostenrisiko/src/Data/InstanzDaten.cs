@@ -1,8 +1,4 @@
-using Selvolio.Common.IOC;
-using Selvolio.Common.Mhtml;
-using Selvolio.Routines.Flow;
 using System;
-using Selvolio.Central.Routines.Basic;
 using Selvolio.Kostenrisiko.Data;
 
 namespace Selvolio.Kostenrisiko.Data
