@@ -50,7 +50,7 @@ namespace Tests.Cs
         }
 
         /// <summary>The runtime on a copy of start/data/ra, as Cmd024.SetupSuite sets it; the registry values are restored once read. Returns the data path.</summary>
-        private static string StartRuntimeOnCopyOfStartData()
+        internal static string StartRuntimeOnCopyOfStartData()
         {
             string source = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "start", "data", "ra");
             string ra = Path.Combine(Path.GetTempPath(), "enterprise-test-" + Guid.NewGuid().ToString("N"));
@@ -81,7 +81,7 @@ namespace Tests.Cs
             return values[0];
         }
 
-        private static void WriteParameter(string datum, int number, string value)
+        internal static void WriteParameter(string datum, int number, string value)
         {
             using (var stream = new FileStream(datum, FileMode.Open, FileAccess.Write))
             {

@@ -201,39 +201,11 @@ namespace Tests.Cs
             }
         }
 
-        /// <summary>The runtime on a copy of start/data/ra with parameter 2 written, as Cmd024.SetupSuite sets it; the registry values are restored once read.</summary>
+        /// <summary>The runtime on a copy of start/data/ra with parameter 2 written (as 039's test sets it up).</summary>
         private static void ReadVatInDomain()
         {
-            string source = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "start", "data", "ra");
-            string ra = Path.Combine(Path.GetTempPath(), "enterprise-test-" + Guid.NewGuid().ToString("N"));
-            foreach (string f in Directory.GetFiles(source, "*", SearchOption.AllDirectories))
-            {
-                string dest = Path.Combine(ra, f.Substring(source.Length + 1));
-                Directory.CreateDirectory(Path.GetDirectoryName(dest));
-                File.Copy(f, dest);
-            }
-            using (var stream = new FileStream(Path.Combine(ra, "dat", "datum"), FileMode.Open, FileAccess.Write))
-            {
-                stream.Position = 20; // parameter 2 of 20 characters
-                stream.Write(Encoding.ASCII.GetBytes(((string)AppDomain.CurrentDomain.GetData("parameter")).PadRight(20)), 0, 20);
-            }
-            var reg = new RAclsRegistry();
-            string[] names = { "DatPath", "ExePath", "NetRAPath", "BenutzerNummer" };
-            string[] values = { Path.Combine(ra, "dat"), Path.Combine(ra, "exe"), Path.Combine(ra, "dat"), "1" };
-            var old = new string[names.Length];
-            for (int i = 0; i < names.Length; i++)
-            {
-                reg.QueryUserInformationString("Global", names[i], ref old[i]);
-                reg.WriteUserInformationString("Global", names[i], values[i]);
-            }
-            try
-            {
-                Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini(), RARuntime.Instance.RAErrorString);
-            }
-            finally
-            {
-                for (int i = 0; i < names.Length; i++) reg.WriteUserInformationString("Global", names[i], old[i] ?? "");
-            }
+            string datum = Path.Combine(Part039Tests.StartRuntimeOnCopyOfStartData(), "datum");
+            Part039Tests.WriteParameter(datum, 2, (string)AppDomain.CurrentDomain.GetData("parameter"));
             AppDomain.CurrentDomain.SetData("vat", new ZivilrechtKostensatz().Basis.Umsatzsteuersatz);
         }
     }
