@@ -102,7 +102,7 @@ namespace SELVOLIO.SA.Controls
             var viewCtrlEx = pdfViewCtrlObject as PDFViewCtrl;
             if ((null != viewCtrlEx) && (null != settings))
             {
-                viewCtrlEx.SetPageViewMode(settings.ViewMode);
+                viewCtrlEx.SetPageViewMode((PDFViewCtrl.PageViewMode)settings.ViewMode);
                 viewCtrlEx.SetZoom(settings.Zoomfactor);
                 viewCtrlEx.SetVScrollPos(0.0);
             }

@@ -78,6 +78,11 @@ namespace SELVOLIO.SA.Controls
    /// </summary>
    internal class ViewInfo
    {
+      public ViewInfo(ViewControlType viewType, Control viewControl, object viewDocument)
+         : this(viewType, viewControl, viewDocument, "", 0)
+      {
+      }
+
       /// <summary>
       /// Without a margin argument, SimulateMargin becomes 0.
       /// </summary>
