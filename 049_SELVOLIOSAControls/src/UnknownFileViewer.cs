@@ -36,8 +36,8 @@ namespace SELVOLIO.SA.Controls
             set
             {
                 _file = value ?? "";
-                var info = new FileInfo(_file);
-                if (_file.Length > 0 && info.Exists)
+                var info = (_file.Length > 0) ? new FileInfo(_file) : null;
+                if (info != null && info.Exists)
                 {
                     picImage.Image = Properties.Resources.o_document_information_128x128;
                     Text = info.Name + "\r\n\r\n" + "Keine Vorschau für diesen Dateityp verfügbar." + "\r\n\r\n"
