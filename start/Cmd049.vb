@@ -156,18 +156,4 @@ Public Module Cmd049
     Private Function Describe(settings As PreviewControl.PreviewControlSettings) As String
         Return "PDF " & settings.PDF.ViewMode.ToString() & " zoom " & settings.PDF.Zoomfactor & " | RTF zoom " & settings.RTF.Zoomfactor & " | Image zoom " & settings.Image.Zoomfactor & " | HTML zoom " & settings.HTML.Zoomfactor
     End Function
-
-    Private Function CloseMs(args As String(), required As Integer) As Integer
-        Return If(args.Length > required AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
-    End Function
-
-    Private Sub RunAfter(ms As Integer, action As System.Action)
-        If ms <= 0 Then Return
-        Dim timer As New Timer With {.Interval = ms}
-        AddHandler timer.Tick, Sub()
-                                   timer.Dispose()
-                                   action()
-                               End Sub
-        timer.Start()
-    End Sub
 End Module

@@ -286,11 +286,11 @@ Public Module Cmd052
     End Class
 
     ''' <summary>The last argument when it is a number: ms until the window is closed; else 0 (the user closes it).</summary>
-    Private Function CloseMs(args As String(), required As Integer) As Integer
+    Friend Function CloseMs(args As String(), required As Integer) As Integer
         Return If(args.Length > required AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
     End Function
 
-    Private Sub RunAfter(ms As Integer, action As Action)
+    Friend Sub RunAfter(ms As Integer, action As Action)
         If ms <= 0 Then Return
         Dim timer As New Timer With {.Interval = ms}
         AddHandler timer.Tick, Sub()

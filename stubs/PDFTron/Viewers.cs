@@ -17,7 +17,7 @@ namespace pdftron.PDF
     /// <summary>WinForms viewer: keeps document, page, zoom, scroll and modes; paints an empty page area.</summary>
     public class PDFViewCtrl : System.Windows.Forms.Control
     {
-        public enum PageViewMode { e_fit_page = 1, e_fit_width, e_fit_height, e_zoom }
+        public enum PageViewMode { e_fit_page = 0, e_fit_width = 1, e_zoom = 2, e_fit_height = 3 }
         public enum PagePresentationMode { e_single_page = 1, e_single_continuous, e_facing, e_facing_continuous, e_facing_cover, e_facing_continuous_cover }
         PDFDoc doc; int page = 1; double zoom = 1, hScroll, vScroll; PageViewMode viewMode = PageViewMode.e_fit_width; PagePresentationMode presentation = PagePresentationMode.e_single_continuous;
         public PDFViewCtrl() { BackColor = System.Drawing.Color.Gray; }
