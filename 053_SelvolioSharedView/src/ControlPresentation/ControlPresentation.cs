@@ -43,15 +43,15 @@ namespace Selvolio.Shared.View.ControlPresentation
             try
             {
                 //USETEXTONLYMENUBARITEMS
-                if (RARuntime.Instance.RADat(CRaspeSkins.USETEXTONLYMENUBARITEMS_VARNUM).Contains("#11791"))
+                if (RARuntime.Instance.get_RADat(CRaspeSkins.USETEXTONLYMENUBARITEMS_VARNUM).Contains("#11791"))
                 {
                     // A parsed name or number still has to be a defined member, since TryParse
                     // also accepts numbers outside the enum.
-                    if (Enum.TryParse(RARuntime.Instance.RADat(CRaspeSkins.MENUBARITEMS_PRESENTATION_VARNUM), out ControlPresentationMode resultEnum))
+                    if (Enum.TryParse(RARuntime.Instance.get_RADat(CRaspeSkins.MENUBARITEMS_PRESENTATION_VARNUM), out ControlPresentationMode resultEnum))
                         if (Enum.IsDefined(typeof(ControlPresentationMode), resultEnum))
                             result = resultEnum;
                 }
-                else if (RARuntime.Instance.RADat(CRaspeSkins.MENUBARITEMS_DISPLAYOPTIONS_VARNUM).Contains("I"))
+                else if (RARuntime.Instance.get_RADat(CRaspeSkins.MENUBARITEMS_DISPLAYOPTIONS_VARNUM).Contains("I"))
                 {
                     // The text branch is used only when the first setting lacks the marker.
                     result = ControlPresentationMode.Text;
