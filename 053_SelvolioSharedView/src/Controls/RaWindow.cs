@@ -8,7 +8,7 @@ namespace Selvolio.Shared.View.Controls
 {
     /// <summary>
     /// The suite's window: its InteractionType (mouse or touch) is followed by the Ra* controls inside it,
-    /// CommandMaximize toggles maximized and normal, and the dialog keys (Alt+Enter, Escape) are raised as
+    /// CommandMaximize toggles maximized and normal, ApplicationCommands.Close closes it, and the dialog keys (Alt+Enter, Escape) are raised as
     /// DialogKeyPressed, where a handler may cancel them; an uncancelled Escape closes the window.
     /// </summary>
     public class RaWindow : Window
@@ -25,6 +25,7 @@ namespace Selvolio.Shared.View.Controls
         {
             CommandBindings.Add(new CommandBinding(CommandMaximize, (s, e) =>
                 WindowState = WindowState == WindowState.Maximized ? WindowState.Normal : WindowState.Maximized));
+            CommandBindings.Add(new CommandBinding(ApplicationCommands.Close, (s, e) => Close()));
         }
 
         public InteractionType InteractionType
