@@ -29,11 +29,10 @@ namespace Selvolio.Shared.View.Controls
         }
 
         /// <summary>
-        /// The default value is null for a property of type double, so WPF rejects the metadata
-        /// when this registration runs.
+        /// NaN (auto width) until set.
         /// </summary>
         public static readonly DependencyProperty ExpandCollapsedImageWidthProperty =
-            DependencyProperty.Register(nameof(ExpandCollapsedImageWidth), typeof(double), typeof(RaDataTree), new PropertyMetadata(null));
+            DependencyProperty.Register(nameof(ExpandCollapsedImageWidth), typeof(double), typeof(RaDataTree), new PropertyMetadata(double.NaN));
 
         public double ExpandCollapsedImageWidth
         {
