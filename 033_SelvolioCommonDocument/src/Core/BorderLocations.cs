@@ -27,5 +27,12 @@ namespace Selvolio.Common.Document.Core
         AllHorizontal   = Top + Bottom + Horizontal,
         AllVertical     = Left + Right + Vertical,
 
+        // The names the cost-risk exporters (041) use for the same lines.
+        Inside          = Inner,
+        Outside         = Outer,
+        LeftRight       = Left + Right,
+        TopBottom       = Top + Bottom,
+        VerticalInside  = Vertical,
+
     }
 }

@@ -11,6 +11,8 @@ namespace Selvolio.Common.Document.Core
 
         Relative,
 
-        Auto
+        Auto,
+
+        Proportional = Relative
     }
 }

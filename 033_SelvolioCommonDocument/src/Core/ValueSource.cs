@@ -9,6 +9,9 @@ namespace Selvolio.Common.Document.Core
 
         Absolute,
 
-        Relative
+        Relative,
+
+        /// <summary> A size given as a step over the parent's, as the cost-risk printer (041) sets it. </summary>
+        Tag = Relative
     }
 }

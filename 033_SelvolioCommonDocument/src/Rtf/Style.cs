@@ -144,6 +144,7 @@ namespace Selvolio.Common.Document.Rtf
             Left,
             Right,
             Centered,
+            Center = Centered,
             Justified
         }
 

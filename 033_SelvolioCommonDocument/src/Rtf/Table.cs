@@ -19,7 +19,10 @@ namespace Selvolio.Common.Document.Rtf
             None,
             Relative,
             Determine,
-            Fixed
+            Fixed,
+            FromColumnWidths = Fixed,
+            /// <summary> Widths as Determine gives them, widened in proportion until the table fills the width. </summary>
+            ContentFill
         }
 
         /// <summary>
@@ -227,6 +230,14 @@ namespace Selvolio.Common.Document.Rtf
                         return FixedColumnWidths.AsEnumerable();
                     }
 
+                case ColumnWidthStyle.ContentFill:
+                    {
+                        var widths = DetermineColumnWidths(totalAvailableWidth).ToArray();
+                        if (widths.Sum(l => l.InTwips) >= totalAvailableWidth.InTwips || widths.All(l => l.InTwips == 0))
+                            return widths;
+                        return GetRelativeColumnWidths(totalAvailableWidth, widths.Select(l => (double)l.InTwips).ToArray());
+                    }
+
                 default:
                     return GetEquidistantColumnWidths(totalAvailableWidth);
             }
@@ -359,6 +370,12 @@ namespace Selvolio.Common.Document.Rtf
                 index = (index + 1) % NumberOfColumns;
             }
             return columnWidths.AsEnumerable();
+        }
+
+        /// <summary> As below, with the table's own ColumnPriorities. </summary>
+        public IEnumerable<Length> DetermineColumnWidths(Length totalAvailableWidth)
+        {
+            return DetermineColumnWidths(totalAvailableWidth, ColumnPriorities);
         }
 
         /// <summary>

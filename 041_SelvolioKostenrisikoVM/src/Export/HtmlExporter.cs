@@ -1,4 +1,3 @@
-using Selvolio.Fees.Common.Diagnostics;
 using Selvolio.Kostenrisiko.VM.ViewModel;
 using System;
 using System.Collections.Generic;

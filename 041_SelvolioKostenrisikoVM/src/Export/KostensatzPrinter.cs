@@ -6,7 +6,6 @@ using Selvolio.Common.Document.Core;
 using Selvolio.Common.Document.Document;
 using Selvolio.Common.Document.Printing;
 using Selvolio.Common.Document.Printing.Core;
-using Selvolio.Kostenrisiko.Calc;
 using Selvolio.Kostenrisiko.Data;
 using Selvolio.Kostenrisiko.VM.ViewModel;
 

@@ -5,6 +5,7 @@ using Selvolio.Kostenrisiko.VM.ViewModel;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using Length = Selvolio.Common.Document.Rtf.Length;
 
 namespace Selvolio.Kostenrisiko.VM.Export
 {
@@ -182,7 +183,7 @@ namespace Selvolio.Kostenrisiko.VM.Export
                 BorderLocations.Outside;
             // The odd column indices (1, 3, 5, …) are the amount column of each instance pair. For
             // three instances the priorities are {1, 3, 5}.
-            gerichtlicheVertretungTable.RowPriorities = instanzen.Select((vm, index) => 2 * index + 1).ToArray();
+            gerichtlicheVertretungTable.ColumnPriorities = instanzen.Select((vm, index) => 2 * index + 1).ToArray();
             gerichtlicheVertretungTable.DefaultCellStyle = _normalStyle;
 
             // Instanz title.

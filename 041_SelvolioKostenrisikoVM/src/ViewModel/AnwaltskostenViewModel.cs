@@ -1053,7 +1053,7 @@ namespace Selvolio.Kostenrisiko.VM.ViewModel
             {
                 1 => $"3100{_nonBreakingWS}VV{_nonBreakingWS}RVG",
                 2 => $"3200{_nonBreakingWS}VV{_nonBreakingWS}RVG",
-                3 => Rechtsform == Rechtsform.none ? $"3208,{_nonBreakingWS}3206{_nonBreakingWS}VV{_nonBreakingWS}RVG" : $"3206{_nonBreakingWS}VV{_nonBreakingWS}RVG",
+                3 => Rechtsform == Rechtsform.None ? $"3208,{_nonBreakingWS}3206{_nonBreakingWS}VV{_nonBreakingWS}RVG" : $"3206{_nonBreakingWS}VV{_nonBreakingWS}RVG",
                 _ => throw new System.InvalidOperationException($"Invalid {nameof(Instanzstufe)}({Instanzstufe})"),
             };
         }
