@@ -41,4 +41,14 @@ Friend Class Common
         Return DialogWindow.ConvertToImage(stream)
     End Function
 
+    ''' <summary>
+    ''' Working area of the screen that shows the window, in WPF units.
+    ''' </summary>
+    Friend Shared Function getScreenRect(ByVal win As Window) As Rect
+        Dim area = Forms.Screen.FromHandle(New Interop.WindowInteropHelper(win).Handle).WorkingArea
+        Dim source = PresentationSource.FromVisual(win)
+        Dim toWpf = If(source Is Nothing OrElse source.CompositionTarget Is Nothing, Matrix.Identity, source.CompositionTarget.TransformFromDevice)
+        Return New Rect(toWpf.Transform(New Point(area.Left, area.Top)), toWpf.Transform(New Point(area.Right, area.Bottom)))
+    End Function
+
 End Class

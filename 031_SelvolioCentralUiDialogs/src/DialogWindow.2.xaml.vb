@@ -13,9 +13,6 @@ Imports galvolin.common.ramain
 ''' </summary>
 Public Class DialogWindow
 
-    Public Delegate Sub LinkClickedEventHandler(href As String)
-    Public Event LinkClicked As LinkClickedEventHandler
-
     Public _ParentWindow As Window = Nothing
     Public _WindowGotClosed As Boolean = False
     Private _close As Boolean = True
@@ -74,36 +71,6 @@ Public Class DialogWindow
             _close = True
         End If
     End Sub
-
-    Public Shared Function ConvertToImage(ByVal buf As Stream) As ImageSource
-        Dim bufno As Integer
-        Dim bi As New BitmapImage()
-        bi.BeginInit()
-        ' The buffer holds the whole stream when its length fits an Integer, else 1024 bytes. A
-        ' 5000-byte stream gives bufno 5001 and a 5002-element array.
-        If buf.Length < Integer.MaxValue Then
-            bufno = buf.Length + 1
-        Else
-            bufno = 1024
-        End If
-        Dim Buffer(bufno) As Byte
-
-        Using im As New MemoryStream()
-            With bi
-                .CreateOptions = BitmapCreateOptions.IgnoreColorProfile
-                Dim iRead As Integer = buf.Read(Buffer, 0, bufno)
-                Do While (iRead > 0)
-                    im.Write(Buffer, 0, iRead)
-                    iRead = buf.Read(Buffer, 0, bufno)
-                Loop
-                .StreamSource = im
-                .DecodePixelHeight = 577
-                .DecodePixelWidth = 570
-                .EndInit()
-            End With
-            Return bi
-        End Using
-    End Function
 
     Private Sub DialogWindow_PreviewMouseDown(sender As Object, e As MouseButtonEventArgs)
         _WindowGotClosed = True

@@ -16,6 +16,8 @@ Imports System.Windows.Interop
 Imports System.Text.RegularExpressions
 Imports galvolin.common.ramain
 Imports pdftron
+Imports EventArgs = System.EventArgs
+Imports Rect = System.Windows.Rect
 
 Partial Public Class DialogWindow
     Inherits RaWindow
@@ -744,6 +746,75 @@ Partial Public Class DialogWindow
         chkDoNotShow.IsChecked = True
         btnOK_Click(btnOK, New RoutedEventArgs)
     End Sub
+#End Region
+
+#Region "Links, images and screen"
+    Public Delegate Sub LinkClickedEventHandler(href As String)
+    Public Event LinkClicked As LinkClickedEventHandler
+
+    ''' <summary>
+    ''' Every link of a loaded page goes through OnLinkClicked; a link that it handles itself does not navigate.
+    ''' </summary>
+    Private Sub DisplayHtml_LoadCompleted(sender As Object, e As Navigation.NavigationEventArgs)
+        Dim document As Object = DisplayHtml.Document
+        If document Is Nothing Then Return
+        For Each anchor As Object In document.getElementsByTagName("a")
+            anchor.onclick = New AnchorClick(Me, anchor)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The click handler that the page calls for one link (its default member); its answer lets the link navigate.
+    ''' </summary>
+    <ComVisible(True)>
+    Public Class AnchorClick
+        Private ReadOnly _window As DialogWindow
+        Private ReadOnly _anchor As HTMLAnchorElement
+
+        Friend Sub New(window As DialogWindow, anchor As HTMLAnchorElement)
+            _window = window
+            _anchor = anchor
+        End Sub
+
+        <DispId(0)>
+        Public Function Invoke() As Boolean
+            Return _window.OnLinkClicked(_anchor)
+        End Function
+    End Class
+
+    Private Shared Function getScreenRect(win As Window) As Rect
+        Return Common.getScreenRect(win)
+    End Function
+
+    Public Shared Function ConvertToImage(ByVal buf As Stream) As ImageSource
+        Dim bufno As Integer
+        Dim bi As New Media.Imaging.BitmapImage()
+        bi.BeginInit()
+        ' The buffer holds the whole stream when its length fits an Integer, else 1024 bytes. A
+        ' 5000-byte stream gives bufno 5001 and a 5002-element array.
+        If buf.Length < Integer.MaxValue Then
+            bufno = buf.Length + 1
+        Else
+            bufno = 1024
+        End If
+        Dim Buffer(bufno) As Byte
+
+        Using im As New MemoryStream()
+            With bi
+                .CreateOptions = Media.Imaging.BitmapCreateOptions.IgnoreColorProfile
+                Dim iRead As Integer = buf.Read(Buffer, 0, bufno)
+                Do While (iRead > 0)
+                    im.Write(Buffer, 0, iRead)
+                    iRead = buf.Read(Buffer, 0, bufno)
+                Loop
+                .StreamSource = im
+                .DecodePixelHeight = 577
+                .DecodePixelWidth = 570
+                .EndInit()
+            End With
+            Return bi
+        End Using
+    End Function
 #End Region
 
 End Class

@@ -16,6 +16,15 @@ Public Class TooltipWindow
         End If
     End Sub
 
+    ''' <summary>
+    ''' The fade-out storyboard of the window's resources.
+    ''' </summary>
+    Private ReadOnly Property FormFadeOut As Storyboard
+        Get
+            Return DirectCast(FindResource("FormFadeOut"), Storyboard)
+        End Get
+    End Property
+
     Private Sub FormFadeOut_Completed(sender As Object, e As EventArgs)
         closeCompleted = True
         Me.Close()
