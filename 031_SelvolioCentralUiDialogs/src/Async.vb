@@ -47,15 +47,24 @@ Public Class [Async]
     ''' <param name="wait">waits for the answer; else returns Default at once</param>
     Public Function ShowAsync(text As String, title As String, arguments As String, wait As Boolean) As DialogButtons
         Dim result = DialogButtons.Default
+        Dim failure As Exception = Nothing
+        ' A failing host ends alone, as a process of its own would; a caller that waits learns of it.
         Dim host As New Thread(Sub()
                                    _asyncShown = True
-                                   Dim answer = ShowHosted(text, title, arguments)
-                                   If wait Then result = answer
+                                   Try
+                                       Dim answer = ShowHosted(text, title, arguments)
+                                       If wait Then result = answer
+                                   Catch ex As Exception
+                                       failure = ex
+                                   End Try
                                End Sub)
         host.SetApartmentState(ApartmentState.STA)
         host.IsBackground = Not wait
         host.Start()
-        If wait Then host.Join()
+        If wait Then
+            host.Join()
+            If failure IsNot Nothing Then Throw New InvalidOperationException("The dialog host failed: " & failure.Message, failure)
+        End If
         Return result
     End Function
 
