@@ -11,5 +11,6 @@ Namespace Global.galvolin.bu.dms
         Minimaler_Zugriff_auf_eigene_Dokumente = 2
         Volle_Rechte_laut_MA_Organisation = 4
         Mit_Lesen = 8
+        All = Die_Minimalen_DMS_Berechtigungen Or Minimaler_Zugriff_auf_eigene_Dokumente Or Volle_Rechte_laut_MA_Organisation Or Mit_Lesen
     End Enum
 End Namespace
