@@ -165,7 +165,7 @@ Public Function RACreatePath(ByVal sPath As String) As Integer
   Dim asSplitPath() As String
 
   ' Returns 0 without doing anything when RADirExist gives a non-zero result. Codes: -1 wildcard
-  ' in path, -2 drive not found, -4 neither UNC nor "X:\" form, -5 error while creating, -6 UNC
+  ' in path, -2 drive not found, -4 neither UNC nor "X:\" (or Mono's "/") form, -5 error while creating, -6 UNC
   ' path without a folder below the share.
   If 0 = RADirExist(sPath) Then
     If InStr(sPath, "*") > 0 Or InStr(sPath, "?") > 0 Then
@@ -174,7 +174,7 @@ Public Function RACreatePath(ByVal sPath As String) As Integer
       ' prüfen, ob UNC-Format
       If InStr(sPath, csUNCPATHID) = 1 Then bIsUNCFormat = True Else bIsUNCFormat = False
 
-      If bIsUNCFormat Or InStr(sPath, ":\") = 2 Then
+      If bIsUNCFormat Or InStr(sPath, ":\") = 2 Or sPath.StartsWith("/") Then
 
         ' Doubled backslashes after the first two chars collapse to one, so Split yields no empty
         ' segments in the middle.

@@ -1296,7 +1296,7 @@ WriteDatSatz_Err:
 
         If backSlash > 0 Then
             Dim di As New DirectoryInfo(folder)
-            found = di.GetFiles(pattern, SearchOption.TopDirectoryOnly).Count() > 0
+            found = di.GetFiles(pattern, SearchOption.TopDirectoryOnly).Count() > 0 OrElse di.GetFiles().Any(Function(f) f.Name.ToUpperInvariant() Like pattern.ToUpperInvariant()) ' any case, as on Windows
         Else
             found = False
         End If

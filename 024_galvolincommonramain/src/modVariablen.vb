@@ -124,8 +124,16 @@ Public Module modVariablen
 #End Region
 
 #Region "Win32"
-    Public Declare Function OemToChar Lib "user32" Alias "OemToCharA" (ByVal lpszSrc As String, ByVal lpszDst As String) As Integer
-    Public Declare Function CharToOem Lib "user32" Alias "CharToOemA" (ByVal lpszSrc As String, ByVal lpszDst As String) As Integer
+    ''' <summary>user32's OemToCharA, which Mono lacks: the text up to its null as OEM (850) bytes, read as ANSI (1252).</summary>
+    Public Function OemToChar(ByVal lpszSrc As String, ByRef lpszDst As String) As Integer
+        lpszDst = Text.Encoding.GetEncoding(850).GetString(Text.Encoding.GetEncoding(1252).GetBytes(lpszSrc.Split(ChrW(0))(0)))
+        Return 1
+    End Function
+    ''' <summary>user32's CharToOemA: the text up to its null as ANSI (1252) bytes, read as OEM (850).</summary>
+    Public Function CharToOem(ByVal lpszSrc As String, ByRef lpszDst As String) As Integer
+        lpszDst = Text.Encoding.GetEncoding(1252).GetString(Text.Encoding.GetEncoding(850).GetBytes(lpszSrc.Split(ChrW(0))(0)))
+        Return 1
+    End Function
     Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As String) As Integer
     Public Declare Function GetModuleFileName Lib "kernel32" Alias "GetModuleFileNameA" (ByVal hModule As IntPtr, ByVal lpFileName As String, ByVal nSize As Integer) As Integer

@@ -18,8 +18,9 @@ Public Enum RAChangeProperties As Short
     NotChange
     Pending
     PlatzIniDat
-    ProjectConfig
-    RAChangePropert_Clear
+    ' The flag that RARuntime's RADat setter reads and RAWriteDatDollarEx raises (bit 1).
+    ProjectConfig = RAALLOW_CHANGE_PROPERTIES
+    RAChangePropert_Clear = 15
     RAChangePropertiesNone
     RAChgGlobalRADAT
     RAChgNULL
