@@ -126,7 +126,7 @@ namespace talrevik.common.dropbox
         {
           using(var conn = new SQLiteConnection())
           {
-            var path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), @"DropBox\config.db");
+            var path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DropBox", "config.db");
 
             conn.ConnectionString = "Data Source=" + path;
             conn.Open();
@@ -164,7 +164,7 @@ namespace talrevik.common.dropbox
       {
         try
         {
-          string filePathHostDb = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), @"DropBox\host.db");
+          string filePathHostDb = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DropBox", "host.db");
 
           if (File.Exists(filePathHostDb))
           {
@@ -186,12 +186,12 @@ namespace talrevik.common.dropbox
       {
         try
         {
-          string filePathInfoJson = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), @"Dropbox\info.json");
+          string filePathInfoJson = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Dropbox", "info.json");
            
           // Roaming AppData is checked first, then local AppData.
           if(!File.Exists(filePathInfoJson)) 
           {
-            filePathInfoJson = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), @"Dropbox\info.json");
+            filePathInfoJson = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Dropbox", "info.json");
           }
 
           if(File.Exists(filePathInfoJson))
