@@ -9,6 +9,7 @@ using ra.business.cloudbox.Logic;
 using ra.business.cloudbox.Logic.Provider.helper;
 using ra.business.cloudbox.Model;
 using ra.business.cloudbox.provider.Base;
+using galvolin.common.ramain;
 
 /// <summary>
 /// Scans one parent folder for data folders matching the box patterns and can map each found box to
