@@ -126,7 +126,7 @@ namespace talrevik.common.dropbox
         {
           using(var conn = new SQLiteConnection())
           {
-            var path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DropBox", "config.db");
+            var path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Dropbox", "config.db");
 
             conn.ConnectionString = "Data Source=" + path;
             conn.Open();
@@ -164,7 +164,7 @@ namespace talrevik.common.dropbox
       {
         try
         {
-          string filePathHostDb = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DropBox", "host.db");
+          string filePathHostDb = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Dropbox", "host.db");
 
           if (File.Exists(filePathHostDb))
           {
