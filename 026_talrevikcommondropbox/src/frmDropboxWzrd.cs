@@ -49,8 +49,8 @@ namespace talrevik.common.dropbox
       {
         case 0:
           this.lbInfo.Text = "Bitte melden Sie sich im Webbrowser an Ihrer Dropbox an und bestätigen\r\nSie auf der Folgeseite durch „Zulassen“, dass „ra cloudsync“ verwendet\r\nwerden darf.\r\n\r\nDanach bestätigen Sie bitte den Vorgang in diesem Dialog mit Klick auf „Weiter“.";
-          this.xpsAbschluss1.Button(XPSAbschluss.btnIds.btPfeilRechts).Enabled = true;
-          this.xpsAbschluss1.Button(XPSAbschluss.btnIds.btOK).Enabled = false;
+          this.xpsAbschluss1.Button(XPSAbschluss.btnIds.idPfeilRechts).Enabled = true;
+          this.xpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Enabled = false;
           // Opens the authorisation URL in the default browser; the user returns here and clicks
           // Next.
           Process.Start(this._url);
@@ -59,8 +59,8 @@ namespace talrevik.common.dropbox
 
         case 1:
           this.lbInfo.Text = this.GetResult();
-          this.xpsAbschluss1.Button(XPSAbschluss.btnIds.btPfeilRechts).Enabled = false;
-          this.xpsAbschluss1.Button(XPSAbschluss.btnIds.btOK).Enabled = true;
+          this.xpsAbschluss1.Button(XPSAbschluss.btnIds.idPfeilRechts).Enabled = false;
+          this.xpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Enabled = true;
           break;
 
         default:
