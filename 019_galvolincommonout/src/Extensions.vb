@@ -11,14 +11,14 @@ Module Extensions
   Private _TraceLock As New Object
 
   <Extension()>
-  Public Sub Trace(clsDebug As XPTrace, functionname As String, longstring As String)
+  Public Sub Trace(clsDebug As xptrace.XPTrace, functionname As String, longstring As String)
     ' Without a flag, the general RADebugFlag() decides whether to trace.
     Trace(clsDebug, Nothing, functionname, longstring)
   End Sub
 
 
   <Extension()>
-  Public Sub Trace(clsDebug As XPTrace, flag As XPtraceSysDebug?, functionname As String, longstring As String)
+  Public Sub Trace(clsDebug As xptrace.XPTrace, flag As XPtraceSysDebug?, functionname As String, longstring As String)
     ' Any exception is swallowed and the message is dropped, including a Nothing functionname in
     ' the split path.
     Try
@@ -37,12 +37,12 @@ Module Extensions
           ' apart.
           longstring = String.Format("[{0}] {1}", Threading.Thread.CurrentThread.ManagedThreadId, longstring)
 
-          If XPTrace.TraceOutputOption = XPTraceOutput.TraceClient Then
+          If xptrace.XPTrace.TraceOutputOption = XPTraceOutput.TraceClient Then
             'Output Trace Client outputs max 255 characters per message
             clsDebug.Monitor(functionname, longstring)
           Else
             'old Output option, "best" responding output over TraceEventService
-            Dim lines = Extensions.SplitLinesForTrace(longstring.RANoNothing().RAReplace(Convert.ToChar(8), " "), functionname)
+            Dim lines = Extensions.SplitLinesForTrace(longstring.RANoNothing().RAReplace({Convert.ToChar(8)}, " "), functionname)
             ' Backspace (char 8) has been replaced by a space before splitting; each line goes
             ' out as four columns.
             For Each line In lines

@@ -9,6 +9,7 @@ Public Module MutexExtensions
 		Return TryEnter(mutex, 0)
 	End Function
 
+	<Runtime.CompilerServices.Extension>
 	Public Function TryEnter(ByVal mutex As Mutex, ByVal timeoutmilliseconds As Integer) As Boolean
 		Dim aquired As Boolean = False
 		Try

@@ -107,7 +107,7 @@ Namespace Logging
 		''' </summary>
 		Public Sub Flush()
 			' Flushen des Loggers
-			For Each appender In CType(_logger, log4net.Core.ILoggerWrapper).Logger.Repository.GetAppenders()
+			For Each appender As log4net.Appender.IAppender In CType(_logger, log4net.Core.ILoggerWrapper).Logger.Repository.GetAppenders()
 				Dim bufferingAppender = TryCast(appender, log4net.Appender.BufferingAppenderSkeleton)
 				If bufferingAppender IsNot Nothing Then
 					bufferingAppender.Flush()

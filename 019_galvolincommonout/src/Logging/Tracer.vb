@@ -14,7 +14,7 @@ Public Class Tracer
     ' Vars ------------------------------------------------------------------------------------------------
     Private _sTraceName As String = "DMS"
     Private _dbgFlag As XPtraceAssemblyDebug
-    Private _oTrace As XPTrace = Nothing ' Trace
+    Private _oTrace As xptrace.XPTrace = Nothing ' Trace
 
     ''' <summary>
     ''' Runs once, before the first Tracer is created. If reading the configuration throws, Tracer
@@ -35,9 +35,9 @@ Public Class Tracer
         ' These XPTrace settings are shared, so they affect every tracer in the process, not just
         ' this one.
         If Not String.IsNullOrEmpty(filepath) Then
-            XPTrace.OutputFile = String.Empty
-            XPTrace.ShareOutputFileWithOtherProcesses = False
-            XPTrace.TraceOutputOption = XPTraceOutput.Combined
+            xptrace.XPTrace.OutputFile = String.Empty
+            xptrace.XPTrace.ShareOutputFileWithOtherProcesses = False
+            xptrace.XPTrace.TraceOutputOption = XPTraceOutput.Combined
         End If
     End Sub
 
@@ -45,18 +45,18 @@ Public Class Tracer
     Public Sub New(ByVal sTraceName As String)
         _dbgFlag = XPtraceAssemblyDebug.clsTrace
         _sTraceName = sTraceName
-        _oTrace = New XPTrace(sTraceName, _dbgFlag)
+        _oTrace = New xptrace.XPTrace(sTraceName, _dbgFlag)
     End Sub
 
     <DebuggerStepThrough()>
     Public Sub New(ByVal sTraceName As String, ByVal dbgFlag As XPtraceAssemblyDebug)
         _dbgFlag = dbgFlag
         _sTraceName = sTraceName
-        _oTrace = New XPTrace(sTraceName, _dbgFlag)
+        _oTrace = New xptrace.XPTrace(sTraceName, _dbgFlag)
     End Sub
 
     <DebuggerStepThrough()>
-    Public Sub New(ByVal sTraceNameDummy As String, ByVal trace As XPTrace)
+    Public Sub New(ByVal sTraceNameDummy As String, ByVal trace As xptrace.XPTrace)
         _dbgFlag = trace.AssemblyDebug
         _sTraceName = sTraceNameDummy
         _oTrace = trace
@@ -104,22 +104,22 @@ Public Class Tracer
         End If
     End Sub
     '
-    Public Sub LogInfo(ByVal sInfo As String)
+    Public Sub LogInfo(ByVal sInfo As String) Implements ILogger.LogInfo
         _oTrace.Trace(shortCallerName, sInfo)
     End Sub
-    Public Sub LogInfo(ByVal strFormat As String, ByVal ParamArray params() As Object)
+    Public Sub LogInfo(ByVal strFormat As String, ByVal ParamArray params() As Object) Implements ILogger.LogInfo
         ' No flag check: the text is always formatted and written. Mismatched braces in strFormat
         ' throw a FormatException.
         Dim sInfo As String = String.Format(strFormat, params)
         _oTrace.Trace(shortCallerName, sInfo)
     End Sub
     '
-    Public Sub LogError(ByVal ex As Exception)
+    Public Sub LogError(ByVal ex As Exception) Implements ILogger.LogError
         If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, ex.ToString)
         ProcessLogger.LogError(ex)
     End Sub
 
-    Public Sub LogError(ByVal ex As Exception, ByVal message As String)
+    Public Sub LogError(ByVal ex As Exception, ByVal message As String) Implements ILogger.LogError
         If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, $"{message}: {ex.ToString}")
         ' shortCallerName is called directly from this method again, so frame 2 is still the
         ' original caller.
@@ -146,11 +146,11 @@ Public Class Tracer
         If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, ex.Message)
     End Sub
 
-    Public Sub LogWarning(ByVal sErr As String)
+    Public Sub LogWarning(ByVal sErr As String) Implements ILogger.LogWarning
         If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, sErr)
     End Sub
 
-    Public Sub LogWarning(ByVal strFormat As String, ByVal ParamArray params() As Object)
+    Public Sub LogWarning(ByVal strFormat As String, ByVal ParamArray params() As Object) Implements ILogger.LogWarning
         If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then
             Dim sErr As String = String.Format(strFormat, params)
             _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, sErr)
