@@ -82,7 +82,7 @@ Friend MustInherit Class PDFErrorBase
             End If
             If bReport Then
                 ret_string = ret_string + String.Format("({0})", Environment.StackTrace)
-                clsDebug.Trace(XPtraceSysDebug.DS_ERROR, "ErrorMessage", ret_string)
+                Trace.clsDebug.Trace(XPtraceSysDebug.DS_ERROR, "ErrorMessage", ret_string)
             End If
 
         Catch ex As Exception

@@ -78,6 +78,7 @@ Public Class PFDFilesRenderer
         eRenderTarget_Viewing = 0  'for normal rendering
         eRenderTarget_Printing
         eRenderTarget_Exporting
+        eRenderTarget_Unknown
     End Enum
 
     Public Property RenderTarget() As EnumRenderTarget
@@ -260,7 +261,7 @@ Public Class PFDFilesRenderer
     ''' only the part of the page that falls inside the clip.
     ''' </summary>
     Private Sub _RenderPage_(page As Integer, graphics As System.Drawing.Graphics, destinationRectangle As System.Drawing.Rectangle)
-        If clsDebug.RADebugFlag(galvolin.common.contracts.XPtraceSysDebug.PERFORMANCE) Then clsDebug.Monitor("RenderPage")
+        If Trace.clsDebug.RADebugFlag(galvolin.common.contracts.XPtraceSysDebug.PERFORMANCE) Then Trace.clsDebug.Monitor("RenderPage")
         Try
             If m_Doc = Nothing Then
                 OpenPDF()
@@ -271,14 +272,14 @@ Public Class PFDFilesRenderer
                                                 destinationRectangle.Location.Y,
                                                 Zoom(destinationRectangle.Width),
                                                 Zoom(destinationRectangle.Height))
-            Dim extendedRect = New galvolin.common.ramain.RECT(destinationRect.Left,
-                                                               destinationRect.Top,
-                                                               destinationRect.Left + destinationRect.Width,
-                                                               destinationRect.Top + destinationRect.Height)
-            Dim rClip = New galvolin.common.ramain.RECT(CInt(graphics.ClipBounds.Left),
-                                                        CInt(graphics.ClipBounds.Top),
-                                                        CInt(graphics.ClipBounds.Right),
-                                                        CInt(graphics.ClipBounds.Bottom))
+            Dim extendedRect = New galvolin.common.ramain.RECT With {.Left = destinationRect.Left,
+                                                                     .Top = destinationRect.Top,
+                                                                     .Right = destinationRect.Left + destinationRect.Width,
+                                                                     .Bottom = destinationRect.Top + destinationRect.Height}
+            Dim rClip = New galvolin.common.ramain.RECT With {.Left = CInt(graphics.ClipBounds.Left),
+                                                              .Top = CInt(graphics.ClipBounds.Top),
+                                                              .Right = CInt(graphics.ClipBounds.Right),
+                                                              .Bottom = CInt(graphics.ClipBounds.Bottom)}
 
             Dim parameters As PXCVLib.PXV_CommonRenderParameters
             Dim flags As EnumRenderParametersFlags = RenderParametersFlags
@@ -321,7 +322,7 @@ Public Class PFDFilesRenderer
                         End Try
                     End If
                 Else
-                    If clsDebug.RADebugFlag() Then clsDebug.Monitor("_RenderPage_", "Rendering ...")
+                    If Trace.clsDebug.RADebugFlag() Then Trace.clsDebug.Monitor("_RenderPage_", "Rendering ...")
                     ' While the HDC is held, the Graphics object cannot be used, so ReleaseHdc
                     ' must run before any further drawing.
                     Dim hdc As IntPtr = graphics.GetHdc()
@@ -330,7 +331,7 @@ Public Class PFDFilesRenderer
                     Finally
                         graphics.ReleaseHdc(hdc)
                     End Try
-                    If clsDebug.RADebugFlag() Then clsDebug.Monitor("_RenderPage_", "... Rendering")
+                    If Trace.clsDebug.RADebugFlag() Then Trace.clsDebug.Monitor("_RenderPage_", "... Rendering")
                 End If
             Finally
                 If allocHWholePageRect Then
@@ -353,7 +354,7 @@ Public Class PFDFilesRenderer
             Trace.ErrorMessage(ex, True)
             Throw New common.contracts.Exceptions.RAOutputException(ex.Message, ex)
         Finally
-            If clsDebug.RADebugFlag(galvolin.common.contracts.XPtraceSysDebug.DS_MONITOR) Then clsDebug.Monitor("RenderPage")
+            If Trace.clsDebug.RADebugFlag(galvolin.common.contracts.XPtraceSysDebug.DS_MONITOR) Then Trace.clsDebug.Monitor("RenderPage")
         End Try
     End Sub
 

@@ -105,7 +105,7 @@ Namespace PDFTronLib
                 Next
             End If
             If (_Annotations.Count > 0) Then
-                For Each fdf In _Annotations
+                For Each fdf As pdftron.FDF.FDFDoc In _Annotations
                     _pdfDoc.FDFMerge(fdf)
                 Next
             End If
@@ -159,7 +159,7 @@ Namespace PDFTronLib
                 result = ReadOnlyLoopThrough(Of Boolean)(_pdfDoc, AddressOf isElementAText, Nothing)
             Catch ex As Exception
                 _tracer.LogErr("Failed: {0}", _path)
-                _tracer.LogErr(ex)
+                _tracer.LogError(ex)
                 result = False
             End Try
             Return result
@@ -167,7 +167,7 @@ Namespace PDFTronLib
 
         Function ExtractText() As String Implements IExistingPDFFileDocument.ExtractText
             _tracer.funcIn()
-            Dim sb As New Text.StringBuilder()
+            Dim sb As New System.Text.StringBuilder()
             ' Unlike HasText, errors here propagate to the caller.
             ReadOnlyLoopThrough(Of Boolean)(_pdfDoc, AddressOf extractTextFromElement, sb)
             _tracer.funcOut()
@@ -421,7 +421,7 @@ Namespace PDFTronLib
             ' runs are appended, with a line break after each text object ends.
             extractTextFromElement = True
             ' objParam must be the StringBuilder passed by ExtractText.
-            Dim sb As Text.StringBuilder = objParam
+            Dim sb As System.Text.StringBuilder = objParam
             Dim elementType As PDF.Element.Type = element.GetType
             Select Case elementType
                 Case PDF.Element.Type.e_text

@@ -24,11 +24,11 @@ Namespace PDFTronLib
             If RARuntime.Instance.RADat(283).Contains("144AK") OrElse RARuntime.Instance.RADat(680).Contains("A") Then
                 ' ========== Word ==============
                 Select Case RMEnvironment.MSOffice.WordPDFConversionEngine
-                    ' Only the Winword engine setting adds pairs here. Any other engine value adds
+                    ' Only the Application (Word) engine setting adds pairs here. Any other engine value adds
                     ' none for this family.
-                    Case RMEnvironment.MSOffice.PDFConversionEngine.Winword
+                    Case RMEnvironment.MSOffice.PDFConversionEngine.Application
                         ' Word
-                        If RMEnvironment.TVSettings.BevorzugteTV = RMEnvironment.TVSettings.Textverarbeitung.WINWORD Then
+                        If RMEnvironment.TVSettings.BevorzugteTV = RMEnvironment.TVSettings.Textverarbeitung.MSWord Then
                             ' Word documents also need Word as the preferred text processor. RTF,
                             ' PapyreDe and ACTT do not.
                             lpairs.AddLast(New FileTypePair(FileType.ftWordDoc, FileType.ftAdobePDF))
@@ -44,14 +44,14 @@ Namespace PDFTronLib
                 ' ========== PowerPoint ============
                 Select Case RMEnvironment.MSOffice.PowerPointPDFConversionEngine
                     ' PowerPoint and Excel pairs each depend only on their own engine setting.
-                    Case RMEnvironment.MSOffice.PDFConversionEngine.Winword
+                    Case RMEnvironment.MSOffice.PDFConversionEngine.Application
                         ' PPT
                         lpairs.AddLast(New FileTypePair(FileType.ftPowerPoint, FileType.ftAdobePDF))
                         lpairs.AddLast(New FileTypePair(FileType.ftPowerPointz, FileType.ftAdobePDF))
                 End Select
                 ' ========== Excel ==============
                 Select Case RMEnvironment.MSOffice.ExcelPDFConversionEngine
-                    Case RMEnvironment.MSOffice.PDFConversionEngine.Winword
+                    Case RMEnvironment.MSOffice.PDFConversionEngine.Application
                         ' XLS
                         lpairs.AddLast(New FileTypePair(FileType.ftExcel, FileType.ftAdobePDF))
                         lpairs.AddLast(New FileTypePair(FileType.ftExcelx, FileType.ftAdobePDF))
@@ -85,6 +85,15 @@ Namespace PDFTronLib
                 Return FileConversionFactory._SupportedFileTypePairs
             End Get
         End Property
+
+        ''' <summary>
+        ''' A PDF has no bit depth or resolution: the PDF specification is taken, then the
+        ''' conversion runs as the three-argument overload.
+        ''' </summary>
+        Public Function Convert(srcfile As String, destfile As String, destConversionType As FileType, bitsPerPixel As Integer, resolution As Single, pdfSpecification As PDFSpecification) As String Implements IFileConversion.Convert
+            Me.PDFSpecification = pdfSpecification
+            Return Convert(srcfile, destfile, destConversionType)
+        End Function
 
         ''' <summary>
         ''' Returns destfile when a file exists there after the attempt, including one that was
@@ -129,11 +138,11 @@ Namespace PDFTronLib
         ''' <summary>
         ''' Auto-properties stay False or Nothing until the caller sets them.
         ''' </summary>
-        Property EmbedFonts As Boolean Implements IDocumentInfo.EmbedFonts
+        Property EmbedFonts As Boolean Implements FileConversionTypes.IFileConversionPDFOptions.EmbedFonts
 
-        Property PDFSpecification As PDFSpecification Implements IDocumentInfo.PDFSpecification
+        Property PDFSpecification As PDFSpecification Implements FileConversionTypes.IFileConversionPDFOptions.PDFSpecification
 
-        Property DefaultPageOrientation As FileConversionTypes.PageOrientation Implements IDocumentInfo.DefaultPageOrientation
+        Property DefaultPageOrientation As FileConversionTypes.PageOrientation Implements FileConversionTypes.IFileConversionPDFOptions.DefaultPageOrientation
 
         Property Author As String Implements IDocumentInfo.Author
 

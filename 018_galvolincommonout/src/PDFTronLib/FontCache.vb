@@ -241,7 +241,7 @@ Namespace PDFTronLib
         Private Shared Sub initLookupTables()
             Dim sPathFonts As String = Environment.GetFolderPath(Environment.SpecialFolder.Fonts)
 
-            Using RegistrierungSchlüsselFonts As Reg.RegistryKey = Reg.LocalMachine.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion\Fonts")
+            Using RegistrierungSchlüsselFonts As Microsoft.Win32.RegistryKey = Reg.LocalMachine.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion\Fonts")
                 _systemFonts = New Dictionary(Of String, FontInfo)
                 Using doc As New PDFDoc()
                     ' Only value names carrying "(TrueType)" are kept. The other registry fonts
@@ -273,7 +273,7 @@ Namespace PDFTronLib
             End Using
 
             _windowsFontSubtitutes = New Dictionary(Of String, FontInfo)
-            Using RegistrierungsschlüsselFontSubstitutes As Reg.RegistryKey = Reg.LocalMachine.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion\FontSubstitutes")
+            Using RegistrierungsschlüsselFontSubstitutes As Microsoft.Win32.RegistryKey = Reg.LocalMachine.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion\FontSubstitutes")
                 For Each valuename As String In RegistrierungsschlüsselFontSubstitutes.GetValueNames
                     ' Anything after a comma in the substitute target is dropped before lookup, so
                     ' only the family name is matched.
@@ -454,7 +454,7 @@ Namespace PDFTronLib
                             Add(Return_pdfont)
                         Catch ex As Exception
                             '' leider eine ziehmlich schlechte Art der Fehlerbehandlung
-                            _tracer.LogErr(ex)
+                            _tracer.LogError(ex)
                             ' Marks that the failure is already logged, so the check after the
                             ' block does not log it a second time.
                             bFontInsErrorProtocol = True

@@ -291,7 +291,7 @@ Namespace PDFTronLib
             Catch ex As Exception
                 ' Wenn die Datei fehlt, wird sie ignoriert
 
-                _tracer.LogErr(ex)
+                _tracer.LogError(ex)
             End Try
             Return False
         End Function
@@ -329,13 +329,13 @@ Namespace PDFTronLib
                     Catch ex As Exception
                         ' z.B. wenn es keine pdf ist
 
-                        _tracer.LogErr(ex)
+                        _tracer.LogError(ex)
                     Finally
                         Try
                             If md IsNot Nothing Then md.Dispose()
                         Catch ex As Exception
 
-                            _tracer.LogErr(ex)
+                            _tracer.LogError(ex)
                         End Try
                     End Try
 
@@ -353,25 +353,25 @@ Namespace PDFTronLib
 
         Public Property EmbedFonts As Boolean Implements IPDFDocumentsMerge.EmbedFonts, IFileConversionPDFOptions.EmbedFonts
 
-        Public Property IncludeItemsBookmarks As Boolean
+        Public Property IncludeItemsBookmarks As Boolean Implements IPDFDocumentsMerge.IncludeItemsBookmarks
 
-        Public Property OptimizeFonts As Boolean
+        Public Property OptimizeFonts As Boolean Implements IPDFDocumentsMerge.OptimizeFonts
 
-        Public Property OptimizeRemoveNamedDests As Boolean
+        Public Property OptimizeRemoveNamedDests As Boolean Implements IPDFDocumentsMerge.OptimizeRemoveNamedDests
 
-        Public Property OptimizeStreamCompression As Boolean
+        Public Property OptimizeStreamCompression As Boolean Implements IPDFDocumentsMerge.OptimizeStreamCompression
 
         Public Property PDFSpecification As PDFSpecification Implements IPDFDocumentsMerge.PDFSpecification, IFileConversionPDFOptions.PDFSpecification
 
-        Public Property ViewerOption_BookmarkVisible As Boolean
+        Public Property ViewerOption_BookmarkVisible As Boolean Implements IPDFDocumentsMerge.ViewerOption_BookmarkVisible
 
         Public Event ProgressChanged As ProgressChangedEventHandler Implements IPDFDocumentsMerge.ProgressChanged
 
-        Public Property Documents As IEnumerable(Of IMergeDocument)
+        Public Property Documents As IEnumerable(Of IMergeDocument) Implements IPDFDocumentsMerge.Documents
 
-        Public Property DocumentInfo As IDocumentInfo
+        Public Property DocumentInfo As IDocumentInfo Implements IPDFDocumentsMerge.DocumentInfo
 
-        Public Property DefaultPageOrientation As PageOrientation
+        Public Property DefaultPageOrientation As PageOrientation Implements IFileConversionPDFOptions.DefaultPageOrientation
 
         Public Function Merge(OutputPDFFile As String) As Boolean Implements IPDFDocumentsMerge.Merge
             ' Returns False without doing anything when no output path is given or the document
@@ -417,7 +417,7 @@ Namespace PDFTronLib
                             If lastBookmark Is Nothing Then lastBookmark = pdfBookmark
                             PageNumber += item.PageCount
                         Catch ex As Exception
-                            _tracer.LogErr(ex)
+                            _tracer.LogError(ex)
                         End Try
 
                         progress.Current += 1
@@ -430,7 +430,7 @@ Namespace PDFTronLib
                             ' Wenn kein Bookmark vorhanden ist, einen DUMMY aufnehmen
                             If lastBookmark Is Nothing Then Bookmark.InsertBookmark(erg._pdfDoc, Nothing, String.Empty, 0)
                         Catch ex As Exception
-                            _tracer.LogErr(ex)
+                            _tracer.LogError(ex)
                         End Try
 
                         Try
@@ -441,7 +441,7 @@ Namespace PDFTronLib
                                 PDFdocViewMode.SetPageMode(PDFDocViewPrefs.PageMode.e_UseNone)
                             End If
                         Catch ex As Exception
-                            _tracer.LogErr(ex)
+                            _tracer.LogError(ex)
                         End Try
 
                         _tracer.LogInfo("Jetzt wird die entgültige Datei gespeichert")
@@ -450,7 +450,7 @@ Namespace PDFTronLib
                             ' Save errors are logged and not rethrown.
                             PDFTronBased.Save(erg._pdfDoc, DocumentInfo, Me, OutputPDFFile)
                         Catch ex As Exception
-                            _tracer.LogErr(ex)
+                            _tracer.LogError(ex)
                         End Try
                     End If
 
@@ -469,7 +469,7 @@ Namespace PDFTronLib
                         ' failure.
                         If erg IsNot Nothing Then erg.Dispose()
                     Catch ex As Exception
-                        _tracer.LogErr(ex)
+                        _tracer.LogError(ex)
                     End Try
                 End Try
             End If

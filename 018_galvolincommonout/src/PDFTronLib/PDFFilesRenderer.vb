@@ -15,7 +15,7 @@ Imports talrevik.central.global.definitions
 Imports talrevik.central.generic.output.Interfaces
 Imports talrevik.central.generic.output.fileconversion.exceptions
 Imports galvolin.common.contracts
-Imports galvolin.common.out.PDFTronLib.PFDFilesRenderer
+Imports galvolin.common.out.PFDFilesRenderer
 
 
 Namespace PDFTronLib

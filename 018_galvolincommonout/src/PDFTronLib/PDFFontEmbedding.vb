@@ -528,7 +528,7 @@ Public Class PDFFontEmbedding
                                     gs.SetFont(fontRP, gs.GetFontSize())
                                 Catch ex As Exception
                                     _tracer.LogErr("bei e_Type: {0}", eType.ToString)
-                                    _tracer.LogErr(ex)
+                                    _tracer.LogError(ex)
                                 End Try
                             End If
                         End If
@@ -574,7 +574,7 @@ Public Class PDFFontEmbedding
                         .SetTextMatrix(src.GetTextMatrix())
                         .UpdateTextMetrics()
                     Catch ex As Exception
-                        _tracer.LogErr(ex)
+                        _tracer.LogError(ex)
                         Stop
                     End Try
                 End If
@@ -586,7 +586,7 @@ Public Class PDFFontEmbedding
                 .SetNewTextLineOffset(nto_x, nto_y)
             End With
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             Stop
         End Try
     End Sub

@@ -90,7 +90,7 @@ Public Class PDFPreNPostOCRProcessor
                 sRet = sDestFile
             End Using ' using(PDFDoc doc = new PDFDoc(...))
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             Throw
         End Try
         ' Logged only on success. On failure the exception is logged and rethrown unchanged.
@@ -179,7 +179,7 @@ Public Class PDFPreNPostOCRProcessor
                 sRet = sDestFile
             End Using ' using(PDFDoc doc = new PDFDoc(...))
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             Throw
         Finally
             ' In Finally, so it also logs the early return and failures; sRet stays empty when
@@ -480,7 +480,7 @@ Public Class PDFPreNPostOCRProcessor
                 elem = fromReader.Next()
             End While
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             _tracer.LogErr("Fehler vernachlässigbar PDF ElementType: {0}", elementType.ToString())
         End Try
     End Sub
@@ -522,7 +522,7 @@ Public Class PDFPreNPostOCRProcessor
                     ele.SetTextMatrix(src.GetTextMatrix)
                     ele.UpdateTextMetrics()
                 Catch ex As Exception
-                    _tracer.LogErr(ex)
+                    _tracer.LogError(ex)
                     Debugger.Break()
                 End Try
             End If
@@ -534,7 +534,7 @@ Public Class PDFPreNPostOCRProcessor
             ele.SetNewTextLineOffset(dx, dy)
             ele = Nothing
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             System.Diagnostics.Debugger.Break()
         End Try
     End Sub

@@ -39,7 +39,7 @@ Public MustInherit Class PDFTronBased
                     pdftron.PDFNet.Initialize(libKey)
                     _tracer.LogInfo("Initialisierung PDFTron erfolgreich")
                 Catch ex As Exception
-                    _tracer.LogErr(ex, "Initialisierung PDFTron fehlgesachlagen")
+                    _tracer.LogError(ex, "Initialisierung PDFTron fehlgesachlagen")
                 End Try
                 ' Runs and records the key even when Initialize has thrown and only been logged.
                 pdftron.PDFNet.SetColorManagement(pdftron.PDFNet.CMSType.e_lcms)

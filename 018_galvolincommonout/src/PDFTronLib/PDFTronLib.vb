@@ -90,6 +90,11 @@ Namespace PDFTronLib
 #End Region
 
 #Region "IFileConversion, HardCoded PDF Options (temporary)"
+    Public Overloads Function Convert(srcfile As String, destfile As String, destConversionType As FileType, bitsPerPixel As Integer, resolution As Single, pdfSpecification As PDFSpecification) As String Implements IFileConversion.Convert
+      Me.PDFSpecification = pdfSpecification
+      Return Convert(srcfile, destfile, destConversionType)
+    End Function
+
     Public Overloads Function Convert(ByVal srcfile As String,
                         ByVal destfile As String,
                         ByVal destConversionType As FileType) As String Implements IFileConversion.Convert

@@ -12,7 +12,7 @@ Public Class PFDFilesRendererFactory
     ''' Gibt eine neue Instanz des PDFTron PreviewRenderers zurück.
     ''' </summary>
     Public Function GetInstance() As IPreviewRenderer Implements IPreviewRendererFactory.GetInstance
-        Trace(clsDebug, "GetInstance", "PDFTronLib.PDFFilesRenderer")
+        Extensions.Trace(Trace.clsDebug, "GetInstance", "PDFTronLib.PDFFilesRenderer")
         ' Passes the factory so the renderer can be given back through ReleaseInstance.
         Return New PDFFilesRenderer(Me)
     End Function

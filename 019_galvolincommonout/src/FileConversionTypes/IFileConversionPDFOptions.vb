@@ -17,5 +17,6 @@ Namespace FileConversionTypes
         Auto
         Landscape
         Portrait
+        Predefined
     End Enum
 End Namespace
