@@ -20,7 +20,7 @@ Public Class EBriefEx
         CREATE_EBRIEF_CREATOR_ERROR = 4
     End Enum
 
-    Private oXPTrace As XPTrace
+    Private oXPTrace As xptrace.XPTrace
 
     Private sAufrufer As String = String.Empty
 
@@ -54,7 +54,7 @@ Public Class EBriefEx
     ''' Both lists must exist before Reset, because Reset clears them.
     ''' </summary>
     Public Sub New(Optional sAufrufInstanz As String = Nothing)
-        oXPTrace = New XPTrace("EBriefEx", XPtraceAssemblyDebug.rxpOut)
+        oXPTrace = New xptrace.XPTrace("EBriefEx", XPtraceAssemblyDebug.rxpOut)
         If sAufrufInstanz IsNot Nothing Then
             sAufrufer = sAufrufInstanz
         End If

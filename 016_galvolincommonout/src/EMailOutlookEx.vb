@@ -10,7 +10,7 @@ Imports galvolin.common.contracts
 
 Friend Class EMailOutlookEx : Implements IDisposable : Implements IEMail
 
-    Private oXPTrace As XPTrace
+    Private oXPTrace As xptrace.XPTrace
     Private sTo As String
     Private sCC As String
     Private sBCC As String
@@ -455,9 +455,9 @@ Friend Class EMailOutlookEx : Implements IDisposable : Implements IEMail
 #Region " statt clsEMailExtern.vb "  'clsEMailExtern mit kleinen Anpassungen nach EMailOutlookEx hierin gepackt
 
     Friend Class clsEMailExtern
-        Private oXPTrace2 As XPTrace
+        Private oXPTrace2 As xptrace.XPTrace
 
-        Public Sub New(oXPTrace As XPTrace)
+        Public Sub New(oXPTrace As xptrace.XPTrace)
             oXPTrace2 = oXPTrace
         End Sub
 

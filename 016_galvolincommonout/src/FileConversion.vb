@@ -31,7 +31,7 @@ Public Class FileConversion
     Implements IProgressSupport
 
     Private _PDFSpecification As contracts.PDFSpecification
-    Private oTrace As XPTrace
+    Private oTrace As xptrace.XPTrace
     Private _TCPPortForCommunicationWithOutputServer As Integer = DefaultTCPPortForCommunicationWithOutputServer
 
     <Obsolete, Browsable(False), EditorBrowsable(EditorBrowsableState.Never)>
@@ -1262,17 +1262,17 @@ Public Class FileConversion
                     ' with BytesToMetafile. A Nothing list leaves metaFiles as Nothing.
                     If Not bIsTXTextControlLicensed Then
                         '--- remote-instance soll auch in dieselbe Trace-Datei für debugging schreiben
-                        If XPTrace.ShareOutputFileWithOtherProcesses Then
-                            rfcObj.TraceOutputFile = XPTrace.OutputFile
+                        If xptrace.XPTrace.ShareOutputFileWithOtherProcesses Then
+                            rfcObj.TraceOutputFile = xptrace.XPTrace.OutputFile
                         Else
                             ' Unless the trace file is shared, the server writes to a sibling
                             ' file, so C:\log\trace.log becomes C:\log\traceOutput.log.
-                            rfcObj.TraceOutputFile = CombinePath(Path.GetDirectoryName(XPTrace.OutputFile), _
-                               Path.GetFileNameWithoutExtension(XPTrace.OutputFile) + "Output" + Path.GetExtension(XPTrace.OutputFile))
+                            rfcObj.TraceOutputFile = CombinePath(Path.GetDirectoryName(xptrace.XPTrace.OutputFile), _
+                               Path.GetFileNameWithoutExtension(xptrace.XPTrace.OutputFile) + "Output" + Path.GetExtension(xptrace.XPTrace.OutputFile))
                         End If
-                        rfcObj.TraceOutputOption = CInt(XPTrace.TraceOutputOption)
-                        rfcObj.TraceOnlySysDebug = CInt(XPTrace.TraceOnlySysDebug)
-                        rfcObj.TraceShareOutputFileWithOtherProcesses = XPTrace.ShareOutputFileWithOtherProcesses
+                        rfcObj.TraceOutputOption = CInt(xptrace.XPTrace.TraceOutputOption)
+                        rfcObj.TraceOnlySysDebug = CInt(xptrace.XPTrace.TraceOnlySysDebug)
+                        rfcObj.TraceShareOutputFileWithOtherProcesses = xptrace.XPTrace.ShareOutputFileWithOtherProcesses
                         countPages = rfcObj.Convert(sInputFileName, sDestFile, fromPage, toPage, CInt(StreamType), CInt(PDFSpecification), metaFilesBinary)
                         If metaFilesBinary IsNot Nothing Then
                             metaFiles = New List(Of Metafile)()
@@ -2112,7 +2112,7 @@ Public Class FileConversion
         End Try
     End Function
 
-    Friend Function ConvertImageToTIF(ByVal img As Image, ByVal sDestFile As String) As String
+    Friend Function ConvertImageToTIF(ByVal img As System.Drawing.Image, ByVal sDestFile As String) As String
         Try
             Dim myImageEncoder As ImageCodecInfo = GetEncoder(ImageFormat.Tiff)
             Dim myEncoder As System.Drawing.Imaging.Encoder = System.Drawing.Imaging.Encoder.Compression
@@ -2600,7 +2600,7 @@ Public Class FileConversion
     ''' </summary>
     Public Sub New()
         _PDFSpecification = NewPDFDocument.DefaultPDFSpecification
-        oTrace = New XPTrace("FileConversion", XPtraceAssemblyDebug.eAssOutput)
+        oTrace = New xptrace.XPTrace("FileConversion", XPtraceAssemblyDebug.eAssOutput)
         DoNotUseExternalConvertersIfPossible = False
         RunConvertInTheCallerProcessIfPossible = False
     End Sub
@@ -2609,7 +2609,7 @@ Public Class FileConversion
     Public Sub New(ByVal tcpPortForCommunicationWithOutputServer As Integer)
         Me.TCPPortForCommunicationWithOutputServer = tcpPortForCommunicationWithOutputServer
         _PDFSpecification = NewPDFDocument.DefaultPDFSpecification
-        oTrace = New XPTrace("FileConversion", XPtraceAssemblyDebug.eAssOutput)
+        oTrace = New xptrace.XPTrace("FileConversion", XPtraceAssemblyDebug.eAssOutput)
     End Sub
 
     '-----------------------------------------------------------------------------------

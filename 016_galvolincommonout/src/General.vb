@@ -45,7 +45,7 @@ Partial Public Class DocumentInfo
     Private m_sCreator As String
 
     ' public properties
-    Public Property Title() As String
+    Public Property Title() As String Implements IDocumentInfo.Title
         Get
             ' The getters never return Nothing, so PDF properties always receive a string.
             If m_sTitle IsNot Nothing Then Return m_sTitle
@@ -55,7 +55,7 @@ Partial Public Class DocumentInfo
             m_sTitle = Value
         End Set
     End Property
-    Public Property Author() As String
+    Public Property Author() As String Implements IDocumentInfo.Author
         Get
             If m_sAuthor IsNot Nothing Then Return m_sAuthor
             Return String.Empty
@@ -64,7 +64,7 @@ Partial Public Class DocumentInfo
             m_sAuthor = Value
         End Set
     End Property
-    Public Property Subject() As String
+    Public Property Subject() As String Implements IDocumentInfo.Subject
         Get
             If m_sSubject IsNot Nothing Then Return m_sSubject
             Return String.Empty
@@ -73,7 +73,7 @@ Partial Public Class DocumentInfo
             m_sSubject = value
         End Set
     End Property
-    Public Property KeyWords() As String
+    Public Property KeyWords() As String Implements IDocumentInfo.KeyWords
         Get
             If m_sKeyWords IsNot Nothing Then Return m_sKeyWords
             Return String.Empty
@@ -82,7 +82,7 @@ Partial Public Class DocumentInfo
             m_sKeyWords = value
         End Set
     End Property
-    Public Property Creator() As String
+    Public Property Creator() As String Implements IDocumentInfo.Creator
         Get
             ' A missing or empty creator is replaced on every read by text of the form
             ' "product (module vfile-version)". It is built from the application name, the

@@ -37,7 +37,7 @@ Public Class MergeDocument
         Me.BookmarkColor = bmColor
     End Sub
 
-    Public Property IncludeExistingBookmarks As Boolean
+    Public Property IncludeExistingBookmarks As Boolean Implements IMergeDocument.IncludeExistingBookmarks
     ''' <summary>
     ''' Private, so it is reachable only through an IDisposable reference or a Using block.
     ''' </summary>
@@ -57,7 +57,7 @@ Public Class MergeDocument
     ''' <summary>
     ''' Friend, so only this assembly can mark a document for deletion.
     ''' </summary>
-    Friend Property DeleteFileOnRelease As Boolean = False
+    Friend Property DeleteFileOnRelease As Boolean = False Implements IMergeDocument.DeleteFileOnRelease
     Public ReadOnly Property FileName As String Implements IMergeDocument.FileName
         Get
             Return Me.m_FileName
@@ -79,4 +79,7 @@ Public MustInherit Class MergeDocuments
     End Sub
     Public Property ViewerOption_BookmarkVisible As Boolean = False
     Public Overridable Property DocumentInfo As IDocumentInfo
+    Public MustOverride ReadOnly Property defaultExt As String
+    Public MustOverride ReadOnly Property fileType As galvolin.common.contracts.PreviewType
+    Public MustOverride Function Merge(ByVal OutputFile As String) As Boolean
 End Class

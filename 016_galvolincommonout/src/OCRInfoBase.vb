@@ -33,7 +33,7 @@ Public Class OCRInfoBase
     Private Const INI_KEY_Service_RegDate As String = "LastKeepAlive"
     Private Shared _isAvailable As Boolean?
     Private Shared ReadOnly _tracer As New clsTraceNet("OCRInfoBase")
-    Private Shared _OCREngineStub As OCRProvider.Interfaces.IOCR = Nothing
+    Private Shared _OCREngineStub As IOCR = Nothing
 
     Private Shared _sINIFile As String = mMain.g_sEloAktIni
     ''' <summary>
@@ -130,7 +130,7 @@ Public Class OCRInfoBase
         Return _isAvailable.Value
     End Function
 
-    Public Shared ReadOnly Property OCREngine() As OCRProvider.Interfaces.IOCR
+    Public Shared ReadOnly Property OCREngine() As IOCR
         Get
             ' Once availability is cached, calling the check again creates no engine, so this
             ' property can keep returning Nothing.

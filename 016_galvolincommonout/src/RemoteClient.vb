@@ -11,7 +11,7 @@ Imports galvolin.common.ramain
 Imports galvolin.common.xptrace
 
 Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
-  Public Shared ServiceTrace As New XPTrace("OUT.DLL", XPtraceAssemblyDebug.Output)
+  Public Shared ServiceTrace As New xptrace.XPTrace("OUT.DLL", XPtraceAssemblyDebug.Output)
   Private Const serverName As String = "7.central.generic.output"
   Private Shared CONNECTIONTIMEOUT As Integer = 3000
   Private _clientStream As NamedPipeClientStream

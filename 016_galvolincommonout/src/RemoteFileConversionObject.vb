@@ -39,7 +39,7 @@ Public Class RemoteFileConversionObject
 #Region "Member-Variablen"
     Private _ExternObject As IRemoteFileConversion
     Private _RemoteFileConverionWrapper As RemoteFileConverionWrapper
-    Private _oTrace As New XPTrace("RemoteFileConvObj")
+    Private _oTrace As New xptrace.XPTrace("RemoteFileConvObj")
 #End Region
 
 

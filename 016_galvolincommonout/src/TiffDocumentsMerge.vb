@@ -53,7 +53,7 @@ Public Class TiffDocumentsMerge
   ''' Returns True only when at least one page was written and the file was flushed. An empty set
   ''' writes nothing and returns False.
   ''' </summary>
-  Private Function Merge(ByVal CompressionType As TiffDocumentProperties.TiffCompressionType, ByVal OutputFile As String) As Boolean
+  Private Overloads Function Merge(ByVal CompressionType As TiffDocumentProperties.TiffCompressionType, ByVal OutputFile As String) As Boolean
     Dim fMerged As Boolean
     Dim FullImageTiff As Image = Nothing
     Dim CompressedPage As Bitmap = Nothing

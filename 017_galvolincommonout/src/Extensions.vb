@@ -7,7 +7,7 @@ Module Extensions
     ''' Passes no flag, so output depends only on the general debug switch.
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Sub Trace(ByVal clsDebug As XPTrace, ByVal functionname As String, ByVal longstring As String)
+    Public Sub Trace(ByVal clsDebug As xptrace.XPTrace, ByVal functionname As String, ByVal longstring As String)
         Trace(clsDebug, Nothing, functionname, longstring)
     End Sub
 
@@ -17,7 +17,7 @@ Module Extensions
     ''' Monitor output mode, the text goes out in one call.
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Sub Trace(ByVal clsDebug As XPTrace,
+    Public Sub Trace(ByVal clsDebug As xptrace.XPTrace,
                                 ByVal flag As XPtraceSysDebug?, ByVal functionname As String, ByVal longstring As String)
         Dim ltracing As Boolean = False
         If flag.HasValue Then
@@ -29,7 +29,7 @@ Module Extensions
 
         If ltracing Then
 
-            If XPTrace.TraceOutputOption = XPTraceOutput.Monitor Then
+            If xptrace.XPTrace.TraceOutputOption = XPTraceOutput.Monitor Then
                 clsDebug.Monitor(functionname, longstring)
                 Exit Sub
             End If

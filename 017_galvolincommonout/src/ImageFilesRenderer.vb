@@ -15,7 +15,7 @@ Imports galvolin.common.platformbase
 ''' waits for the first page to arrive.
 ''' </summary>
 Public Class ImageFilesRenderer
-    Implements IPreviewRenderer
+    Implements IPreviewRenderer, IDisposable
 
 
     Private _codecs As RasterCodecs
@@ -208,7 +208,7 @@ Public Class ImageFilesRenderer
     ''' back to the pool. The instance may be handed out again, so the caller must not keep
     ''' using it. _FactoryLock keeps the push from interleaving with GetInstance.
     ''' </summary>
-    Public Sub ReleaseInstance()
+    Public Sub ReleaseInstance() Implements IPreviewRenderer.ReleaseInstance
         SyncLock ImageFilesRendererFactory._FactoryLock
             Filename = Nothing
             _factory.ReleaseInstance(Me)
@@ -377,7 +377,7 @@ Public Class ImageFilesRenderer
     ''' Starts the background load once per file. _loaded is set even when there is no file
     ''' name, so no load is tried until Filename is set again.
     ''' </summary>
-    Public Sub LoadFile()
+    Public Sub LoadFile() Implements IPreviewRenderer.LoadFile
         If clsDebug.RADebugFlag(XPtraceSysDebug.Critical) Then clsDebug.Monitor("LoadFile")
         Try
             SyncLock Me._SyncLockFilename

@@ -6,13 +6,13 @@ Imports galvolin.common.contracts
 ''' </summary>
 Friend Class Trace
 
-    Private Shared m_clsDebug As XPTrace
+    Private Shared m_clsDebug As xptrace.XPTrace
 
-    Public Shared ReadOnly Property clsDebug() As XPTrace
+    Public Shared ReadOnly Property clsDebug() As xptrace.XPTrace
         Get
             ' Created on first use.
             If Trace.m_clsDebug Is Nothing Then
-                Trace.m_clsDebug = New XPTrace("convImages", XPtraceAssemblyDebug.Imageconverter)
+                Trace.m_clsDebug = New xptrace.XPTrace("convImages", XPtraceAssemblyDebug.Imageconverter)
             End If
             Return m_clsDebug
         End Get

@@ -10,7 +10,7 @@ Namespace AccessDB
   Public Class clsDatabase
 #Region "Member-Variablen"
     Private Shared sKeyField As String = Nothing
-    Private Shared oXPTrace As XPTrace = New XPTrace("Out.clsDatabase", XPtraceAssemblyDebug.OUTPUT)
+    Private Shared oXPTrace As xptrace.XPTrace = New xptrace.XPTrace("Out.clsDatabase", XPtraceAssemblyDebug.OUTPUT)
 #End Region
 
 #Region "Constructor"

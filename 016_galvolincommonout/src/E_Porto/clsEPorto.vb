@@ -395,7 +395,7 @@ Namespace E_Porto
             Private iPreisliste As Integer
             Private miShopOrderID As Long = -1
             Private oClient As WebClient
-            Private oXPTrace As XPTrace
+            Private oXPTrace As xptrace.XPTrace
 #Region "Events"
             Public Event OnTermsAndConditions As OnTermsAndConditionsEventHandler
             Public Shadows Delegate Sub OnTermsAndConditionsEventHandler(ByVal sender As Object, ByVal e As EventArgs)
@@ -463,7 +463,7 @@ Namespace E_Porto
 
 #Region "Constructors"
             Public Sub New()
-                oXPTrace = New XPTrace("EPorto", XPtraceAssemblyDebug.fUntimed Or XPtraceAssemblyDebug.fAutoTimed)
+                oXPTrace = New xptrace.XPTrace("EPorto", XPtraceAssemblyDebug.fUntimed Or XPtraceAssemblyDebug.fAutoTimed)
                 oClient = New WebClient()
                 sUserToken = Nothing
                 dblPortokasse = 0.0
@@ -942,7 +942,7 @@ Namespace E_Porto
                 Return bResult
             End Function
 
-            Private Sub TraceErrorComplete(ByRef oXPTrace As XPTrace, sFunction As String, sExMessage As String, iErrNumber As Integer)
+            Private Sub TraceErrorComplete(ByRef oXPTrace As xptrace.XPTrace, sFunction As String, sExMessage As String, iErrNumber As Integer)
                 If oXPTrace.RADebugFlag(XPtraceSysDebug.fMessages) Then
                     'einfacher Trace
                     oXPTrace.Monitor(sFunction, "Number " & iErrNumber.ToString & ":")
@@ -1547,14 +1547,14 @@ Namespace E_Porto
 
 
             <Serializable()>
-            <Xml.Serialization.XmlRoot("CheckoutShoppingCartPNGRequest")>
+            <System.Xml.Serialization.XmlRoot("CheckoutShoppingCartPNGRequest")>
             Public Class CheckoutShoppingCartPNGRequest2
                 Private _userToken As String
                 Private _shopOrderId As Long
                 Private _ppl As Integer
                 Private _positions As Positions
                 Private _total As Integer
-                <Xml.Serialization.XmlElement(Order:=1)>
+                <System.Xml.Serialization.XmlElement(Order:=1)>
                 Property userToken As String
                     Get
                         Return _userToken
@@ -1563,7 +1563,7 @@ Namespace E_Porto
                         _userToken = value
                     End Set
                 End Property
-                <Xml.Serialization.XmlElement("shopOrderId", Order:=2)>
+                <System.Xml.Serialization.XmlElement("shopOrderId", Order:=2)>
                 Property shopOrderId As Long
                     Get
                         Return _shopOrderId
@@ -1572,7 +1572,7 @@ Namespace E_Porto
                         _shopOrderId = value
                     End Set
                 End Property
-                <Xml.Serialization.XmlElement(Order:=3)>
+                <System.Xml.Serialization.XmlElement(Order:=3)>
                 Property ppl As Integer
                     Get
                         Return _ppl
@@ -1581,7 +1581,7 @@ Namespace E_Porto
                         _ppl = value
                     End Set
                 End Property
-                <Xml.Serialization.XmlElement(Order:=4)>
+                <System.Xml.Serialization.XmlElement(Order:=4)>
                 Property positions As Positions
                     Get
                         Return _positions
@@ -1590,7 +1590,7 @@ Namespace E_Porto
                         _positions = value
                     End Set
                 End Property
-                <Xml.Serialization.XmlElement(Order:=5)>
+                <System.Xml.Serialization.XmlElement(Order:=5)>
                 Property total As Integer
                     Get
                         Return _total

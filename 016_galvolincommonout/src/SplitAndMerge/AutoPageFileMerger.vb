@@ -571,7 +571,7 @@ Public Class AutoPageFileMerger
 
 #Region "Member"
 
-    Protected _xpTracer As XPTrace = New XPTrace("AutoPageFileMerger", XPtraceAssemblyDebug.GenericOutput)
+    Protected _xpTracer As xptrace.XPTrace = New xptrace.XPTrace("AutoPageFileMerger", XPtraceAssemblyDebug.GenericOutput)
     Protected _theDefPageSeparatorDetector As BlackPageSeparator = New BlackPageSeparator()
     Protected _theDefEmptyPageDetector As WhitePageSeparator = New WhitePageSeparator()
     Protected _theListOfPageFileToMerge As New List(Of FileDocument)

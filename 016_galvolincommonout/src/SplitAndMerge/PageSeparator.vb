@@ -13,7 +13,7 @@ Namespace SplitAndMerge
 #Region "members"
 
 #Region "Public 'static' Member Variables "
-        Protected Shared _xpTracer As XPTrace = New XPTrace("BlackAndWhitePart", contracts.XPtraceAssemblyDebug.debug_logOut)
+        Protected Shared _xpTracer As xptrace.XPTrace = New xptrace.XPTrace("BlackAndWhitePart", contracts.XPtraceAssemblyDebug.debug_logOut)
 #End Region
 #Region "Public 'member' Variables"
         Private _theBitmapObj As Image = Nothing

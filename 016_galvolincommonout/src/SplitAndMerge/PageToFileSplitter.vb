@@ -66,7 +66,7 @@ Public Class PageToFileSplitter
         End Set
     End Property
 
-    Protected _xpTracer As New XPTrace("PageToFileSplitter", XPtraceAssemblyDebug.XPAssemblyMask)
+    Protected _xpTracer As New xptrace.XPTrace("PageToFileSplitter", XPtraceAssemblyDebug.XPAssemblyMask)
 
     ''' <summary>
     ''' Entries accumulate across calls and are never cleared here. Readers should lock on

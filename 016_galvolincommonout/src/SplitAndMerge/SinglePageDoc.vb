@@ -20,7 +20,7 @@ Namespace SplitAndMerge
         Public MustOverride ReadOnly Property DefaultExt As String
         Public MustOverride ReadOnly Property FileType() As PreviewType
         Public MustOverride ReadOnly Property AsImage() As Image
-        Public MustOverride ReadOnly Property AsPDF() As pdf.SimplePDFDocument
+        Public MustOverride ReadOnly Property AsPDF() As SimplePDFDocument
 #End Region
 
 

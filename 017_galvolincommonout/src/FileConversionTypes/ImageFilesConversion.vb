@@ -88,14 +88,14 @@ Namespace FileConversionTypes
                                 ' PaperSize gives hundredths of an inch. For example, 827x1169
                                 ' becomes 8.27x11.69 in. If no printer is available, the size
                                 ' stays zero and the fallback below is used.
-                                objpdf.DefaultPageSizeInches = New Drawing.SizeF(pd.DefaultPageSettings.PaperSize.Width / 100.0, pd.DefaultPageSettings.PaperSize.Height / 100.0)
+                                objpdf.DefaultPageSizeInches = New System.Drawing.SizeF(pd.DefaultPageSettings.PaperSize.Width / 100.0, pd.DefaultPageSettings.PaperSize.Height / 100.0)
                             End Using
                         Catch ex As Exception
                         End Try
                         If objpdf.DefaultPageSizeInches.Height = 0.0F Or objpdf.DefaultPageSizeInches.Width = 0.0F Then
                             ' The fallback is given in landscape order. The orientation setting
                             ' below turns it when needed.
-                            objpdf.DefaultPageSizeInches = New Drawing.SizeF(11.69, 8.27)                       'default DIN A4
+                            objpdf.DefaultPageSizeInches = New System.Drawing.SizeF(11.69, 8.27)                       'default DIN A4
                         End If
                         With objpdf.DefaultPageSizeInches
                             ' Landscape puts the longer side across and Portrait puts it down. Any
@@ -103,9 +103,9 @@ Namespace FileConversionTypes
                             ' to match its image.
                             Select Case DefaultPageOrientation
                                 Case PageOrientation.Landscape
-                                    objpdf.DefaultPageSizeInches = New Drawing.SizeF(Math.Max(.Width, .Height), Math.Min(.Width, .Height))
+                                    objpdf.DefaultPageSizeInches = New System.Drawing.SizeF(Math.Max(.Width, .Height), Math.Min(.Width, .Height))
                                 Case PageOrientation.Portrait
-                                    objpdf.DefaultPageSizeInches = New Drawing.SizeF(Math.Min(.Width, .Height), Math.Max(.Width, .Height))
+                                    objpdf.DefaultPageSizeInches = New System.Drawing.SizeF(Math.Min(.Width, .Height), Math.Max(.Width, .Height))
                                 Case Else
                                     'keep native page size
                             End Select
@@ -191,12 +191,12 @@ Namespace FileConversionTypes
                         'bestimmen des systemeinstellungen 'papiergroesse'
                         Try
                             Using pd As System.Drawing.Printing.PrintDocument = New System.Drawing.Printing.PrintDocument()
-                                objpdf.DefaultPageSizeInches = New Drawing.SizeF(pd.DefaultPageSettings.PaperSize.Width / 100.0, pd.DefaultPageSettings.PaperSize.Height / 100.0)
+                                objpdf.DefaultPageSizeInches = New System.Drawing.SizeF(pd.DefaultPageSettings.PaperSize.Width / 100.0, pd.DefaultPageSettings.PaperSize.Height / 100.0)
                             End Using
                         Catch ex As Exception
                         End Try
                         If objpdf.DefaultPageSizeInches.Height = 0.0F Or objpdf.DefaultPageSizeInches.Width = 0.0F Then
-                            objpdf.DefaultPageSizeInches = New Drawing.SizeF(11.69, 8.27)                       'default DIN A4
+                            objpdf.DefaultPageSizeInches = New System.Drawing.SizeF(11.69, 8.27)                       'default DIN A4
                         End If
 
                         ForEachImagePage.InvokeForEachPageImage(sOrgUncompressedSrcFile, AddressOf AddImageToPDF, objpdf)
@@ -330,7 +330,7 @@ Namespace FileConversionTypes
             ' A zero size is treated as 1 inch. This keeps the ratio below from dividing by zero.
             If sngInch2CdrH = 0 Then sngInch2CdrH = 1
             If sngInch2CdrW = 0 Then sngInch2CdrW = 1
-            Dim DefaultPageSizeInches As Drawing.SizeF = objpdf.DefaultPageSizeInches
+            Dim DefaultPageSizeInches As System.Drawing.SizeF = objpdf.DefaultPageSizeInches
             Dim pnlh As Double = objpdf.DefaultPageSizeInches.Width / objpdf.DefaultPageSizeInches.Height
             Dim decPnlBitmapScaleRatio As Double = sngInch2CdrW / sngInch2CdrH
 
@@ -339,13 +339,13 @@ Namespace FileConversionTypes
             If decPnlBitmapScaleRatio > 1.0 Then    'landscape
                 If pnlh < 1.0 Then  'und es ist nicht landscape
                     pnlh = 1.0 / pnlh
-                    DefaultPageSizeInches = New Drawing.SizeF(objpdf.DefaultPageSizeInches.Height, objpdf.DefaultPageSizeInches.Width)
+                    DefaultPageSizeInches = New System.Drawing.SizeF(objpdf.DefaultPageSizeInches.Height, objpdf.DefaultPageSizeInches.Width)
                 End If
             Else 'und es ist portrait
                 If pnlh > 1.0 Then
                     'panel ist aber landscape
                     pnlh = 1.0 / pnlh
-                    DefaultPageSizeInches = New Drawing.SizeF(objpdf.DefaultPageSizeInches.Height, objpdf.DefaultPageSizeInches.Width)
+                    DefaultPageSizeInches = New System.Drawing.SizeF(objpdf.DefaultPageSizeInches.Height, objpdf.DefaultPageSizeInches.Width)
                 End If
             End If
             ' With NoScaling, the sizes passed to AddBitmapHandle are taken as page inches.
@@ -395,7 +395,7 @@ Namespace FileConversionTypes
         ''' </summary>
         Private Class AddImageToPDFData
             Public pdfDocument As NewPDFDocument
-            Public DefaultPageSizeInches As Drawing.SizeF
+            Public DefaultPageSizeInches As System.Drawing.SizeF
         End Class
 
         ''' <summary>

@@ -101,7 +101,7 @@ Public Class TiffPrintController
         End Get
     End Property
 
-    Public Overrides Sub OnStartPrint(document As PrintDocument, e As PrintEventArgs)
+    Public Overrides Sub OnStartPrint(document As System.Drawing.Printing.PrintDocument, e As PrintEventArgs)
         If clsDebug.RADebugFlag(XPtraceSysDebug.Enter) Then clsDebug.Monitor("TiffPrintController", "OnStartPrint", "DPI=" & CStr(m_DocumentProperties.Resolution) & "x" & CStr(m_DocumentProperties.Resolution))
         Try
             ' The TIFF encoder is looked up once and reused for later prints by the same
@@ -122,7 +122,7 @@ Public Class TiffPrintController
         End Get
     End Property
 
-    Public Overrides Function OnStartPage(document As PrintDocument, e As PrintPageEventArgs) As Graphics
+    Public Overrides Function OnStartPage(document As System.Drawing.Printing.PrintDocument, e As PrintPageEventArgs) As Graphics
         Dim gGraphics As Graphics
         If clsDebug.RADebugFlag(XPtraceSysDebug.Enter) Then clsDebug.Monitor("TiffPrintController", "OnStartPage")
         Try
@@ -138,7 +138,7 @@ Public Class TiffPrintController
         End Try
     End Function
 
-    Public Overrides Sub OnEndPage(document As PrintDocument, e As PrintPageEventArgs)
+    Public Overrides Sub OnEndPage(document As System.Drawing.Printing.PrintDocument, e As PrintPageEventArgs)
         If clsDebug.RADebugFlag(XPtraceSysDebug.Enter) Then clsDebug.Monitor("TiffPrintController", "OnEndPage")
         Try
             MyBase.OnEndPage(document, e)
@@ -247,7 +247,7 @@ Public Class TiffPrintController
 
     End Sub
 
-    Public Overrides Sub OnEndPrint(document As PrintDocument, e As PrintEventArgs)
+    Public Overrides Sub OnEndPrint(document As System.Drawing.Printing.PrintDocument, e As PrintEventArgs)
         If clsDebug.RADebugFlag(XPtraceSysDebug.Enter) Then clsDebug.Monitor("TiffPrintController", "OnEndPrint")
         Try
             MyBase.OnEndPrint(document, e)
