@@ -303,7 +303,7 @@ Public Class CPDFFileSplitterBMBased
             ' as the current result.
             _eLastSplitResult = eSplitResult.Success
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             _eLastSplitResult = eSplitResult.ErrCannotExtractPagesToFile
             _sLastFailReasonText = String.Format("{0}: Seitenauslagerung fehlgeschlagen ({1}.pdf)", bmi.BMTitle, bmi.BMPgKey)
         Finally
@@ -359,7 +359,7 @@ Public Class CPDFFileSplitterBMBased
             End If
             returnValue = sTargetPartFile
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             _sLastFailReasonText = String.Format("Fehler beim Hinzufügen von {0} in die Teilpdf {1}", bmi.BMTitle, sTargetPartFile)
             _eLastSplitResult = eSplitResult.ErrCannotCreatePartFile
         Finally
@@ -461,7 +461,7 @@ Public Class CPDFFileSplitterBMBased
                 _lstResultFile.Add(lastAffectedSplitFile)
             Next
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             _eLastSplitResult = eSplitResult.ErrCannotCreateBM4PartFile
             If (lastProblemBMI IsNot Nothing) Then
                 _sLastFailReasonText = String.Format("Fehler beim Erstellen des Bookmarks '{0}' in die Teilpdf {1}", lastProblemBMI.BMTitle, lastAffectedSplitFile)
@@ -500,14 +500,14 @@ Public Class CPDFFileSplitterBMBased
             ' A directory that cannot be deleted now, for example because files are still in
             ' use, is left for deletion at process end.
             General.FileSystem.KillFileOnProcessEnd(_sWorkingTempDir)
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Try
             If _bmInfoRoot IsNot Nothing Then
                 _bmInfoRoot.Dispose()
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
     End Sub
 

@@ -195,7 +195,7 @@ Friend Class CPDFTronBookmarkInfo : Implements IDisposable
 
     Catch ex As Exception
       If tracer IsNot Nothing Then
-        tracer.LogErr(ex)
+        tracer.LogError(ex)
       End If
     End Try
     If tracer IsNot Nothing Then

@@ -147,7 +147,7 @@ Public Class CbeAConformance
             ' Replaces everything gathered so far, so callers must test Failed before any other
             ' bit.
             eFlags = EnumbeAConformanceFlags.Failed
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         Finally
             _tracer.funcOut("File: {0}, Result: {1}", sPDFFile, eFlags)
         End Try
@@ -272,7 +272,7 @@ Public Class CbeAConformance
                 sOutFile = sOutFilePDF
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
 
         _tracer.funcOut("Result: {0}", sOutFile)
@@ -289,7 +289,7 @@ Public Class CbeAConformance
             Try
                 PDFTronLib.PDFTronBased._SaveAsPdfA(sPDFFile, sOutFilePDF, PDFSpecification.PDFA_999, bEmbedFont)
             Catch ex As Exception
-                _tracer.LogErr(ex)
+                _tracer.LogError(ex)
             End Try
             If Not (IO.File.Exists(sOutFilePDF)) Then sOutFilePDF = String.Empty
             Return sOutFilePDF
@@ -303,7 +303,7 @@ Public Class CbeAConformance
             Try
                 PDFTronLib.PDFTronBased._EmbedFonts(sPDFFile, sOutFilePDF)
             Catch ex As Exception
-                _tracer.LogErr(ex)
+                _tracer.LogError(ex)
             End Try
             ' When the font-embedding option is OK and embedding wrote nothing, the input is
             ' copied so the caller still gets a file. Otherwise an empty string is returned.

@@ -54,7 +54,7 @@ Public Class DefaultPrinterCompatibleDC
                     Exit For
                 Catch ex As InvalidPrinterException
                     If i = MAX_TRIES Then
-                        Throw New Exceptions.RAOutputException("Fehler beim Ermitteln des HDC des Standarddruckers", ex)
+                        Throw New contracts.Exceptions.RAOutputException("Fehler beim Ermitteln des HDC des Standarddruckers", ex)
                     Else
                         Thread.Sleep(200)
                     End If

@@ -387,12 +387,12 @@ Public Class EMail
     Private Function checkWindowsDefaultMailClient() As MAIL_KOMPONENTE
         Dim cc As String = String.Empty
         Dim rc As MAIL_KOMPONENTE = MAIL_KOMPONENTE.NONE
-        Using reg As New RAclsRegistry
-            reg.Company = "Clients"
-            reg.ProductName = "Mail"
-            reg.QueryUserInformationString(String.Empty, String.Empty, cc)
-            If String.IsNullOrEmpty(cc) Then reg.QueryMachineInformationString(String.Empty, String.Empty, cc)
-        End Using
+        With New RAclsRegistry
+            .Company = "Clients"
+            .ProductName = "Mail"
+            .QueryUserInformationString(String.Empty, String.Empty, cc)
+            If String.IsNullOrEmpty(cc) Then .QueryMachineInformationString(String.Empty, String.Empty, cc)
+        End With
         If Not String.IsNullOrEmpty(cc) Then
             If clsDebug.RADebugFlag() Then clsDebug.Monitor("checkWindowsDefaultMailClient", "Wert = " & cc)
             cc = cc.ToLower
@@ -412,7 +412,7 @@ Public Class EMail
     ' Überprüfen, ob Outlook als Mailkomponente installiert ist
     Private Function CheckClient_Outlook(ByVal checked_MAPI As Boolean, ByVal checked_EBrief As Boolean, ByRef executable As String, ByRef version As String, iModusOrg As MAIL_KOMPONENTE) As Boolean
         ' Outlook ist nicht installiert..
-        Do While RMEnvironment.MSOffice.IsApplicationInstalled(RMEnvironment.MSOffice.Applications.Outlook, executable, version)
+        Do While RMEnvironment.MSOffice.IsApplicationInstalled(RMEnvironment.MSOffice.Applications.MSOutlook, executable, version)
             Try
                 If _MailKomponente Is Nothing Then
                     ' Version ermitteln

@@ -702,11 +702,11 @@ Public Class EMessageWrapper
         ' Properties
         Public Property Attachments As EMessageAttachmentCollection
             Get
-                Return New EMessageAttachmentCollection(Me.Item("Attachments"))
+                Return New EMessageAttachmentCollection(Me.PropertyValue("Attachments"))
             End Get
             Set(value As EMessageAttachmentCollection)
                 ' Only the underlying collection object is stored; the wrapper is not kept.
-                Me.Item("Attachments") = value.BaseInstance
+                Me.PropertyValue("Attachments") = value.BaseInstance
             End Set
         End Property
 

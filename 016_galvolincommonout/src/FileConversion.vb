@@ -45,6 +45,7 @@ Public Class FileConversion
     Private _druck32Lock As Object = New Object
     Private Const LOGPIXELSX As Long = 88
     Private Const LOGPIXELSY As Long = 90
+    Private Const MM_TEXT As Integer = 1
 
     Private m_bDocumentComplete As Boolean
     Private m_PrintingStarted As Boolean
@@ -262,7 +263,7 @@ Public Class FileConversion
                                                    onMessageBodyOnly As Boolean) As Process
 
         Return CreatePDFAsExternalCall(inputFilePath, outputFilePath, _
-                                             Nothing, deleteInputFileOnCreation, onMessageBodyOnly)
+                                             CType(Nothing, DocumentInfo), deleteInputFileOnCreation, onMessageBodyOnly)
     End Function
 
     '----------------------------------------------------------------------------------------------------
@@ -414,7 +415,7 @@ Public Class FileConversion
                 bDo = True
             End If
             'Testauftrag #16032 RT.ini (PdfTronLib) kann noch nicht per Config geändert werden
-            If Not bDo AndAlso RARuntime.Instance.RADat.Contains("#16032") AndAlso String.Equals(System.IO.Path.GetExtension(sInputFileName), ".txt", StringComparison.InvariantCultureIgnoreCase) Then
+            If Not bDo AndAlso RARuntime.Instance.RADat(RAGlobalDat._AND_).Contains("#16032") AndAlso String.Equals(System.IO.Path.GetExtension(sInputFileName), ".txt", StringComparison.InvariantCultureIgnoreCase) Then
                 bDo = True
             End If
         End If
@@ -429,7 +430,7 @@ Public Class FileConversion
     ''' </summary>
     Public Function Convert(ByVal sInputFileName As String, _
                            ByVal sDestFile As String, ByVal eConversionType As PreviewType) As String
-        Trace(clsDebug, "Convert", "=> Input:" + sInputFileName + " Output:" + sDestFile)
+        Extensions.Trace(clsDebug, "Convert", "=> Input:" + sInputFileName + " Output:" + sDestFile)
         ' The printer watcher is shared, so its state and printer name are read under its lock. A
         ' failure while tracing is ignored.
         SyncLock Printer.DefaultPrinterWatcher.SyncObject
@@ -449,7 +450,7 @@ Public Class FileConversion
             Using fs As New MyFile(sInputFileName)
                 If sInputFileName <> fs.File Then
                     sInputFileName = fs.File
-                    Trace(clsDebug, "Convert", "Input Copied File:" + sInputFileName + " Output:" + sDestFile)
+                    Extensions.Trace(clsDebug, "Convert", "Input Copied File:" + sInputFileName + " Output:" + sDestFile)
                 End If
                 'Bug26729
                 Dim bDo As Boolean = False
@@ -510,7 +511,7 @@ Public Class FileConversion
                                         If Printer.DefaultPrinterWatcher.IsStarted Then
                                             Helper.ErrorMessage(ex, True)
                                             Try
-                                                Trace(clsDebug, "Convert", "<=> Input:" + sInputFileName + " DefaultPrinter:" + Printer.DefaultPrinterWatcher.DefaultPrinterName)
+                                                Extensions.Trace(clsDebug, "Convert", "<=> Input:" + sInputFileName + " DefaultPrinter:" + Printer.DefaultPrinterWatcher.DefaultPrinterName)
                                             Catch
                                             End Try
                                             System.Threading.Thread.Sleep(200)
@@ -541,7 +542,7 @@ Public Class FileConversion
             SyncLock Printer.DefaultPrinterWatcher.SyncObject
                 If Printer.DefaultPrinterWatcher.IsStarted Then
                     Try
-                        Trace(clsDebug, "Convert", "<= Input:" + sInputFileName + " DefaultPrinter:" + Printer.DefaultPrinterWatcher.DefaultPrinterName)
+                        Extensions.Trace(clsDebug, "Convert", "<= Input:" + sInputFileName + " DefaultPrinter:" + Printer.DefaultPrinterWatcher.DefaultPrinterName)
                     Catch
                     End Try
                 End If
@@ -685,7 +686,7 @@ Public Class FileConversion
     ''' or any exception gives String.Empty, and the exception is only logged.
     ''' </summary>
     Private Function ConvertMsgToRTF(ByVal oAPP As MSOutlookWrapper, ByVal sInputFileName As String, ByVal sDestFile As String) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToRTF", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToRTF", sInputFileName)
         Try
             If (Not oAPP Is Nothing AndAlso Not String.IsNullOrEmpty(sInputFileName)) Then
                 Using InputFile As New MyFile(sInputFileName)
@@ -709,7 +710,7 @@ Public Class FileConversion
     ''' Same contract as ConvertMsgToRTF, writing HTML.
     ''' </summary>
     Private Function ConvertMsgToHTML(ByVal oAPP As MSOutlookWrapper, ByVal sInputFileName As String, ByVal sDestFile As String) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToHTML", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToHTML", sInputFileName)
         Try
             If (Not oAPP Is Nothing AndAlso Not String.IsNullOrEmpty(sInputFileName)) Then
                 Using InputFile As New MyFile(sInputFileName)
@@ -730,19 +731,19 @@ Public Class FileConversion
     End Function
 
     Private Function ConvertMsgToBodyFormat(ByVal oAPP As MSOutlookWrapper, ByVal sInputFileName As String, ByVal sDestFile As String) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToBodyFormat", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToBodyFormat", sInputFileName)
         Try
             If (Not oAPP Is Nothing AndAlso Not String.IsNullOrEmpty(sInputFileName)) Then
                 Using InputFile As New MyFile(sInputFileName)
                     Using mail As MSOutlookWrapper.MailItem = oAPP.LoadMailItem(InputFile.File)
-                        Trace(oTrace, "ConvertMsgToBodyFormat", "BodyFormat=" & mail.BodyFormat.ToString)
+                        Extensions.Trace(oTrace, "ConvertMsgToBodyFormat", "BodyFormat=" & mail.BodyFormat.ToString)
                         Dim bodyFormat As MSOutlookWrapper.OlBodyFormat = mail.BodyFormat
                         If mail.BodyFormat = MSOutlookWrapper.OlBodyFormat.olFormatHTML Then
                             ' With ForceRTFBodyExtraction set, HTML bodies are saved as RTF as
                             ' well.
                             If (Not (General.COutputPDFCreationOption.ForceRTFBodyExtraction = 0)) Then
                                 bodyFormat = MSOutlookWrapper.OlBodyFormat.olFormatRichText
-                                Trace(oTrace, "ConvertMsgToBodyFormat", "but forced to BodyFormat=" & bodyFormat.ToString)
+                                Extensions.Trace(oTrace, "ConvertMsgToBodyFormat", "but forced to BodyFormat=" & bodyFormat.ToString)
                             End If
                         End If
                         ' The destination extension is replaced to match the format written, and
@@ -795,7 +796,7 @@ Public Class FileConversion
     ''' Same contract as ConvertMsgToRTF, writing the alternative HTML export.
     ''' </summary>
     Private Function ConvertMsgToAlternativeFormat(ByVal oAPP As MSOutlookWrapper, ByVal sInputFileName As String, ByVal sDestFile As String) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToAlternativeFormat", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToAlternativeFormat", sInputFileName)
         Try
             If (Not oAPP Is Nothing AndAlso Not String.IsNullOrEmpty(sInputFileName)) Then
                 Using InputFile As New MyFile(sInputFileName)
@@ -819,7 +820,7 @@ Public Class FileConversion
     ''' Same contract as ConvertMsgToRTF, writing plain text.
     ''' </summary>
     Private Function ConvertMsgToTxt(ByVal oAPP As MSOutlookWrapper, ByVal sInputFileName As String, ByVal sDestFile As String) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToTxt", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToTxt", sInputFileName)
         Try
             If (Not oAPP Is Nothing AndAlso Not String.IsNullOrEmpty(sInputFileName)) Then
                 Using InputFile As New MyFile(sInputFileName)
@@ -859,7 +860,7 @@ Public Class FileConversion
     ''' as .emessage. A nested one that fails is left out.
     ''' </summary>
     Private Function ConvertMsgToEMessage(ByVal oAPP As MSOutlookWrapper, ByVal sInputFileName As String, ByVal sDestFile As String) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToEMessage", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMsgToEMessage", sInputFileName)
         Try
             If (Not oAPP Is Nothing AndAlso Not String.IsNullOrEmpty(sInputFileName)) Then
                 Using InputFile As New MyFile(sInputFileName)
@@ -869,7 +870,7 @@ Public Class FileConversion
                         Dim rtfFile As String = General.FileSystem.GetTempFile(".rtf", "CA")
                         If mail.SaveAsRTF(rtfFile) Then
                             '--- die RTF-Datei als E-Brief umwandeln (E-Message)
-                            Using eBrief As New RAEBriefNoDialog(Me)
+                            Using eBrief As New RAEBriefNoDialog(Me, Nothing)
                                 '--- Attributen setzen...
                                 Dim entries As System.Collections.Specialized.StringCollection = mail.To
                                 If entries IsNot Nothing Then
@@ -960,9 +961,9 @@ Public Class FileConversion
 
     Private Function ConvertMSGTo_Alt(ByVal sInputFileName As String, ByVal sDestFile As String, ByVal covertTextDelegate As Func(Of String, String, String)) As String
         Dim sRet As String = Nothing
-        Dim is2007Installed As Boolean = MSOffice.IsApplicationInstalled(MSOffice.Applications.Outlook)
+        Dim is2007Installed As Boolean = MSOffice.IsApplicationInstalled(MSOffice.Applications.MSOutlook)
         If Not is2007Installed Then
-            Trace(oTrace, "ConvertMSGTo_Alt", "Outlook is not detected ignore though --> " + sInputFileName)
+            Extensions.Trace(oTrace, "ConvertMSGTo_Alt", "Outlook is not detected ignore though --> " + sInputFileName)
             is2007Installed = True
         End If
         If is2007Installed Then
@@ -1026,9 +1027,9 @@ Public Class FileConversion
                           sInputFileName)
         Try
             Dim sRet As String = Nothing
-            Dim is2007Installed As Boolean = MSOffice.IsApplicationInstalled(MSOffice.Applications.Outlook)
+            Dim is2007Installed As Boolean = MSOffice.IsApplicationInstalled(MSOffice.Applications.MSOutlook)
             If Not is2007Installed Then
-                Trace(oTrace, "ConvertMSGTo", "Outlook is not detected, ignore though --> " + sInputFileName)
+                Extensions.Trace(oTrace, "ConvertMSGTo", "Outlook is not detected, ignore though --> " + sInputFileName)
                 is2007Installed = True
             End If
             If is2007Installed Then
@@ -1043,12 +1044,12 @@ Public Class FileConversion
                     If RARuntime.Instance.RAGetProfileInteger("Outlook-Schnittstelle", "MSGtoPDF", 0, "Global.ini").Equals(1) Then
                         sTemp = General.FileSystem.GetTempFile(sTempDir, ".htm", "CG")
                         sRet = ConvertMsgToAlternativeFormat(oAPP, sInputFileName, sTemp)
-                        Trace(oTrace, "ConvertMSGTo", "ConvertMsgToAlternativeFormat --> " + sRet)
+                        Extensions.Trace(oTrace, "ConvertMSGTo", "ConvertMsgToAlternativeFormat --> " + sRet)
                     Else
                         Try
                             sTemp = General.FileSystem.GetTempFile(sTempDir, ".rtf", "CC")
                             sRet = ConvertMsgToBodyFormat(oAPP, sInputFileName, sTemp)
-                            Trace(oTrace, "ConvertMSGTo", "ConvertMsgToBodyFormat --> " + sRet)
+                            Extensions.Trace(oTrace, "ConvertMSGTo", "ConvertMsgToBodyFormat --> " + sRet)
                         Catch ex As Exception
                             Helper.ErrorMessage(ex, True)
                         End Try
@@ -1061,7 +1062,7 @@ Public Class FileConversion
                             Try
                                 sTemp = General.FileSystem.GetTempFile(sTempDir, ".htm", "CE")
                                 sRet = ConvertMsgToHTML(oAPP, sInputFileName, sTemp)
-                                Trace(oTrace, "ConvertMSGTo", "ConvertMsgToHTML --> " + sRet)
+                                Extensions.Trace(oTrace, "ConvertMSGTo", "ConvertMsgToHTML --> " + sRet)
                             Catch
                                 General.FileSystem.KillFile(sTemp)
                                 sRet = Nothing
@@ -1069,17 +1070,17 @@ Public Class FileConversion
                                 Try
                                     sTemp = General.FileSystem.GetTempFile(sTempDir, ".rtf", "CC")
                                     sRet = ConvertMsgToRTF(oAPP, sInputFileName, sTemp)
-                                    Trace(oTrace, "ConvertMSGTo", "ConvertMsgToRTF --> " + sRet)
+                                    Extensions.Trace(oTrace, "ConvertMSGTo", "ConvertMsgToRTF --> " + sRet)
                                 Catch
                                     '--- versuche TXT
                                     Try
                                         sTemp = General.FileSystem.GetTempFile(sTempDir, ".txt", "CF")
                                         sRet = ConvertMsgToTxt(oAPP, sInputFileName, sTemp)
-                                        Trace(oTrace, "ConvertMSGTo", "ConvertMsgToTxt --> " + sRet)
+                                        Extensions.Trace(oTrace, "ConvertMSGTo", "ConvertMsgToTxt --> " + sRet)
                                     Catch
                                         General.FileSystem.KillFile(sTemp)
                                         sRet = Nothing
-                                        Trace(oTrace, "ConvertMSGTo", "unbekanntes Format")
+                                        Extensions.Trace(oTrace, "ConvertMSGTo", "unbekanntes Format")
                                     End Try
                                 End Try
                             End Try
@@ -1239,7 +1240,7 @@ Public Class FileConversion
                                   ByVal toPage As Integer, _
                                   ByRef countPages As Integer, _
                                  Optional ByRef metaFiles As List(Of Metafile) = Nothing) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertTextTo->OutputExe", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertTextTo->OutputExe", sInputFileName)
         Dim r As String = String.Empty
 
         Try
@@ -1422,7 +1423,7 @@ Public Class FileConversion
             Case FileType.pdf
                 Return ConvertPDFToPDF(sInputFileName, sDestFile)
             Case FileType.pptx, FileType.ppt
-                If MSOffice.PowerPointPDFConversionEngine = MSOffice.PDFConversionEngine.MSOffice Then
+                If MSOffice.PowerPointPDFConversionEngine = MSOffice.PDFConversionEngine.Application Then
                     Return ConvertPowerPointTo(sInputFileName, sDestFile, PreviewType.pdf)
                 End If
             ' mht and mhtml are not converted, and String.Empty is returned.
@@ -1432,14 +1433,14 @@ Public Class FileConversion
                 Return String.Empty
             Case FileType.rtf
                 ' For rtf, an empty Word result also falls through to the generic converter.
-                If MSOffice.WordPDFConversionEngine = MSOffice.PDFConversionEngine.MSOffice Then
+                If MSOffice.WordPDFConversionEngine = MSOffice.PDFConversionEngine.Application Then
                     Dim x As String = ConvertWordTo(sInputFileName, sDestFile, PreviewType.pdf)
                     If Not String.IsNullOrEmpty(x) Then
                         Return x
                     End If
                 End If
             Case FileType.docm, FileType.docx, FileType.lwp, FileType.wpd
-                If MSOffice.WordPDFConversionEngine = MSOffice.PDFConversionEngine.MSOffice Then
+                If MSOffice.WordPDFConversionEngine = MSOffice.PDFConversionEngine.Application Then
                     Dim x As String = ConvertWordTo(sInputFileName, sDestFile, PreviewType.pdf)
                     ' For the Word formats, a missing result file falls back to the generic
                     ' converter.
@@ -1452,7 +1453,7 @@ Public Class FileConversion
             Case FileType.wmf
                 Return ConvertWmfRAToPDF(sInputFileName, sDestFile)
             Case FileType.xls, FileType.xlsx
-                If MSOffice.ExcelPDFConversionEngine = MSOffice.PDFConversionEngine.MSOffice Then
+                If MSOffice.ExcelPDFConversionEngine = MSOffice.PDFConversionEngine.Application Then
                     Return ConvertExcelTo(sInputFileName, sDestFile, PreviewType.pdf)
                 End If
             Case FileType.emessage
@@ -1482,7 +1483,7 @@ Public Class FileConversion
             Case FileType.pdf
                 Return ConvertPDFToTIF(sInputFileName, sDestFile)
             Case FileType.pptx, FileType.ppt
-                If MSOffice.PowerPointPDFConversionEngine = MSOffice.PDFConversionEngine.MSOffice Then
+                If MSOffice.PowerPointPDFConversionEngine = MSOffice.PDFConversionEngine.Application Then
                     Return ConvertPowerPointTo(sInputFileName, sDestFile, PreviewType.tif)
                 End If
             Case FileType.mht
@@ -1490,7 +1491,7 @@ Public Class FileConversion
             Case FileType.mhtml
                 Return String.Empty
             Case FileType.rtf
-                If MSOffice.WordPDFConversionEngine = MSOffice.PDFConversionEngine.MSOffice Then
+                If MSOffice.WordPDFConversionEngine = MSOffice.PDFConversionEngine.Application Then
                     '#10871
                     Dim x As String = ConvertWordTo(sInputFileName, sDestFile, PreviewType.tif)
                     If String.IsNullOrEmpty(x) Then
@@ -1500,7 +1501,7 @@ Public Class FileConversion
                     Return x
                 End If
             Case FileType.docm, FileType.docx, FileType.wpd
-                If MSOffice.WordPDFConversionEngine = MSOffice.PDFConversionEngine.MSOffice Then
+                If MSOffice.WordPDFConversionEngine = MSOffice.PDFConversionEngine.Application Then
                     '#10871
                     Dim x As String = ConvertWordTo(sInputFileName, sDestFile, PreviewType.tif)
                     If String.IsNullOrEmpty(x) Then
@@ -1512,7 +1513,7 @@ Public Class FileConversion
             Case FileType.wmf
                 Return ConvertWmfRAToTIF(sInputFileName, sDestFile)
             Case FileType.xls, FileType.xlsx
-                If MSOffice.ExcelPDFConversionEngine = MSOffice.PDFConversionEngine.MSOffice Then
+                If MSOffice.ExcelPDFConversionEngine = MSOffice.PDFConversionEngine.Application Then
                     Return ConvertExcelTo(sInputFileName, sDestFile, PreviewType.tif)
                 End If
             Case FileType.emessage
@@ -1556,7 +1557,7 @@ Public Class FileConversion
                                   ByVal sDestFile As String, _
                                   ByVal ePreviewType As PreviewType _
                                  ) As String
-        Trace(clsDebug, "ConvertWordTo", "Interne Verarbeitung: " & sInputFileName)
+        Extensions.Trace(clsDebug, "ConvertWordTo", "Interne Verarbeitung: " & sInputFileName)
         ' Side effect on the instance: True when CreateDefaultPDFA4WordDocs is 0, False otherwise.
         ' The value stays for every later conversion on this instance and decides whether
         ' SetPDFSpecification runs.
@@ -1569,7 +1570,7 @@ Public Class FileConversion
             ' An existing destination is deleted first because File.Move does not overwrite.
             If Not String.Equals(s, sDestFile, StringComparison.InvariantCultureIgnoreCase) Then
                 General.FileSystem.KillFile(sDestFile)
-                Trace(clsDebug, "StartCreatingPDF", "before Move")
+                Extensions.Trace(clsDebug, "StartCreatingPDF", "before Move")
                 ' For TIFF the PDF is only an intermediate and is deleted after ConvertPDFToTIF.
                 If Helper.GetPreviewType(ePreviewType) = PreviewType.tif Then
                     Dim tempPDftoDelete As String = General.FileSystem.GetTempFile(".pdf", "C2")
@@ -1579,7 +1580,7 @@ Public Class FileConversion
                     Return sDestFile
                 End If
                 IO.File.Move(s, sDestFile)
-                Trace(clsDebug, "StartCreatingPDF", "Erfolgreich verschoben")
+                Extensions.Trace(clsDebug, "StartCreatingPDF", "Erfolgreich verschoben")
             Else
                 If (Helper.GetPreviewType(ePreviewType) = PreviewType.tif) Then
                     Dim tempPDftoDelete As String = General.FileSystem.GetTempFile(".pdf", "C2")
@@ -1588,7 +1589,7 @@ Public Class FileConversion
                     General.FileSystem.KillFile(s)
                     Return sDestFile
                 End If
-                Trace(clsDebug, "StartCreatingPDF", "Erfolgreich")
+                Extensions.Trace(clsDebug, "StartCreatingPDF", "Erfolgreich")
             End If
             Return sDestFile
         End If
@@ -1603,7 +1604,7 @@ Public Class FileConversion
                                  ) As String
         Try
             Dim stv As New clsStartRaTextverarbeitung()
-            Trace(clsDebug, "ConvertExcelTo", "clsStartRaTextverarbeitung: " & sInputFileName)
+            Extensions.Trace(clsDebug, "ConvertExcelTo", "clsStartRaTextverarbeitung: " & sInputFileName)
             ' The Excel PDF is copied, not moved, to sDestFile and is always deleted in the
             ' Finally block. Any failure is logged and gives Nothing.
             Dim s As String = stv.ConvertExcelToPDF(sInputFileName)
@@ -1635,7 +1636,7 @@ Public Class FileConversion
                                          ByVal sDestFile As String, _
                                          ByVal ePreviewType As PreviewType, _
                                          ByVal App As AppWrapper) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertAppWrapperTo", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertAppWrapperTo", sInputFileName)
         Try
             ' The application is started on demand.
             If Not App.IsReady Then AppWrapper.InitApplication(App)
@@ -1721,7 +1722,7 @@ Public Class FileConversion
     Private Function ConvertWmfRAToPDF(ByVal sInputFileName As String, ByVal sDestFile As String) As String
         ' The wmfra=old marker in RADat selects the earlier renderer. It passes the file content
         ' as a string and places every page with AddEnhMetaFileHandle.
-        If RARuntime.Instance.RADat.Contains("wmfra=old") Then
+        If RARuntime.Instance.RADat(RAGlobalDat._AND_).Contains("wmfra=old") Then
             Return ConvertWmfRAToPDF_vor_Bug31406(sInputFileName, sDestFile)
         Else
             Return ConvertWmfRAToPDF_Bug31406(sInputFileName, sDestFile) 'vor t/20740
@@ -1736,7 +1737,7 @@ Public Class FileConversion
             '#13549
             Dim t2 As New NewPDFDocument
             Try
-                Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertWmfRAToPDF", sInputFileName)
+                Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertWmfRAToPDF", sInputFileName)
                 '--- Format der Quell-Datei als ERSTEN ZEILE: wmfra=new
                 t2.ScaleMode = NewPDFDocument.EnumScaleMode.Millimeters
 
@@ -1746,19 +1747,19 @@ Public Class FileConversion
                 Dim _dina4Hoehe = 297.0
                 Dim iLeft, iTop, iBreite, iHoehe As Integer
 
-                Dim bDebugDump As Boolean = RARuntime.Instance.RADat.Contains("wmfra")
+                Dim bDebugDump As Boolean = RARuntime.Instance.RADat(RAGlobalDat._AND_).Contains("wmfra")
 
                 If bDebugDump Then
-                    Trace(oTrace, "ConvertWmfRAToPDF", "Eingangsdatei ins Temp-Verzeich. kopieren...")
+                    Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "Eingangsdatei ins Temp-Verzeich. kopieren...")
                     File.Copy(sInputFileName, sDestFile & ".wmfra", True)
                 End If
 
-                Trace(oTrace, "ConvertWmfRAToPDF", "Inhalt an LoadAusdruckFile() übergeben...")
+                Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "Inhalt an LoadAusdruckFile() übergeben...")
                 Dim lenSourceFile As Integer = CInt(FileLen(sInputFileName))
                 ' The return value is used as the page count. Zero or less skips the loop, and an
                 ' empty document is still saved in the Finally block.
                 Dim nrOfPages As Integer = LoadAusdruckFile(sInputFileName, lenSourceFile)
-                Trace(oTrace, "ConvertWmfRAToPDF", "Anzahlseiten: " & nrOfPages.ToString)
+                Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "Anzahlseiten: " & nrOfPages.ToString)
 
                 ' druck32 pages are numbered from 1 here, both for SeitenInfo and for
                 ' GetPageHandle.
@@ -1766,18 +1767,18 @@ Public Class FileConversion
                     ' iZoom starts at 0 for every page, so no zoom value carries over from the
                     ' previous page.
                     Dim iZoom As Integer = 0
-                    Trace(oTrace, "ConvertWmfRAToPDF", "SeitenInfo: Seite " & iSeite.ToString)
+                    Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "SeitenInfo: Seite " & iSeite.ToString)
                     SeitenInfo(iSeite, iLeft, iTop, iBreite, iHoehe, iZoom)
-                    Trace(oTrace, "ConvertWmfRAToPDF", String.Format("SeitenInfo({0}, {1}, {2}, {3}, {4})", iSeite, iLeft, iTop, iBreite, iHoehe, iZoom))
+                    Extensions.Trace(oTrace, "ConvertWmfRAToPDF", String.Format("SeitenInfo({0}, {1}, {2}, {3}, {4})", iSeite, iLeft, iTop, iBreite, iHoehe, iZoom))
 
                     ' A page wider than high gets an A4 landscape page (297 x 210), otherwise an
                     ' A4 portrait page (210 x 297). ScaleMode is millimetres.
                     If iBreite > iHoehe Then
-                        Trace(oTrace, "ConvertWmfRAToPDF", String.Format("Seite: {0}, Querformat", iSeite))
+                        Extensions.Trace(oTrace, "ConvertWmfRAToPDF", String.Format("Seite: {0}, Querformat", iSeite))
                         ausdruckBreite = _dina4Hoehe
                         ausdruckHoehe = _dina4Breite
                     Else
-                        Trace(oTrace, "ConvertWmfRAToPDF", String.Format("Seite: {0}, Hochformat", iSeite))
+                        Extensions.Trace(oTrace, "ConvertWmfRAToPDF", String.Format("Seite: {0}, Hochformat", iSeite))
                         ausdruckBreite = _dina4Breite
                         ausdruckHoehe = _dina4Hoehe
                     End If
@@ -1790,7 +1791,7 @@ Public Class FileConversion
                     Dim hDC As IntPtr = IntPtr.Zero
                     Try
                         '--- Bug 19804 Powerpoint als wmf
-                        Trace(oTrace, "ConvertWmfRAToPDF", "Try rendering over HDC")
+                        Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "Try rendering over HDC")
                         ' First path renders into the page's device context. Any exception from
                         ' here on, including the missing-HDC one, switches this page to the
                         ' AddEnhMetaFileHandle fallback.
@@ -1801,16 +1802,16 @@ Public Class FileConversion
                         ' MM_TEXT makes one logical unit one device pixel, which the device-caps
                         ' scaling below relies on.
                         SetMapMode(hDC, MM_TEXT)
-                        Trace(oTrace, "ConvertWmfRAToPDF", "GetPageHandle: Seite " & iSeite.ToString)
+                        Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "GetPageHandle: Seite " & iSeite.ToString)
                         ' GetPageHandle receives the page DC and returns the page as an enhanced
                         ' metafile handle plus its size. The handle is deleted in the Finally
                         ' block.
                         hEmf = GetPageHandle(hDC, iSeite, iPageWidth, iPageHeight)
-                        Trace(oTrace, "ConvertWmfRAToPDF", "GetPageHandle: Seite " & iSeite.ToString & ", hEmf: " & hEmf.ToString)
+                        Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "GetPageHandle: Seite " & iSeite.ToString & ", hEmf: " & hEmf.ToString)
                         ' With #-80190 in RADat, the metafile is replayed record by record through
                         ' myPlayMetaFile instead of PlayEnhMetaFile. The target size is the
                         ' druck32 size divided by 100, plus 0.5.
-                        If RARuntime.Instance.RADat.Contains("#-80190") _
+                        If RARuntime.Instance.RADat(RAGlobalDat._AND_).Contains("#-80190") _
                         Then
                             '--- Treat do not shrink but rather enlarge!!!
                             Using g As Graphics = Graphics.FromHdc(hDC)
@@ -1840,7 +1841,7 @@ Public Class FileConversion
                     Catch ex As Exception
                         '--- Bug 20544
                         '--- Fallback
-                        Trace(oTrace, "ConvertWmfRAToPDF", "Fallback using AddEnhMetaFileHandle")
+                        Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "Fallback using AddEnhMetaFileHandle")
                         ' The fallback asks druck32 for the page without a DC and hands the handle
                         ' to the PDF document with zero offsets.
                         hEmf = GetPageHandle(IntPtr.Zero, iSeite, iPageWidth, iPageHeight)
@@ -1874,7 +1875,7 @@ Public Class FileConversion
                 ' before an exception still end up in sDestFile.
                 FreeAusdruck()
                 t2.Save(sDestFile)
-                Trace(oTrace, XPtraceSysDebug.eSysInOutDetails, "ConvertWmfRAToPDF", sInputFileName)
+                Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOutDetails, "ConvertWmfRAToPDF", sInputFileName)
             End Try
         End SyncLock
         Return sDestFile
@@ -1919,9 +1920,9 @@ Public Class FileConversion
         '#6982
         SyncLock _druck32Lock
 
-            Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertWmfRAToPDF", sInputFileName)
+            Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertWmfRAToPDF", sInputFileName)
 
-            Trace(oTrace, "ConvertWmfRAToPDF", "...in den Speicher laden...")
+            Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "...in den Speicher laden...")
             Dim t2 As NewPDFDocument = New NewPDFDocument()
             t2.ScaleMode = NewPDFDocument.EnumScaleMode.Millimeters
 
@@ -1936,23 +1937,23 @@ Public Class FileConversion
                                                                                 New System.Text.EncoderReplacementFallback("*"),
                                                                                 New System.Text.DecoderReplacementFallback("*")))
             '#19077
-            Dim bDebugDump As Boolean = RARuntime.Instance.RADat.Contains("wmfra")
+            Dim bDebugDump As Boolean = RARuntime.Instance.RADat(RAGlobalDat._AND_).Contains("wmfra")
 
             If bDebugDump Then
-                Trace(oTrace, "ConvertWmfRAToPDF", "Eingangsdatei ins Temp-Verzeich. kopieren...")
+                Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "Eingangsdatei ins Temp-Verzeich. kopieren...")
                 File.Copy(sInputFileName, sDestFile & ".wmfra", True)
             End If
 
-            Trace(oTrace, "ConvertWmfRAToPDF", "Inhalt an LoadAusdruck() übergeben...")
+            Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "Inhalt an LoadAusdruck() übergeben...")
             Dim nrOfPages As Integer = LoadAusdruck(sData, sData.Length)
-            Trace(oTrace, "ConvertWmfRAToPDF", "Anzahlseiten: " & nrOfPages.ToString)
+            Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "Anzahlseiten: " & nrOfPages.ToString)
             ' The loop is zero-based, but druck32 is addressed with SeiteImAusdruck + 1.
             For SeiteImAusdruck As Integer = 0 To nrOfPages - 1
                 Dim iPageWidth As Integer = 0
                 Dim iPageHeight As Integer = 0
-                Trace(oTrace, "ConvertWmfRAToPDF", "GetPageHandle: Seite " & (SeiteImAusdruck + 1).ToString)
+                Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "GetPageHandle: Seite " & (SeiteImAusdruck + 1).ToString)
                 Dim hEmf As IntPtr = GetPageHandle(IntPtr.Zero, SeiteImAusdruck + 1, iPageWidth, iPageHeight)
-                Trace(oTrace, "ConvertWmfRAToPDF", "GetPageHandle: Seite " & (SeiteImAusdruck + 1).ToString & ", hEmf: " & hEmf.ToString)
+                Extensions.Trace(oTrace, "ConvertWmfRAToPDF", "GetPageHandle: Seite " & (SeiteImAusdruck + 1).ToString & ", hEmf: " & hEmf.ToString)
                 If iPageWidth > iPageHeight Then
                     ausdruckBreite = _dina4Hoehe
                     ausdruckHoehe = _dina4Breite
@@ -1999,7 +2000,7 @@ Public Class FileConversion
             ' sDestFile unwritten.
             t2.Save(sDestFile)
 
-            Trace(oTrace, XPtraceSysDebug.eSysInOutDetails, "ConvertWmfRAToPDF", sInputFileName)
+            Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOutDetails, "ConvertWmfRAToPDF", sInputFileName)
 
         End SyncLock
         Return sDestFile
@@ -2010,7 +2011,7 @@ Public Class FileConversion
     End Function
 
     Private Function ConvertImageToPDF(ByVal sInputFileName As String, ByVal sDestFile As String) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertImageToPDF", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertImageToPDF", sInputFileName)
         Dim mytiff As String = Nothing
         Try
             Dim ft As FileType = RAFileHelper.GetFileType(sInputFileName)
@@ -2025,7 +2026,7 @@ Public Class FileConversion
 
             ' True means the image's embedded colour management is used. Any exception is logged
             ' and gives String.Empty.
-            Using img As Image = Image.FromFile(sInputFileName, True)
+            Using img As System.Drawing.Image = System.Drawing.Image.FromFile(sInputFileName, True)
                 Using ImgDoc As New ImagePrintDocument
                     ImgDoc.Image = img
                     ImgDoc.ImageFileName = sInputFileName
@@ -2086,7 +2087,7 @@ Public Class FileConversion
     End Function
 
     Private Function ConvertImageToTIF(ByVal sInputFileName As String, ByVal sDestFile As String, ByVal ft As FileType) As String
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertImageToTIF", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertImageToTIF", sInputFileName)
         Try
             Select Case ft
                 ' TIFF input is rewritten through the generic converter. Other images are loaded
@@ -2095,7 +2096,7 @@ Public Class FileConversion
                     '--- #6565
                     Return ConvertTIF2TIF(sInputFileName, sDestFile)
                 Case Else
-                    Using img As Image = Image.FromFile(sInputFileName, True)
+                    Using img As System.Drawing.Image = System.Drawing.Image.FromFile(sInputFileName, True)
                         If oTrace.RADebugFlag() Then
                             oTrace.Monitor("ConvertImageToTIF", "Other")
                         End If
@@ -2191,7 +2192,7 @@ Public Class FileConversion
     ''' Bug 14418: HTML als Auswertungsquelle nutzen
     ''' </history>
     Public Function Mime_ExtractHTMLAndAttachments(ByVal sInputFileName As String, ByVal sdestHTMLFileWithoutDirectory As String, addEMessageHeader As Boolean) As List(Of String)
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "Mime_ExtractHTMLAndAttachments", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "Mime_ExtractHTMLAndAttachments", sInputFileName)
         Try
             ' Everything is extracted next to the input. mail.emessage gives mail.emessage_Files
             ' with the HTML, an images subfolder and an attachments subfolder.
@@ -2236,7 +2237,7 @@ Public Class FileConversion
         ' Converts the body files and, unless bodyOnly, the attachments one by one into temp files
         ' of the target type, then merges them into sDestFile. Every temp file and temp directory
         ' is removed afterwards, also on failure.
-        Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMimeTo", sInputFileName)
+        Extensions.Trace(oTrace, XPtraceSysDebug.eSysInOut, "ConvertMimeTo", sInputFileName)
         Try
             Dim htmlTemp As String = General.FileSystem.GetTempFile(".html", "C5")
             Dim eMessageRoot As String = General.FileSystem.GetTempDir(, "")
@@ -2429,7 +2430,7 @@ Public Class FileConversion
                 Using InputFile As New MyFile(srcfile)
                     If srcfile <> InputFile.File Then
                         srcfile = InputFile.File
-                        Trace(clsDebug, "Convert", "Input Copied File:" + srcfile + " Output:" + destfile)
+                        Extensions.Trace(clsDebug, "Convert", "Input Copied File:" + srcfile + " Output:" + destfile)
                     End If
                     Return x.Convert(srcfile, destfile, destFileType)
                 End Using
@@ -2459,10 +2460,10 @@ Public Class FileConversion
         ' specification step) and then ConvertPDFToTIF. The PDF is deleted afterwards.
         If x Is Nothing Then
             Dim pdffile As String = General.FileSystem.GetTempFile(".pdf", "CT1")
-            Trace(clsDebug, "Convert2TIFFUsingExternAssemblies", "Converting to PDF")
+            Extensions.Trace(clsDebug, "Convert2TIFFUsingExternAssemblies", "Converting to PDF")
             pdffile = Me.ConvertToPDF(srcfile, pdffile)
             Try
-                Trace(clsDebug, "Convert2TIFFUsingExternAssemblies", "Converting PDF to TIFF")
+                Extensions.Trace(clsDebug, "Convert2TIFFUsingExternAssemblies", "Converting PDF to TIFF")
                 Return ConvertPDFToTIF(pdffile, destfile)
             Finally
                 General.FileSystem.KillFile(pdffile)
@@ -2506,7 +2507,7 @@ Public Class FileConversion
         Dim x As IFileConversion = FileConverterFactory.CreateInstance( _
                     New FileTypePair(srcFileType, destFileType))
         If x IsNot Nothing Then
-            Trace(oTrace, "Convert2PDFUsingExternAssemblies", String.Format("Using '{0}' Assembly '{1}'", _
+            Extensions.Trace(oTrace, "Convert2PDFUsingExternAssemblies", String.Format("Using '{0}' Assembly '{1}'", _
                                                                             x.GetType().ToString, x.GetType().Assembly.GetName().Name))
             If Not String.IsNullOrEmpty(destfile) Then
                 If File.Exists(destfile) Then
@@ -2814,7 +2815,7 @@ Public Class FileConversion
             ' 0 means not read yet, so the RADat check runs once per process. 2 stands for on and
             ' 1 for off.
             If _iShouldLogExtractedText = 0 Then
-                If RARuntime.Instance.RADat.Contains("ocrout") Then
+                If RARuntime.Instance.RADat(RAGlobalDat._AND_).Contains("ocrout") Then
                     _iShouldLogExtractedText = 2
                 Else
                     _iShouldLogExtractedText = 1
@@ -3034,7 +3035,7 @@ Public Class FileConversion
                 b = (tags.Item(PDFTag_Searchable) = "True")
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return b
     End Function
@@ -3049,7 +3050,7 @@ Public Class FileConversion
             End If
             b = SetStringTagsIntoFile(sPDFFile, tags)
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return b
     End Function
@@ -3068,7 +3069,7 @@ Public Class FileConversion
                 SetStringTagsIntoFile(sPDFFile, tags)
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
     End Sub
 
@@ -3166,7 +3167,7 @@ Public Class FileConversion
                         _tracer.LogInfo("Ergebnis ist eine Kopie: {0}", sResultFile)
                         Return sResultFile
                     Catch ex As Exception
-                        _tracer.LogErr(ex)
+                        _tracer.LogError(ex)
                     End Try
                 End If
 
@@ -3185,7 +3186,7 @@ Public Class FileConversion
                             pdfFileToProcess = Me.Convert(sInputFile, PreviewType.pdf)
                             oldDocs.Add(pdfFileToProcess)
                         Catch ex As Exception
-                            _tracer.LogErr(ex)
+                            _tracer.LogError(ex)
                         End Try
                     End If
 
@@ -3210,7 +3211,7 @@ Public Class FileConversion
         Catch ex As Exception
             ' Errors are logged and swallowed. The caller gets whatever result was set, possibly
             ' String.Empty.
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             Helper.ErrorMessage(ex, True)
         Finally
             '#22997
@@ -3223,7 +3224,7 @@ Public Class FileConversion
         End Try
 
         ' With the ocrout marker, a copy of the result stays in the temp folder.
-        If RARuntime.Instance.RADat.Contains("ocrout") Then
+        If RARuntime.Instance.RADat(RAGlobalDat._AND_).Contains("ocrout") Then
             If Not String.IsNullOrEmpty(sResultFile) AndAlso IO.File.Exists(sResultFile) Then
                 IO.File.Copy(sResultFile, System.IO.Path.GetTempFileName & "_CreateSearchablePDF.pdf", True)
             End If
@@ -3256,7 +3257,7 @@ Public Class FileConversion
         Dim oldDocs As New List(Of String)
         ' The ocrout marker keeps every intermediate file and copies the result to the temp
         ' folder.
-        Dim bOCRWithoutIntermediateCopies As Boolean = RARuntime.Instance.RADat.Contains("ocrout")
+        Dim bOCRWithoutIntermediateCopies As Boolean = RARuntime.Instance.RADat(RAGlobalDat._AND_).Contains("ocrout")
 
         _tracer.funcIn("Input: {0}", sInputFile)
 
@@ -3298,7 +3299,7 @@ Public Class FileConversion
                         _tracer.LogInfo("Ergebnis ist eine Kopie: {0}", sResultFile)
                         Return sResultFile
                     Catch ex As Exception
-                        _tracer.LogErr(ex)
+                        _tracer.LogError(ex)
                     End Try
                 End If
                 _tracer.LogInfo("Start Fall 2-: File kann/muss über OCR durchsuchbar gemacht werden: {0}", sInputFile)
@@ -3314,7 +3315,7 @@ Public Class FileConversion
                             pdfFileToProcess = Me.Convert(sInputFile, PreviewType.pdf)
                             If Not bOCRWithoutIntermediateCopies Then oldDocs.Add(pdfFileToProcess)
                         Catch ex As Exception
-                            _tracer.LogErr(ex)
+                            _tracer.LogError(ex)
                         End Try
                     End If
 
@@ -3340,7 +3341,7 @@ Public Class FileConversion
                 _tracer.LogInfo("Ende Fall 2-: File kann/muss über OCR durchsuchbar gemacht werden: {0}, Result: {1}", sInputFile, sResultFile)
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             Helper.ErrorMessage(ex, True)
         Finally
             '#22997

@@ -226,7 +226,7 @@ Public Class FileConverterFactory
             logger.AppendLine("OCR-Files found:")
 
             ' When OCR is disabled the container stays empty and GetExports yields nothing.
-            Dim asarray() As Assembly = New List(Of Assembly).ToArray()
+            Dim asarray() As Assembly = (New List(Of Assembly)).ToArray()
 
             If DisableOCRFeature Then
                 logger.AppendLine("Kein OCR Feature erwünscht bzw. bei 64-Bit Prozessen")

@@ -606,6 +606,7 @@ Friend Module Helper
     ''' <param name="ex">das was in der Messagebox angezeigt werden soll</param>
     ''' <returns>immer 0</returns>
     ''' <remarks></remarks>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ErrorMessage(ex As Exception) As Long
         ' This goes to the Boolean overload, so the box shows the full ex.ToString, stack
         ' trace included.
@@ -619,6 +620,7 @@ Friend Module Helper
     ''' <param name="bSilent">wenn <code>True</code> wird der Fehler nur ins Trace geschrieben - default = False</param>
     ''' <returns>immer 0</returns>
     ''' <remarks></remarks>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ErrorMessage(ex As Exception, sMessageText As String, Optional bSilent As Boolean = False) As Long
         ' Any exception while tracing or showing the box is swallowed, and the method still
         ' returns 0.
@@ -641,6 +643,7 @@ Friend Module Helper
     ''' <param name="bSilent">wenn <code>True</code> wird die Exception nur ins Trace geschrieben</param>
     ''' <returns>imnmer 0</returns>
     ''' <remarks></remarks>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ErrorMessage(ex As Exception, bSilent As Boolean) As Long
         Try
             clsDebug.Trace(XPtraceSysDebug.prError, ex.TargetSite.Name, ex.ToString)

@@ -81,7 +81,7 @@ Public Class MSOutlookWrapper
         End Try
     End Sub
     Function LoadMailItem(filename As String) As MailItem
-        Trace(clsDebug, contracts.XPtraceSysDebug.ProcedureStart, "MSOutlookWrapper.LoadMailItem", filename)
+        Extensions.Trace(clsDebug, contracts.XPtraceSysDebug.ProcedureStart, "MSOutlookWrapper.LoadMailItem", filename)
         Try
             If _oAPP IsNot Nothing Then
                 ' Failures inside CreateItemFromTemplate propagate as RAOutputException; Nothing
@@ -95,7 +95,7 @@ Public Class MSOutlookWrapper
 
             Return Nothing
         Finally
-            Trace(clsDebug, contracts.XPtraceSysDebug.ProcedureEnd, "MSOutlookWrapper.LoadMailItem", filename)
+            Extensions.Trace(clsDebug, contracts.XPtraceSysDebug.ProcedureEnd, "MSOutlookWrapper.LoadMailItem", filename)
         End Try
     End Function
 

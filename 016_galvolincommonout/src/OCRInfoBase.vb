@@ -67,7 +67,7 @@ Public Class OCRInfoBase
             bSearchable = FileConversion.isPDFSearchable(sPDFFile, False)
         Catch ex As Exception
             _tracer.LogErr("File: {0}", sPDFFile)
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return bSearchable
     End Function
@@ -94,7 +94,7 @@ Public Class OCRInfoBase
     End Function
 
     Public Shared Function getInstalledOCREngineOnLocalMachine() As IEnumerable(Of IOcrEngineInfo)
-        Return talrevik.Central.Generic.Output.__internal.ConvertToPDF.FileConverterFactory.GetAvailableOcrEnigneInfos(True)
+        Return FileConverterFactory.GetAvailableOcrEnigneInfos(True)
     End Function
 
     Public Shared Function isOCRAvailableOnLocalMachine() As Boolean
@@ -103,7 +103,7 @@ Public Class OCRInfoBase
         If Not _isAvailable.HasValue Then
             Try
                 If _OCREngineStub Is Nothing Then
-                    _OCREngineStub = talrevik.Central.Generic.Output.__internal.ConvertToPDF.FileConverterFactory.CreateOCREngine(talrevik.Central.Generic.Output.__internal.ConvertToPDF.FileConverterFactory.DefaultOCREngineName)
+                    _OCREngineStub = FileConverterFactory.CreateOCREngine(FileConverterFactory.DefaultOCREngineName)
                 End If
 
                 If _OCREngineStub IsNot Nothing Then
@@ -163,7 +163,7 @@ Public Class OCRInfoBase
             RARuntime.Instance.RAPutProfile(sSec, INI_KEY_Service_RegDate, sValue, _sINIFile)
 
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
     End Sub
 
@@ -181,7 +181,7 @@ Public Class OCRInfoBase
                 Next
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return liMachines
     End Function
@@ -216,7 +216,7 @@ Public Class OCRInfoBase
                 End If
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return bServiceRunning
     End Function
@@ -231,7 +231,7 @@ Public Class OCRInfoBase
             ' empty list FirstOrDefault yields Nothing, not String.Empty.
             sServiceAvailable = getOCRAvailableMachines().FirstOrDefault
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return sServiceAvailable
     End Function
@@ -248,7 +248,7 @@ Public Class OCRInfoBase
                 End If
             Next
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return sServiceAvailable
     End Function
@@ -296,7 +296,7 @@ Public Class OCRInfoBase
                 End If
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
     End Sub
 End Class

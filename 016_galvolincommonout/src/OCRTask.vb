@@ -303,7 +303,7 @@ Public Class OCRTask
             End If
         Catch ex As Exception
             OUT_Result = TOCRTaskResult.TaskCreationError
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             taskCleanUP()
         Finally
             If _bCreated Then
@@ -330,7 +330,7 @@ Public Class OCRTask
             Next
             Directory.Delete(OCRTaskFileMan.getTaskFileDir(OUT_TaskID, False), True)      ' kill Task Dir and Output/Input Dir
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         _tracer.funcOut("TaskID: {0}", OUT_TaskID)
     End Sub
@@ -405,7 +405,7 @@ Public Class OCRTask
             OUT_Result = TOCRTaskResult.Unknown
         Catch ex As Exception
             _tracer.LogInfo("{0}: Fehler, siehe nachfolgende Exception!", OUT_TaskID)
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
 
         _tracer.funcOut("{0}: {1}", OUT_TaskID, OUT_Result = TOCRTaskResult.Unknown)
@@ -461,7 +461,7 @@ Public Class OCRTask
                 End If
             End If
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
             OUT_ErrorInfoText = OUT_ErrorInfoText & "| " & ex.Message
             OUT_Result = TOCRTaskResult.DispatchError
         Finally
@@ -472,7 +472,7 @@ Public Class OCRTask
                 End If
             Catch ex As Exception
 
-                _tracer.LogErr(ex)
+                _tracer.LogError(ex)
             End Try
 
             _tracer.funcOut("{4}: {0} | {1} | {2} | {3}", OUT_TaskID, IN_CallbackDLLPath, IN_CallbackClassName, IN_CallbackProcName, dispatchedFiles)
@@ -519,7 +519,7 @@ Public Class OCRTask
 
             Catch ex As Exception
                 ret = 1
-                _tracer.LogErr(ex)
+                _tracer.LogError(ex)
                 _tracer.LogErr("{0}: Ausnahmefehler bei {1}", OUT_TaskID, sShortInFileName)
                 Try
                     OUT_ErrorInfoText &= "|" & ex.Message
@@ -527,7 +527,7 @@ Public Class OCRTask
                     File.Copy(sFile, sOutFile, True)
                     OUT_ErrorInfoText &= String.Format("| 1:1 übernommen: {0}", sShortInFileName)
                 Catch ex1 As Exception
-                    _tracer.LogErr(ex1)
+                    _tracer.LogError(ex1)
                     ret = 1
                     sErr = sShortInFileName & " konnte nicht 1:1 übernommen werden! "
                     OUT_ErrorInfoText &= "| " & sErr
@@ -594,7 +594,7 @@ Public Class OCRTask
 
                 _tracer.LogInfo("callback complete... {0} | {1} | {2} | {3}", OUT_TaskID, IN_CallbackDLLPath, IN_CallbackClassName, IN_CallbackProcName)
             Catch ex As Exception
-                _tracer.LogErr(ex)
+                _tracer.LogError(ex)
                 Try
                     OUT_ErrorInfoText = OUT_ErrorInfoText & "| " & ex.Message
                     OUT_Result = TOCRTaskResult.CallbackError

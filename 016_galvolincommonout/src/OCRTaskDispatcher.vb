@@ -76,7 +76,7 @@ Public Class OCRTaskDispatcher
                 End If
                 sRes = "started"
             Catch ex As Exception
-                _tracer.LogErr(ex)
+                _tracer.LogError(ex)
             End Try
             _tracer.funcOut("{0}", sRes)
         End If
@@ -118,7 +118,7 @@ Public Class OCRTaskDispatcher
                 End If
             End While
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         Finally
             If _thMainLoop IsNot Nothing AndAlso bTimedOutToTerminate <> False Then
                 _tracer.LogInfo("Shutdown timeout, Dispatcher will be forced to terminate...")
@@ -199,7 +199,7 @@ Public Class OCRTaskDispatcher
                 End If
             End While
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         Finally
             _tracer.funcOut("stop running!")
         End Try
@@ -230,7 +230,7 @@ Public Class OCRTaskDispatcher
                 End If
             End SyncLock
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Public Class OCRTaskDispatcher
                 End If
             End SyncLock
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return sNextFile
     End Function
@@ -282,7 +282,7 @@ Public Class OCRTaskDispatcher
             End If
         Catch ex As Exception
             ' An exception is only logged. The file keeps whatever extension it had reached.
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         Finally
             _tracer.funcOut("Taskfile: {0}, result: {1}", sFileName, bDispatchingResult)
         End Try

@@ -64,7 +64,7 @@ Public Class OCRTaskErrorDispatcher
                 End If
             End SyncLock
         Catch ex As Exception
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
     End Sub
 
@@ -103,7 +103,7 @@ Public Class OCRTaskErrorDispatcher
             End If
         Catch ex As Exception
             ' An exception is only logged. The file keeps whatever extension it had reached.
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         Finally
             _tracer.funcOut("Taskfile: {0}, result: {1}", sFileName, bRequesterCallbackResult)
         End Try

@@ -236,7 +236,7 @@ Public Class OCRTaskFileMan
             End If
         Catch ex As Exception
             _tracer.LogInfo(sTaskID)
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return lstResults
     End Function
@@ -259,7 +259,7 @@ Public Class OCRTaskFileMan
             IO.File.Copy(sTaskFile, sResult)
         Catch ex As Exception
             _tracer.LogInfo(sTaskFile)
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return sResult
     End Function
@@ -271,7 +271,7 @@ Public Class OCRTaskFileMan
             serializeTo(task, sResult)
         Catch ex As Exception
             _tracer.LogInfo(task.OUT_TaskID)
-            _tracer.LogErr(ex)
+            _tracer.LogError(ex)
         End Try
         Return sResult
     End Function

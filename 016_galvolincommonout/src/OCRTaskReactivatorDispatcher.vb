@@ -112,7 +112,7 @@ Partial Public Class OCRTaskReactivatorDispatcher
                End If
            End SyncLock
        Catch ex As Exception
-           _tracer.LogErr(ex)
+           _tracer.LogError(ex)
        End Try
    End Sub
 
@@ -129,7 +129,7 @@ Partial Public Class OCRTaskReactivatorDispatcher
            ' Caught here so one unreadable task does not stop the sweep. The path is logged to
            ' identify it.
            _tracer.LogInfo(sTaskFile)
-           _tracer.LogErr(ex)
+           _tracer.LogError(ex)
        End Try
    End Sub
 
@@ -163,7 +163,7 @@ Partial Public Class OCRTaskReactivatorDispatcher
            End If
 
        Catch ex As Exception
-           _tracer.LogErr(ex)
+           _tracer.LogError(ex)
        Finally
            _tracer.funcOut("{0}: ", sTaskFileName)
        End Try
@@ -197,7 +197,7 @@ Partial Public Class OCRTaskReactivatorDispatcher
            End If
 
        Catch ex As Exception
-           _tracer.LogErr(ex)
+           _tracer.LogError(ex)
        Finally
            _tracer.funcOut("{0}: ", sTaskFileName)
        End Try

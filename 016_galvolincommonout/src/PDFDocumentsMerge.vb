@@ -1006,7 +1006,7 @@ Partial Public Class PDFDocumentsMerge
                     _handle = IntPtr.Zero
                 End If
                 If _mdTemp IsNot Nothing Then
-                    _mdTemp.release()
+                    CType(_mdTemp, IDisposable).Dispose()
                     _mdTemp = Nothing
                 End If
             End Sub

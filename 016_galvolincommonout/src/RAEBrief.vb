@@ -24,50 +24,50 @@ Public Class RAEBrief
 
         Public Property sAufrufendeProgrammfunktion As String
             Get
-                Return MyBase.Item("sAufrufendeProgrammFunktion")
+                Return MyBase.PropertyValue("sAufrufendeProgrammFunktion")
             End Get
             Set(value As String)
-                MyBase.Item("sAufrufendeProgrammFunktion") = value
+                MyBase.PropertyValue("sAufrufendeProgrammFunktion") = value
             End Set
         End Property
         Public Property sRaEpostGerichtsAktenNr As String
             Get
-                Return MyBase.Item("sRaEpostGerichtsAktenNr")
+                Return MyBase.PropertyValue("sRaEpostGerichtsAktenNr")
             End Get
             Set(value As String)
-                MyBase.Item("sRaEpostGerichtsAktenNr") = value
+                MyBase.PropertyValue("sRaEpostGerichtsAktenNr") = value
             End Set
         End Property
         Public Property sRaEpostAbsenderAktenNr As String
             Get
-                Return MyBase.Item("sRaEpostAbsenderAktenNr")
+                Return MyBase.PropertyValue("sRaEpostAbsenderAktenNr")
             End Get
             Set(value As String)
-                MyBase.Item("sRaEpostAbsenderAktenNr") = value
+                MyBase.PropertyValue("sRaEpostAbsenderAktenNr") = value
             End Set
         End Property
         Public Property sRaEPostEmpfaengerNummer As String
             Get
-                Return MyBase.Item("sRaEPostEmpfaengerNummer")
+                Return MyBase.PropertyValue("sRaEPostEmpfaengerNummer")
             End Get
             Set(value As String)
-                MyBase.Item("sRaEPostEmpfaengerNummer") = value
+                MyBase.PropertyValue("sRaEPostEmpfaengerNummer") = value
             End Set
         End Property
         Public Property sRaEpostEmpfaengerAktenNr As String
             Get
-                Return MyBase.Item("sRaEpostEmpfaengerAktenNr")
+                Return MyBase.PropertyValue("sRaEpostEmpfaengerAktenNr")
             End Get
             Set(value As String)
-                MyBase.Item("sRaEpostEmpfaengerAktenNr") = value
+                MyBase.PropertyValue("sRaEpostEmpfaengerAktenNr") = value
             End Set
         End Property
         Public Property sRaEpostBetreff As String
             Get
-                Return MyBase.Item("sRaEpostBetreff")
+                Return MyBase.PropertyValue("sRaEpostBetreff")
             End Get
             Set(value As String)
-                MyBase.Item("sRaEpostBetreff") = value
+                MyBase.PropertyValue("sRaEpostBetreff") = value
             End Set
         End Property
 
@@ -124,74 +124,74 @@ Public Class RAEBrief
 
         Public Property sDisableAutoSubject As String
             Get
-                Return MyBase.Item("sDisableAutoSubject")
+                Return MyBase.PropertyValue("sDisableAutoSubject")
             End Get
             Set(value As String)
-                MyBase.Item("sDisableAutoSubject") = value
+                MyBase.PropertyValue("sDisableAutoSubject") = value
             End Set
         End Property
         Public Property sErweiterteStellvertreterKonstanten As String
             Get
-                Return MyBase.Item("sErweiterteStellvertreterKonstanten")
+                Return MyBase.PropertyValue("sErweiterteStellvertreterKonstanten")
             End Get
             Set(value As String)
-                MyBase.Item("sErweiterteStellvertreterKonstanten") = value
+                MyBase.PropertyValue("sErweiterteStellvertreterKonstanten") = value
             End Set
         End Property
         Public Property sExtendedProxyArgs As String
             Get
-                Return MyBase.Item("sExtendedProxyArgs")
+                Return MyBase.PropertyValue("sExtendedProxyArgs")
             End Get
             Set(value As String)
-                MyBase.Item("sExtendedProxyArgs") = value
+                MyBase.PropertyValue("sExtendedProxyArgs") = value
             End Set
         End Property
         Public Property sFinishedFile As String
             Get
-                Return MyBase.Item("sFinishedFile")
+                Return MyBase.PropertyValue("sFinishedFile")
             End Get
             Set(value As String)
-                MyBase.Item("sFinishedFile") = value
+                MyBase.PropertyValue("sFinishedFile") = value
             End Set
         End Property
         Public Property sGKZ As String
             Get
-                Return MyBase.Item("sGKZ")
+                Return MyBase.PropertyValue("sGKZ")
             End Get
             Set(value As String)
-                MyBase.Item("sGKZ") = value
+                MyBase.PropertyValue("sGKZ") = value
             End Set
         End Property
         Public Property sRaEpostEmpfaengerName As String
             Get
-                Return MyBase.Item("sRaEpostEmpfaengerName")
+                Return MyBase.PropertyValue("sRaEpostEmpfaengerName")
             End Get
             Set(value As String)
-                MyBase.Item("sRaEpostEmpfaengerName") = value
+                MyBase.PropertyValue("sRaEpostEmpfaengerName") = value
             End Set
         End Property
         Public Property sRaEpostRtf As String
             Get
-                Return MyBase.Item("sRaEpostRtf")
+                Return MyBase.PropertyValue("sRaEpostRtf")
             End Get
             Set(value As String)
-                MyBase.Item("sRaEpostRtf") = value
+                MyBase.PropertyValue("sRaEpostRtf") = value
             End Set
         End Property
         Public Property sRaEpostText As String
             Get
-                Return MyBase.Item("sRaEpostText")
+                Return MyBase.PropertyValue("sRaEpostText")
             End Get
             Set(value As String)
-                MyBase.Item("sRaEpostText") = value
+                MyBase.PropertyValue("sRaEpostText") = value
             End Set
         End Property
         Public Property sAnsprechpartner As String
             Get
-                Return MyBase.Item("sAnsprechpartner")
+                Return MyBase.PropertyValue("sAnsprechpartner")
             End Get
             Set(value As String)
-                MyBase.Item("sAnsprechpartner") = value
+                MyBase.PropertyValue("sAnsprechpartner") = value
             End Set
         End Property
 
@@ -212,10 +212,10 @@ Public Class RAEBrief
 
         Public Property bNichtZippen As Boolean
             Get
-                Return MyBase.Item("bNichtZicken")
+                Return MyBase.PropertyValue("bNichtZicken")
             End Get
             Set(value As Boolean)
-                MyBase.Item("bNichtZicken") = value
+                MyBase.PropertyValue("bNichtZicken") = value
             End Set
         End Property
         Public Property bDeleteAttachments As Boolean

@@ -60,7 +60,7 @@ Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
           Dim streamClient As StreamString = New StreamString(_clientStream)
           Dim data2 As String = Nothing
           Using m As IO.MemoryStream = New IO.MemoryStream
-            Common.Serialization.XMLFileSerialization.SerializeType(Of IPCRequest)(data, m)
+            XMLFileSerialization.SerializeType(Of IPCRequest)(data, m)
             Dim bData As Byte() = m.ToArray
             data2 = System.Text.Encoding.Default.GetString(bData)
           End Using
@@ -70,7 +70,7 @@ Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
             Dim response As IPCRequest = Nothing
 
             Using m As IO.MemoryStream = New IO.MemoryStream(System.Text.Encoding.Default.GetBytes(data2))
-              response = Common.Serialization.XMLFileSerialization.DeserializeType(Of IPCRequest)(m)
+              response = XMLFileSerialization.DeserializeType(Of IPCRequest)(m)
             End Using
             If response IsNot Nothing Then
               If Not String.IsNullOrEmpty(response.SerializedException) Then
@@ -81,7 +81,7 @@ Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
                   Try
                     ex = TryCast(_formatter.Deserialize(m), Exception)
                   Catch ex2 As Exception
-                    Common.Helper.ErrorMessage(ex2, True)
+                    Helper.ErrorMessage(ex2, True)
                   End Try
 
                   If ex IsNot Nothing Then
@@ -99,12 +99,12 @@ Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
         Catch raEx As RAOutputException
           Dim inner As Exception = raEx
           Do While inner IsNot Nothing
-            Common.Helper.ErrorMessage(inner, True)
+            Helper.ErrorMessage(inner, True)
             inner = inner.InnerException
           Loop
           Throw
         Catch ioEx As IO.IOException
-          Common.Helper.ErrorMessage(ioEx, True)
+          Helper.ErrorMessage(ioEx, True)
           Thread.Sleep(2000)
           Dim pid_ As Integer = RemoteClient.ServerPID()
           If Not pid_.Equals(currentServerPID) Then
@@ -116,7 +116,7 @@ Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
           End If
 
         Catch ioEx As InvalidOperationException
-          Common.Helper.ErrorMessage(ioEx, True)
+          Helper.ErrorMessage(ioEx, True)
           Thread.Sleep(2000)
           Dim pid_ As Integer = RemoteClient.ServerPID()
           If Not pid_.Equals(currentServerPID) Then
@@ -133,7 +133,7 @@ Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
             If TypeOf ex2 Is InvalidOperationException OrElse
               TypeOf ex2 Is IO.IOException OrElse
               TypeOf ex2 Is OutOfMemoryException Then
-              Common.Helper.ErrorMessage(ex, True)
+              Helper.ErrorMessage(ex, True)
               Thread.Sleep(5000)
               Dim pid_ As Integer = RemoteClient.ServerPID()
               If Not pid_.Equals(currentServerPID) Then
@@ -290,7 +290,7 @@ Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
       End If
     Catch ex As AbandonedMutexException
       ' Thread/Process didn't release the mutex so it won't create a server
-      Common.Helper.ErrorMessage(ex, True)
+      Helper.ErrorMessage(ex, True)
     Finally
       Thread.EndCriticalRegion()
     End Try
@@ -322,7 +322,7 @@ Friend Class RemoteClient : Implements IDisposable, IRemoteFunctions
           Try
             _clientStream.Close()
           Catch ex As Exception
-            Common.Helper.ErrorMessage(ex, True)
+            Helper.ErrorMessage(ex, True)
           End Try
 
           _clientStream = Nothing

@@ -39,7 +39,7 @@ Public Class RemoteFileConversionObject
 #Region "Member-Variablen"
     Private _ExternObject As IRemoteFileConversion
     Private _RemoteFileConverionWrapper As RemoteFileConverionWrapper
-    Private _oTrace As New xptrace.XPTrace("RemoteFileConvObj")
+    Private _oTrace As New xptrace.XPTrace("RemoteFileConvObj", XPtraceAssemblyDebug.Output)
 #End Region
 
 
@@ -59,10 +59,10 @@ Public Class RemoteFileConversionObject
     Public Function IsConnected() As Boolean
         Try
             Dim nTest As Integer = _ExternObject.IsAlive
-            If _oTrace.RADebugFlag Then _oTrace.Monitor(, CStr(True)) ' Kommentar: Ist HostEntity installiert (als System-Task)?
+            If _oTrace.RADebugFlag Then _oTrace.Monitor(Nothing, CStr(True)) ' Kommentar: Ist HostEntity installiert (als System-Task)?
             Return True
         Catch
-            If _oTrace.RADebugFlag Then _oTrace.Monitor(, CStr(False)) ' Kommentar: Ist HostEntity installiert (als System-Task)?
+            If _oTrace.RADebugFlag Then _oTrace.Monitor(Nothing, CStr(False)) ' Kommentar: Ist HostEntity installiert (als System-Task)?
             Return False
         End Try
     End Function
@@ -94,7 +94,7 @@ Public Class RemoteFileConversionObject
 
     Private Sub Init()
         Try
-            If _oTrace.RADebugFlag(XPtraceSysDebug.Enter) Then _oTrace.Monitor(, "Initialisiere Remote Object")
+            If _oTrace.RADebugFlag(XPtraceSysDebug.Enter) Then _oTrace.Monitor(Nothing, "Initialisiere Remote Object")
             _RemoteFileConverionWrapper = New RemoteFileConverionWrapper
             ' An instance not implementing IRemoteFileConversion throws here and is handled
             ' like a load failure.
@@ -103,7 +103,7 @@ Public Class RemoteFileConversionObject
             Call Helper.ErrorMessage(ex, True)
 
         Finally
-            If _oTrace.RADebugFlag(XPtraceSysDebug.Leave) Then _oTrace.Monitor(, "Initialisierung abgeschlossen")
+            If _oTrace.RADebugFlag(XPtraceSysDebug.Leave) Then _oTrace.Monitor(Nothing, "Initialisierung abgeschlossen")
         End Try
     End Sub
 

@@ -39,8 +39,8 @@ Public Class StreamString
     ''' <returns>Den Inhalt des Streams</returns>
     Public Function ReadString() As String
 
-        If RADebugFlag(XPtraceSysDebug.RATraceModes) = True Then
-            Monitor("ReadString", String.Format("[{0}]", System.Threading.Thread.CurrentThread.ManagedThreadId))
+        If RemoteClient.ServiceTrace.RADebugFlag(XPtraceSysDebug.RATraceModes) = True Then
+            RemoteClient.ServiceTrace.Monitor("ReadString", String.Format("[{0}]", System.Threading.Thread.CurrentThread.ManagedThreadId))
         End If
 
         Try
@@ -72,8 +72,8 @@ Public Class StreamString
             Return Nothing
 
         Finally
-            If RADebugFlag(XPtraceSysDebug.RATraceSystemCalls) = True Then
-                Monitor("ReadString", String.Format("[{0}]", System.Threading.Thread.CurrentThread.ManagedThreadId))
+            If RemoteClient.ServiceTrace.RADebugFlag(XPtraceSysDebug.RATraceSystemCalls) = True Then
+                RemoteClient.ServiceTrace.Monitor("ReadString", String.Format("[{0}]", System.Threading.Thread.CurrentThread.ManagedThreadId))
             End If
         End Try
 
@@ -88,8 +88,8 @@ Public Class StreamString
     ''' <returns>Zeichenzahl der geschriebenen Zeichen</returns>
     Public Overloads Function WriteString(outString As String) As Integer
 
-        If RADebugFlag(XPtraceSysDebug.RATraceModes) = True Then
-            Monitor("WriteString", String.Format("[{0}]", System.Threading.Thread.CurrentThread.ManagedThreadId))
+        If RemoteClient.ServiceTrace.RADebugFlag(XPtraceSysDebug.RATraceModes) = True Then
+            RemoteClient.ServiceTrace.Monitor("WriteString", String.Format("[{0}]", System.Threading.Thread.CurrentThread.ManagedThreadId))
         End If
 
         Try
@@ -110,8 +110,8 @@ Public Class StreamString
             Return outBuffer.Length + 2
 
         Finally
-            If RADebugFlag(XPtraceSysDebug.RATraceSystemCalls) = True Then
-                Monitor("WriteString", String.Format("[{0}]", System.Threading.Thread.CurrentThread.ManagedThreadId))
+            If RemoteClient.ServiceTrace.RADebugFlag(XPtraceSysDebug.RATraceSystemCalls) = True Then
+                RemoteClient.ServiceTrace.Monitor("WriteString", String.Format("[{0}]", System.Threading.Thread.CurrentThread.ManagedThreadId))
             End If
         End Try
 

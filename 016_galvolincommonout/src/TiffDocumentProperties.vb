@@ -138,7 +138,7 @@ Public MustInherit Class MyReflectionBase
     ''' Matches public static or instance methods with names compared case-insensitively. It returns
     ''' Nothing when no instance is wrapped, and also for methods without a return value.
     ''' </summary>
-    Public Function ExecuteMethod(ByVal methodName As String, ByVal args() As Object) As Object
+    Public Function ExecuteMethod(ByVal methodName As String, ByVal ParamArray args() As Object) As Object
         If _Class IsNot Nothing Then
             Try
                 Return _Classtype.InvokeMember(methodName, System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Static _

@@ -2,6 +2,7 @@ Public Interface IOcrEngineInfo
 
   ReadOnly Property EngineName As String
   ReadOnly Property Version As String
+  ReadOnly Property Status As Boolean
 
   ReadOnly Property Settings As IEnumerable(Of OcrEngineSetting)
 

@@ -32,7 +32,7 @@ Public Class OcrEngineInfo
         End Get
     End Property
 
-    Public Property Status As Boolean
+    Public Property Status As Boolean Implements IOcrEngineInfo.Status
         Get
             Return _Status
         End Get

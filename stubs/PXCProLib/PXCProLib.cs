@@ -10,6 +10,8 @@ using PdfSharp.Drawing;
 using PdfSharp.Pdf;
 using PdfSharp.Pdf.IO;
 
+// A VB module in the SDK: its members are reached unqualified too.
+[Microsoft.VisualBasic.CompilerServices.StandardModule]
 public static class PXCProLib
 {
     public const int DS_OK = 0;
@@ -54,6 +56,8 @@ public static class PXCProLib
     {
         public int StartPage, EndPage, InsertBefore;
     }
+
+    public static readonly int PXCp_BMInfo_Size = Marshal.SizeOf(typeof(PXCp_BMInfo));
 
     private sealed class Doc
     {

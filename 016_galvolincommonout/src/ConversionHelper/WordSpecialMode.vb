@@ -98,7 +98,7 @@ Namespace ConversionHelper
         Public Sub [Exit]()
             ' _lock is read without a check, so Enter must have run and Dispose must not have run
             ' yet. Only a lock held by this process is released.
-            If _lock.LockType = LockType.Self Then
+            If _lock.LockType = Locks.LockType.Self Then
                 TeminateProcesses()
                 _lock.Unlock()
             End If

@@ -924,7 +924,7 @@ Namespace E_Porto
                         Dim xDoc As New System.Xml.XmlDocument()
                         xDoc.XmlResolver = Nothing
                         xDoc.LoadXml(sMessage)
-                        Dim arrXML As Xml.XmlNodeList
+                        Dim arrXML As System.Xml.XmlNodeList
 
                         For Each oFeld As SOAPFelder In oFelder.Values
                             arrXML = xDoc.GetElementsByTagName(oFeld.FeldName)

@@ -405,7 +405,7 @@ Namespace Printing
                         End Using
                     End Using
                 Catch ex As Exception
-                    _Tracer.LogErr(ex)
+                    _Tracer.LogError(ex)
                     wrapper.Exception = ex
                 Finally
                     FileSystem.KillFile(tmpXPSFile, False)

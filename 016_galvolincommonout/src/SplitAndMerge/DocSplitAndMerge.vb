@@ -116,7 +116,7 @@ Namespace SplitAndMerge
                 Dim theArgs As New ProgressChangedEventArgs(0, Me.Count - 1)
                 RaiseEvent ProgressChanged(Me, theArgs)
 
-                Dim theFileConversion As New fileConversion.FileConversion
+                Dim theFileConversion As New FileConversion
                 lCount = 0
                 For Each fullpathOriginal As String In Me
                     lCount += 1
@@ -139,7 +139,7 @@ Namespace SplitAndMerge
 
         Public Function ___startOperation___() As Integer
             Dim fullpathTempTiff As String = General.FileSystem.GetTempFile(".tif", "DSAM")
-            Dim fctTIFF As fileConversion.FileConversion
+            Dim fctTIFF As FileConversion
             Dim lCount As Integer
             Try
                 Call validateParametersAndOptions()
@@ -147,7 +147,7 @@ Namespace SplitAndMerge
                 Dim theArgs As New ProgressChangedEventArgs(0, Me.Count - 1)
                 RaiseEvent ProgressChanged(Me, theArgs)
 
-                fctTIFF = New fileConversion.FileConversion()
+                fctTIFF = New FileConversion()
 
                 lCount = 0
                 For Each fullpathOriginal As String In Me

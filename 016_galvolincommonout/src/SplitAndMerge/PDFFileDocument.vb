@@ -160,7 +160,7 @@ Namespace SplitAndMerge
                 Dim theExt As String = Path.GetExtension(sFilename).ToLower
                 If theExt <> ".pdf" Then
                     sConverted = General.FileSystem.GetTempFile(Me.DefaultExt, "PFD")
-                    Using fctToFile As New fileConversion.FileConversion()
+                    Using fctToFile As New FileConversion()
                         sConverted = fctToFile.ConvertToPDF(sFilename, sConverted)
                     End Using
 

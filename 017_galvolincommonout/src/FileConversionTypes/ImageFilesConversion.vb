@@ -280,8 +280,8 @@ Namespace FileConversionTypes
 
         Private Sub AddImageToPDF_org(ByVal e As ImagePageOperationArgs, ByVal userdata As Object)
             Dim objpdf As AddImageToPDFData = CType(userdata, AddImageToPDFData)
-            Dim imageBitmap As System.Drawing.Bitmap = CType(e.Image, Drawing.Bitmap)
-            Dim oImage As Drawing.Image = e.Image
+            Dim imageBitmap As System.Drawing.Bitmap = CType(e.Image, System.Drawing.Bitmap)
+            Dim oImage As System.Drawing.Image = e.Image
             Dim imageHandle As IntPtr
 
             Dim i As Integer = 0
@@ -300,10 +300,10 @@ Namespace FileConversionTypes
                             clsDebug.Monitor("AddImageToPDF", $"Image {oImage.Width}x{oImage.Height} ist zu groß und wird verkleinert...")
                         End If
 
-                        Dim s1 As Drawing.Image = oImage.GetThumbnailImage(CInt(oImage.Width / 2), CInt(oImage.Height / 2), Nothing, (IntPtr.Zero))
+                        Dim s1 As System.Drawing.Image = oImage.GetThumbnailImage(CInt(oImage.Width / 2), CInt(oImage.Height / 2), Nothing, (IntPtr.Zero))
                         oImage.Dispose()
                         oImage = s1
-                        imageBitmap = CType(oImage, Drawing.Bitmap)
+                        imageBitmap = CType(oImage, System.Drawing.Bitmap)
 
                         If clsDebug.RADebugFlag Then
                             clsDebug.Monitor("AddImageToPDF", $"Image wurde auf {oImage.Width}x{oImage.Height} verkleinert.")

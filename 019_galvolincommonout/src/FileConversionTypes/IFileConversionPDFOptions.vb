@@ -18,5 +18,6 @@ Namespace FileConversionTypes
         Landscape
         Portrait
         Predefined
+        [Default]
     End Enum
 End Namespace

@@ -244,7 +244,7 @@ Namespace Printing.PrintController
                 Select Case _PrintingBounds
                     Case galvolin.common.out.Printing.PrintingBounds.PageBounds
                     ' nothing to do ...
-                    Case galvolin.common.out.Printing.PrintingBounds.PrintableArea
+                    Case galvolin.common.out.Printing.PrintingBounds.PrintableBounds
                         boundingrectangle = e.PageSettings.PrintableArea
                         ' We need to rotate bounding rectangle when paper is in Landscape mode
                         ' because System.Drawing.Metafile object does not rotate anything
@@ -253,7 +253,7 @@ Namespace Printing.PrintController
                 End Select
 
                 ' Der Druckbereich muss An das Zielformat angepasst werden
-                myRecord = New RAMain.RECT(0, 0, CInt(boundingrectangle.Width * 25.4 * PageScale), CInt(boundingrectangle.Height * 25.4 * PageScale))
+                myRecord = New RAMain.RECT With {.Left = 0, .Top = 0, .Right = CInt(boundingrectangle.Width * 25.4 * PageScale), .Bottom = CInt(boundingrectangle.Height * 25.4 * PageScale)}
 
                 ' Reset for every page so a name from an earlier page never reaches
                 ' CreateEnhMetaFile.

@@ -171,7 +171,7 @@ Public Class PDFPrintDocument
                 ' The previous renderer is released before it is replaced.
                 If Not _renderer Is Nothing Then _renderer.ReleaseInstance()
                 ' The renderer always targets printing, whatever RenderTarget holds.
-                _renderer = New PDFTronLib.PDFFilesRenderer(_PDFRendererFactory) With {.RenderTarget = PDFTronLib.PFDFilesRenderer.EnumRenderTarget.eRenderTarget_Printing}
+                _renderer = New PDFTronLib.PDFFilesRenderer(_PDFRendererFactory) With {.RenderTarget = PFDFilesRenderer.EnumRenderTarget.eRenderTarget_Printing}
                 _renderer.Filename = Value
                 _renderer.LoadFile()
             End If
@@ -308,10 +308,10 @@ Public Class PDFPrintDocument
 
                 Dim cr As New PXCVLib.PXV_CommonRenderParameters
 
-                Dim WholePageRect As New RECT(rect2print.Left _
-                , rect2print.Top _
-                , rect2print.Left + rect2print.Width _
-                , rect2print.Top + rect2print.Height)
+                Dim WholePageRect As New RECT With {.Left = rect2print.Left _
+                , .Top = rect2print.Top _
+                , .Right = rect2print.Left + rect2print.Width _
+                , .Bottom = rect2print.Top + rect2print.Height}
 
                 cr.flags = m_eRenderParametersFlags
                 cr.RenderTarget = m_eRenderTarget
@@ -382,7 +382,7 @@ Public Class PDFPrintDocument
 
                 'Use only if your clients don't like print cache
                 ' ... _RenderPage (on) actually don't build up print cache
-                PXCVLib.PXCV_ReleasePageCachedData(m_Doc, page, PXCVLib.PXV_FreeCachedData.PXF_CachedPageImages Or PXCVLib.PXV_FreeCachedData.PXF_CachedTextObjects)
+                PXCVLib.PXCV_ReleasePageCachedData(m_Doc, page, PXCVLib.PXCV_ReleaseCachedDataFlags.pxvrcd_ReleaseDocumentImages Or PXCVLib.PXCV_ReleaseCachedDataFlags.pxvrcd_ReleaseDocumentFonts)
             End If
 
             Return True

@@ -1,0 +1,2 @@
+' 016 uses this assembly's Friend types (PXCVLib, PDFTronLib.PDFDocumentsMerge).
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("galvolin.common.out")>
