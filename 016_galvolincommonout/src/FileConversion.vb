@@ -926,7 +926,7 @@ Public Class FileConversion
                                 If File.Exists(sDestFile) Then General.FileSystem.KillFile(sDestFile, False)
                                 ' An existing destination was deleted before this call. On failure
                                 ' the result is String.Empty.
-                                If eBrief.CreateEBrief(sDestFile) = ErrorCodes.SUCCESS Then
+                                If eBrief.CreateEBrief(sDestFile) = RAEBriefNoDialog.CREATE_EBRIEF.CREATE_EBRIEF_OK Then
                                 Else
                                     sDestFile = String.Empty
                                 End If

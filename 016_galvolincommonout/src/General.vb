@@ -279,7 +279,7 @@ Friend Module Helper
 
         Try
             ' Any exception from detection is swallowed and the default is returned.
-            Result = SELVOLIO.SA.Core.TextFileEncodingDetector.DetectTextFileEncoding(sFilePath)
+            Result = SELVOLIO.SA.Core.EncodingDetector.GetEncoding(SELVOLIO.SA.Core.EncodingDetector.FromFile(sFilePath))
 
             'Wenn Null retournert wird, der default verwenden
             If Result Is Nothing Then

@@ -73,7 +73,7 @@ Friend Class MSPowerPointWrapper
                 If mMain.clsDebug.RADebugFlag(XPtraceSysDebug.rtError) Then
                     mMain.clsDebug.Monitor("MSPowerPointWrapper.SourceFile", ex.Message)
                 End If
-                Throw New contracts.Exceptions.RAPrinterException(Exceptions.RAPrinterExceptionsType.ERR_RAPRINT_OPENDOC, ex)
+                Throw New contracts.Exceptions.RAPrinterException(contracts.Exceptions.RAPrinterExceptionsType.ERR_RAPRINT_OPENDOC, ex)
             Finally
                 If mMain.clsDebug.RADebugFlag(XPtraceSysDebug.rtFuncEnd) Then
                     mMain.clsDebug.Monitor("MSPowerPointWrapper.SourceFile")
@@ -113,7 +113,7 @@ Friend Class MSPowerPointWrapper
                 If mMain.clsDebug.RADebugFlag(XPtraceSysDebug.rtError) Then
                     mMain.clsDebug.Monitor("MSPowerPointWrapper.PrinterName", ex.Message)
                 End If
-                Throw New contracts.Exceptions.RAPrinterException(Exceptions.RAPrinterExceptionsType.ERR_RAPRINT_CANTSETPRINTER, ex)
+                Throw New contracts.Exceptions.RAPrinterException(contracts.Exceptions.RAPrinterExceptionsType.ERR_RAPRINT_CANTSETPRINTER, ex)
             Finally
                 If mMain.clsDebug.RADebugFlag(XPtraceSysDebug.rtFuncEnd) Then
                     mMain.clsDebug.Monitor("MSPowerPointWrapper.PrinterName")

@@ -31,15 +31,15 @@ Public Class MsgHelper
             mail.BodyHtml = msg.BodyHtml
             mail.BodyRtf = msg.BodyRtf
             mail.BodyText = msg.BodyText
-            mail.SentOn = msg.SentOn
+            mail.SentOn = msg.SentOn?.LocalDateTime
 
             ' Importance is matched by numeric value between the two libraries' enums. A missing
             ' or unmatched value keeps MsgKit's default.
-            If msg.Importance.HasValue AndAlso CInt(msg.Importance) = MsgReader.Outlook.MessageImportance.IMPORTANCE_HIGH Then
+            If msg.Importance.HasValue AndAlso CInt(msg.Importance) = MsgReader.Outlook.MessageImportance.High Then
                mail.Importance = MsgKit.Enums.MessageImportance.IMPORTANCE_HIGH
-            ElseIf msg.Importance.HasValue AndAlso CInt(msg.Importance) = MsgReader.Outlook.MessageImportance.IMPORTANCE_LOW Then
+            ElseIf msg.Importance.HasValue AndAlso CInt(msg.Importance) = MsgReader.Outlook.MessageImportance.Low Then
                mail.Importance = MsgKit.Enums.MessageImportance.IMPORTANCE_LOW
-            ElseIf msg.Importance.HasValue AndAlso CInt(msg.Importance) = MsgReader.Outlook.MessageImportance.IMPORTANCE_NORMAL Then
+            ElseIf msg.Importance.HasValue AndAlso CInt(msg.Importance) = MsgReader.Outlook.MessageImportance.Normal Then
                mail.Importance = MsgKit.Enums.MessageImportance.IMPORTANCE_NORMAL
             End If
 
