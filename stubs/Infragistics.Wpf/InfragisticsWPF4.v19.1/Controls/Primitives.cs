@@ -18,6 +18,9 @@ namespace Infragistics.Controls.Editors.Primitives
     /// <summary>The row of cells of one multi-column combo item.</summary>
     public class ComboCellsPanel : StackPanel { }
 
+    /// <summary>The header cell of a multi-column combo's column.</summary>
+    public class ComboHeaderCellControl : ContentControl { }
+
     /// <summary>One cell of a multi-column combo row.</summary>
     public class ComboCellControl : ContentControl
     {
