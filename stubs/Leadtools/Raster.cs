@@ -47,7 +47,7 @@ namespace Leadtools
         }
         internal Bitmap Current { get { lock (Sync) return Pages[_page - 1]; } set { lock (Sync) Pages[_page - 1] = value; } }
         internal Bitmap CurrentGet() => Current;
-        internal void CurrentSet(Bitmap b) { var old = Current; Current = b; b.SetResolution(XResolution, YResolution); if (!ReferenceEquals(old, b)) old.Dispose(); }
+        internal void CurrentSet(Bitmap b) { var old = Current; Current = b; if (XResolution > 0 && YResolution > 0) b.SetResolution(XResolution, YResolution); if (!ReferenceEquals(old, b)) old.Dispose(); }
         public int Width => Current.Width;
         public int Height => Current.Height;
         public int XResolution { get; set; } = 96;
@@ -156,7 +156,7 @@ namespace Leadtools.Codecs
         {
             if (FrameCount(img) > 1) img.SelectActiveFrame(FrameDimension.Page, index);
             var bmp = new Bitmap(img.Width, img.Height, PixelFormat.Format32bppArgb);
-            bmp.SetResolution(img.HorizontalResolution, img.VerticalResolution);
+            if (img.HorizontalResolution > 0 && img.VerticalResolution > 0) bmp.SetResolution(img.HorizontalResolution, img.VerticalResolution);
             using (var g = Graphics.FromImage(bmp)) g.DrawImage(img, 0, 0, img.Width, img.Height);
             return bmp;
         }
@@ -236,6 +236,7 @@ namespace Leadtools.Codecs
                     first.Param[0] = new EncoderParameter(Encoder.SaveFlag, (long)EncoderValue.MultiFrame);
                     first.Param[1] = new EncoderParameter(Encoder.Compression, compression);
                     prepared[0].Save(fileName, codec, first);
+                    if (prepared.Count == 1) return;
                     using (var next = new EncoderParameters(2))
                     {
                         next.Param[0] = new EncoderParameter(Encoder.SaveFlag, (long)EncoderValue.FrameDimensionPage);
@@ -268,7 +269,7 @@ namespace Leadtools.Codecs
         internal static Bitmap ToBitonal(Bitmap src)
         {
             var dst = new Bitmap(src.Width, src.Height, PixelFormat.Format1bppIndexed);
-            dst.SetResolution(src.HorizontalResolution, src.VerticalResolution);
+            if (src.HorizontalResolution > 0 && src.VerticalResolution > 0) dst.SetResolution(src.HorizontalResolution, src.VerticalResolution);
             var data = dst.LockBits(new Rectangle(0, 0, dst.Width, dst.Height), ImageLockMode.WriteOnly, PixelFormat.Format1bppIndexed);
             var row = new byte[data.Stride];
             for (int y = 0; y < src.Height; y++)
@@ -307,7 +308,7 @@ namespace Leadtools.Drawing
         public static RasterImage ConvertFromImage(Image image, ConvertFromImageOptions options)
         {
             var bmp = new Bitmap(image.Width, image.Height, PixelFormat.Format32bppArgb);
-            bmp.SetResolution(image.HorizontalResolution, image.VerticalResolution);
+            if (image.HorizontalResolution > 0 && image.VerticalResolution > 0) bmp.SetResolution(image.HorizontalResolution, image.VerticalResolution);
             using (var g = Graphics.FromImage(bmp)) g.DrawImage(image, 0, 0, image.Width, image.Height);
             return new RasterImage(bmp);
         }
