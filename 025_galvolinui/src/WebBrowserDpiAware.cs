@@ -77,7 +77,7 @@ namespace galvolin.ui
 		{
 			// Flags are OR-ed onto what the host passed in so its existing settings are kept while
 			// the 3D border is dropped and themed controls are used.
-			info.dwFlags = info.dwFlags | (uint)DOCHOSTUIFLAG.NO3DBORDER | (uint)DOCHOSTUIFLAG.THEME;
+			info.dwFlags = info.dwFlags | (uint)DOCHOSTUIFLAG.DOCHOSTUIFLAG_NO3DBORDER | (uint)DOCHOSTUIFLAG.DOCHOSTUIFLAG_THEME;
 		}
 
 

@@ -1,10 +1,8 @@
 using System;
-using RaCommon;
 using talrevik.central;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using RAData;
 
 namespace galvolin.ui
 {
@@ -118,7 +116,8 @@ namespace galvolin.ui
             HMVERFAHREN,
             HMNACHRICHTEN,
             HMBERECHNUNGEN,
-            HMZV
+            HMZV,
+            Standard
         }
         public enum BtnStyle
         {

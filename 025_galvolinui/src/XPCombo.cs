@@ -5,7 +5,6 @@ using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using System.ComponentModel;
-using talrevik.central.global_definitions.interfaces;
 using galvolin.common.contracts;
 
 namespace galvolin.ui

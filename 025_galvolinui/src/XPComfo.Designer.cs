@@ -3,7 +3,7 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using Selvolio.Central.ComponentModel;
+using talrevik.central.Core;
 
 namespace galvolin.ui
 {

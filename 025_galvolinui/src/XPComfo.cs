@@ -6,7 +6,7 @@ using System.Data;
 using System.Windows.Forms;
 using System.Drawing.Design;
 
-using Selvolio.Central.ComponentModel;
+using talrevik.central.Core;
 using galvolin.ui.ComfoBtnEdit;
 
 namespace galvolin.ui

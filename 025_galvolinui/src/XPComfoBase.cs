@@ -11,7 +11,7 @@ using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using System.Windows.Forms.Design;
-using Selvolio.Central.ComponentModel;
+using talrevik.central.Core;
 using galvolin.common.contracts;
 
 
@@ -35,7 +35,7 @@ namespace galvolin.ui
         private bool _withCheckboxes;
         internal bool _withNumSelect;
         private bool _ersterEintragAlle;
-        private bool _ersterEintragLeer;
+        internal bool _ersterEintragLeer;
         private bool _useOnlyFirstCol;
         private bool _multiLine;
         private bool _showAllData;
@@ -43,7 +43,7 @@ namespace galvolin.ui
 
         #region fields for internal use
         internal galvolin.common.contracts.XPMasken _maske;
-        private string _sComment;
+        internal string _sComment;
         internal string _sEnum;
         internal string _sFilename;        
         internal string _sFilenameComplete = "";
@@ -69,7 +69,7 @@ namespace galvolin.ui
         internal int _iCols;
         internal int _iTextCol;
         internal int _iColorCol;
-        private int _iMaxRows = -1;
+        internal int _iMaxRows = -1;
         internal int _iDefaultIndex = -1;
         internal string _sMaxLength;
         internal bool _bAutomAufklappen;        
@@ -78,7 +78,7 @@ namespace galvolin.ui
         /// stale", and OnDrawItem recalculates before drawing. The size 20 must stay in step with
         /// the copy loop in CopyFrom.
         /// </summary>
-        private int[] _arrWidth = new int[20];
+        internal int[] _arrWidth = new int[20];
         /// <summary>
         /// One-based column numbers taken from "View=" (e.g. "View=1+3" gives 1 and 3). When the
         /// list is empty, every column is drawn.
@@ -1006,7 +1006,7 @@ namespace galvolin.ui
             return result;
         }
 
-        private void readMaskenDataUserdef()
+        internal void readMaskenDataUserdef()
         {
             try
             {

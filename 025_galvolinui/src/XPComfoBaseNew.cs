@@ -7,7 +7,7 @@ using System.ComponentModel;
 using System.Windows.Forms.Design;
 using System.Windows.Forms;
 using Selvolio;
-using Selvolio.Central.ComponentModel;
+using talrevik.central.Core;
 using galvolin.common.contracts;
 namespace galvolin.ui
 {

@@ -14,7 +14,7 @@ namespace galvolin.ui
 
     using ra.data.mask;
 
-    using Selvolio.Central.ComponentModel;
+    using talrevik.central.Core;
     #endregion using
 
     [DesignerCategory("galvolin.ui")]

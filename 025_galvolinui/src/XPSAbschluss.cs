@@ -9,7 +9,6 @@ using System.Drawing.Design;
 using System.Drawing.Imaging;
 using System.IO;
 
-using talrevik.central.definitions;
 
 namespace galvolin.ui
  {
@@ -252,7 +251,7 @@ namespace galvolin.ui
 		{
 			// The general ButtonClick is raised through EventHelper.FireAndForgetEvent rather than
 			// invoked directly on this line.
-			Selvolio.Central.ComponentModel.EventHelper.FireAndForgetEvent(ButtonClick, new object[] { sender, e });
+			talrevik.central.Core.EventHelper.FireAndForgetEvent(ButtonClick, new object[] { sender, e });
 		}
         Form _fParent = null;
         bool bButtonsMitText;

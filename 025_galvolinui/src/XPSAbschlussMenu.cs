@@ -621,7 +621,7 @@ namespace galvolin.ui {
 		/// <param name="e"></param>
 		private void newBtn_Click(object sender, EventArgs e) {
 			// Clicks are forwarded through the shared helper with sender and arguments unchanged.
-			Selvolio.Central.ComponentModel.EventHelper.FireAndForgetEvent(ButtonClick, new object[] { sender, e });
+			talrevik.central.Core.EventHelper.FireAndForgetEvent(ButtonClick, new object[] { sender, e });
 		}
 		protected void newBtn_VisibleChanged(object sender, EventArgs e) {
 			if (

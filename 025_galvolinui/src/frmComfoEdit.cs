@@ -1,9 +1,4 @@
-using HtmlRenderer.Entities;
 using Selvolio.Central;
-using Selvolio.Central.Help;
-using Selvolio.ra;
-using talrevik.central.routines;
-using talrevik.core.contracts;
 using galvolin.common.contracts;
 using System;
 using System.Diagnostics;

@@ -294,7 +294,7 @@ namespace galvolin.ui
         protected override void OnShown(EventArgs e)
         {
             base.OnShown(e);
-            if (RARuntime.Instance.get_RADat(RARuntime.RADAT.MENÜHILFE).Contains(RARuntime.RADAT_MENUEHILFE_POSDIALOG.Desc))
+            if (RARuntime.Instance.get_RADat(RADAT.MENÜHILFE).Contains(RADAT.MENUEHILFE_POSDIALOG))
             {
                 try
                 {

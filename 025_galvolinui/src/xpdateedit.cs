@@ -1,5 +1,4 @@
 using System;
-using galvolin.helper;
 using System.Drawing;
 using System.Collections;
 using System.Text.RegularExpressions;

@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using System.IO;
 using System.Drawing.Imaging;
 using System.Drawing;
-using RA.Data.Mask;
 using System.ComponentModel;
 
 namespace galvolin.ui.wdm

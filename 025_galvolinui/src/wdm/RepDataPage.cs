@@ -5,7 +5,6 @@ using System.Linq;
 using System.Text;
 using System.Drawing;
 using System.Timers;
-using Selvolio.Central.Sec;
 using Control = System.Windows.Forms.Control;
 using Timer = System.Timers.Timer;
 

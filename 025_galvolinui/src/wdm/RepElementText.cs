@@ -8,7 +8,6 @@ namespace galvolin.ui.wdm
     using talrevik.central.global.definitions;
     using System.Windows.Forms;
     using TheArtOfDev.HtmlRenderer.WinForms;
-    using TheArtOfDev.HtmlRenderer.Core.Entities;
 
     /// <summary>
     /// Paints text that can carry inline codes, each starting with char 5, for size, bold,
