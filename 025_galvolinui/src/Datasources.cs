@@ -206,9 +206,8 @@ namespace galvolin.ui
       {
         if (globalFiles != null && globalFiles.Length > 0)
         {
-          // Union only removes identical full paths, so the same file name in both folders shows
-          // up twice.
-          files = localFiles.Union(globalFiles).ToArray();
+          // A form in the pool's folder stands for the global one of the same file name.
+          files = localFiles.Concat(globalFiles.Where(g => !localFiles.Any(l => string.Equals(Path.GetFileName(l), Path.GetFileName(g), StringComparison.OrdinalIgnoreCase)))).ToArray();
         }
         else
         {

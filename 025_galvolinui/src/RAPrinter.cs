@@ -265,10 +265,9 @@ namespace galvolin.ui
 				}
 				while (pos > 0)
 				{
-					// Replaces every "^Frist" + the day count at once. "^Frist1" also matches the
-					// start of "^Frist14", so with mixed counts the shorter one can consume part
-					// of a longer one.
-					aktRTF.Rtf = aktRTF.Rtf.Replace("^Frist" + tage, DateTime.Today.AddDays(tage).ToShortDateString());
+					// Replaces every "^Frist" + these digits at once; a placeholder with more
+					// digits ("^Frist14" when "^Frist1" is replaced) is left for its own turn.
+					aktRTF.Rtf = System.Text.RegularExpressions.Regex.Replace(aktRTF.Rtf, @"\^Frist" + fristtage + @"(?!\d)", DateTime.Today.AddDays(tage).ToShortDateString());
 
 					// After each replacement the scan restarts from the top. A "^Frist" with no
 					// digits after it stops the loop; if it sits near the end of the text,
@@ -693,7 +692,7 @@ namespace galvolin.ui
         {
             // The margins are in hundredths of an inch, so 50 is half an inch on every side.
             DefaultPageSettings.Margins = new Margins(50, 50, 50, 50);
-            m_tray_list = new List<string>();
+            m_tray_list = UIGlobalVars.GetTrayList(PrinterSettings.PrinterName);
             // The printer list is read once here; printers added later are not accepted by PName
             // until a new instance is created.
             m_printer_list = UIGlobalVars.GetPrinterList();
@@ -732,6 +731,7 @@ namespace galvolin.ui
                     {
                         PrinterSettings.PrinterName = sLastPrinter;
                     }
+                    m_tray_list = UIGlobalVars.GetTrayList(PrinterSettings.PrinterName);
                     if (PrinterSettings.IsValid)
                     {
                         // The event also fires when an unknown name led to a fallback, so
@@ -898,8 +898,7 @@ namespace galvolin.ui
         {
             get
             {
-                // The tray list is created empty and never filled here, so this returns -1 and the
-                // setter does nothing unless the list is filled somewhere else.
+                // The tray list holds the paper sources of the current printer.
                 if (m_tray_list != null)
                 {
                     if (m_tray_list.Contains(m_inputTrayName))
