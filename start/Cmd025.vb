@@ -8,6 +8,16 @@ Imports galvolin.ui.wdm
 ''' shown (under Xvfb); a last number argument closes them after that many ms (OK is pressed).</summary>
 Public Module Cmd025
 
+    ''' <summary>The suite runs in German (dates dd.MM.yyyy, decimal comma) on Windows, as on its users' machines.</summary>
+    Private Sub German025()
+        ' The forms ask Windows for its product name (HKLM); Mono's registry is given the one of the suite's platform.
+        Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion")
+            If key.GetValue("ProductName") Is Nothing Then key.SetValue("ProductName", "Windows 10 Pro")
+        End Using
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("de-DE")
+    End Sub
+
     Private Function CloseMs025(args As String(), required As Integer) As Integer
         Return If(args.Length > required AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
     End Function
@@ -48,6 +58,7 @@ Public Module Cmd025
 
     <Command("ui-info", "<prompt> [title] [icon] [check] [close-ms]  XPInfo.ShowDialog (icon: Information, Warning, Error, Question, ...; check ticks the box) -> result")>
     Public Function Info025(args As String()) As Integer
+        German025()
         Need(args, 1, "ui-info <prompt> [title] [icon] [check] [close-ms]")
         Dim tick = args.Skip(1).Contains("check")
         Dim texts = args.Take(args.Length - If(CloseMs025(args, 1) > 0, 1, 0)).Where(Function(a) a <> "check").ToArray()
@@ -60,6 +71,7 @@ Public Module Cmd025
 
     <Command("ui-comfo", "<mask-id> [new]  pick list of a mask from mas\masken.dat (XPComfo, or XPComfoNew over ra.data.mask): settings and entries")>
     Public Function Comfo025(args As String()) As Integer
+        German025()
         Need(args, 1, "ui-comfo <mask-id> [new]")
         Dim items As IEnumerable
         Using form As New Form()
@@ -86,6 +98,7 @@ Public Module Cmd025
 
     <Command("ui-comfo-edit", "<mask-id> [add-entry] [close-ms]  edit dialog of a pick list (frmComfoEdit via XPComfo.ShowEditDlg); OK saves the mask file")>
     Public Function ComfoEdit025(args As String()) As Integer
+        German025()
         Need(args, 1, "ui-comfo-edit <mask-id> [add-entry] [close-ms]")
         Dim ms = CloseMs025(args, 1)
         Dim entry = If(args.Length > 1 AndAlso Not (args.Length = 2 AndAlso ms > 0), args(1), Nothing)
@@ -100,7 +113,7 @@ Public Module Cmd025
                                            timer.Dispose()
                                            Dim dlg = Application.OpenForms.OfType(Of frmComfoEdit)().FirstOrDefault()
                                            If dlg Is Nothing Then Return
-                                           Dim grid = Descendants025(dlg).OfType(Of XPGrid)().First()
+                                           Dim grid = DirectCast(GetType(frmComfoEdit).GetField("Grid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dlg), XPGrid)
                                            If entry IsNot Nothing Then
                                                Dim cells = entry.Split(CChar(vbTab))
                                                grid.Rows.Add(cells.Cast(Of Object)().Take(grid.ColumnCount).ToArray())
@@ -125,6 +138,7 @@ Public Module Cmd025
 
     <Command("ui-entry", "<date|month|amount> <text> [close-ms]  type a text into XPDateEdit / XPBetrag and leave the field -> value")>
     Public Function Entry025(args As String()) As Integer
+        German025()
         Need(args, 2, "ui-entry <date|month|amount> <text> [close-ms]")
         Using form As New Form With {.Text = "ui-entry"}
             Dim field As TextBox
@@ -189,22 +203,42 @@ Public Module Cmd025
         Return 0
     End Function
 
-    ''' <summary>Prints the document of a RAPrinter into page images (no printer needed) and reports the pages.</summary>
+    ''' <summary>Prints into page images (A4 at 100 dpi) instead of a printer, which this machine has none of.</summary>
+    Private Class PageImages025
+        Inherits Printing.PrintController
+        Public ReadOnly Pages As New List(Of Bitmap)
+        Private _g As Graphics
+
+        Public Overrides Function OnStartPage(document As Printing.PrintDocument, e As Printing.PrintPageEventArgs) As Graphics
+            Dim page As New Bitmap(827, 1169)
+            Pages.Add(page)
+            _g = Graphics.FromImage(page)
+            _g.Clear(Color.White)
+            Return _g
+        End Function
+
+        Public Overrides Sub OnEndPage(document As Printing.PrintDocument, e As Printing.PrintPageEventArgs)
+            _g.Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>Prints the document of a RAPrinter (PDrucken) into page images and reports the pages.</summary>
     Private Sub PrintPages025(rap As RAPrinter, outPng As String)
-        Dim preview As New Printing.PreviewPrintController()
-        rap.PrintController = preview
-        Dim pages As New List(Of Printing.PreviewPageInfo)
-        AddHandler rap.EndPrint, Sub() pages.AddRange(preview.GetPreviewPageInfo())
+        Dim pages As New PageImages025()
+        rap.PrintController = pages
+        ' Without an installed printer the document reports its error in a message box: it is closed after 2 s.
+        PressOkAfter025(2000)
         rap.PDrucken(0)
-        Console.WriteLine("Pages printed: " & pages.Count)
-        If pages.Count > 0 AndAlso Not String.IsNullOrEmpty(outPng) Then
-            pages(0).Image.Save(outPng, Drawing.Imaging.ImageFormat.Png)
+        Console.WriteLine("Printer: " & If(rap.PrinterSettings.IsValid, rap.PrinterSettings.PrinterName, "(none installed)") & " | pages printed: " & pages.Pages.Count)
+        If pages.Pages.Count > 0 AndAlso Not String.IsNullOrEmpty(outPng) Then
+            pages.Pages(0).Save(outPng, Drawing.Imaging.ImageFormat.Png)
             Console.WriteLine("Page 1: " & outPng)
         End If
     End Sub
 
     <Command("ui-block", "<file.rtf|.txt> [$VAR=value ...] [out.png]  RAPrinter text block: change, fill ^FristNN and $WZ, print (page images), text")>
     Public Function Block025(args As String()) As Integer
+        German025()
         Need(args, 1, "ui-block <file.rtf|.txt> [$VAR=value ...] [out.png]")
         Dim rap As New RAPrinter()
         rap.BLoadBlockFile(args(0), False)
@@ -219,6 +253,7 @@ Public Module Cmd025
 
     <Command("ui-form", "<file> [formular-typ] [VAR=value ...] [out.png]  RAPrinter WDM form from the pool: variables, fill, print (page images)")>
     Public Function Form025(args As String()) As Integer
+        German025()
         Need(args, 1, "ui-form <file> [formular-typ] [VAR=value ...] [out.png]")
         Dim rap As New RAPrinter()
         Dim typ = If(args.Length > 1 AndAlso IsNumeric(args(1)), CInt(args(1)), 2)
@@ -241,6 +276,7 @@ Public Module Cmd025
 
     <Command("ui-form-edit", "<file> [formular-typ] [close-ms]  WDM form in the input panel (wdm.FormularEdit): fields and their values when closed")>
     Public Function FormEdit025(args As String()) As Integer
+        German025()
         Need(args, 1, "ui-form-edit <file> [formular-typ] [close-ms]")
         Dim typ = If(args.Length > 1 AndAlso IsNumeric(args(1)) AndAlso Not (args.Length = 2 AndAlso CloseMs025(args, 1) > 0), CInt(args(1)), 2)
         Dim pool = galvolin.ui.RA.PoolPath
@@ -282,21 +318,18 @@ Public Module Cmd025
         Return 0
     End Function
 
-    <Command("ui-barcode", "<EAN8|EAN13|DataMatrix> <text> <out.png> [scale]  bar code cell image (BarCodeColumn)")>
+    <Command("ui-barcode", "<EAN8|EAN13|DataMatrix> <text> <out.png> [scale]  bar code image of the grid's bar code cells (galvolin.ui.barcode)")>
     Public Function Barcode025(args As String()) As Integer
         Need(args, 3, "ui-barcode <EAN8|EAN13|DataMatrix> <text> <out.png> [scale]")
-        Using form As New Form()
-            Dim grid As New DataGridView With {.Dock = DockStyle.Fill}
-            form.Controls.Add(grid)
-            Dim col As New BarCodeColumn With {.BarCode = CType([Enum].Parse(GetType(BarCodeColumn.BarCodes), args(0), True), BarCodeColumn.BarCodes)}
-            If args.Length > 3 Then col.ScaleFactor = CInt(args(3))
-            grid.Columns.Add(col)
-            grid.Rows.Add(args(1))
-            Dim cell = grid.Rows(0).Cells(0)
-            Dim image = DirectCast(cell.FormattedValue, Drawing.Image)
-            image.Save(args(2), Drawing.Imaging.ImageFormat.Png)
-            Console.WriteLine(args(0) & " " & args(1) & ": " & image.Width & "x" & image.Height & " -> " & args(2))
-        End Using
+        Dim scale = If(args.Length > 3, CInt(args(3)), 1)
+        Dim image As Bitmap
+        Select Case args(0).ToUpperInvariant()
+            Case "EAN8" : image = New galvolin.ui.barcode.EAN8().Encode(args(1), scale)
+            Case "EAN13" : image = New galvolin.ui.barcode.EAN13().Encode(args(1), scale)
+            Case Else : image = New galvolin.ui.barcode.DataMatrix(args(1)).Encode(scale)
+        End Select
+        image.Save(args(2), Drawing.Imaging.ImageFormat.Png)
+        Console.WriteLine(args(0) & " " & args(1) & ": " & image.Width & "x" & image.Height & " -> " & args(2))
         Return 0
     End Function
 

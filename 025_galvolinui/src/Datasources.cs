@@ -184,6 +184,12 @@ namespace galvolin.ui
         return Text;
       }
     }
+    /// <summary>The sub folder of that name in any case (file systems that tell cases apart).</summary>
+    private static string FolderOf(string parent, string name)
+    {
+      return Directory.Exists(parent) ? Directory.GetDirectories(parent).FirstOrDefault(d => string.Equals(Path.GetFileName(d), name, StringComparison.OrdinalIgnoreCase)) ?? Path.Combine(parent, name) : Path.Combine(parent, name);
+    }
+
     /// <summary>
     /// gibt die Liste aller vorhandenen Formular-Itmes zurück
     /// </summary>
@@ -195,9 +201,9 @@ namespace galvolin.ui
       var tmplist = new List<FormularComboItem>();
 
       // Dateinamen vom Benutzerverzeichnis
-      string[] localFiles = Directory.GetFiles(Path.Combine(RA.PoolPath, "FORMULAR"), "*." + extension);
+      string[] localFiles = Directory.GetFiles(FolderOf(RA.PoolPath, "FORMULAR"), "*." + extension);
       // Dateinamen vom global Verzeichnis
-      string[] globalFiles = Directory.GetFiles(Path.Combine(RA.DatPath, "FORMULAR"), "*." + extension);
+      string[] globalFiles = Directory.GetFiles(FolderOf(RA.DatPath, "FORMULAR"), "*." + extension);
 
       string[] files;
 

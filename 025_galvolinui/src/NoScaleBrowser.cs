@@ -7,7 +7,7 @@ namespace galvolin.ui
 	/// The title bar browser of XPForm: its size is set by the form in pixels, so form scaling
 	/// leaves it alone.
 	/// </summary>
-	internal class NoScaleBrowser : WebBrowserDpiAware
+	internal class NoScaleBrowser : WebBrowser
 	{
 		protected override void ScaleControl(SizeF factor, BoundsSpecified specified)
 		{

@@ -107,14 +107,13 @@ namespace galvolin.ui
             m_control = ctrl;
             m_control_parent = ctrl.Parent;
             m_control_location = ctrl.Location;
-            // The font is copied through a GDI font handle, so the saved font is a separate object
-            // from the control's.
-            m_control_font = Font.FromHfont(ctrl.Font.ToHfont());
+            // The font is copied, so the saved font is a separate object from the control's.
+            m_control_font = (Font)ctrl.Font.Clone();
             
             newParent.Controls.Add(ctrl);
             // The control sits 2 px below the panel top, and the panel takes the control's width.
             ctrl.Location = new Point(0, 2);
-            ctrl.Font = Font.FromHfont(m_control_font.ToHfont());
+            ctrl.Font = (Font)m_control_font.Clone();
             newParent.Width = ctrl.Width;
         }
 
@@ -129,7 +128,7 @@ namespace galvolin.ui
                     m_control.Parent = m_control_parent;
                 }
                 m_control.Location = m_control_location;
-                m_control.Font = Font.FromHfont(m_control_font.ToHfont());
+                m_control.Font = (Font)m_control_font.Clone();
 
                 if (null != m_control.Parent)
                 {
@@ -142,7 +141,7 @@ namespace galvolin.ui
         {
             if (null != m_control)
             {
-                m_control.Font = Font.FromHfont(m_control_font.ToHfont());
+                m_control.Font = (Font)m_control_font.Clone();
             }
         }
 
