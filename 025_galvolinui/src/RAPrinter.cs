@@ -265,9 +265,9 @@ namespace galvolin.ui
 				}
 				while (pos > 0)
 				{
-					// Replaces every "^Frist" + these digits at once; a placeholder with more
+					// Replaces every "^Frist" + this day count at once (also written "05"); one with more
 					// digits ("^Frist14" when "^Frist1" is replaced) is left for its own turn.
-					aktRTF.Rtf = System.Text.RegularExpressions.Regex.Replace(aktRTF.Rtf, @"\^Frist" + fristtage + @"(?!\d)", DateTime.Today.AddDays(tage).ToShortDateString());
+					aktRTF.Rtf = System.Text.RegularExpressions.Regex.Replace(aktRTF.Rtf, @"\^Frist0*" + tage + @"(?!\d)", DateTime.Today.AddDays(tage).ToShortDateString());
 
 					// After each replacement the scan restarts from the top. A "^Frist" with no
 					// digits after it stops the loop; if it sits near the end of the text,
