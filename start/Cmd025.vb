@@ -274,7 +274,7 @@ Public Module Cmd025
         Return 0
     End Function
 
-    <Command("ui-form-edit", "<file> [formular-typ] [close-ms]  WDM form in the input panel (wdm.FormularEdit): fields and their values when closed")>
+    <Command("ui-form-edit", "<file> [formular-typ] [close-ms]  WDM form shown in the input panel (wdm.FormularEdit): its input fields")>
     Public Function FormEdit025(args As String()) As Integer
         German025()
         Need(args, 1, "ui-form-edit <file> [formular-typ] [close-ms]")
