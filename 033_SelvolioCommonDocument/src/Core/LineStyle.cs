@@ -16,5 +16,14 @@ namespace Selvolio.Common.Document.Core
         Double,
 
         Thick,
+
+        DoubleDashed,
+
+        // The printing part names these styles so.
+        Solid = Single,
+
+        DoubleSolid = Double,
+
+        DashedDotted = DotDashed,
     }
 }

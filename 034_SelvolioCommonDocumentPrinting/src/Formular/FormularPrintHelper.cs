@@ -6,6 +6,7 @@ using System.Linq;
 using Selvolio.Common.Document.Core;
 using Selvolio.Common.Document.Printing.Core;
 using Color = Selvolio.Common.Document.Core.Color;
+using Rectangle = Selvolio.Common.Document.Core.Rectangle;
 
 namespace Selvolio.Common.Document.Printing.Formular
 {

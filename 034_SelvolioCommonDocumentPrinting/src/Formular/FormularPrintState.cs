@@ -11,13 +11,13 @@ namespace Selvolio.Common.Document.Printing.Formular
     internal class FormularPrintState
     {
         private readonly PrinterFactory _printerFactory;
-        public Document.Formular.Formular Formular { get; }
+        public Selvolio.Common.Document.Formular.Formular Formular { get; }
         public IFormularPartPrinter ContentPrinter { get; }
         public IFormularPrintHelper PrintHelper { get; } = new FormularPrintHelper();
         public int CurrentPageNumber { get; set; }
         public bool IsInitialized { get; set; }
 
-        public FormularPrintState(Document.Formular.Formular formular)
+        public FormularPrintState(Selvolio.Common.Document.Formular.Formular formular)
         {
             Formular = formular ?? throw new ArgumentNullException(nameof(formular));
 

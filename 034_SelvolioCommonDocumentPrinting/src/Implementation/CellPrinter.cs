@@ -3,6 +3,7 @@ using System.Drawing;
 using Selvolio.Common.Document.Core;
 using Selvolio.Common.Document.Document;
 using Selvolio.Common.Document.Printing.Core;
+using Rectangle = Selvolio.Common.Document.Core.Rectangle;
 
 namespace Selvolio.Common.Document.Printing.Implementation
 {

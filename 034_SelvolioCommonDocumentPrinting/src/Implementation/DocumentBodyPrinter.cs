@@ -5,6 +5,7 @@ using System.Linq;
 using Selvolio.Common.Document.Core;
 using Selvolio.Common.Document.Document;
 using Selvolio.Common.Document.Printing.Core;
+using Rectangle = Selvolio.Common.Document.Core.Rectangle;
 
 namespace Selvolio.Common.Document.Printing.Implementation
 {
@@ -76,6 +77,23 @@ namespace Selvolio.Common.Document.Printing.Implementation
 
             return _documentPartPrinters.Max(part => part.GetMinimalWidth(graphics) + part.DocumentPart.Margins.Horizontal) + 
                     _documentBody.Padding.Horizontal;
+        }
+
+        public Length2D GetTotalSize(Graphics graphics)
+        {
+            if (graphics == null)
+            {
+                throw new ArgumentNullException(nameof(graphics));
+            }
+
+            // The parts stand one below the other: the widest gives the width, the heights add up.
+            var total = Length2D.Zero;
+            foreach (var part in _documentPartPrinters)
+            {
+                var size = part.GetTotalSize(graphics) + part.DocumentPart.Margins.Size;
+                total = new Length2D(Length.Max(total.X, size.X), total.Y + size.Y);
+            }
+            return total + _documentBody.Padding.Size;
         }
 
         public bool Initialize(Graphics graphics, Length2D maximalAvailableSize, float fontSizeCorrection)

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using Selvolio.Common.Document.Core;
 using Selvolio.Common.Document.Formular;
+using Rectangle = Selvolio.Common.Document.Core.Rectangle;
 
 namespace Selvolio.Common.Document.Printing.Formular.Printer
 {
