@@ -16,6 +16,7 @@ namespace Selvolio.Common.Document.Printing {
     using PrinterSettings = Selvolio.Common.Document.Printing.Core.PrinterSettings;
     using Color = Selvolio.Common.Document.Core.Color;
     using FontStyle = Selvolio.Common.Document.Core.FontStyle;
+    using Margins = System.Drawing.Printing.Margins;
 
     #endregion
 
@@ -320,7 +321,7 @@ namespace Selvolio.Common.Document.Printing {
         private static void PrintWatermark(Graphics graphics, PrintState printState) {
             // The text follows the page diagonal from bottom left to top right. For A4 portrait,
             // atan(297/210) is about 54.7 degrees, which gives -54.7.
-            var angle = -(float)(180 * Math.Atan(printState.Margins.PageHeight / printState.Margins.PageWidth) / Math.PI);
+            var angle = -(float)(180 * Math.Atan((double)(printState.Margins.PageHeight / printState.Margins.PageWidth)) / Math.PI);
             // The centre of the whole page, not of the content area.
             Length2D centerAbsolutePosition = 0.5 * new Length2D(printState.Margins.PageWidth, printState.Margins.PageHeight);
             printState.Printer.DrawCenteredString(graphics,

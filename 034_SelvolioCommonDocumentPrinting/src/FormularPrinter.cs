@@ -9,6 +9,7 @@ using Selvolio.Common.Document.Printing.Extensions;
 using Selvolio.Common.Document.Printing.Formular;
 using Selvolio.Common.Document.Printing.Implementation;
 using Font = System.Drawing.Font;
+using Margins = System.Drawing.Printing.Margins;
 
 namespace Selvolio.Common.Document.Printing
 {

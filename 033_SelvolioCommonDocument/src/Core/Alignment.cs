@@ -12,5 +12,24 @@ namespace Selvolio.Common.Document.Core
         Far,
         Inner,
         Outer,
+
+        Fill,
+
+        // The printing part names these alignments so.
+        Unset = Default,
+
+        Justified = Default,
+
+        Left = Near,
+
+        Top = Near,
+
+        Right = Far,
+
+        Bottom = Far,
+
+        PageInnerEdge = Inner,
+
+        PageOuterEdge = Outer,
     }
 }

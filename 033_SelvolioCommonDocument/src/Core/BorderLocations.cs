@@ -27,5 +27,9 @@ namespace Selvolio.Common.Document.Core
         AllHorizontal   = Top + Bottom + Horizontal,
         AllVertical     = Left + Right + Vertical,
 
+        // The printing part names the lines between cells so.
+        InnerVertical   = Vertical,
+        InnerHorizontal = Horizontal,
+
     }
 }

@@ -11,6 +11,17 @@ namespace Selvolio.Common.Document.Core
 
         Relative,
 
-        Auto
+        Auto,
+
+        // The printing part names these so: the default column shares the rest evenly, a relative one by its ratio.
+        Default = None,
+
+        AutoRelative = None,
+
+        KeepRelativeRatio = Relative,
+
+        AutoRelativeWithMinWidth = Relative,
+
+        Fixed = Absolute,
     }
 }

@@ -53,7 +53,7 @@ namespace Selvolio.Common.Document.Core
         /// or left; vertically, Default means centered. Inner and Outer are treated the same as
         /// Near and Far.
         /// </summary>
-        public static Rectangle GetAlignedArea(this Rectangle rectangle, Length2D sizeOfInnerRectangle, Alignment horizontalAlignment, Alignment verticalAlignment)
+        public static Rectangle GetAlignedArea(this Rectangle rectangle, Length2D sizeOfInnerRectangle, Alignment horizontalAlignment, Alignment verticalAlignment = Alignment.Near)
         {
             Length x;
             switch (horizontalAlignment)

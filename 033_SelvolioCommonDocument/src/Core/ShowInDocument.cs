@@ -15,5 +15,12 @@ namespace Selvolio.Common.Document.Core
         FromSecondPage = 2,
 
         AllPages = 1 + 2,
+
+        // The printing part names these so.
+        Nothing = None,
+
+        OnFirstPage = FirstPage,
+
+        OnFollowingPages = FromSecondPage,
     }
 }

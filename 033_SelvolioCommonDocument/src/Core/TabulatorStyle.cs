@@ -14,5 +14,8 @@ namespace Selvolio.Common.Document.Core
         Center,
 
         Decimal,
+
+        // The printing part names the default stop so.
+        Null = Default,
     }
 }

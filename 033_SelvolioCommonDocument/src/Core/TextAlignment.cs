@@ -14,5 +14,11 @@ namespace Selvolio.Common.Document.Core
         Center,
 
         Justified,
+
+        // Justified and stretched to the full width (the printing part).
+        BlockJustified,
+
+        // The printing part names the default so.
+        UpperLeft = Default,
     }
 }

@@ -11,7 +11,7 @@ namespace Selvolio.Common.Document.Printing.Core
     {
         private const float _minimalFontSize = 0.5f;
 
-        public FontInfoSimply(string fontName, float fontSize, FontStyle fontStyle, Selvolio.Common.Document.Core.Color foreground, LineStyle underlineStyle, LineStyle strikeThroughStyle)
+        public FontInfoSimply(string fontName, float fontSize, FontStyle fontStyle, Selvolio.Common.Document.Core.Color foreground, LineStyle underlineStyle = LineStyle.Solid, LineStyle strikeThroughStyle = LineStyle.Solid)
         {
             FontName = fontName ?? throw new ArgumentNullException("fontName");
             // Zero, negative or tiny sizes are raised to 0.5, e.g. 0 becomes 0.5.

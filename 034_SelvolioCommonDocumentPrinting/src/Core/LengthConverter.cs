@@ -179,7 +179,13 @@ namespace Selvolio.Common.Document.Printing.Core
                 
                 // An empty or unbounded clip gives no usable width, so the visible clip bounds are
                 // tried next.
-                if (clipWidthBefore > 0 && clipWidthAfter > 0)
+                // Mono's libgdiplus keeps the clip in pixels in every unit: there the ratio is the
+                // pixels per millimetre.
+                if (clipWidthAfter == clipWidthBefore && pageUnit != GraphicsUnit.Millimeter)
+                {
+                    ratio = (decimal)(graphics.DpiX / 25.4f);
+                }
+                else if (clipWidthBefore > 0 && clipWidthAfter > 0)
                 {
                     // For example, 756 units before and 200 mm after give 3.78 units per
                     // millimeter.

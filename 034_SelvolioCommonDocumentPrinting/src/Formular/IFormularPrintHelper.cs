@@ -19,7 +19,7 @@ namespace Selvolio.Common.Document.Printing.Formular
         /// </summary>
         void DrawRawString(System.Drawing.Graphics graphics, String rawString, System.Drawing.Font font, Color color, Rectangle rectangle, Selvolio.Common.Document.Core.TextAlignment textAlignment, bool allowWordWrap = true, int layer = 0);
 
-        Length2D RequiredSizeRaw(System.Drawing.Graphics graphics, String text, System.Drawing.Font font, bool allowWordWrap, System.Drawing.StringFormat stringFormat = null);
+        Length2D RequiredSizeRaw(System.Drawing.Graphics graphics, String text, System.Drawing.Font font, bool allowWordWrap = false, System.Drawing.StringFormat stringFormat = null);
 
         /// <summary>
         /// Measures as if wrapped to maxWidth, where wrapping is allowed.
