@@ -34,5 +34,9 @@ namespace Selvolio.Common.Document.Core
         TopBottom       = Top + Bottom,
         VerticalInside  = Vertical,
 
+        // The printing part names the lines between cells so.
+        InnerVertical   = Vertical,
+        InnerHorizontal = Horizontal,
+
     }
 }

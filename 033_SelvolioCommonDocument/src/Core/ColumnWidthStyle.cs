@@ -13,6 +13,17 @@ namespace Selvolio.Common.Document.Core
 
         Auto,
 
-        Proportional = Relative
+        Proportional = Relative,
+
+        // The printing part names these so: the default column shares the rest evenly, a relative one by its ratio.
+        Default = None,
+
+        AutoRelative = None,
+
+        KeepRelativeRatio = Relative,
+
+        AutoRelativeWithMinWidth = Relative,
+
+        Fixed = Absolute,
     }
 }
