@@ -809,7 +809,7 @@ namespace Selvolio.RaComfoBox.View.Controls
 
                 ComboColumn column;
 
-                if (def.DataType == RaComfoBoxColumnDataType.Image)
+                if (def.DataType == RaComfoBoxColumnDataType.Color)
                 {
                     var imageComboBoxColumn = new ImageComboColumn { Key = def.Caption };
                     column = imageComboBoxColumn;

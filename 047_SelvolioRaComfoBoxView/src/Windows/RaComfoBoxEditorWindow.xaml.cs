@@ -415,6 +415,8 @@ namespace Selvolio.RaComfoBox.View.Windows
 
         private void RaWindowFooter_ButtonOkClick(object sender, EventArgs e)
         {
+            if (_context.Value.SaveMaskCommand.CanExecute(null))
+                _context.Value.SaveMaskCommand.Execute(null);
             DialogResult = true;
 
             Close();
