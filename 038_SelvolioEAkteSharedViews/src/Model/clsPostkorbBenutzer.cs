@@ -32,7 +32,7 @@ namespace Selvolio.EAkte.Shared.Views.Model
         /// requested. Users follow, but only those with a BenutzerPfad. Any exception returns null
         /// instead of a list.
         /// </summary>
-        public static object GetPostkorbBenutzer(bool mitAktenSB = true, string sKeineAutomWeiterLeitung = "keine aut. Weiterleitung")
+        public static ObservableCollection<EpkBenutzer> GetPostkorbBenutzer(bool mitAktenSB = true, string sKeineAutomWeiterLeitung = "keine aut. Weiterleitung")
         {
             ObservableCollection<EpkBenutzer> result = new ObservableCollection<EpkBenutzer>();
             try
