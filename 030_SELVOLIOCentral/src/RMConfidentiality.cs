@@ -1,15 +1,8 @@
-using talrevik.business.documentmanager;
-using SELVOLIO.SA.Central.Crypto;
 using SELVOLIO.SA.Core;
-using selvolio.sa.routines;
-using galvolin.bu.dms.Contracts;
 using galvolin.bu.dms.Data;
 using galvolin.bu.dms.Data.DataSources;
-using galvolin.dat;
-using galvolin.gd;
 using galvolin.stm;
 using Selvolio.Central.Ui.Dialogs;
-using SELVOLIO.Central.Models;
 using System;
 using System.Collections;
 using System.Collections.Generic;

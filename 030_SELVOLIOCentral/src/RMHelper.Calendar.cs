@@ -5,7 +5,6 @@ using System.Xml.Serialization;
 using SELVOLIO.SA.Central;
 using SELVOLIO.SA.Core;
 using galvolin;
-using galvolin.kalender;
 
 namespace SELVOLIO.Central
 {

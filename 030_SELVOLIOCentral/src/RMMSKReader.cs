@@ -2,10 +2,7 @@ using System.Windows.Forms;
 using System.Collections.Generic;
 using galvolin.common.contracts;
 using SELVOLIO.SA.Core;
-using SELVOLIO.SA.Core.Crypto;
-using SELVOLIO.SA.Central.Crypto;
 using System;
-using SELVOLIO.SA.Central.Data.MaskFiles;
 
 namespace SELVOLIO.Central
 {

@@ -1,7 +1,6 @@
 using System;
 using SELVOLIO.SA.Core;
 using SELVOLIO.SA.Central;
-using SELVOLIO.SA.Central.Data.NAMFiles;
 
 namespace SELVOLIO.Central
 {
