@@ -1,4 +1,6 @@
+using SELVOLIO.SA.Central.Crypto;
 using SELVOLIO.SA.Core;
+using SimpleCryptor = SELVOLIO.SA.Central.Crypto.SimpleCryptor;
 using galvolin.bu.dms.Data;
 using galvolin.bu.dms.Data.DataSources;
 using galvolin.stm;

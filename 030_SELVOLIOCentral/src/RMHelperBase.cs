@@ -27,7 +27,7 @@ namespace SELVOLIO.Central
         /// Sleep is passed through to the handler unchanged; nothing here pauses the calling
         /// thread.
         /// </summary>
-        protected static void FireProgress(int min, int max, int value, string text, bool visible, int sleep)
+        protected static void FireProgress(int min, int max, int value, string text = "", bool visible = true, int sleep = 0)
         {
             // While suspended, progress calls are dropped rather than queued, so nothing from that
             // span is replayed on resume.
@@ -87,7 +87,7 @@ namespace SELVOLIO.Central
             _progressValue = 0;
         }
 
-        protected static void ResetProgress(int min, int max, int value)
+        protected static void ResetProgress(int min, int max, int value = 0)
         {
             _progressMin = min;
             _progressMax = max;

@@ -2,6 +2,7 @@ using System.Windows.Forms;
 using System.Collections.Generic;
 using galvolin.common.contracts;
 using SELVOLIO.SA.Core;
+using SELVOLIO.SA.Central.Crypto;
 using System;
 
 namespace SELVOLIO.Central

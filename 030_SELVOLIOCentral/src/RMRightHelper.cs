@@ -97,7 +97,7 @@ namespace SELVOLIO.Central
         /// Returns false for unknown rights and on any exception. When SELVOLIO is not installed it
         /// always returns true.
         /// </summary>
-        public static bool IsRMRight(int rmUserNumber, string rmDatPath, string poolShortcut, RMRight right, string additionalParameter)
+        public static bool IsRMRight(int rmUserNumber, string rmDatPath, string poolShortcut, RMRight right, string additionalParameter = "")
         {
             bool result = false;
             int rechteModulIni = 0;

@@ -419,7 +419,7 @@ namespace SELVOLIO.Central.UI.EAFileBrowser
                             // Dates are shown as day.month.year with time, for example 05.03.2024
                             // 14:07:09, without a date picker.
                             col.Format = "dd.MM.yyyy HH:mm:ss";
-                            col.Style = ColumnStyle.DateWithoutDropDown;
+                            col.Style = Infragistics.Win.UltraWinGrid.ColumnStyle.DateWithoutDropDown;
                         }
                     }
                     catch { }
@@ -466,7 +466,7 @@ namespace SELVOLIO.Central.UI.EAFileBrowser
                 band.Columns["SelectedExtension"].DefaultCellValue = "*";
                 band.Columns["SelectedExtension"].Hidden = !this._showColumn_SelectedExtension;
                 band.Columns["SelectedExtension"].Nullable = Infragistics.Win.UltraWinGrid.Nullable.EmptyString;
-                band.Columns["SelectedExtension"].Style = ColumnStyle.DropDownList;
+                band.Columns["SelectedExtension"].Style = Infragistics.Win.UltraWinGrid.ColumnStyle.DropDownList;
                 band.Columns["SelectedExtension"].Width = 120;
             }
             catch (Exception exc)
