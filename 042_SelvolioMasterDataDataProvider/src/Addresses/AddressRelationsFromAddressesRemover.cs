@@ -30,7 +30,7 @@ namespace Selvolio.MasterData.DataProvider.Addresses
             if (param == null)
                 throw new ArgumentNullException($"{nameof(param)}");
 
-            var result = new RemoveAddressRelationsResult();
+            var result = new RemoveAddressRelationsResult(0);
             if (param.AddressInfos == null || param.AddressInfos.Length == 0)
                 return result;
 
@@ -163,7 +163,7 @@ namespace Selvolio.MasterData.DataProvider.Addresses
         {
             try
             {
-                L.Error(msg, ex);
+                LogFacade.Error(msg, ex);
             }
             catch (Exception)
             {

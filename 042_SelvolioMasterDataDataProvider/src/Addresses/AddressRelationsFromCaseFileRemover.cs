@@ -33,7 +33,7 @@ namespace Selvolio.MasterData.DataProvider.Addresses
                     throw new ArgumentNullException(nameof(param));
                 }
 
-                var res = new RemoveAddressRelationsResult();
+                var res = new RemoveAddressRelationsResult(0);
 
                 if (param.AddressInfos == null)
                 {
@@ -247,7 +247,7 @@ namespace Selvolio.MasterData.DataProvider.Addresses
         {
             // Logging errors are swallowed so that a logging failure never hides the original
             // exception.
-            try { galvolin.common.logging.L.Error(msg, ex); } catch { }
+            try { galvolin.common.logging.LogFacade.Error(msg, ex); } catch { }
         }
 
         /// <summary>
@@ -256,7 +256,7 @@ namespace Selvolio.MasterData.DataProvider.Addresses
         /// <param name="msg"></param>
         private void Log(string msg)
         {
-            try { galvolin.common.logging.L.Info(msg); } catch { }
+            try { galvolin.common.logging.LogFacade.Info(msg); } catch { }
         }
 
     }

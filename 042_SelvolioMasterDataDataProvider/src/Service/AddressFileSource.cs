@@ -9,6 +9,7 @@ using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
 using System.Threading.Tasks;
+using galvolin.common.ramain;
 
 namespace Selvolio.MasterData.DataProvider.Service
 {
@@ -176,6 +177,31 @@ namespace Selvolio.MasterData.DataProvider.Service
                 _adrUtils.GetAdresse(adrNo, ref adr, String.Empty, String.Empty, true, true);
                 return adr;
             }
+        }
+
+        public bool Load()
+        {
+            throw new NotImplementedException();
+        }
+
+        public bool Load(string searchText)
+        {
+            throw new NotImplementedException();
+        }
+
+        public void LoadAsync()
+        {
+            throw new NotImplementedException();
+        }
+
+        public void LoadAsync(int addressNr)
+        {
+            throw new NotImplementedException();
+        }
+
+        public bool Save()
+        {
+            throw new NotImplementedException();
         }
 
         #endregion Methoden interface

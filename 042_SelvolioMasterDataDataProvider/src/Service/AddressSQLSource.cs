@@ -94,6 +94,31 @@ namespace Selvolio.MasterData.DataProvider.Service
             worker.RunWorkerAsync(searchText);
         }
 
+        public bool Load()
+        {
+            throw new NotImplementedException();
+        }
+
+        public bool Load(string searchText)
+        {
+            throw new NotImplementedException();
+        }
+
+        public void LoadAsync()
+        {
+            throw new NotImplementedException();
+        }
+
+        public void LoadAsync(int addressNr)
+        {
+            throw new NotImplementedException();
+        }
+
+        public bool Save()
+        {
+            throw new NotImplementedException();
+        }
+
         #endregion Methoden öffentlich
 
         #region Methoden private

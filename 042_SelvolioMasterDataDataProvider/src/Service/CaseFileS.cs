@@ -88,7 +88,7 @@ namespace Selvolio.MasterData.DataProvider.Service
         {
     	    // Trust checks are active only when this setting contains the value of items.G; when
     	    // inactive every case file counts as trusted.
-    	    vertrauennstellungActive = RARuntime.Instance.RADat(RARuntime.Instance.RADatCaseFiles.ersltechtefzugriff).Contains(items.G.ToString(CultureInfo.InvariantCulture));
+    	    vertrauennstellungActive = RARuntime.Instance.get_RADat(RARuntime.Instance.RADatCaseFiles.ersltechtefzugriff).Contains(items.G.ToString(CultureInfo.InvariantCulture));
             if (RARuntime.Instance.RAbWelcherKonvertierungsStand(Konvertierungsstand.raqlstorage))
             {
                 // The backend is fixed for the object's lifetime, so a conversion-state change is
@@ -513,7 +513,7 @@ namespace Selvolio.MasterData.DataProvider.Service
 				// Display is on when this setting contains the value of items.G, the opposite of
 				// what its name suggests.
 				if (_showmahnstufe == 2)
-					_showmahnstufe = RARuntime.Instance.RADat(RARuntime.Instance.RADatCaseFiles.ofaktemahnstufeanichtanzeigen).Contains(items.G.ToString(CultureInfo.InvariantCulture)) ? 1 : 0;
+					_showmahnstufe = RARuntime.Instance.get_RADat(RARuntime.Instance.RADatCaseFiles.ofaktemahnstufeanichtanzeigen).Contains(items.G.ToString(CultureInfo.InvariantCulture)) ? 1 : 0;
 
 				return _showmahnstufe == 1;
 			}
