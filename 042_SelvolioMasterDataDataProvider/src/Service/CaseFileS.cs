@@ -478,7 +478,7 @@ namespace Selvolio.MasterData.DataProvider.Service
 	        return _data.LoadCaseFileModelAsync(fileNo);
 	    }
 
-	    public SolidColorBrush CaseFileBrush(int value)
+	    public SolidColorBrush CaseFileBrush(int value = 0)
         {
             // Default pale background, kept for unknown levels or when dunning display is off.
             var mahnstuffenColor = System.Windows.Media.Color.FromArgb(255, 255, 255, 208);

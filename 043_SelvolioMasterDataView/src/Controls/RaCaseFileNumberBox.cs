@@ -108,7 +108,7 @@ namespace Selvolio.MasterData.View.Controls
             get
             {
                 if (_sortAbgelegteAktenCommand == null)
-                    _sortAbgelegteAktenCommand = new SimpleForwarderCommand(
+                    _sortAbgelegteAktenCommand = new RelayCommand(
                         () => 
                         {
                             RefreshCurrentResults();

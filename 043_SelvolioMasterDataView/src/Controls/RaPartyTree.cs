@@ -859,7 +859,7 @@ namespace Selvolio.MasterData.View.Controls
                     if (old) { rmd.UseOnlyFirstCol = true; }
 
                     // The first split removes the code and leaves the rest in sKuerzel.
-                    RARuntime.Instance.RASplitABC(ref str, ref sKuerzel);  // kz abschneiden
+                    RARuntime.Instance.RASplitABC(ref str, ref sKuerzel, "\t");  // kz abschneiden
 
                     if (aktenbeteiligter.lBeteiligtenArt != RABeteiligtenArt.raBEMANDANT && 
                         aktenbeteiligter.lBeteiligtenArt != RABeteiligtenArt.raBEGEGNER &&
@@ -868,7 +868,7 @@ namespace Selvolio.MasterData.View.Controls
                         // For kinds other than client, opponent and opponent representative, a
                         // second split trims the designation further.
                         string sBez = string.Empty;
-                        RARuntime.Instance.RASplitABC(ref sKuerzel, ref sBez); // bezeichung bei Gegnervertretern abschneiden
+                        RARuntime.Instance.RASplitABC(ref sKuerzel, ref sBez, "\t"); // bezeichung bei Gegnervertretern abschneiden
 
                     }
 
