@@ -305,7 +305,9 @@ Public Class Functions
                                               (ret And DocumentChannel.ELetter) = DocumentChannel.ELetter,
                                               (ret And DocumentChannel.ELetterDecrypted) = DocumentChannel.ELetterDecrypted)
 
-                ElseIf (ret And DocumentChannel.WebFile) = DocumentChannel.WebFile Then
+                End If
+
+                If (ret And DocumentChannel.WebFile) = DocumentChannel.WebFile Then
                     DKSKey = _DKSKey
                     Save2WebAkte(_CaseFileNumber,
                                         If(_addressobject.Vor.Length > 0, _addressobject.Vor.Substring(0, 1) & ". ", String.Empty) & _addressobject.Nam,

@@ -22,7 +22,7 @@ Namespace GoApp
 
             GetPassword()
 
-            Dim goAccount = New List(Of GoAccount)
+            Dim goAccounts = New List(Of GoAccount)
             Dim goDev1 As GoAccount.Device = Nothing
             Dim goDev2 As GoAccount.Device = Nothing
             Dim goAccPw As String = String.Empty
@@ -39,11 +39,11 @@ Namespace GoApp
                     account.EMail = goAccEmail
                     account.Device1 = goDev1
                     account.Device2 = goDev2
-                    goAccount.Add(account)
+                    goAccounts.Add(account)
                 End If
             Next
 
-            Return goAccount
+            Return goAccounts
         End Function
 
 
@@ -51,7 +51,7 @@ Namespace GoApp
         ''' Active only when the DeSync key "aktiv" is j or J; a missing file or key means inactive.
         ''' </summary>
         Private Function IsActiveUser(id As Integer) As Boolean
-            Dim path = Io.Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, $"Benutzer\{id}\rabox.ini")
+            Dim path = Io.Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "Benutzer", id.ToString, "rabox.ini")
             If Not Io.File.Exists(path) Then Return False
 
             Dim value = ""
@@ -65,7 +65,7 @@ Namespace GoApp
             dev1 = Nothing
             dev2 = Nothing
 
-            Dim path = Io.Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, $"Benutzer\{id}\rabox.ini")
+            Dim path = Io.Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "Benutzer", id.ToString, "rabox.ini")
             If Not File.Exists(path) Then Return False
 
             Dim value = ""
@@ -92,7 +92,7 @@ Namespace GoApp
             Dim decryptionPassword = $"{kdNr}{kdNr}"
 
             Dim result = False
-            Dim goAppPath = Io.Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "Go\exp")
+            Dim goAppPath = Io.Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "go\exp")
 
             ' Only files whose names start with "!!" are read; the first file naming this user
             ' ends the search.
