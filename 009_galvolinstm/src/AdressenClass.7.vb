@@ -10,16 +10,9 @@ Imports galvolin.common.ramain
 Partial Public Class AdressenClass
 
 
-    Private mlNamensListenFileNr As Int32
-    Private msNamenslistenPath As String
 
-    Private msAlterdateiname As String
 
-    Private mbNamenslistenSchnellschreiben As Boolean
-    Private mbSchnellesSchreiben As Boolean
-    Private msNeuerDatenPath As String
 
-    Private mbKonvertierung As Boolean
 
 
 #Region "Namensliste ( NAM )"

@@ -9,10 +9,7 @@ Partial Public Class clsAktenroutinen
     ''' This value is also the year modulus and the lock-retry wait, so changing it alters year
     ''' arithmetic as well.
     ''' </summary>
-    Public Const gconstMaxAkten_kostenlos As Integer = 100
 
-    Private m_SetzeSB_Anlagenummernkreis As String
-    Private mvarclsAkte As clsAkte
 
 #Region "AktenNrErmittelnUndPruefen()"
     '--------------------------------------------------------------------------------------------------------

@@ -14,9 +14,7 @@ Imports galvolin.common.ramain
 Imports galvolin.common.contracts
 Partial Public Class clsAktenroutinen
 
-    Private _VertrauensstellungenPruefen As Boolean
 
-    Public Const gconstMaxAkten_kostenlos As Integer = 100
 
     Public Function SetInfo(ByVal sAktennummer As String, ByVal lModus As Integer, ByVal lEintragNummer As Integer, ByVal cInfonummer As Byte, ByVal sDatum As String) As Boolean
         Dim bErfolgreich As Boolean

@@ -9,8 +9,6 @@ Partial Public Class clsAktenroutinen
     ''' <summary>
     ''' Also the offset added to years below 70 in ErstelleNamGNamMZeile.
     ''' </summary>
-    Public Const gconstMaxAkten_kostenlos As Integer = 100
-    Private mbFastnamMnamG As Boolean
 
 #End Region
 

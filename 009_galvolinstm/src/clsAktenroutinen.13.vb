@@ -460,12 +460,8 @@ LeseNamDateien_ADRREL_error:
 
 #Region "Volumenlizenz und Akten begrenzung"
 
-    Public Const GCSPLATZHALTER_VORJAHRE = "$V"
-    Public Const GCSPLATZHALTER_AKTUELLESJAHR = "$J"
 
-    Public Const gcsTEXT_VOLUMENLIZENZ_JAHRE As String = "Die Anlage von Akten ist nur in den Jahrgängen $V und $J möglich!"
 
-    Public Const gconstMaxAkten_kostenlos As Int32 = 100
 
     Public Function ErstesVorjahrErmitteln(ByVal lAktuellesJahr As Integer) As Integer
         If lAktuellesJahr > 2017 Then

@@ -13,13 +13,8 @@ Imports System.Windows.Forms
 ''' </summary>
 Partial Public Class clsAktenroutinen
 
-    Public Const gconstDatenInit As String = "Datensatz INIT"
-    Private mbHauptAkteStattUnterAkte As Boolean
 
-    Private mlLeseArt As raEnumlleseart
 
-    Private mbDebug As Boolean
-    Private m_bAkten_Auf_SQL_Temporär_abgeschaltet As Boolean
     ''' <summary>
     ''' Liest die Akte in das Objekt und liest auch im Hintergrund noch die Zielakte, wenn die Verwaltungsakte angegeben wurde.
     ''' </summary>
@@ -272,7 +267,6 @@ Partial Public Class clsAktenroutinen
     End Function
 
     Private dd As System.IO.FileStream
-    Private Const P_CLIDDATUM As Integer = &H40000000
     ''' <summary>
     ''' Liest aus dem PR Daten ein
     ''' </summary>

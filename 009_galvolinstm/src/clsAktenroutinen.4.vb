@@ -10,7 +10,6 @@ Partial Public Class clsAktenroutinen
     ''' Serves as the length of one record in the "wv" and "AB" files, and as the retry sleep for
     ''' the notes files.
     ''' </summary>
-    Public Const gconstMaxAkten_kostenlos As Integer = &H64
 
     Friend Function lese_wv(ByRef oAkte As clsAkte, ByVal llfdnummer As Integer, ByVal vonjahr As Integer, ByVal spath As String) As Boolean
         Dim lTag As Integer = 0

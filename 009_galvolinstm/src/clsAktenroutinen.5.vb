@@ -7,9 +7,7 @@ Imports galvolin.common.ramain
 Imports galvolin.common.contracts
 
 Partial Public Class clsAktenroutinen
-    Public Const gconstMaxAkten_kostenlos As Integer = 100
 
-    Private mbSachbearbeiterZweistellig As Boolean
 
     Private Function lese_info(ByRef clsakte As clsAkte, ByVal llfdnummer As Integer, ByVal vonjahr As Integer, ByVal lLeseart As raEnumlleseart, ByVal spath As String, ByVal yunterakte As Byte) As Boolean
         Dim lRetStatus As Integer

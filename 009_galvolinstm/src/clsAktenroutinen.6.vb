@@ -22,25 +22,12 @@ Partial Public Class clsAktenroutinen
 
 #Region "Attribute"
 
-    Public Const gconstMaxAktenText As String =
-"ACHTUNG:" & vbCr & "Mit dieser Demonstrationsversion können jetzt keine Akten mehr angelegt werden. Bitte wenden Sie sich so schnell wie möglich an Ihren SELVOLIO Partner, der Ihnen diese Version übergeben hat." & vbCr & vbCr & "Ohne Lizenzierung kann SELVOLIO nur noch eingeschränkt eingesetzt werden!" & vbCr & "Telefon 030 / 000 00 - 000"
-    Public Const gcsTEXT_VOLUMENLIZENZ_2007 As String =
-"Die Anlage von Akten ist erst ab dem 01.01.2007 möglich!" & vbCr & "Aktualisieren Sie bitte das Datum Ihres Computers."
 
-    Public Const gcsTEXT_AKTENVOLUMEN_LEER As String =
-"Achtung!" & vbCr & "Sie können keine Akten mehr anlegen. Wenden Sie sich bitte an Ihren SELVOLIO Partner."
 
-    Public Const gconstMaxAkten_kostenlos As Integer = 100
 
 #End Region
 
-    Private mbGetAkteBeteiligteNichtLesen As Boolean
-    Private mbNurPRSchreiben As Boolean
-    Private mbNamensListenNichtSchreiben As Boolean
-    Private mbAktenDLL_PutAkteNeueAkte As Boolean
 
-    Private mvarAktenDLL_PutAkteZulassen As Boolean
-    Private Nullstring As String
 
 
 #Region "PutAkte"

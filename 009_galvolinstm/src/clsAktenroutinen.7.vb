@@ -16,7 +16,6 @@ Partial Public Class clsAktenroutinen
     ''' <summary>
     ''' Also used as the 100-byte record length of the follow-up file.
     ''' </summary>
-    Public Const gconstMaxAkten_kostenlos As Integer = 100
 
     Friend Function schreibe_wv(ByVal mvarclsakte As clsAkte, ByVal llfdNummer As Integer, ByVal iJahrgang As Integer, ByVal spath As String) As Boolean
 

@@ -5,7 +5,6 @@ Imports talrevik.common.Constdec_1
 Imports galvolin.common.ramain
 
 Partial Public Class clsAktenroutinen
-    Private m_silentmode As Boolean
 
 #Region "Geschlossene files (Info und pb und beteiligte) oder Pool Akten formatieren von v.s. 6.11 für lesen in 7 "
     Private Function schreibe_info(mvarclsakte As clsAkte, llfdNummer As Integer, iJahrgang As Integer, spath As String, yunterakte As Byte) As Boolean

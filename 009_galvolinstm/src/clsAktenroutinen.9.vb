@@ -13,10 +13,8 @@ Partial Public Class clsAktenroutinen
     ''' <summary>
     ''' Also serves as the record length of the ab files.
     ''' </summary>
-    Public Const gconstMaxAkten_kostenlos As Integer = 100
 #End Region
 
-    Private gbAktenDLL_DebugMode As Boolean
 
 #Region "Aktenverwaltung"
     Private Function schreibe_ab(mvarclsakte As clsAkte, llfdNummer As Integer, iJahrgang As Integer, spath As String) As Boolean

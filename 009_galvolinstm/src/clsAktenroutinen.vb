@@ -12,14 +12,7 @@ Imports galvolin.stm.contracts
     Private Const _ASCII_048 As String = "0"
     Private Const _ASCII_065 As String = "A"
     Private Const _ASCII_095 As String = "_"
-    Dim _IstUnterakte As Boolean
     Dim _VertrauensstellungenPruefen As Boolean
-    Dim _ASCII_000 As String
-    Dim _ASCII_001 As String
-    Dim _ASCII_002 As String
-    Dim _ASCII_009 As String
-    Dim _SubstitutionTextASCII_010, _SubstitutionTextASCII_013 As String
-    Dim _SubstitutionTextASCII_095 As String
 
     Public Const gconstDatenInit As String = "Datensatz INIT"
 
@@ -78,7 +71,6 @@ Imports galvolin.stm.contracts
     Private mbNamensListenNichtSchreiben As Boolean
 
     Private mvarclsAkte As clsAkte
-    Private m_AktenDLL_KeinenDatensatzLock As Boolean
     Private gbAktenDLL_DebugMode As Boolean
     Private mbSachbearbeiterZweistellig As Boolean
     Private mbAktenDLL_PutAkteNeueAkte As Boolean
@@ -88,7 +80,6 @@ Imports galvolin.stm.contracts
 
     Private Nullstring As String
     Private mbDebug As Boolean
-    Private msAlternativerPool As String
 
 
     Private Const P_CLIDDATUM As Integer = 2 ^ 30
@@ -99,8 +90,6 @@ Imports galvolin.stm.contracts
             Return _aktenSql.Value
         End Get
     End Property
-    Private _aktenSql As Lazy(Of Akten_SQL)
-    Private m_AlteAktenkurzbezeichnung As String
     Public WriteOnly Property silentmode() As Boolean
         Set(ByVal value As Boolean)
             m_silentmode = value
