@@ -287,13 +287,6 @@ Partial Public Class AdressenClass
         TemporaereAdressen = 3
     End Enum
 
-    Public Structure datum
-        ''' <summary>
-        ''' The length of 20 applies when the structure is written or read with the Visual Basic
-        ''' file functions.
-        ''' </summary>
-        <VBFixedString(20)> Public sParameter As String
-    End Structure
 
     ''' <summary>
     ''' Writes one relation per address in the comma-separated list sAdressen, each pointing to

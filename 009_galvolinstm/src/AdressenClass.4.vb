@@ -14,7 +14,7 @@ Partial Public Class AdressenClass
     ''' uses the address files. ADR is changed in place: its number, pool and date fields can be
     ''' rewritten.
     ''' </summary>
-    Public Sub PutAdresse(ByRef ADR As Adresse, Optional ByRef AdresseLöschen As Boolean = False, Optional ByRef SchnellAnlage As Boolean = False)
+    Public Overloads Sub PutAdresse(ByRef ADR As Adresse, Optional ByRef AdresseLöschen As Boolean = False, Optional ByRef SchnellAnlage As Boolean = False)
         Dim sPathO As String = String.Empty
         Dim adrA As New adredit
         Dim oldAdr As New Adresse

@@ -605,7 +605,7 @@ PROC_ERR:
     ''' Setzt das Lese Objekt um, das sicherstellt das erwirkte Objekt gleichen Pfades haben.
     ''' </summary>
     ''' <param name="addressSqlAccessor">Veranlasst die SQL Datenbank.</param>
-    Private Sub EnsureSameAlternatePoolPath(ByVal addressSqlAccessor As Selvolio.Adressen.Shared.MSSQLAdressen)
+    Private Sub EnsureSameAlternatePoolPath(ByVal addressSqlAccessor As MSSQLAdressen)
 
         If addressSqlAccessor Is Nothing Then Return
 

@@ -856,7 +856,7 @@ Public Class clsListen
         End Get
     End Property
 
-    Default Private ReadOnly Property ADOConnection(sDatabaseName As String) As ADODB.Connection
+    Default Friend ReadOnly Property ADOConnection(sDatabaseName As String) As ADODB.Connection
         Get
             ' Each access opens a new read-only connection, and the caller owns it.
             Dim cnADO As New ADODB.Connection

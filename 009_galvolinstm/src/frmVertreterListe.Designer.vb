@@ -85,8 +85,8 @@ Partial Class frmVertreterListe
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents XpsAbschluss1 As ui.XPSAbschluss
-    Friend WithEvents lstVertreter As ui.XPListBox
-    Friend WithEvents lstMehrfachAuswahl As ui.XPListBox
-    Friend WithEvents XpToolBar1 As ui.XPToolBar
+    Friend WithEvents XpsAbschluss1 As galvolin.ui.XPSAbschluss
+    Friend WithEvents lstVertreter As galvolin.ui.XPListBox
+    Friend WithEvents lstMehrfachAuswahl As galvolin.ui.XPListBox
+    Friend WithEvents XpToolBar1 As galvolin.ui.XPToolBar
 End Class

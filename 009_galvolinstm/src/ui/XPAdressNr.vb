@@ -164,7 +164,7 @@ Public Class XPAdressNr
     Private m_selectionCommitted As Boolean
 
     <Category("galvolin.ui")> _
-    <DefaultValue(Nothing)> _
+    <DefaultValue(CType(Nothing, Object))> _
     <Browsable(False)> _
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
     Public Property Adr() As Adresse
