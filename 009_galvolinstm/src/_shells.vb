@@ -1,7 +1,5 @@
 Public Class DBManager
 End Class
-Public Class adrAkte
-End Class
 Public Class CommunicationIndexFileRoutines
 End Class
 Partial Public Class STMdataset
