@@ -1,5 +1,3 @@
-Public Class DBManager
-End Class
 Public Class CommunicationIndexFileRoutines
 End Class
 Partial Public Class STMdataset
