@@ -139,10 +139,10 @@ Partial Friend Class Akten_SQL
 End Class
 
 Module clsAkteExtensions
-    Public Function ToEmpty(CaseFile As clsAkte, PropertyValue As String) As String
+    <System.Runtime.CompilerServices.Extension> Public Function ToEmpty(CaseFile As clsAkte, PropertyValue As String) As String
         Return ToEmpty(CaseFile, PropertyValue, True)
     End Function
-    Public Function DBNull_ToNothing(clsakte As clsAkte, Value As Object) As Object
+    <System.Runtime.CompilerServices.Extension> Public Function DBNull_ToNothing(clsakte As clsAkte, Value As Object) As Object
         Dim result As Object
 
         ' Only DBNull becomes Nothing, and every other value, including Nothing, passes through.
@@ -154,7 +154,7 @@ Module clsAkteExtensions
 
         Return result
     End Function
-    Public Function ToEmpty(CaseFile As clsAkte, PropertyValue As String, Trim As Boolean) As String
+    <System.Runtime.CompilerServices.Extension> Public Function ToEmpty(CaseFile As clsAkte, PropertyValue As String, Trim As Boolean) As String
         Dim result As String = String.Empty
 
         ' Null or empty input gives String.Empty, never Nothing.

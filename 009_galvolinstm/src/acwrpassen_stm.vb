@@ -498,7 +498,7 @@ Public Class colAktenbeteiligte
 
     Private msInsolvensverfahrensstatus As String
 
-    Default ReadOnly Property CountBeteiligte(ByVal lBeteiligter As RABeteiligtenArt) As Integer
+    ReadOnly Property CountBeteiligte(ByVal lBeteiligter As RABeteiligtenArt) As Integer
         Get
             Dim lBeteiliger As Integer = 0
             Dim BeeiligteAkt As clsAktenbeteiligter

@@ -15,6 +15,9 @@ Public Class clsAdressbezug
       Vertr = 1
       WVertr
       AP
+      Vertreter = Vertr
+      Gegenvertreter = WVertr
+      Ansprechpartner = AP
    End Enum
 
    ''' <summary>

@@ -32,6 +32,13 @@ Partial Public Class clsAktenroutinen
         RALeseKeinenAktenstand = 2 ^ 9
         RALeseOnlineAufschlag = 2 ^ 10
         RALeseDiktatzeichenErsteller = 2 ^ 11
+        keine = 0
+        Readinit = 0
+        RaLeseBasisDetailPB = RaLesePB
+        LADE_STAMM = 0
+        ADRESSEN = 0
+        bolDaten = RaAlleDatenLesen
+        bolSQL_Daten = RaAlleDatenLesen
     End Enum
 
 #Region "IstUnterAkte"

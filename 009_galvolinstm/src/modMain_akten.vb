@@ -44,8 +44,13 @@ Public Module modMain_akten
         Logger.Append(line, status = StatusLog.Fehler)
     End Sub
 
-    Public Sub WriteLogFile(text As String)
-        Logger.Append(text, False)
+    ''' <summary>Appends a line to the given log file, or to the master data log.</summary>
+    Public Sub WriteLogFile(text As String, Optional datei As String = Nothing)
+        If String.IsNullOrEmpty(datei) Then
+            Logger.Append(text, False)
+        Else
+            System.IO.File.AppendAllText(datei, text & Environment.NewLine)
+        End If
     End Sub
 
     Friend Sub LogAktenBeteiligter(akte As clsAkte, beteiligter As clsAktenbeteiligter)
@@ -82,7 +87,7 @@ Public Module modMain_akten
     End Sub
 
     ''' <summary>True for a sub file number ("123/21-1"); slashIndex is the 1-based position of its "-".</summary>
-    Public Function IsUnterAktenNummer(aktenNr As String, ByRef slashIndex As Integer) As Boolean
+    Public Function IsUnterAktenNummer(aktenNr As String, Optional ByRef slashIndex As Integer = 0) As Boolean
         Dim s As String = If(aktenNr, String.Empty).Trim()
         slashIndex = InStr(s, "-")
         Return InStr(s, "/") > 0 AndAlso slashIndex > InStr(s, "/") AndAlso slashIndex < s.Length AndAlso IsNumeric(s.Substring(slashIndex))
