@@ -8,7 +8,7 @@ Partial Friend Class Akten_SQL
         Dim iStartPosition As Integer = 2
 
         Dim tmp As New clsAkte
-        Dim rs As Common.DbDataReader = Nothing
+        Dim rs As System.Data.Common.DbDataReader = Nothing
 
         If String.IsNullOrEmpty(saktennummer) Then
             Return tmp
@@ -175,7 +175,7 @@ Partial Friend Class Akten_SQL
     End Function
 
     Private Function LeseStundensaetze(ByVal sGUIDAkte As String) As List(Of clsAktenStundensaetze)
-        Dim rs As Common.DbDataReader
+        Dim rs As System.Data.Common.DbDataReader
 
         Try
 
@@ -206,7 +206,7 @@ Partial Friend Class Akten_SQL
     End Function
 
     Private Function LeseSBsZurAkte(ByVal sGUIDAkte As String) As colSBsZurAkte
-        Dim rs As Common.DbDataReader = Nothing
+        Dim rs As System.Data.Common.DbDataReader = Nothing
 
         Try
 
@@ -240,7 +240,7 @@ Partial Friend Class Akten_SQL
 
     Friend Function LeseNamDateien_SQL(ByVal sSuchString As String, ByVal colDaten As colNamSuche, Optional bAbgelegteZulässig As Boolean = False) As Boolean
 
-        Dim rs As Common.DbDataReader = Nothing
+        Dim rs As System.Data.Common.DbDataReader = Nothing
         Dim TMP As clsGefundeneAkte
         Dim sMand As String = "smandant"
 
@@ -346,7 +346,7 @@ Partial Friend Class Akten_SQL
         ' --------------------------------------------------------
         ' aktenVolltextsucheMSSQL
         ' --------------------------------------------------------
-        Dim rs As Common.DbDataReader = Nothing
+        Dim rs As System.Data.Common.DbDataReader = Nothing
         Dim strSource As String = ""
         Dim SuchregelFelder_1 As String = ""
         Dim SuchregelFelder_2 As String = ""
@@ -497,7 +497,7 @@ Partial Friend Class Akten_SQL
 
     Friend Function LeseAktenhistorie(ByRef colHistorie As colInfoDatei, ByVal sGuidAkte As String, Optional ByVal sAktennummer As String = "") As Boolean
 
-        Dim rs As Common.DbDataReader = Nothing
+        Dim rs As System.Data.Common.DbDataReader = Nothing
 
         Try
 

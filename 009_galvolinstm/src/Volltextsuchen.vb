@@ -15,6 +15,11 @@ Friend Class Volltextsuchen
         spacesAndSymbols = 3 'Trenner  = Space und Symbole
         spacesSymbolsAndCtrl = 7 'Trenner  = Space, Symbole und Steuerzeichen
         spacesSymbolsCtrlAndDigits = 15 'Trenner  = Space, Symbole, Steuerzeichen und Ziffern
+        userDefined = specialSep
+        spaces = 1
+        symbols = 2
+        ctrlCharacters = 4
+        digits = 8
 		
 	End Enum
 	

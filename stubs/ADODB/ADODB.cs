@@ -28,8 +28,12 @@ namespace ADODB
         private readonly Recordset _rs; private readonly DataColumn _col;
         internal Field(Recordset rs, DataColumn col) { _rs = rs; _col = col; }
         public string Name { get { return _col.ColumnName; } }
-        public DataTypeEnum Type { get { return _col.ExtendedProperties["adType"] is DataTypeEnum t ? t : DataTypeEnum.adVariant; } }
-        public int DefinedSize { get { return _col.MaxLength; } }
+        public DataTypeEnum Type
+        {
+            get { return _col.ExtendedProperties["adType"] is DataTypeEnum t ? t : DataTypeEnum.adVariant; }
+            set { _col.ExtendedProperties["adType"] = value; if (_col.Table.Rows.Count == 0) _col.DataType = Fields.ClrType(value); }
+        }
+        public int DefinedSize { get { return _col.MaxLength; } set { if (_col.DataType == typeof(string)) _col.MaxLength = value > 0 ? value : -1; } }
         public int ActualSize { get { var v = Value; return v == null || v is DBNull ? 0 : Convert.ToString(v).Length; } }
         public int Attributes { get { return _col.AllowDBNull ? (int)FieldAttributeEnum.adFldIsNullable : 0; } }
         public object OriginalValue { get { var r = _rs.CurrentRow; return r != null && r.HasVersion(DataRowVersion.Original) ? r[_col, DataRowVersion.Original] : Value; } }
@@ -232,6 +236,7 @@ namespace ADODB
             if (!string.IsNullOrEmpty(DefaultDatabase)) _con.ChangeDatabase(DefaultDatabase);
         }
         public void Close() { if (_con != null) _con.Close(); _con = null; }
+        public void Cancel() { }
         internal SqlCommand NewCommand(string sql)
         {
             if (_con == null) throw new InvalidOperationException("The connection is closed.");
