@@ -24,9 +24,12 @@
             Columns.Add("PLZ", GetType(String))
             Columns.Add("Ort", GetType(String))
             Columns.Add("Telefon", GetType(String))
+            Columns.Add("Telefon2", GetType(String))
             Columns.Add("Mobilnummer", GetType(String))
             Columns.Add("Adresszusatz", GetType(String))
             Columns.Add("K", GetType(String))
+            Columns.Add("K1", GetType(String))
+            Columns.Add("K2", GetType(String))
         End Sub
 
         Default Public ReadOnly Property Item(index As Integer) As AdressenTabRow
@@ -156,6 +159,30 @@
             End Get
             Set(value As String)
                 Me("K") = value
+            End Set
+        End Property
+        Public Property Telefon2 As String
+            Get
+                Return If(IsNull("Telefon2"), String.Empty, CStr(Me("Telefon2")))
+            End Get
+            Set(value As String)
+                Me("Telefon2") = value
+            End Set
+        End Property
+        Public Property K1 As String
+            Get
+                Return If(IsNull("K1"), String.Empty, CStr(Me("K1")))
+            End Get
+            Set(value As String)
+                Me("K1") = value
+            End Set
+        End Property
+        Public Property K2 As String
+            Get
+                Return If(IsNull("K2"), String.Empty, CStr(Me("K2")))
+            End Get
+            Set(value As String)
+                Me("K2") = value
             End Set
         End Property
     End Class

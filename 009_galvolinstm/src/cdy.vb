@@ -3,6 +3,8 @@
 ''' Stand-in: the product hides these strings from a reader, so no coder is written here; each call throws.
 ''' </summary>
 Public Class cdy
+    Public Property RAErrorText As String = String.Empty
+
     Public Function abc(text As String, schluessel As String) As String
         Throw New NotSupportedException("cdy.abc: the coding of protected address data is not part of this build.")
     End Function

@@ -27,7 +27,7 @@ Public Class clsAktennummerZV
     ''' is shared, the digit count is read only once, when the class is first used.
     ''' </summary>
     Private Shared regexAktennrSql As New Text.RegularExpressions.Regex(
-     "^(?<LaufendeNummer>\d{1," & GetNumberOfDigitsCaseFileRecordNr().ToString() & "})(\/)?(?<Jahrgang>(\d{1,2}|\d{4}))(-(?<UnteraktenNummer>\d{1,2}))?((?<BeteiligtenArt>[A-Z])(?<BeteiligtenNummer>\d{1,3})?)?$")
+     "^(?<LaufendeNummer>\d{1," & G.GetNumberOfDigitsCaseFileRecordNr().ToString() & "})(\/)?(?<Jahrgang>(\d{1,2}|\d{4}))(-(?<UnteraktenNummer>\d{1,2}))?((?<BeteiligtenArt>[A-Z])(?<BeteiligtenNummer>\d{1,3})?)?$")
 #End Region
 
 #Region "Methoden"

@@ -396,6 +396,10 @@ LeseNamDateien_ADRREL_error:
         Return VertrauensstellungenFunc.UnterakteHinzufügen(SubCaseFileNr)
     End Function
 
+    Private Function CreateAkten_SQL(pool As String) As Akten_SQL
+        Return If(String.IsNullOrEmpty(pool), New Akten_SQL(), New Akten_SQL(pool))
+    End Function
+
     Private Sub VertrauensstellungenDatenhaltungInitialisieren()
         VertrauensstellungenFunc = New VertrauensstellungenFunktionen
     End Sub

@@ -100,10 +100,10 @@ Imports galvolin.stm.contracts
     ''' </summary>
     Default Public Property LiefereLetzteAktennummer(Jahrgang As Integer, Anlagenummernkreis As Integer, Optional bCommitTrans As Boolean = False) As String
         Get
-            Return aktenSql.LiefereLetzteAktennummer(Jahrgang, Anlagenummernkreis)
+            Return aktenSql.NummernkreisAkte(Jahrgang, Anlagenummernkreis)
         End Get
         Set(value As String)
-            aktenSql.LiefereLetzteAktennummer(Jahrgang, Anlagenummernkreis, bCommitTrans) = value
+            aktenSql.NummernkreisAkte(Jahrgang, Anlagenummernkreis, bCommitTrans) = value
         End Set
     End Property
     ''' <summary>
@@ -191,7 +191,7 @@ Imports galvolin.stm.contracts
             If value <> msAlternativerPool Then
                 AufbewahrungsdauerReferateGelesen = False
                 msAlternativerPool = value
-                _aktenSql = New Lazy(Of Akten_SQL)(Function() New Akten_SQL(False, value))
+                _aktenSql = New Lazy(Of Akten_SQL)(Function() CreateAkten_SQL(value))
                 If VertrauensstellungenFunc IsNot Nothing Then
                     VertrauensstellungenFunc.AlternativerPoolPath = msAlternativerPool
                 End If

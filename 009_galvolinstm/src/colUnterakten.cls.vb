@@ -49,7 +49,7 @@ End Class
         End Set
     End Property
 
-    Private Function AktenNummerPrüfen(ByVal sAktenNr As String) As Boolean
+    Friend Shared Function AktenNummerPrüfen(ByVal sAktenNr As String) As Boolean
         Try
             ' Wenn nach dem Schrägstrich folgende Zeichen sind
             ' ist es eine Aktennummer

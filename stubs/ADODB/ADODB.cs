@@ -209,6 +209,7 @@ namespace ADODB
     }
 
     public class RecordsetClass : Recordset { }
+    public class ConnectionClass : Connection { }
 
     public class Connection
     {
