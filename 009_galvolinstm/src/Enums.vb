@@ -5,5 +5,7 @@ Module Enums
 	Friend Enum ExceptionHandling
 		ReThrow = 0
 		CatchWithDisplayingErrorMsg
+		[Throw] = ReThrow
+		ThrowException = ReThrow
 	End Enum
 End Module

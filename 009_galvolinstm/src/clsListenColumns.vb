@@ -45,6 +45,8 @@ Public Class clsListenColumns : Inherits CollectionBase
         ctBankKonto = 97
         ctBankStandard = 98
         ctAnsprecherID = 99
+        ctBankVerbdgIBAN = ctBankName
+        ctBankVerbdgBank = ctBankKonto
     End Enum
 
 

@@ -839,7 +839,7 @@ ErrHandler:
     Private Sub adrfarbe()
 
         If Me.Enabled Then
-            Me.BackColor = talrevik.business.stammdaten.Contracts.DefaultBackcolor
+            Me.BackColor = galvolin.stm.Contracts.DefaultBackcolor
         Else
             Me.BackColor = System.Drawing.SystemColors.ControlLight
         End If
@@ -1696,7 +1696,7 @@ ErrHandler:
             MyBase.Enabled = Nr
             MyBase.TabStop = Nr
             If Nr Then
-                Me.BackColor = talrevik.business.stammdaten.Contracts.DefaultBackcolor
+                Me.BackColor = galvolin.stm.Contracts.DefaultBackcolor
             Else
                 Me.BackColor = System.Drawing.SystemColors.ControlLight
             End If
@@ -1723,7 +1723,7 @@ ErrHandler:
 #Region "enable/disable NumPadTouchPopUp"
 
     Private Sub cm_info_click(sender As Object, ea As EventArgs)
-        talrevik.MigrationHelp.Bedienhinweis("Eingabe einer Adressnummer oder Eingabe eines Nachnamens mit <ENTER> oder Doppelklick bestätigen." & vbCrLf & "Auswahlliste mit Adressnummern wird angezeigt.", "Bedienhinweis")
+        MigrationHelp.Bedienhinweis("Eingabe einer Adressnummer oder Eingabe eines Nachnamens mit <ENTER> oder Doppelklick bestätigen." & vbCrLf & "Auswahlliste mit Adressnummern wird angezeigt.", "Bedienhinweis")
     End Sub
 #End Region
 
