@@ -159,7 +159,7 @@ Public Class AdressenMassenLeserFileSystem
       ' Upper bound 99 gives 100 slots, one per address file 0 to 99.
       Dim adrfiles(99) As String
 
-      addressUtil.LeseAdrAll(adrfiles, galvolin.common.Enums.ExceptionHandling.ReThrow)
+      addressUtil.LeseAdrAll(adrfiles, Enums.ExceptionHandling.ReThrow)
 
       Return Me.GetAddresses(adrfiles)
 
@@ -168,7 +168,7 @@ Public Class AdressenMassenLeserFileSystem
    Private Function ReadGerichtsOrtAddresses(ByVal addressUtil As AdressenClass) As IList(Of Adresse)
 
       Dim adrfiles(99) As String
-      addressUtil.LeseGOAdrAll(adrfiles, galvolin.common.Enums.ExceptionHandling.ReThrow)
+      addressUtil.LeseGOAdrAll(adrfiles, Enums.ExceptionHandling.ReThrow)
 
       Return Me.GetAddresses(adrfiles)
 
@@ -195,7 +195,7 @@ Public Class AdressenMassenLeserFileSystem
                                   String.Empty,
                                   adressFileContents(fileIdx),
                                   True, True,
-                                  galvolin.common.Enums.ExceptionHandling.ReThrow)
+                                  Enums.ExceptionHandling.ReThrow)
          Catch ex As Exception
             modMain_akten.LogDatei("at GetAddresses, ex:" + ex.ToString,
                                    modMain_akten.LogDateien.Stammdaten,

@@ -119,7 +119,7 @@ Partial Public Class clsAktenroutinen
                 End If
             End If
 
-            If galvolin.stm.colUnterakten.AktenNummerPrüfen(sAktenNr_Holen) = False Then
+            If clsUnterakte.AktenNummerPrüfen(sAktenNr_Holen) = False Then
                 PutAkte = -1  'RAzahl_Error
                 Exit Function
             End If

@@ -208,7 +208,7 @@ Partial Public Class clsIBAN
 
       ' Every exception ends in the same empty result as an unknown BLZ, so callers cannot tell
       ' the two apart.
-      If clsDebug.RADebugFlag(contracts.XPtraceSysDebug.Fatal) Then TraceErrorComplete("PruefeausnahmeADONET", ex.Message)
+      If clsDebug.RADebugFlag(galvolin.common.contracts.XPtraceSysDebug.Fatal) Then TraceErrorComplete("PruefeausnahmeADONET", ex.Message)
 
       If Not m_bSilentMode Then
         MsgBox("Fehler prüfe IBAN: " & ex.Message, MsgBoxStyle.Critical, "Bilden IBAN")

@@ -19,11 +19,11 @@ Friend Class frmBeteiligtenVerwKompakt
         If Not File.Exists(sConverter) Then
             sConverter = IO.Path.Combine(ramain.RARuntime.Instance.RAPlatz.sNetRAPath, "winexe\BTKonvert.exe")
         End If
-        btnConvert.Enabled = File.Exists(sConverter) AndAlso ramain.RARuntime.Instance.RAIsRecht(contracts.Rechtvariable.bVerwalter)
+        btnConvert.Enabled = File.Exists(sConverter) AndAlso ramain.RARuntime.Instance.RAIsRecht(galvolin.common.contracts.Rechtvariable.bVerwalter)
 
         ' When both checks fail, the converter message wins because it is assigned last.
         If Not btnConvert.Enabled Then
-            If Not ramain.RARuntime.Instance.RAIsRecht(contracts.Rechtvariable.bVerwalter) Then
+            If Not ramain.RARuntime.Instance.RAIsRecht(galvolin.common.contracts.Rechtvariable.bVerwalter) Then
                 lbState.Text = "Sie benötigen Verwalter-Rechte, um die Aktualisierung zu starten."
             End If
 

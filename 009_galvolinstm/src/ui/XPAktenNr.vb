@@ -631,7 +631,7 @@ Namespace ui
                 'ggf. kleinste aktennummer setzen
                 If String.IsNullOrEmpty(_kleinsteAktennummer) Then
                     If Not String.IsNullOrEmpty(modmain_adressen.RAPLATZ.sPoolPath) Then
-                        _kleinsteAktennummer = galvolin.common.ramain.RARuntime.Instance.get_RADat(109)
+                        _kleinsteAktennummer = galvolin.common.ramain.RARuntime.Instance.RADat(109)
                     End If
                     ' Without a stored value containing a slash, "1/70" is the first valid file
                     ' number.
