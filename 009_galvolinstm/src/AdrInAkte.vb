@@ -847,7 +847,7 @@ Public Class AdrInAkte
                     If AktenNichtMehrfachLiefern Then
                         ' Distinct keeps the first row of each file number and compares numbers
                         ' case-sensitively.
-                        Dim rDistinct = colAkten.Distinct(Of adrAkte)(New adrAkteComparer)
+                        Dim rDistinct = colAkten.Distinct(New adrAkteComparer)
                         colAkten = rDistinct.ToList()
                     End If
 

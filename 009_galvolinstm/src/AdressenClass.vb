@@ -531,7 +531,7 @@ Partial Public Class AdressenClass
 					' unprefixed text.
 					lTempPos1 = InStr(vbNewLine & sDateiText, vbNewLine & sAdrNr)
 					If lTempPos1 > 0 Then
-						lTempPos2 = InStr(lTempPos1 + Len(sAdrNr), sDateiText, vbNewLine)
+						lTempPos2 = InStr(CInt(lTempPos1 + Len(sAdrNr)), sDateiText, vbNewLine)
 						If lTempPos2 > 0 Then
 							' The +2 also removes the CR/LF ending the line, so no empty line
 							' remains. The last line without a line break is cut up to the end of

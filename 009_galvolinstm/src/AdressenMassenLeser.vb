@@ -51,9 +51,8 @@ Public Class AdressenMassenLeserSql
             ' A failure on one address is logged and the loop goes on; that address stays in the
             ' list, possibly without its derived properties.
             Try
-               MSSQLAdressen.SetAddressPropertiesDerivedFromOtherProperties(Adresse:=adresse,
-                                                                             getrennteAusgabeDesNamens:=getrennteAusgabeDesNamens,
-                                                                             bEncryptedInSQL:=Nothing)
+               MSSQLAdressen.SetAddressPropertiesDerivedFromOtherProperties(AdrStruktur:=adresse,
+                                                                             getrennteAusgabedesNamens:=getrennteAusgabeDesNamens)
                AdressenClass.AdresseSonderanpassungWennPostfach(adresse, False)
             Catch ex As Exception
                modMain_akten.LogDatei("Fehler beim setzen von erweiterten Adresseigenschaften bei Adresse " + adresse.Nr,

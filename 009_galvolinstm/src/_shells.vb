@@ -1,2 +1,0 @@
-Public Class CommunicationIndexFileRoutines
-End Class
