@@ -37,6 +37,21 @@ Public Module modMain_akten
     Friend VertrauensstellungenFunc As VertrauensstellungenFunktionen
     Friend AufbewahrungsdauerReferateGelesen As Boolean
 
+    ''' <summary>Retention period (years) per Referat 1..99 from GLOBAL.INI [AKTENVERWALTUNG] AUFBEWAHRUNG_REFERAT_n; 0 = none.</summary>
+    Friend AufbewahrungsdauerReferate(99) As Integer
+
+    Friend Sub AufbewahrungsdauerReferateLesen()
+        For i As Integer = 1 To 99
+            AufbewahrungsdauerReferate(i) = CInt(Val(RARuntime.Instance.RAGetProfile("AKTENVERWALTUNG", "AUFBEWAHRUNG_REFERAT_" & i, "0", "GLOBAL.INI")))
+        Next
+        AufbewahrungsdauerReferateGelesen = True
+    End Sub
+
+    ''' <summary>Appends to the protocol of the subject numbers (LOGFILES\Betreffnummern.log of the central log folder).</summary>
+    Friend Sub BetreffProtokollSchreiben(text As String)
+        WriteLogFile(text, System.IO.Path.Combine(RARuntime.Instance.RAPlatz.LogfilePathCentral, "Betreffnummern.log"))
+    End Sub
+
     ''' <summary>Writes one line to the master data log (LOGFILES\~STM.LOG.TMP under the DAT path).</summary>
     Public Sub LogDatei(text As String, datei As LogDateien, aktion As AktionLog, status As StatusLog, Optional zusatz As Object = Nothing)
         Dim line As String = datei.ToString() & " " & aktion.ToString() & " " & status.ToString() & ": " & text
