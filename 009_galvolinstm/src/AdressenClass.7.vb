@@ -70,7 +70,7 @@ Partial Public Class AdressenClass
         ADR.Nam = Replace(ADR.Nam, vbNullChar, String.Empty)
 
         Dim NAM_inhalt As String = ADR.Nam
-        Z0 = namenszusatz(ADR.Nam)
+        Z0 = namenszusatz(ADR.Nam, "", 0)
 
         ' Lowercased so the prefix tests below ignore case. That is why the literal in the
         ' valuation-committee test is passed through LCase as well.
