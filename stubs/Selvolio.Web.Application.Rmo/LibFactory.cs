@@ -6,6 +6,7 @@ namespace Selvolio.Web.Application.Rmo.Omk
     {
         bool ExistsClient(int addressNumber);
         void RemoveClient(int addressNumber);
+        void UpdateClient(int addressNumber);
     }
 }
 
