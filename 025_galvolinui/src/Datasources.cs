@@ -184,6 +184,12 @@ namespace galvolin.ui
         return Text;
       }
     }
+    /// <summary>The sub folder of that name in any case (file systems that tell cases apart).</summary>
+    private static string FolderOf(string parent, string name)
+    {
+      return Directory.Exists(parent) ? Directory.GetDirectories(parent).FirstOrDefault(d => string.Equals(Path.GetFileName(d), name, StringComparison.OrdinalIgnoreCase)) ?? Path.Combine(parent, name) : Path.Combine(parent, name);
+    }
+
     /// <summary>
     /// gibt die Liste aller vorhandenen Formular-Itmes zurück
     /// </summary>
@@ -195,9 +201,9 @@ namespace galvolin.ui
       var tmplist = new List<FormularComboItem>();
 
       // Dateinamen vom Benutzerverzeichnis
-      string[] localFiles = Directory.GetFiles(Path.Combine(RA.PoolPath, "FORMULAR"), "*." + extension);
+      string[] localFiles = Directory.GetFiles(FolderOf(RA.PoolPath, "FORMULAR"), "*." + extension);
       // Dateinamen vom global Verzeichnis
-      string[] globalFiles = Directory.GetFiles(Path.Combine(RA.DatPath, "FORMULAR"), "*." + extension);
+      string[] globalFiles = Directory.GetFiles(FolderOf(RA.DatPath, "FORMULAR"), "*." + extension);
 
       string[] files;
 
@@ -206,9 +212,8 @@ namespace galvolin.ui
       {
         if (globalFiles != null && globalFiles.Length > 0)
         {
-          // Union only removes identical full paths, so the same file name in both folders shows
-          // up twice.
-          files = localFiles.Union(globalFiles).ToArray();
+          // A form in the pool's folder stands for the global one of the same file name.
+          files = localFiles.Concat(globalFiles.Where(g => !localFiles.Any(l => string.Equals(Path.GetFileName(l), Path.GetFileName(g), StringComparison.OrdinalIgnoreCase)))).ToArray();
         }
         else
         {
