@@ -86,7 +86,7 @@ Partial Class Volltextsuche
         Me.XpButton1.Margin = New System.Windows.Forms.Padding(4)
         Me.XpButton1.Name = "XpButton1"
         Me.XpButton1.Size = New System.Drawing.Size(109, 25)
-        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType._7
+        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Go
         Me.XpButton1.TabIndex = 19
         Me.XpButton1.Text = "&Start"
         Me.XpButton1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText

@@ -733,8 +733,8 @@ Friend Class Volltextsuche
             .RAMainApp = My.Application
         End With
 
-        XpToolBar2.AddTool(XPToolBar.TBControlTyp.EXE, "Ausblenden", XPButton.BtnStdType._43, Nothing, "Ausblenden", Nothing)
-        XpToolBar2.AddTool(XPToolBar.TBControlTyp.EXE, "Einblenden", XPButton.BtnStdType._42, Nothing, "Einblenden", Nothing)
+        XpToolBar2.AddTool(XPToolBar.TBControlTyp.EXE, "Ausblenden", XPButton.BtnStdType.Ausblenden, Nothing, "Ausblenden", Nothing)
+        XpToolBar2.AddTool(XPToolBar.TBControlTyp.EXE, "Einblenden", XPButton.BtnStdType.Einblenden, Nothing, "Einblenden", Nothing)
 
         ' Both tools start hidden. Their indices 0 and 1 follow the order in which they were added
         ' above.

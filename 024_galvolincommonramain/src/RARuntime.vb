@@ -375,6 +375,15 @@ Partial Public NotInheritable Class RARuntime
         End Get
     End Property
 
+    ''' <summary>Address number of the logged-in user (0 when none is set or the user is unknown).</summary>
+    Public ReadOnly Property UserAdressnummer As Integer
+        Get
+            Dim user As IRABenutzer = RABenutzer.Users.CurrentRAUser
+            If user Is Nothing Then Return 0
+            Return CInt(Val(user.AdressNr))
+        End Get
+    End Property
+
     Public Property RADat(ByVal lIndex As Integer) As String
         Get
 

@@ -11,10 +11,10 @@ using System.Drawing.Design;
 namespace galvolin.ui
 {
 	/// <summary>
-	/// Count stays last so its value equals the number of button ids before it, here 8.
+	/// Count stays after the standard button ids so its value equals their number, here 8.
 	/// </summary>
 	public enum BtnIds
-	{	idInfo, idHilfe, idSuchen, idKurzfilm, idClip, idBenutzer, idAbbruch, idOK, Count }
+	{	idInfo, idHilfe, idSuchen, idKurzfilm, idClip, idBenutzer, idAbbruch, idOK, Count, den_Neue_Seite }
 	public enum BoxStyle { Round, Rect }
 	public enum ComfoBoxColorShape { Rectangle, FilledCircle }
 

@@ -26,7 +26,11 @@ namespace galvolin.ui
 		Klassik,
 		Transparent,
 		Taskpane,
-		TaskpanePanel
+		TaskpanePanel,
+		XPFameFlat,
+		XPFameSilverMedium,
+		XP,
+		ColorByCaption
 	}
 
 	public enum XPCaptionAlignment
@@ -64,7 +68,8 @@ namespace galvolin.ui
 		DropDown,
 		ArrowDown,
 		ThreeDots,
-		Calendar
+		Calendar,
+		Ellipse
 	}
 
 	public class CollapsedEventArgs : EventArgs { }

@@ -39,19 +39,24 @@ namespace galvolin.ui
 		{
 			Appearance_XP		= 0,
 			Appearance_2D		= 1,
-			Appearance_3D		= 2
+			Appearance_3D		= 2,
+			Single				= Appearance_2D,
+			Fixed3D				= Appearance_3D
 		}
 		public enum enumComboStyle
 		{
 			Dropdown_Kombinationsfeld		= 0,
 			Dropdown_Listen_Kombinationsfeld= 1,
 			Dropdown_Liste					= 2,
-			Dropdown_Menue					= 3
+			Dropdown_Menue					= 3,
+			Liste							= Dropdown_Liste
 		}
 		public enum enumBorderStyle
 		{
 			Kein			= 0,
-			Einfach			= 1
+			Einfach			= 1,
+			None			= Kein,
+			Single			= Einfach
 		}
 		public enum enumSonderFunktionen
 		{

@@ -95,6 +95,76 @@ namespace galvolin.ui
 		[Category("galvolin.ui")]
 		public int RtfWidth { get; set; }
 
+		/// <summary>Fonts of the printed title and footer.</summary>
+		[Category("galvolin.ui")]
+		public Font TitleFont { get; set; } = UIGlobalVars.DefaultTitleFont;
+		[Category("galvolin.ui")]
+		public Font FooterFont { get; set; } = UIGlobalVars.DefaultFooterFont;
+
+		/// <summary>Where Enter moves the current cell: down (as DataGridView does) or right, wrapping to the next row.</summary>
+		public enum EnterBehaviorEnum { MoveCursorDown, MoveCursorRight }
+		[Category("galvolin.ui")]
+		[DefaultValue(EnterBehaviorEnum.MoveCursorDown)]
+		public EnterBehaviorEnum EnterBehavior { get; set; }
+
+		/// <summary>Appends a row whose cells are the tab-separated parts of the line.</summary>
+		public int AddItem(string line)
+		{
+			string[] cells = (line ?? "").Split(staticFuncs.chrTab);
+			if (ColumnCount < cells.Length)
+				Array.Resize(ref cells, ColumnCount);
+			return Rows.Add(cells);
+		}
+
+		private string _searchText = "";
+
+		/// <summary>
+		/// Searches the cells after the current one for the search text (case-insensitive), going on at the
+		/// top; a new search, or one without text, asks for the text first. Selects and returns whether a hit was found.
+		/// </summary>
+		public bool IsInGrid(bool bNeueSuche = false)
+		{
+			if (bNeueSuche || _searchText.Length == 0)
+			{
+				_searchText = Microsoft.VisualBasic.Interaction.InputBox("Suchen nach:", "Suchen", _searchText);
+				if (_searchText.Length == 0) return false;
+			}
+			int cols = ColumnCount, total = RowCount * cols;
+			if (total == 0) return false;
+			int start = CurrentCell == null ? -1 : CurrentCell.RowIndex * cols + CurrentCell.ColumnIndex;
+			for (int i = 1; i <= total; i++)
+			{
+				int pos = (start + i) % total;
+				DataGridViewCell cell = Rows[pos / cols].Cells[pos % cols];
+				if (cell.Visible && Convert.ToString(cell.FormattedValue).IndexOf(_searchText, StringComparison.OrdinalIgnoreCase) >= 0)
+				{
+					CurrentCell = cell;
+					return true;
+				}
+			}
+			return false;
+		}
+
+		private bool MoveRightOnEnter(Keys keyData)
+		{
+			if (EnterBehavior != EnterBehaviorEnum.MoveCursorRight || (keyData & Keys.KeyCode) != Keys.Enter || CurrentCell == null)
+				return false;
+			int col = CurrentCell.ColumnIndex + 1, row = CurrentCell.RowIndex;
+			while (col < ColumnCount && !Columns[col].Visible) col++;
+			if (col >= ColumnCount)
+			{
+				col = 0;
+				while (col < ColumnCount && !Columns[col].Visible) col++;
+				row++;
+			}
+			if (row < RowCount && col < ColumnCount)
+			{
+				EndEdit();
+				CurrentCell = Rows[row].Cells[col];
+			}
+			return true;
+		}
+
 		private void SetCellBorderStyle()
 		{
 			CellBorderStyle = _drawCellDividerH && _drawCellDividerV ? DataGridViewCellBorderStyle.Single
@@ -110,6 +180,7 @@ namespace galvolin.ui
 				KeyDownEx(this, e);
 				if (e.Handled) return true;
 			}
+			if (MoveRightOnEnter(e.KeyData)) return true;
 			return base.ProcessDataGridViewKey(e);
 		}
 
@@ -121,6 +192,7 @@ namespace galvolin.ui
 				KeyDownEx(this, e);
 				if (e.Handled) return true;
 			}
+			if (MoveRightOnEnter(keyData)) return true;
 			return base.ProcessDialogKey(keyData);
 		}
 

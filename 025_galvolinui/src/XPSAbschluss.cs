@@ -1112,7 +1112,8 @@ namespace galvolin.ui
 		/// </summary>
 		public enum btnIds {
 			idAbbruch, idOK, idMaximize, idMinimize, idUEbernehmen, idDrucker, idClipboard, idEBrief, idEMail, idExcelExport, idSMS,
-			idPfeilRechts, idPfeilLinks, idChkDrucken, idChkEAkte, idTouch, idEVersand
+			idPfeilRechts, idPfeilLinks, idChkDrucken, idChkEAkte, idTouch, idEVersand,
+			btnAbbruch = idAbbruch, Ok = idOK
 		}
 		public enum BtnStdOKType {
 			Okay = 1, 

@@ -31,7 +31,8 @@ namespace galvolin.ui
 			tbtCheckBox = 4,
 			tbtLabel = 8,
 			tbtButtonCombo = 9,
-			tbtButtonState = 10
+			tbtButtonState = 10,
+			EXE
 		};
 
 		public delegate void XPButtonsOnClick(object sender, System.EventArgs e);

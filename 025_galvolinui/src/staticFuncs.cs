@@ -60,6 +60,10 @@ namespace galvolin.ui
 			return style == font.Style ? font : new Font(font, style);
 		}
 
+		public static Font FontChangeBold(Font font, bool on) { return SetBold(font, on); }
+
+		public static Font FontChangeSize(Font font, float size) { return SetSize(font, size); }
+
 		public static Font SetSize(this Font font, float size)
 		{
 			return size == font.Size ? font : new Font(font.FontFamily, size > 0 ? size : 1f, font.Style, font.Unit);

@@ -3221,7 +3221,7 @@ Namespace ui
                     _mahnstufe = value
                     ' While disabled, the level is stored but the colour isn't changed.
                     If Not Me.Enabled Then Return
-                    Dim col As Color = galvolin.ui.staticFuncs.GetAktenNrBackgroundColor()
+                    Dim col As Color = GetAktenNrBackgroundColor()
 
                     If stm_akten_ui_info_ini.MahnstufeAnzeigen Then
                         ' The colours are: 1 Gold, 2 Orange, 3 and 4 Red. Any other value, or
@@ -3233,7 +3233,7 @@ Namespace ui
                         ElseIf (_mahnstufe = 3 Or Mahnstufe = 4) Then
                             col = Color.Red
                         Else
-                            col = galvolin.ui.staticFuncs.GetAktenNrBackgroundColor()
+                            col = GetAktenNrBackgroundColor()
                         End If
                     End If
 

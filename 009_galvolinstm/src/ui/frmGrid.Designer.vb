@@ -42,7 +42,7 @@ Namespace ui
                         Or System.Windows.Forms.AnchorStyles.Left) _
                         Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
             Me.XpGrid1.BackgroundColor = System.Drawing.Color.White
-            Me.XpGrid1.BorderColor = Global.UIGlobalVars.DefaultBorderColor
+            Me.XpGrid1.BorderColor = Global.galvolin.ui.UIGlobalVars.DefaultBorderColor
             Me.XpGrid1.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
             Me.XpGrid1.DrawCellBorders = True
             Me.XpGrid1.DrawCellDividerH = True
@@ -92,7 +92,7 @@ Namespace ui
             Me.mnuSuchen.Name = "mnuSuchen"
             Me.mnuSuchen.Padding = New System.Windows.Forms.Padding(2, 0, 2, 0)
             Me.mnuSuchen.Size = New System.Drawing.Size(57, 23)
-            Me.mnuSuchen.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Search
+            Me.mnuSuchen.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Suchen
             Me.mnuSuchen.Text = "S&uchen"
             Me.mnuSuchen.ToolTipText = "Suchen"
             '
@@ -103,7 +103,7 @@ Namespace ui
             Me.mnuDrucken.Name = "mnuDrucken"
             Me.mnuDrucken.Padding = New System.Windows.Forms.Padding(2, 0, 2, 0)
             Me.mnuDrucken.Size = New System.Drawing.Size(61, 23)
-            Me.mnuDrucken.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Print
+            Me.mnuDrucken.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Drucken
             Me.mnuDrucken.Text = "&Drucken"
             Me.mnuDrucken.ToolTipText = "Drucken"
             '

@@ -261,5 +261,6 @@ Public Enum Konvertierungsstand As Integer
     Welche710Version
     WvFelderErweitert
     ZV9_Vorkehrungen_2018_10_30
+    raStandOrdnerstruktur
 End Enum
 End Namespace
