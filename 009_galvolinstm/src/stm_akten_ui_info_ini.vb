@@ -364,7 +364,7 @@ fehler:
             ' The preselection travels through Container2 of RAINFO.INI and is read back below.
             Info_WriteContainer(befehl)
 
-            altmenubefehl = RARuntime.Instance.RAPlatz.sExePath + "\32alta.exe " + CStr(RAclsBenutzer.Instance.lNummer) + Chr$(RASTRING_TRENNER) + Inst
+            altmenubefehl = RARuntime.Instance.RAPlatz.sExePath + "\32alta.exe " + CStr(RAclsBenutzer.Instance.lNummer) + Chr(RASTRING_TRENNER) + Inst
             altagestartet = True
             Cursor.Current = Cursors.WaitCursor
             Cursor.Current = Cursors.Arrow

@@ -17,7 +17,7 @@ End Enum
 
 Public Module RAStringKonstanten
     ''' <summary>Separator between the parameters of a program's command line: a space, the runtime's default fragment separator.</summary>
-    Public ReadOnly RASTRING_TRENNER As Integer = 32
+    Public Const RASTRING_TRENNER As Integer = 32
     ''' <summary>Code that follows the address number at the start of an address line ("4711*...").</summary>
     Public Const gsAsciiAttribut As String = "*"
 End Module
