@@ -32,6 +32,13 @@ Partial Public Class clsAktenroutinen
         RALeseKeinenAktenstand = 2 ^ 9
         RALeseOnlineAufschlag = 2 ^ 10
         RALeseDiktatzeichenErsteller = 2 ^ 11
+        keine = 0
+        Readinit = 0
+        RaLeseBasisDetailPB = RaLesePB
+        LADE_STAMM = 0
+        ADRESSEN = 0
+        bolDaten = RaAlleDatenLesen
+        bolSQL_Daten = RaAlleDatenLesen
     End Enum
 
 #Region "IstUnterAkte"
@@ -389,6 +396,10 @@ LeseNamDateien_ADRREL_error:
         Return VertrauensstellungenFunc.UnterakteHinzufügen(SubCaseFileNr)
     End Function
 
+    Private Function CreateAkten_SQL(pool As String) As Akten_SQL
+        Return If(String.IsNullOrEmpty(pool), New Akten_SQL(), New Akten_SQL(pool))
+    End Function
+
     Private Sub VertrauensstellungenDatenhaltungInitialisieren()
         VertrauensstellungenFunc = New VertrauensstellungenFunktionen
     End Sub
@@ -460,12 +471,8 @@ LeseNamDateien_ADRREL_error:
 
 #Region "Volumenlizenz und Akten begrenzung"
 
-    Public Const GCSPLATZHALTER_VORJAHRE = "$V"
-    Public Const GCSPLATZHALTER_AKTUELLESJAHR = "$J"
 
-    Public Const gcsTEXT_VOLUMENLIZENZ_JAHRE As String = "Die Anlage von Akten ist nur in den Jahrgängen $V und $J möglich!"
 
-    Public Const gconstMaxAkten_kostenlos As Int32 = 100
 
     Public Function ErstesVorjahrErmitteln(ByVal lAktuellesJahr As Integer) As Integer
         If lAktuellesJahr > 2017 Then
