@@ -10,16 +10,9 @@ Imports galvolin.common.ramain
 Partial Public Class AdressenClass
 
 
-    Private mlNamensListenFileNr As Int32
-    Private msNamenslistenPath As String
 
-    Private msAlterdateiname As String
 
-    Private mbNamenslistenSchnellschreiben As Boolean
-    Private mbSchnellesSchreiben As Boolean
-    Private msNeuerDatenPath As String
 
-    Private mbKonvertierung As Boolean
 
 
 #Region "Namensliste ( NAM )"
@@ -77,7 +70,7 @@ Partial Public Class AdressenClass
         ADR.Nam = Replace(ADR.Nam, vbNullChar, String.Empty)
 
         Dim NAM_inhalt As String = ADR.Nam
-        Z0 = namenszusatz(ADR.Nam)
+        Z0 = namenszusatz(ADR.Nam, "", 0)
 
         ' Lowercased so the prefix tests below ignore case. That is why the literal in the
         ' valuation-committee test is passed through LCase as well.

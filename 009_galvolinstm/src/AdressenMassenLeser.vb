@@ -51,9 +51,8 @@ Public Class AdressenMassenLeserSql
             ' A failure on one address is logged and the loop goes on; that address stays in the
             ' list, possibly without its derived properties.
             Try
-               MSSQLAdressen.SetAddressPropertiesDerivedFromOtherProperties(Adresse:=adresse,
-                                                                             getrennteAusgabeDesNamens:=getrennteAusgabeDesNamens,
-                                                                             bEncryptedInSQL:=Nothing)
+               MSSQLAdressen.SetAddressPropertiesDerivedFromOtherProperties(AdrStruktur:=adresse,
+                                                                             getrennteAusgabedesNamens:=getrennteAusgabeDesNamens)
                AdressenClass.AdresseSonderanpassungWennPostfach(adresse, False)
             Catch ex As Exception
                modMain_akten.LogDatei("Fehler beim setzen von erweiterten Adresseigenschaften bei Adresse " + adresse.Nr,
@@ -159,7 +158,7 @@ Public Class AdressenMassenLeserFileSystem
       ' Upper bound 99 gives 100 slots, one per address file 0 to 99.
       Dim adrfiles(99) As String
 
-      addressUtil.LeseAdrAll(adrfiles, galvolin.common.Enums.ExceptionHandling.ReThrow)
+      addressUtil.LeseAdrAll(adrfiles, Enums.ExceptionHandling.ReThrow)
 
       Return Me.GetAddresses(adrfiles)
 
@@ -168,7 +167,7 @@ Public Class AdressenMassenLeserFileSystem
    Private Function ReadGerichtsOrtAddresses(ByVal addressUtil As AdressenClass) As IList(Of Adresse)
 
       Dim adrfiles(99) As String
-      addressUtil.LeseGOAdrAll(adrfiles, galvolin.common.Enums.ExceptionHandling.ReThrow)
+      addressUtil.LeseGOAdrAll(adrfiles, Enums.ExceptionHandling.ReThrow)
 
       Return Me.GetAddresses(adrfiles)
 
@@ -195,7 +194,7 @@ Public Class AdressenMassenLeserFileSystem
                                   String.Empty,
                                   adressFileContents(fileIdx),
                                   True, True,
-                                  galvolin.common.Enums.ExceptionHandling.ReThrow)
+                                  Enums.ExceptionHandling.ReThrow)
          Catch ex As Exception
             modMain_akten.LogDatei("at GetAddresses, ex:" + ex.ToString,
                                    modMain_akten.LogDateien.Stammdaten,

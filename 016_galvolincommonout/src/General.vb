@@ -45,7 +45,7 @@ Partial Public Class DocumentInfo
     Private m_sCreator As String
 
     ' public properties
-    Public Property Title() As String
+    Public Property Title() As String Implements IDocumentInfo.Title
         Get
             ' The getters never return Nothing, so PDF properties always receive a string.
             If m_sTitle IsNot Nothing Then Return m_sTitle
@@ -55,7 +55,7 @@ Partial Public Class DocumentInfo
             m_sTitle = Value
         End Set
     End Property
-    Public Property Author() As String
+    Public Property Author() As String Implements IDocumentInfo.Author
         Get
             If m_sAuthor IsNot Nothing Then Return m_sAuthor
             Return String.Empty
@@ -64,7 +64,7 @@ Partial Public Class DocumentInfo
             m_sAuthor = Value
         End Set
     End Property
-    Public Property Subject() As String
+    Public Property Subject() As String Implements IDocumentInfo.Subject
         Get
             If m_sSubject IsNot Nothing Then Return m_sSubject
             Return String.Empty
@@ -73,7 +73,7 @@ Partial Public Class DocumentInfo
             m_sSubject = value
         End Set
     End Property
-    Public Property KeyWords() As String
+    Public Property KeyWords() As String Implements IDocumentInfo.KeyWords
         Get
             If m_sKeyWords IsNot Nothing Then Return m_sKeyWords
             Return String.Empty
@@ -82,7 +82,7 @@ Partial Public Class DocumentInfo
             m_sKeyWords = value
         End Set
     End Property
-    Public Property Creator() As String
+    Public Property Creator() As String Implements IDocumentInfo.Creator
         Get
             ' A missing or empty creator is replaced on every read by text of the form
             ' "product (module vfile-version)". It is built from the application name, the
@@ -279,7 +279,7 @@ Friend Module Helper
 
         Try
             ' Any exception from detection is swallowed and the default is returned.
-            Result = SELVOLIO.SA.Core.TextFileEncodingDetector.DetectTextFileEncoding(sFilePath)
+            Result = SELVOLIO.SA.Core.EncodingDetector.GetEncoding(SELVOLIO.SA.Core.EncodingDetector.FromFile(sFilePath))
 
             'Wenn Null retournert wird, der default verwenden
             If Result Is Nothing Then
@@ -606,6 +606,7 @@ Friend Module Helper
     ''' <param name="ex">das was in der Messagebox angezeigt werden soll</param>
     ''' <returns>immer 0</returns>
     ''' <remarks></remarks>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ErrorMessage(ex As Exception) As Long
         ' This goes to the Boolean overload, so the box shows the full ex.ToString, stack
         ' trace included.
@@ -619,6 +620,7 @@ Friend Module Helper
     ''' <param name="bSilent">wenn <code>True</code> wird der Fehler nur ins Trace geschrieben - default = False</param>
     ''' <returns>immer 0</returns>
     ''' <remarks></remarks>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ErrorMessage(ex As Exception, sMessageText As String, Optional bSilent As Boolean = False) As Long
         ' Any exception while tracing or showing the box is swallowed, and the method still
         ' returns 0.
@@ -641,6 +643,7 @@ Friend Module Helper
     ''' <param name="bSilent">wenn <code>True</code> wird die Exception nur ins Trace geschrieben</param>
     ''' <returns>imnmer 0</returns>
     ''' <remarks></remarks>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ErrorMessage(ex As Exception, bSilent As Boolean) As Long
         Try
             clsDebug.Trace(XPtraceSysDebug.prError, ex.TargetSite.Name, ex.ToString)

@@ -17,5 +17,7 @@ Namespace FileConversionTypes
         Auto
         Landscape
         Portrait
+        Predefined
+        [Default]
     End Enum
 End Namespace
