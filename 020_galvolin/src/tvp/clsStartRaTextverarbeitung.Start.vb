@@ -1,12 +1,11 @@
-Imports galvolin.common.ramain
+Namespace tvp
 
 ''' <summary>
 ''' Starts the office's word processor through its automation object and reports when it is ready
 ''' (TextverarbeitungBereitOderTimeOut). The word processor is a host program: CreateObject finds it
-''' only where the program holds a class of its ProgId; otherwise the start ends as
-''' wdResult_CreateObjectFailed.
+''' only where COM serves its ProgId; otherwise the start ends as wdResult_CreateObjectFailed.
 ''' </summary>
-Public Class clsStartRaTextverarbeitung
+Partial Public Class clsStartRaTextverarbeitung
 
     Public Event TextverarbeitungBereitOderTimeOut(ByVal sender As Object, ByVal bTimeOut As Boolean)
 
@@ -30,7 +29,7 @@ Public Class clsStartRaTextverarbeitung
         End Select
 
         Try
-            oTextverarbeitung = ComObjects.CreateObject(sProgId)
+            oTextverarbeitung = CreateObject(sProgId)
         Catch ex As Exception
             oTextverarbeitung = Nothing
         End Try
@@ -75,3 +74,4 @@ Public Class clsStartRaTextverarbeitung
         wdResult_SchnittstelleNichtEingerichtet = -5
     End Enum
 End Class
+End Namespace
