@@ -1,4 +1,5 @@
 using System;
+using talrevik.business.epostfach.core.Framework.Helper;
 
 namespace talrevik.business.epostfach.core.Framework
 {

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using talrevik.business.epostfach.core.Framework.Helper;
 
 namespace talrevik.business.epostfach.core.Framework
 {

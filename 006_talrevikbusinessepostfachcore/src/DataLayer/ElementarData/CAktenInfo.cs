@@ -4,7 +4,7 @@ using System.Text.RegularExpressions;
 
 using System.Windows.Forms;
 
-using galvolin.bu.dms.Data.DMSDocumentFields;
+using static galvolin.bu.dms.Data.DMSDocumentFields;
 
 using galvolin.bu.dms.DMSData;
 

@@ -11,10 +11,6 @@ using talrevik.business.epostfach.core.Common.Data;
 using talrevik.business.epostfach.core.DataLayer.ElementarData.Interfaces;
 using talrevik.business.epostfach.core.Framework;
 using talrevik.business.epostfach.core.Framework.Helper;
-using talrevik.business.FileSystemWatcher.FileSystemWatcherCore.Data;
-using talrevik.business.FileSystemWatcher.FileSystemWatcherCore.Framework;
-using talrevik.business.FileSystemWatcher.FileSystemWatcherCore.Framework.BearbeiterFindung;
-using talrevik.business.FileSystemWatcher.FileSystemWatcherCore.Framework.Helper;
 using talrevik.business.stammdaten.bearbeiter;
 using talrevik.central.generic.output;
 using talrevik.central.generic.output.Interfaces;
@@ -722,7 +718,7 @@ namespace talrevik.business.epostfach.core.DataLayer.ElementarData
         }
 
         [Browsable(false)]
-        public virtual Document TheVerfNotizInfoDoc
+        public virtual Selvolio.EAkte.Library.WF.Data.Document TheVerfNotizInfoDoc
         {
             get
             {

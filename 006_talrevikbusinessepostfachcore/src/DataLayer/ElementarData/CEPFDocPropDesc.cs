@@ -3,7 +3,7 @@ using System.Linq.Expressions;
 
 using talrevik.business.epostfach.core.DataLayer.ElementarData.Interfaces;
 
-using galvolin.bu.dms.Data.DMSDocumentFields;
+using static galvolin.bu.dms.Data.DMSDocumentFields;
 
 namespace talrevik.business.epostfach.core.DataLayer.ElementarData {
     // statische Deskriptercache-Schicht (zwischen über

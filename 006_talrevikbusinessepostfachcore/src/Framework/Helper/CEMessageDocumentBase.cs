@@ -4,7 +4,7 @@ using System;
 using System.IO;
 using System.Linq.Expressions;
 
-using galvolin.bu.dms.Data.DMSDocumentFields;
+using static galvolin.bu.dms.Data.DMSDocumentFields;
 using galvolin.common.ramain;
 using galvolin.common.@out;
 
@@ -299,7 +299,7 @@ protected     virtual void    createPreviewFileInternal()
                 // with ".pdf" appended is used.
                 var tempFile = Path.GetTempFileName() + ".pdf";
 
-                converter.Convert(sSourceFile, tempFile, galvolin.common.contracts.PreviewType.Pdf);
+                converter.Convert(sSourceFile, tempFile, galvolin.common.contracts.PreviewType.PDF);
 
                 if (File.Exists(tempFile))
                 {

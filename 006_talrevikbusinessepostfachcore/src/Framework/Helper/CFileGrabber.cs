@@ -34,6 +34,13 @@ namespace talrevik.business.epostfach.core.Framework.Helper
       TheRegexNotFilter = sRegexNotFilter;
     }
 
+    // grabs at once (top directory only), so the list can be used directly
+    public CFileGrabber(string sDirectory, string sGrabPattern)
+      : this(sDirectory, sGrabPattern, string.Empty, string.Empty)
+    {
+      start();
+    }
+
     public CFileGrabber():
       base()
     {
@@ -52,6 +59,15 @@ namespace talrevik.business.epostfach.core.Framework.Helper
     //
     //  parameter:  1.) bTopDirOnly = true # nur im Top-Verzeichnis sonst auch Sub-Verzeichnisse
     //
+    //  parameter:  1.) addDirectoryToFilname = false # nur die Dateinamen ohne Verzeichnis
+    public void start(bool addDirectoryToFilname, bool bTopDirOnly = true)
+    {
+      start(bTopDirOnly);
+      if (!addDirectoryToFilname)
+        for (int i = 0; i < Count; i++)
+          this[i] = Path.GetFileName(this[i]);
+    }
+
     public void start(bool bTopDirOnly)
     {
       Clear();

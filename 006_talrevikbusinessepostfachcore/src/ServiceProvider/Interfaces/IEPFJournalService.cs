@@ -1,4 +1,5 @@
 using System;
+using talrevik.business.epostfach.core.Framework;
 using talrevik.business.epostfach.core.DataLayer.Interfaces;
 using talrevik.business.epostfach.core.BusinessLayer.Interfaces;
 using talrevik.business.epostfach.core.Framework.Helper;

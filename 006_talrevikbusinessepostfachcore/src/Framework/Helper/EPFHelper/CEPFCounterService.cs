@@ -4,7 +4,7 @@ using System.Timers;
 using System.Threading;
 using System.Diagnostics;
 using talrevik.business.epostfach.core.DataLayer.ElementarData;
-using talrevik.business.epostfach.core.DataLayer.CEPFDataConvention;
+using static talrevik.business.epostfach.core.DataLayer.CEPFDataConvention;
 using galvolin.business.FileSystemWatcher;
 using talrevik.central.global.definitions.configuration;
 

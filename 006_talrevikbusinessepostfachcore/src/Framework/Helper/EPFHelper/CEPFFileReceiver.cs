@@ -1,6 +1,6 @@
 using System;
 using System.IO;
-using talrevik.business.epostfach.core.DataLayer.CEPFDataConvention;
+using static talrevik.business.epostfach.core.DataLayer.CEPFDataConvention;
 using talrevik.business.epostfach.core.DataLayer.ElementarData;
 
 namespace talrevik.business.epostfach.core.Framework.Helper.EPFHelper

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.IO;
-using talrevik.business.epostfach.core.DataLayer.CEPFDataConvention;
+using static talrevik.business.epostfach.core.DataLayer.CEPFDataConvention;
 using talrevik.central.routines.CPFileDirSystemHelper;
 using talrevik.business.epostfach.core.DataLayer.ElementarData;
 

@@ -210,7 +210,7 @@ namespace talrevik.business.epostfach.core.Framework.Helper.EPFHelper
 
                     var result = new EakteFields
                     {
-                        Akte = aktenr + "/" + jahr,
+                        Akte = aktenr == null ? string.Empty : aktenr + "/" + jahr,
                         Betreff = betreff,
                         Besitzer = besitzer,
                         IsEingangsfachSet = isFachSet,
@@ -330,7 +330,7 @@ namespace talrevik.business.epostfach.core.Framework.Helper.EPFHelper
 
                     var result = new EakteFields
                     {
-                        Akte = aktenr + "/" + jahr,
+                        Akte = aktenr == null ? string.Empty : aktenr + "/" + jahr,
                         Betreff = betreff,
                         Besitzer = besitzer,
                         IsEingangsfachSet = isFachSet,
