@@ -1,6 +1,8 @@
 using System;
 using System.Text;
 using System.Runtime.InteropServices;
+using System.Linq;
+using galvolin.common.ramain;
 
 namespace talrevik.business.epostfach.core.Framework.Helper
 {
@@ -18,14 +20,38 @@ namespace talrevik.business.epostfach.core.Framework.Helper
   // -------------------------------------------------------------------------------------------------------
   public class CIniFile
   {
-    [DllImport("kernel32")]  //Importing DLL FILE TO WRITE TO INI FILE  
-    private static extern long WritePrivateProfileString(string section, string key, string val, string filePath);
+    // The profile functions of Windows, read and written through the runtime's IniReader (no kernel32 here).
+    private static long WritePrivateProfileString(string section, string key, string val, string filePath)
+    {
+      using (IniReader ini = new IniReader(filePath))
+      {
+        ini.SetEntry(section, key, val);
+        return ini.Save() ? 1 : 0;
+      }
+    }
 
-    [DllImport("kernel32")]  //Importing DLL FILE TO READ FROM INI FILE  (for retval being a StringBuilder type)
-    private static extern int GetPrivateProfileString(string section, string key, string def, System.Text.StringBuilder retVal, int size, string filePath);
+    private static int GetPrivateProfileString(string section, string key, string def, System.Text.StringBuilder retVal, int size, string filePath)
+    {
+      using (IniReader ini = new IniReader(filePath))
+      {
+        string s = ini.get_Entry(section, key, def).Value ?? "";
+        retVal.Append(s.Length < size ? s : s.Substring(0, size - 1));
+        return retVal.Length;
+      }
+    }
 
-    [DllImport("kernel32")]  //Importing DLL FILE TO READ FROM INI FILE (for retVal being an array of bytes)
-    private static extern int GetPrivateProfileString(string section, string key, string def, byte[] retVal, int size, string filePath);
+    // key null: the keys of the section, each ended by \0
+    private static int GetPrivateProfileString(string section, string key, string def, byte[] retVal, int size, string filePath)
+    {
+      using (IniReader ini = new IniReader(filePath))
+      {
+        string s = key == null ? string.Concat(ini.GetEntries(section).Keys.Select(k => k + "\0")) : ini.get_Entry(section, key, def).Value;
+        byte[] b = System.Text.Encoding.ASCII.GetBytes(s ?? "");
+        int n = Math.Min(b.Length, size);
+        Array.Copy(b, retVal, n);
+        return n;
+      }
+    }
 
     public string IniPath { get; set;  }
     public int MaxValueLen { get; set; }
