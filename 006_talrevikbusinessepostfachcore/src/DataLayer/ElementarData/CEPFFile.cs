@@ -360,9 +360,7 @@ namespace talrevik.business.epostfach.core.DataLayer.ElementarData {
 				string sTarget = string.Empty;
 				if(this.HasDescriptionDir) {
 					DirectoryInfo theDucoDocDir = new DirectoryInfo(this.sDescriptionDir); 
-					// sTarget is still empty here, so the destination name comes from docSubDir of
-					// an empty string, not of the file path.
-					sTarget = System.IO.Path.Combine(sTargetDir,CEPFDataConvention.CEPFDocDirectoryDef.docSubDir(sTarget));
+					sTarget = System.IO.Path.Combine(sTargetDir,CEPFDataConvention.CEPFDocDirectoryDef.docSubDir(this.sNurDateiname));
 					System.IO.Directory.Move(theDucoDocDir.FullName,sTarget);
 				}
 				if(this.CanDeserialize) {
