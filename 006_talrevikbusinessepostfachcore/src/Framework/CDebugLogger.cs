@@ -16,6 +16,7 @@ namespace talrevik.business.epostfach.core.Framework {
   {
 
     private static string _sImplementation = "EPFFrameWork-Debug";
+    private static IFactory _theFactory = new CDebugLoggerFactory();
 
     public CDebugLogger()
     {

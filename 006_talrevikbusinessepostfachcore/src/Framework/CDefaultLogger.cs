@@ -12,6 +12,7 @@ namespace talrevik.business.epostfach.core.Framework {
   /// flags.
   /// </summary>
   public class CDefaultLogger : ILoggerService {
+    private static IFactory _theFactory = new CDefaultLoggerFactory();
 
     #region Trace
     private class Log {

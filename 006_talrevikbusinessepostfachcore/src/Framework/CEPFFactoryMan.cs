@@ -416,12 +416,12 @@ namespace talrevik.business.epostfach.core.Framework
       Assembly asm = Assembly.GetAssembly(typeof(CEPFFactoryMan));
       foreach (Type type in asm.GetTypes())
       {
-        if (type.GetInterface("IFactorySupport") != null)
+        if (type.IsClass && !type.IsAbstract && type.GetInterface("IFactorySupport") != null)
         {
           try
           {
             bool bFactoryFound = false;
-            FieldInfo[] fields = type.GetFields(BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Static);
+            FieldInfo[] fields = type.GetFields(BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Static | BindingFlags.FlattenHierarchy);
             foreach (FieldInfo field in fields)
             {
               try
@@ -433,7 +433,7 @@ namespace talrevik.business.epostfach.core.Framework
                 {
                   // Reading the field through InvokeMember forces the declaring type's static
                   // initialization; the returned value itself is discarded.
-                  type.InvokeMember(field.Name, BindingFlags.DeclaredOnly |
+                  type.InvokeMember(field.Name, BindingFlags.FlattenHierarchy |
                     BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static | BindingFlags.GetField,
                     null,
                     null,

@@ -20,6 +20,7 @@ public class CSelvoLioEnvironment : ISelvoLioEnvironment, IFactorySupport, IDisp
     private static CSelvoLioEnvironment _theInstance = null;
     private CSBToBenutzerMap _theSBBenutzerMap = null; //Dictionary<string, string>
     private static CRAMaskenDatei _dieMaskenDatei = null;
+    private static IFactory _theFactory = new CSelvoLioEnvironmentFactory();
     public static ISelvoLioEnvironment getInstance()
     {
       return _theInstance;

@@ -59,9 +59,11 @@ namespace talrevik.business.epostfach.core.DataLayer.Document
             get { return IFactorySupportDef.DefaultImpl; }
         }
 
+        protected static IFactory _theFactory = new CEPFDocumentFactory();
+
         public IFactory getFactory()
         {
-            return new CEPFDocumentFactory();
+            return _theFactory;
         }
 
         /// <summary>
