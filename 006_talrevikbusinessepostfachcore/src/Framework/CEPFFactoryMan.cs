@@ -411,7 +411,7 @@ namespace talrevik.business.epostfach.core.Framework
     static CEPFFactoryMan()
     {
       // Runs once, before first use of the type: scans only this class's own assembly, and for
-      // every type implementing an interface named IFactorySupport reads each static field typed
+      // every concrete class implementing an interface named IFactorySupport reads each static field (own or inherited) typed
       // IFactory (or implementing it), so that the field's initializer runs.
       Assembly asm = Assembly.GetAssembly(typeof(CEPFFactoryMan));
       foreach (Type type in asm.GetTypes())
