@@ -411,17 +411,17 @@ namespace talrevik.business.epostfach.core.Framework
     static CEPFFactoryMan()
     {
       // Runs once, before first use of the type: scans only this class's own assembly, and for
-      // every type implementing an interface named IFactorySupport reads each static field typed
+      // every concrete class implementing an interface named IFactorySupport reads each static field (own or inherited) typed
       // IFactory (or implementing it), so that the field's initializer runs.
       Assembly asm = Assembly.GetAssembly(typeof(CEPFFactoryMan));
       foreach (Type type in asm.GetTypes())
       {
-        if (type.GetInterface("IFactorySupport") != null)
+        if (type.IsClass && !type.IsAbstract && type.GetInterface("IFactorySupport") != null)
         {
           try
           {
             bool bFactoryFound = false;
-            FieldInfo[] fields = type.GetFields(BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Static);
+            FieldInfo[] fields = type.GetFields(BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Static | BindingFlags.FlattenHierarchy);
             foreach (FieldInfo field in fields)
             {
               try
@@ -433,7 +433,7 @@ namespace talrevik.business.epostfach.core.Framework
                 {
                   // Reading the field through InvokeMember forces the declaring type's static
                   // initialization; the returned value itself is discarded.
-                  type.InvokeMember(field.Name, BindingFlags.DeclaredOnly |
+                  type.InvokeMember(field.Name, BindingFlags.FlattenHierarchy |
                     BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static | BindingFlags.GetField,
                     null,
                     null,
