@@ -40,7 +40,7 @@ Public Class AktenNrConvert
 
     Public Property Akte() As String
         Get
-            Return String.Format("{0}/{1,2:00}", mAktenNummer, mAktenJahrgang Mod 1000)
+            Return String.Format("{0}/{1,2:00}", mAktenNummer, mAktenJahrgang Mod 100)
         End Get
         Set(ByVal value As String)
             If value.Trim().Length = 0 Then
