@@ -1,6 +1,6 @@
 Imports galvolin.stm
 
-''' <summary>Commands of 009_galvolinstm (master data): file numbers, IBAN check, addresses and name search in file mode.</summary>
+''' <summary>Commands of 009_galvolinstm (master data): file numbers, IBAN check, case-file locks.</summary>
 Public Module Cmd009
 
     <Command("stm-aktennr", "<nummer/jahr>  case-file number split into number, year and sort key (AktenNrConvert)")>
@@ -21,5 +21,17 @@ Public Module Cmd009
             Console.WriteLine("PruefeIBAN: " & i.PruefeIBAN(args(0)))
         End Using
         Return If(r = clsIBANValidation.ReturnType.IsValid, 0, 1)
+    End Function
+
+    <Command("stm-sperre", "<aktennr>  locks a case file in the pool (SperrenClass.Sperren), shows the lock info, a second lock attempt, and unlocks")>
+    Public Function Sperre(args As String()) As Integer
+        Need(args, 1, "stm-sperre 17/24")
+        Dim s As New SperrenClass()
+        Dim ok = s.Sperren(args(0))
+        Console.WriteLine("Gesperrt: " & ok & "  Info: " & s.SperrInfoLesen(args(0)))
+        Dim fehler As String = Nothing
+        Console.WriteLine("Zweite Sperre: " & New SperrenClass().Sperren(args(0), fehler) & "  " & fehler)
+        Console.WriteLine("Entsperrt: " & s.Entsperren(args(0)) & "  Gesperrt danach: " & New SperrenClass().IstGesperrt(args(0)))
+        Return If(ok, 0, 1)
     End Function
 End Module

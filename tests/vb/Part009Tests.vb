@@ -1,8 +1,43 @@
+Imports System.IO
+Imports galvolin.common.ramain
 Imports galvolin.stm
 Imports Xunit
 
-''' <summary>009_galvolinstm (master data): file numbers, IBAN check, addresses and name search in file mode.</summary>
+''' <summary>009_galvolinstm (master data): file numbers, IBAN check, case-file locks (runtime on a copy of start/data).</summary>
 Public Class Part009Tests
+
+    ''' <summary>Starts the runtime on a data copy, as the program's start does (test classes run one at a time).</summary>
+    Shared Sub New()
+        Dim ra = Path.Combine(CopyOfStartData(), "ra")
+        Dim reg As New RAclsRegistry()
+        Dim values As New Dictionary(Of String, String) From {
+            {"DatPath", "dat"}, {"NetRAPath", "dat"}, {"Datpath", "dat"}, {"ExePath", "exe"}, {"ExeRA", "exe"}, {"Exera", "exe"}}
+        Dim before As New Dictionary(Of String, String)
+        For Each name In values.Keys.Concat({"BenutzerNummer", "Benutzernummer"})
+            Dim old As String = Nothing
+            reg.QueryUserInformationString("Global", name, old)
+            before(name) = old
+            reg.WriteUserInformationString("Global", name, If(values.ContainsKey(name), Path.Combine(ra, values(name)), "1"))
+        Next
+        RARuntime.Instance.RARefresh()
+        RARuntime.Instance.RAReadPlatz_Benutzerini()
+        For Each v In before
+            If String.IsNullOrEmpty(v.Value) Then reg.DeleteUserInformationValue("Global", v.Key) Else reg.WriteUserInformationString("Global", v.Key, v.Value)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LockIsHeldUntilReleased()
+        Dim s As New SperrenClass()
+        Assert.True(s.Sperren("17/24"))
+        Assert.StartsWith("BenutzerNr:1 am ", s.SperrInfoLesen("17/24"))
+        Dim fehler As String = Nothing
+        Assert.False(New SperrenClass().Sperren("17/24", fehler))
+        Assert.StartsWith("Die Akte ""17/24"" ist durch Benutzer 1 seit ", fehler)
+        Assert.True(s.Entsperren("17/24"))
+        Assert.False(New SperrenClass().IstGesperrt("17/24"))
+        Assert.True(New SperrenClass().Sperren("17/24"))
+    End Sub
 
     <Fact>
     Public Sub FileNumberSplitsIntoNumberYearAndKey()
