@@ -1,6 +1,6 @@
 Imports galvolin.stm
 
-''' <summary>Commands of 009_galvolinstm (master data): file numbers, IBAN check, case-file locks.</summary>
+''' <summary>Commands of 009_galvolinstm (master data): file numbers (AktenNrConvert, clsAktennummer), IBAN check, case-file locks.</summary>
 Public Module Cmd009
 
     <Command("stm-aktennr", "<nummer/jahr>  case-file number split into number, year and sort key (AktenNrConvert)")>
@@ -9,6 +9,15 @@ Public Module Cmd009
         Dim c As New AktenNrConvert With {.Akte = args(0)}
         Console.WriteLine("Nummer: " & c.AktenNummer & "  Jahrgang: " & c.AktenJahrgang & "  Akte: " & c.Akte & "  Schlüssel: " & c.AkteToInt)
         Return 0
+    End Function
+
+    <Command("stm-aktenparse", "<aktennummer>  parses a file number with sub-file and party (clsAktennummer), e.g. 123/24-2M1")>
+    Public Function AktenParse(args As String()) As Integer
+        Need(args, 1, "stm-aktenparse 123/24-2M1")
+        Dim a As New clsAktennummer(args(0), True, True)
+        Console.WriteLine("OK: " & a.OK & "  Nummer: " & a.LaufendeNummer & "  Jahrgang: " & a.Jahrgang & "  Unterakte: " & a.UnteraktenNummer &
+                          "  Beteiligter: " & a.BeteiligtenArt & a.BeteiligtenNummer & "  Hauptakte: " & a.GetAktennummerHauptakte() & "  Voll: " & a.GetAktennummerFull())
+        Return If(a.OK, 0, 1)
     End Function
 
     <Command("stm-iban", "<iban>  IBAN check (clsIBANValidation, and clsIBAN.PruefeIBAN without ERIC)")>

@@ -60,6 +60,27 @@ Public Class Part009Tests
     End Sub
 
     <Fact>
+    Public Sub FileNumberParsesSubFileAndParty()
+        Dim a As New clsAktennummer("123/24-2M1", True, True)
+        Assert.True(a.OK)
+        Assert.Equal(2, a.UnteraktenNummer)
+        Assert.Equal("123/24-2M1", a.GetAktennummerFull())
+    End Sub
+
+    <Fact>
+    Public Sub FileNumberParserPadsYearsRejectsPartsNotAllowedAndReadsAddressReferences()
+        Assert.Equal("123/09", New clsAktennummer("123/9").GetAktennummerHauptakte())
+        Assert.Equal("5/19A2", New clsAktennummer("00519A2", False, True).GetAktennummerFull())
+        Assert.False(New clsAktennummer("123/24-2").OK)
+        Assert.False(New clsAktennummer("12x/ab", True, True).OK)
+        Assert.False(New clsAktennummer("").OK)
+        Dim adr As New clsAktennummer("*A42")
+        Assert.True(adr.OK)
+        Assert.Equal(42, adr.Adressnummer)
+        Assert.Equal("", adr.GetAktennummerFull())
+    End Sub
+
+    <Fact>
     Public Sub IbanCheckAcceptsAValidIban()
         Assert.Equal(clsIBANValidation.ReturnType.IsValid, clsIBANValidation.CheckIBAN("DE89 3704 0044 0532 0130 00"))
     End Sub
