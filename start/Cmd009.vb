@@ -43,4 +43,14 @@ Public Module Cmd009
         Console.WriteLine("Entsperrt: " & s.Entsperren(args(0)) & "  Gesperrt danach: " & New SperrenClass().IstGesperrt(args(0)))
         Return If(ok, 0, 1)
     End Function
+
+    <Command("stm-referate", "  lists the pool's departments (Referate) with their VAT proposal (colReferate, pr\referate)")>
+    Public Function Referate(args As String()) As Integer
+        Dim col As New colReferate()
+        For Each r In col
+            Console.WriteLine(r.Referat & "  " & r.Kontobezeichnung.PadRight(24) & r.mehrwertsteuervorschlag)
+        Next
+        Console.WriteLine(col.Count & " Referate")
+        Return If(col.Count > 0, 0, 1)
+    End Function
 End Module

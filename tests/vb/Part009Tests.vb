@@ -81,6 +81,16 @@ Public Class Part009Tests
     End Sub
 
     <Fact>
+    Public Sub DepartmentsAreReadFromFixedRecordsWithBlankRateAsMinusOne()
+        Dim col As New colReferate()
+        Assert.Equal(3, col.Count)
+        Assert.Equal("02", col(1).Referat)
+        Assert.Equal("Arbeitsrecht", col(1).Kontobezeichnung)
+        Assert.Equal(19.0, col(1).dblmehrwertsteuervorschlag)
+        Assert.Equal(-1.0, col(2).dblmehrwertsteuervorschlag)
+    End Sub
+
+    <Fact>
     Public Sub IbanCheckAcceptsAValidIban()
         Assert.Equal(clsIBANValidation.ReturnType.IsValid, clsIBANValidation.CheckIBAN("DE89 3704 0044 0532 0130 00"))
     End Sub
