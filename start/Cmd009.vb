@@ -53,4 +53,15 @@ Public Module Cmd009
         Console.WriteLine(col.Count & " Referate")
         Return If(col.Count > 0, 0, 1)
     End Function
+
+    <Command("stm-sachbearbeiter", "  lists the case workers with their file, follow-up and calendar codes and user number (colSachbearbeiter, standard\sbtermin.txt)")>
+    Public Function SachbearbeiterListe(args As String()) As Integer
+        Dim col As New Sachbearbeiter.colSachbearbeiter()
+        For i = 0 To col.Count - 1
+            Dim sb = col(i)
+            Console.WriteLine(sb.AktenSachbearbeiter & "  " & sb.WiedervorlagenSachbearbeiter.PadRight(3) & sb.KalenderSachbearbeiter.PadRight(6) & sb.Vorname.Trim() & " " & sb.Name.Trim() & "  Benutzer " & sb.iBenutzerNr)
+        Next
+        Console.WriteLine(col.Count & " Sachbearbeiter")
+        Return If(col.Count > 0, 0, 1)
+    End Function
 End Module

@@ -91,6 +91,17 @@ Public Class Part009Tests
     End Sub
 
     <Fact>
+    Public Sub CaseWorkersAreReadFromTheirColumns()
+        Dim col As New galvolin.stm.Sachbearbeiter.colSachbearbeiter()
+        Assert.Equal(2, col.Count)
+        Assert.Equal("B", col(1).AktenSachbearbeiter)
+        Assert.Equal("BB", col(1).WiedervorlagenSachbearbeiter)
+        Assert.Equal("BERND", col(1).KalenderSachbearbeiter)
+        Assert.Equal("Beispiel", col(1).Name.Trim())
+        Assert.Equal(2, col(1).iBenutzerNr)
+    End Sub
+
+    <Fact>
     Public Sub IbanCheckAcceptsAValidIban()
         Assert.Equal(clsIBANValidation.ReturnType.IsValid, clsIBANValidation.CheckIBAN("DE89 3704 0044 0532 0130 00"))
     End Sub
