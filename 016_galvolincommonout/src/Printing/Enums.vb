@@ -28,6 +28,10 @@ Namespace Printing
         ''' </summary>
         PageBounds
 
+        ''' <summary>The names 034 uses: the printable area, and the whole sheet from the page corner.</summary>
+        PrintableArea = PrintableBounds
+        CutsAtPageMargin = PageBounds
+
     End Enum
 
 
