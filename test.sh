@@ -10,6 +10,8 @@ for a in tests/cs/bin/Debug/net48/Tests.Cs.dll tests/vb/bin/Debug/net48/Tests.Vb
   [ -f "$a" ] && asms+=("$a")
 done
 export MONO_IOMAP=all
+# The printer of 034: a private CUPS queue "Datei" that prints into a file (034_.../printer/cups.sh).
+eval "$(034_SelvolioCommonDocumentPrinting/printer/cups.sh)"
 xvfb=()
 [ -z "${DISPLAY:-}" ] && command -v xvfb-run >/dev/null && xvfb=(xvfb-run -a)
 rc=0
