@@ -11,6 +11,8 @@ Public Module Cmd024
     ''' </summary>
     Public Function SetupSuite(dataDir As String) As Boolean
         Dim ra = Path.Combine(Path.GetFullPath(dataDir), "ra")
+        ' Set up once a folder: the start does it before every command, some commands again on another folder.
+        If ra = setUpOn Then Return True
         Dim reg As New RAclsRegistry()
         reg.WriteUserInformationString("Global", "DatPath", Path.Combine(ra, "dat"))
         reg.WriteUserInformationString("Global", "ExePath", Path.Combine(ra, "exe"))
@@ -22,10 +24,15 @@ Public Module Cmd024
         reg.WriteUserInformationString("Global", "Exera", Path.Combine(ra, "exe"))
         reg.WriteUserInformationString("Global", "Benutzernummer", "1")
         reg.WriteUserInformationString("Global", "Netrapath", Path.Combine(ra, "dat"))
+        ' The runtime reads its paths once; RARefresh makes it read them again for another folder.
+        RARuntime.Instance.RARefresh()
         Dim ok = RARuntime.Instance.RAReadPlatz_Benutzerini()
         If Not ok Then Console.WriteLine("Setup failed: " & RARuntime.Instance.RAErrorString)
+        setUpOn = If(ok, ra, Nothing)
         Return ok
     End Function
+
+    Private setUpOn As String
 
     Private Function Runtime() As RARuntime
         If Not SetupSuite(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")) Then Throw New InvalidOperationException("the runtime did not start")
