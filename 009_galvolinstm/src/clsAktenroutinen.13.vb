@@ -39,6 +39,7 @@ Partial Public Class clsAktenroutinen
         ADRESSEN = 0
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
+        alles_lesen = RaAlleDatenLesen
     End Enum
 
 #Region "IstUnterAkte"
