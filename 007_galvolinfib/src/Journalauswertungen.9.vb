@@ -2,7 +2,6 @@ Imports galvolin.common.ramain
 
 Partial Public Class Journalauswertungen
 
-    Private Property clsfkt As clsFunktionen
 
     ''' <summary>
     ''' Erstellt Bedingung fuer RowFilter

@@ -69,6 +69,45 @@ Partial Public Class JournaldatenFile
         Next
         Return myjahre.ToArray
     End Function
+    ''' <summary>
+    ''' Reads the journal file DAUyy of the year (seven lines a booking, as clsBuchenFile.Schreibebuchung writes
+    ''' them) into JournalTab, numbering the rows in ID. With bDatenprüfen every booking is checked and the
+    ''' errors are logged. Group sums are formed by the reports, not here. False when the file is missing.
+    ''' </summary>
+    Public Function journalFillBinary(theBuchungsjahr As String, Optional bDatasetLöschen As Boolean = True, Optional bDatenprüfen As Boolean = False,
+                          Optional bKeineMeldungOhneFehler As Boolean = True, Optional Gruppensumme As clsFunktionen.eJournalGruppensummen =
+                          clsFunktionen.eJournalGruppensummen.Keine, Optional sAlternativerPoolPath As String = "") As Boolean Implements iJournaldaten.journalFillBinary
+        Dim sPfad As String = If(sAlternativerPoolPath.Length > 0, (sAlternativerPoolPath & SUB_PATH).Replace("\\", "\"), filePath)
+        Dim sDatei As String = sPfad & "DAU" & theBuchungsjahr.RASubString(2, 2)
+        If m_FibuDS Is Nothing Then m_FibuDS = New FibuDataset
+        If bDatasetLöschen Then m_FibuDS.JournalTab.Clear()
+        m_Buchungsjahr = CInt(Val(theBuchungsjahr))
+        If Not RARuntime.Instance.RAFileExist(sDatei) Then Return False
+
+        miFikoBereich = If(RARuntime.Instance.RADat(645).Contains("E"), 1299, 1099)
+        m_iFehler = 0
+        m_sProtokoll = String.Empty
+        Dim sZeilen() As String = IO.File.ReadAllText(sDatei, System.Text.Encoding.Default).Split({vbCrLf}, StringSplitOptions.None)
+        Dim iID As Integer = m_FibuDS.JournalTab.Count
+        For i As Integer = 0 To sZeilen.Length - 7 Step 7
+            Dim sBuchung(6) As String
+            Array.Copy(sZeilen, i, sBuchung, 0, 7)
+            Dim neueZeile As FibuDataset.JournalTabRow = m_FibuDS.JournalTab.NewJournalTabRow
+            iID += 1
+            neueZeile.ID = iID
+            bildeneueJournalrow(neueZeile, sBuchung, i + 1, theBuchungsjahr, bDatenprüfen, sAlternativerPoolPath)
+            m_FibuDS.JournalTab.AddJournalTabRow(neueZeile)
+        Next
+        If bDatenprüfen Then
+            If m_iFehler > 0 Then
+                DataCheckErrMsg = True
+                SchreibeProtokoll()
+            ElseIf Not bKeineMeldungOhneFehler Then
+                MsgBox("Bei der Prüfung wurden keine Fehler gefunden.", MsgBoxStyle.Information, "Journalüberprüfung")
+            End If
+        End If
+        Return True
+    End Function
     Private Function SplitZeile2(Zeile As String, ByRef mydatarow As FibuDataset.JournalTabRow) As Integer
 
         Dim c As Integer

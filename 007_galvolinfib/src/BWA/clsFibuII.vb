@@ -26,5 +26,30 @@ Partial Friend Class clsFibuII
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Like the members above, the Fibu II data (module 42) is not read here: Fill reads nothing, the lists
+    ''' are empty and View is Nothing.
+    ''' </summary>
+    Public Sub Fill() Implements IData.Fill
+    End Sub
+
+    Public ReadOnly Property View(ByVal eType As eViewType, ByVal sPool As String) As clsView Implements IData.View
+        Get
+            Return Nothing
+        End Get
+    End Property
+
+    Public Function getYears() As System.ComponentModel.BindingList(Of System.Collections.Generic.KeyValuePair(Of Integer, String)) Implements IData.getYears
+        Return New System.ComponentModel.BindingList(Of System.Collections.Generic.KeyValuePair(Of Integer, String))
+    End Function
+
+    Public Function getMonth(ByVal iYear As Integer) As System.ComponentModel.BindingList(Of System.Collections.Generic.KeyValuePair(Of Integer, String)) Implements IData.getMonth
+        Return New System.ComponentModel.BindingList(Of System.Collections.Generic.KeyValuePair(Of Integer, String))
+    End Function
+
+    Public Function getKonten(ByVal iYear As Integer) As System.ComponentModel.BindingList(Of System.Collections.Generic.KeyValuePair(Of Integer, String)) Implements IData.getKonten
+        Return New System.ComponentModel.BindingList(Of System.Collections.Generic.KeyValuePair(Of Integer, String))
+    End Function
+
 End Class
 End Namespace

@@ -14,6 +14,7 @@ Public Interface IData
     Property Filter() As clsFilter
     Property Pools() As List(Of String)
     ReadOnly Property CurrentView() As clsView
+    ReadOnly Property View(ByVal eType As eViewType, ByVal sPool As String) As clsView
 
     Property DataCheckErrMsg() As Boolean
 

@@ -44,14 +44,14 @@ Namespace Kosten
             Return Added
         End Function
 
-        Public Event Progress(ByVal lProgress As Integer) Implements Global.galvolin.fib.IKostenDaten.Progress
-        Public Event Status(ByVal sMessage As String) Implements Global.galvolin.fib.IKostenDaten.Status
+        Public Event Progress(ByVal lProgress As Integer) Implements IKostenDaten.Progress
+        Public Event Status(ByVal sMessage As String) Implements IKostenDaten.Status
 
         Public Sub New(ByRef Parent As clsKostenDaten)
             m_Parent = Parent
         End Sub
 
-        Private Property [ReadOnly]() As Boolean Implements Global.galvolin.fib.IKostenDaten.bReadOnly
+        Private Property [ReadOnly]() As Boolean Implements IKostenDaten.bReadOnly
             Get
                 Return m_bReadOnly
             End Get
@@ -60,13 +60,13 @@ Namespace Kosten
             End Set
         End Property
 
-        Public WriteOnly Property archiviert() As Boolean Implements Global.galvolin.fib.IKostenDaten.archiviert
+        Public WriteOnly Property archiviert() As Boolean Implements IKostenDaten.archiviert
             Set(ByVal value As Boolean)
                 m_barchiviert = value
             End Set
         End Property
 
-        Public WriteOnly Property konvertierung() As Boolean Implements Global.galvolin.fib.IKostenDaten.konvertierung
+        Public WriteOnly Property konvertierung() As Boolean Implements IKostenDaten.konvertierung
             Set(ByVal value As Boolean)
                 m_Konvertierung = value
             End Set
@@ -75,7 +75,7 @@ Namespace Kosten
         ''' <summary>
         ''' Anzeigeliste anhand der übergebenen Filterkriterien Füllen
         ''' </summary>
-        Private Function Fill(ByRef CFilter As clsKostenFilter) As Integer Implements Global.galvolin.fib.IKostenDaten.Fill
+        Private Function Fill(ByRef CFilter As clsKostenFilter) As Integer Implements IKostenDaten.Fill
             Dim sLine As String = String.Empty
             Try
                 m_CFilter = CFilter
@@ -315,7 +315,7 @@ Namespace Kosten
             Return 0
         End Function
 
-        Private Function Save() As Integer Implements Global.galvolin.fib.IKostenDaten.Save
+        Private Function Save() As Integer Implements IKostenDaten.Save
             Dim sSatz(9) As String
             Dim sSatzLogOld(9) As String
             Dim sKosten As String = String.Empty
@@ -712,7 +712,7 @@ Namespace Kosten
             Return System.Text.Encoding.Default.GetString(System.Text.Encoding.GetEncoding(850).GetBytes(Value))
         End Function
 
-        Private Function ListOfStundensaetze() As List(Of strucStundensatz) Implements Global.galvolin.fib.IKostenDaten.ListOfStundensaetze
+        Private Function ListOfStundensaetze() As List(Of strucStundensatz) Implements IKostenDaten.ListOfStundensaetze
             Dim aFileContent() As String = Nothing
             Dim pos As Integer
             Dim lstZeithonorare As New List(Of strucStundensatz)
@@ -755,7 +755,7 @@ Namespace Kosten
             Return lstZeithonorare
         End Function
 
-        Private Function ListOfKostenarten() As List(Of clsKostenArt) Implements Global.galvolin.fib.IKostenDaten.ListOfKostenarten
+        Private Function ListOfKostenarten() As List(Of clsKostenArt) Implements IKostenDaten.ListOfKostenarten
             Return clsKostenArten.SingletonInstance
         End Function
 
@@ -1007,21 +1007,21 @@ Namespace Kosten
             End If
         End Function
 
-        Private Sub Sort(ByVal SortType As Integer) Implements Global.galvolin.fib.IKostenDaten.Sort
+        Private Sub Sort(ByVal SortType As Integer) Implements IKostenDaten.Sort
             m_Parent.Sort(SortType)
         End Sub
 
-        Private ReadOnly Property ListItems() As System.Collections.Generic.IList(Of galvolin.fib.IKostenItem) Implements galvolin.fib.IKostenDaten.ListItems
+        Private ReadOnly Property ListItems() As System.Collections.Generic.IList(Of IKostenItem) Implements IKostenDaten.ListItems
             Get
                 Return CType(m_Parent, IKostenDaten).ListItems
             End Get
         End Property
 
-        Public Sub Sort(ByVal Name As String, ByVal Direction As System.ComponentModel.ListSortDirection) Implements Global.galvolin.fib.IKostenDaten.Sort
+        Public Sub Sort(ByVal Name As String, ByVal Direction As System.ComponentModel.ListSortDirection) Implements IKostenDaten.Sort
             m_Parent.Sort(Name, Direction)
         End Sub
 
-        Public ReadOnly Property isLocked() As Boolean Implements Global.galvolin.fib.IKostenDaten.isLocked
+        Public ReadOnly Property isLocked() As Boolean Implements IKostenDaten.isLocked
             Get
                 ' True only when a filter was set, it is not read-only, and LockWrite for its Akte
                 ' returns False.
@@ -1033,7 +1033,7 @@ Namespace Kosten
         ''' Collects the distinct Akten of records whose line two after the Akte line equals
         ''' searchproperty, converted to T.
         ''' </summary>
-        Public Function FastReader(Of T)(ByVal searchproperty As String, ByVal returnproperty As String) As T() Implements Global.galvolin.fib.IKostenDaten.FastReader
+        Public Function FastReader(Of T)(ByVal searchproperty As String, ByVal returnproperty As String) As T() Implements IKostenDaten.FastReader
             Dim retPropertie As T() = New T() {}
             ' The default filter is kept in m_CFilter, so it also affects isLocked.
             If m_CFilter Is Nothing Then

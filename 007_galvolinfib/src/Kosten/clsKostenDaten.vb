@@ -451,7 +451,7 @@ Namespace Kosten
             End Function
         End Class
 
-        Public Property bReadOnly As Boolean Implements galvolin.fib.Definitions.IKostenDaten.bReadOnly
+        Public Property bReadOnly As Boolean Implements IKostenDaten.bReadOnly
             Set(ByVal value As Boolean)
                 m_CDaten.bReadOnly = value
             End Set
@@ -460,19 +460,19 @@ Namespace Kosten
             End Get
         End Property
 
-        Public WriteOnly Property archiviert As Boolean Implements galvolin.fib.Definitions.IKostenDaten.archiviert
+        Public WriteOnly Property archiviert As Boolean Implements IKostenDaten.archiviert
             Set(ByVal value As Boolean)
                 m_CDaten.archiviert = value
             End Set
         End Property
 
-        Public WriteOnly Property konvertierung As Boolean Implements galvolin.fib.Definitions.IKostenDaten.konvertierung
+        Public WriteOnly Property konvertierung As Boolean Implements IKostenDaten.konvertierung
             Set(ByVal value As Boolean)
                 m_CDaten.konvertierung = value
             End Set
         End Property
 
-        Private Function Fill(ByRef CFilter As clsKostenFilter) As Integer Implements galvolin.fib.Definitions.IKostenDaten.Fill
+        Private Function Fill(ByRef CFilter As clsKostenFilter) As Integer Implements IKostenDaten.Fill
             ' Clearing the list also invalidates any earlier numeric sort.
             Me.Clear()
             m_iSorted = -1
@@ -509,7 +509,7 @@ Namespace Kosten
                 Return m_CDaten.Fill(CFilter)
             End If
         End Function
-        Public Function Save() As Integer Implements galvolin.fib.Definitions.IKostenDaten.Save
+        Public Function Save() As Integer Implements IKostenDaten.Save
             Return m_CDaten.Save
         End Function
 
@@ -549,7 +549,7 @@ Namespace Kosten
             Dim CH As New clsCloud(Nothing)
             CH.ArchiviereKosten(sKID)
         End Function
-        Public Function ListOfStundensaetze() As System.Collections.Generic.List(Of strucStundensatz) Implements galvolin.fib.Definitions.IKostenDaten.ListOfStundensaetze
+        Public Function ListOfStundensaetze() As System.Collections.Generic.List(Of strucStundensatz) Implements IKostenDaten.ListOfStundensaetze
             Return m_CDaten.ListOfStundensaetze()
         End Function
 
@@ -645,7 +645,7 @@ Namespace Kosten
             Return m_CDaten.FastReader(Of T)(searchproperty, returnproperty)
         End Function
 
-        Private Function ListOfKostenarten() As List(Of clsKostenArt) Implements galvolin.fib.Definitions.IKostenDaten.ListOfKostenarten
+        Private Function ListOfKostenarten() As List(Of clsKostenArt) Implements IKostenDaten.ListOfKostenarten
             Return m_CDaten.ListOfKostenarten
         End Function
     End Class

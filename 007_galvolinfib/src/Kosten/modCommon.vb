@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 
 Namespace Kosten
-Module modCommon
+Public Module modCommon
     Public Const APP_INI_NAME As String = "Kosten.ini"
 
     Public FileLock As galvolin.stm.SperrenClass
