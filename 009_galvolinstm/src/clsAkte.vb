@@ -59,6 +59,11 @@ Public Class clsAkte
         Notarakte = 2
         Insolvensakte = 3
         Schlichtungsakte = 4
+        Anwaltsakte = Rechtsanwaltsakte
+        Notariatsakte = Notarakte
+        Insolvenzakte = Insolvensakte
+        Anwalt = Rechtsanwaltsakte
+        Notariat = Notarakte
     End Enum
 
 

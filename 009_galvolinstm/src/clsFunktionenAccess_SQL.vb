@@ -70,7 +70,7 @@ Public Class clsFunktionenAccess_SQL
 	''' <summary>
 	''' Opens the connection if needed because BeginTransaction requires an open connection.
 	''' </summary>
-	Friend Sub BeginTransaktion()
+	Public Sub BeginTransaktion()
 		If oConn.State <> ConnectionState.Open Then
 			oConn.Open()
 		End If
@@ -82,7 +82,7 @@ Public Class clsFunktionenAccess_SQL
 	''' If Commit fails, a rollback is attempted, and only a rollback error is shown. In every case
 	''' the flag is cleared and the connection closed.
 	''' </summary>
-	Friend Sub CommitTransaktion()
+	Public Sub CommitTransaktion()
 		Try
 			oTrans.Commit()
 		Catch ex As Exception
@@ -96,7 +96,7 @@ Public Class clsFunktionenAccess_SQL
 		oConn.Close()
 	End Sub
 
-	Friend Sub RollbackTransaktion()
+	Public Sub RollbackTransaktion()
 		Try
 			oTrans.Rollback()
 		Catch ex As Exception
@@ -147,7 +147,7 @@ Public Class clsFunktionenAccess_SQL
     ''' for tblFibuKonto, the accounting script is run and the logins created. The result is always
     ''' True, and errors propagate.
     ''' </summary>
-    Friend Function PruefeErweitereDatenbankstruktur() As Boolean
+    Public Function PruefeErweitereDatenbankstruktur() As Boolean
 
         Dim oparam As System.Data.SqlClient.SqlParameter
         Dim scmd As DbCommand
