@@ -30,7 +30,8 @@ namespace galvolin.ui
 		XPFameFlat,
 		XPFameSilverMedium,
 		XP,
-		ColorByCaption
+		ColorByCaption,
+		NoTitleLine
 	}
 
 	public enum XPCaptionAlignment
