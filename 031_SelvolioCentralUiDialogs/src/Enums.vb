@@ -6,6 +6,7 @@ Public Enum DialogButtons
     ''' Values are powers of two, so buttons combine with Or and are tested with HasFlag.
     ''' </summary>
     [Default] = 0
+    None = [Default]
     OK = 1
     Yes = 2
     Cancel = 4
