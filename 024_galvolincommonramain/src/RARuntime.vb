@@ -410,17 +410,17 @@ Partial Public NotInheritable Class RARuntime
             End If
         End Set
     End Property
+    ' The whole text of a file, read in the system's default encoding.
+    Public Function FileToString(ByVal sFile As String) As String
+        Return System.IO.File.ReadAllText(sFile, System.Text.Encoding.Default)
+    End Function
+
 
     ''' <summary>
     ''' Diese Routine prüft, ob eine Directory existiert
     ''' </summary>
     ''' <param name="sPath">Directory-Path; sPath muss ohne '\' enden</param>
     ''' <value>ergebnis: [<>0] - Directory existiert; [=0] - Directory existiert nicht</value>
-    ' The whole text of a file, read in the system's default encoding.
-    Public Function FileToString(ByVal sFile As String) As String
-        Return System.IO.File.ReadAllText(sFile, System.Text.Encoding.Default)
-    End Function
-
     Public ReadOnly Property RADirExist(ByVal sPath As String) As Integer
         Get
             Trace(XPtraceSysDebug.sub_load, "RADirExist", sPath, "", "RADirExist")
