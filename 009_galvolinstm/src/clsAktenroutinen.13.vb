@@ -40,6 +40,24 @@ Partial Public Class clsAktenroutinen
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
         alles_lesen = RaAlleDatenLesen
+        ' Names 007 (accounting) reads files with.
+        richtiggestellt = RaAlleDatenLesen
+        LeseSuchbegriff = RaLeseBetreff
+        Komplett = RaAlleDatenLesen
+        KompletteAkte = RaAlleDatenLesen
+        db_modusLesen = RaAlleDatenLesen
+        Netzwerk = RaAlleDatenLesen
+        nureinmal = keine
+        EinzelneAktennummerausVollsichtTabelle = keine
+        laEinträgeAktentabelle = keine
+        Beteiligte = RaLesePB
+        laBeteiligte = RaLesePB
+        raInfoDatei = RaLeseInfo
+        Sozietätsanteile = RaLeseInfo
+        lMitSoziengrafik = RaLeseInfo
+        Nur_Anzahl = 2 ^ 12
+        MitAktennummern = 2 ^ 13
+        OhneLoeschMarkiertePfadCheck = 2 ^ 14
     End Enum
 
 #Region "IstUnterAkte"

@@ -22,7 +22,7 @@ Partial Public Class clsAktenroutinen
     ''' <param name="lleseart"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function getakte_net(ByVal sAktennummer As String, ByVal lleseart As raEnumlleseart, Optional bMitMeldung As Boolean = True) As clsAkte
+    Public Function getakte_net(ByVal sAktennummer As String, Optional ByVal lleseart As raEnumlleseart = raEnumlleseart.RaAlleDatenLesen, Optional bMitMeldung As Boolean = True) As clsAkte
         Dim i As Integer
         Dim llfd As Integer
         Dim iJahr As Integer
