@@ -86,6 +86,7 @@ Public Class AdrInAkte
         eLaufendeAkten = 0
         eAbgelegteAkten = -1
         eAlleAkten = 2
+        aktiv = eLaufendeAkten
     End Enum
     ''' <summary>
     ''' When True, Insert_Relation_AkteAdr writes without taking the "adrrel" lock.
