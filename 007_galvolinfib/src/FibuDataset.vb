@@ -739,4 +739,81 @@ Partial Public Class FibuDataset
             End Set
         End Property
     End Class
+
+    ' The names under which the EÜR pieces read a journal row: the booking date, the finance account, the
+    ' account of an income or of an expense, and the record kind (AR income, AUG expense).
+    Partial Public Class JournalTabRow
+        Public ReadOnly Property Buchungsdatum() As Date
+            Get
+                Return Me.Datum
+            End Get
+        End Property
+        Public ReadOnly Property cBuchungsdatum() As Date
+            Get
+                Return Me.Datum
+            End Get
+        End Property
+        Public ReadOnly Property EB() As Date
+            Get
+                Return Me.Datum
+            End Get
+        End Property
+        Public ReadOnly Property DatumVon() As Date
+            Get
+                Return Me.Datum
+            End Get
+        End Property
+        Public ReadOnly Property Ausgabemonat() As Date
+            Get
+                Return Me.Datum
+            End Get
+        End Property
+        Public ReadOnly Property KtoBank() As String
+            Get
+                Return Me.Fiko
+            End Get
+        End Property
+        Public ReadOnly Property UStKonto() As String
+            Get
+                Return Me.Sako
+            End Get
+        End Property
+        Public ReadOnly Property EinnahmeKonto() As String
+            Get
+                Return If(Me.HabenSoll = "H", Me.Sako, String.Empty)
+            End Get
+        End Property
+        Public ReadOnly Property KontonummerEinnahmen() As String
+            Get
+                Return Me.EinnahmeKonto
+            End Get
+        End Property
+        Public ReadOnly Property AusgabeKonto() As String
+            Get
+                Return If(Me.HabenSoll = "S", Me.Sako, String.Empty)
+            End Get
+        End Property
+        Public ReadOnly Property Kontonummerausgaben() As String
+            Get
+                Return Me.AusgabeKonto
+            End Get
+        End Property
+        Public ReadOnly Property SAR() As String
+            Get
+                Return If(Me.HabenSoll = "H", Finanzbuchhaltung.AR, Finanzbuchhaltung.AUG)
+            End Get
+        End Property
+        ' 1 for a booking of another year than the journal's (sJahrgang), else 0.
+        Public ReadOnly Property Altjahr() As Integer
+            Get
+                Return If(Me.sJahrgang.Length > 0 AndAlso Me.sJahrgang <> Me.Datum.Year.ToString, 1, 0)
+            End Get
+        End Property
+        ' The journal marks no bookings of the turnover book; none is one.
+        Public ReadOnly Property IsTIDUmsatzBuch() As Integer
+            Get
+                Return 0
+            End Get
+        End Property
+    End Class
 End Class

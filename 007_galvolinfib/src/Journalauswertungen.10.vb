@@ -85,7 +85,7 @@ Partial Public Class Journalauswertungen
         For Each kontonummer In filter.lstErloes
             ' Nothing if the account is not in lstKonten. The label is then just the account
             ' number, because & treats Nothing as an empty string.
-            Dim lst1 = lstKonten.Where(Function(x) x.sako = kontonummer).Select(Function(x) x.sBezeichnung).FirstOrDefault
+            Dim lst1 = lstKonten.Where(Function(x) x.sKontonummer = kontonummer).Select(Function(x) x.sBezeichnung).FirstOrDefault
 
             Dim itmNetto = nettoRow.AddSaldo(New ListBetriebsergebnis With {.Was = kontonummer & "  " & lst1,
                                                                             .cMonat = (From row In nettoJourAufwände Where row.Sako = kontonummer AndAlso row.Aktenkennzeichen = "" Select row.Einnahmenetto).Sum,
@@ -143,7 +143,7 @@ Partial Public Class Journalauswertungen
         ' These per-account cost sums do not exclude rows with an Aktenkennzeichen, while the cost
         ' totals do. The sub-rows need not add up to the header row.
         For Each kontonummer In filter.lstAufwand
-            Dim lst1 = lstKonten.Where(Function(x) x.sako = kontonummer).Select(Function(x) x.sBezeichnung).FirstOrDefault
+            Dim lst1 = lstKonten.Where(Function(x) x.sKontonummer = kontonummer).Select(Function(x) x.sBezeichnung).FirstOrDefault
 
             nettoRow1.AddSaldo(New ListBetriebsergebnis With {.Was = kontonummer & "  " & lst1,
                                                                             .cMonat = (From row In nettoJourAufwände Where row.Sako = kontonummer Select row.Ausgabenetto).Sum,
@@ -163,7 +163,7 @@ Partial Public Class Journalauswertungen
 
 
         For Each kontonummer In filter.lstErloes
-            Dim lst1 = lstKonten.Where(Function(x) x.sako = kontonummer).Select(Function(x) x.sBezeichnung).FirstOrDefault
+            Dim lst1 = lstKonten.Where(Function(x) x.sKontonummer = kontonummer).Select(Function(x) x.sBezeichnung).FirstOrDefault
 
             Dim itmBrutto = bruttoRow.AddSaldo(New ListBetriebsergebnis With {.Was = kontonummer & "  " & lst1,
                                                                             .cMonat = (From row In nettoJourAufwände Where row.Sako = kontonummer AndAlso row.Aktenkennzeichen = "" AndAlso row.EinnahmeBrutto <> 0 Select row.EinnahmeBrutto).Sum,
@@ -214,7 +214,7 @@ Partial Public Class Journalauswertungen
         lst.Add(bruttoRow1)
 
         For Each kontonummer In filter.lstAufwand
-            Dim lst1 = lstKonten.Where(Function(x) x.sako = kontonummer).Select(Function(x) x.sBezeichnung).FirstOrDefault
+            Dim lst1 = lstKonten.Where(Function(x) x.sKontonummer = kontonummer).Select(Function(x) x.sBezeichnung).FirstOrDefault
 
             bruttoRow1.AddSaldo(New ListBetriebsergebnis With {.Was = kontonummer & "  " & lst1,
                                                                             .cMonat = (From row In nettoJourAufwände Where row.Sako = kontonummer Select row.Ausgabebrutto).Sum,

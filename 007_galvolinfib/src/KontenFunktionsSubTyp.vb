@@ -8,5 +8,6 @@ Public Enum KontenFunktionsSubTyp
     <Description("BWA Standard")> BWA_Std = 1
     <Description("BWA EA")> BWA_EA = 2
     <Description("BWA Liquid")> BWA_Liq = 4
+    <Description("BWA alle")> BWA_Alle = BWA_Std Or BWA_EA Or BWA_Liq
 
 End Enum

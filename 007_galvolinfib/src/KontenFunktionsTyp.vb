@@ -26,6 +26,7 @@ Public Enum KontenFunktionsTyp
 
     <Description("Sachbearbeiterkonto")> Sachbearbeiter = 256
     <Description("Referatskonto")> Referat = 512
+    <Description("SB/Ref.")> SBRef = Sachbearbeiter Or Referat
 
     <Description("Hilfskonten")> BWA = 1024
     <Description("Afa")> Afa = 2048

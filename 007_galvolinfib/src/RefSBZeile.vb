@@ -20,7 +20,7 @@ Public Class RefSBZeile
     Public Property cMwst As Decimal
     <Browsable(False)>
     Public Property cAnteil As Decimal
-    Public Sub New(sReferat As String, sSB As String, Brutto As Decimal, MwSt As Decimal, Netto As Decimal, Anteil As Decimal)
+    Public Sub New(sReferat As String, sSB As String, Brutto As Decimal, MwSt As Decimal, Netto As Decimal, Optional Anteil As Decimal = 0)
         Me.sSB = sSB
         ' A four-character department code keeps its last two characters, e.g. "0312" becomes
         ' "12". Other lengths stay unchanged. Nothing here throws.

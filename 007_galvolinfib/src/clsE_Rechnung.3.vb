@@ -178,7 +178,7 @@ Partial Public Class clsEÜRechnung
 
             ' The name comes from the first matching account entry. Unmatched accounts keep
             ' "nicht angelegt".
-            Dim ialIDN As List(Of KontenZeile) = kontenliste.FindAll(Function(p) p.sKontonr.Equals(sKonto))
+            Dim ialIDN As List(Of KontenZeile) = kontenliste.FindAll(Function(p) p.sKontonummer.Equals(sKonto))
 
             If ialIDN.Count > 0 Then
                 'Kontobezeichnung vorhanden?

@@ -98,7 +98,7 @@ Partial Public Class clsEÜRechnung
 
             kontoLinqName = Kontenliste.FindAll(Function(sachKonto As KontenZeile)
 
-                                                    If sachKonto.sKonto = kontoJahr Then
+                                                    If sachKonto.sKontonummer = kontoJahr Then
                                                         Return "True"
                                                     Else
                                                         Return "False"

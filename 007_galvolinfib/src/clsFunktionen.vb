@@ -134,6 +134,7 @@ Public NotInheritable Class clsFunktionen
         BetreffRSV = 2 ^ 4
         BetreffGegner = 2 ^ 5
         KeineSozienLesen = 2 ^ 6
+        ActenMitKurzBez = Aktenkurzbezeichnung
         Aktenkennzeichen = 2 ^ 7
     End Enum
 

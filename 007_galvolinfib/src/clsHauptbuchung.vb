@@ -924,7 +924,7 @@ Public Class clsBWAroutinen
         Using oKonten As New KontenFunktionen
             oKonten.Type = KontenFunktionsTyp.BWA
             oKonten.Fill()
-            Dim lst = oKonten.KontenFunktion(KontenFunktionsTyp.BWA).SubTypes(KontenFunktionsSubTyp.BWA_Std)
+            Dim lst = oKonten(KontenFunktionsTyp.BWA, KontenFunktionsSubTyp.BWA_Std)
             For Each oFunktion In lst
                 For Each oKonto In oFunktion.Konten
                     Dim oB As New KontenZuordnung
@@ -951,7 +951,7 @@ Public Class clsBWAroutinen
             oKonten.Type = KontenFunktionsTyp.EUeFormular
             oKonten.Year = Jahr
             oKonten.Fill()
-            Dim lst = oKonten.KontenFunktion(KontenFunktionsTyp.EUeFormular).SubTypes(KontenFunktionsSubTyp.None)
+            Dim lst = oKonten(KontenFunktionsTyp.EUeFormular, KontenFunktionsSubTyp.None)
             For Each oFunktion In lst
                 For Each oKonto In oFunktion.Konten
                     Dim oB As New KontenZuordnung
@@ -1048,7 +1048,7 @@ Public Class clsBWAroutinen
     Public Sub New()
         Dim sFilename As String = galvolin.common.ramain.RARuntime.Instance.RAPlatz.sPoolPath & "\steuer\mdb\bwa.mdb"
 
-        galvolin.common.ramain.RARuntime.Instance.RAFileExist(sFilename)
+        galvolin.common.ramain.RARuntime.Instance.get_RAFileExist(sFilename)
 
         InitAdapter("System.Data.OleDb")
         ' The Jet 4.0 OLE DB provider is only available to 32-bit processes.

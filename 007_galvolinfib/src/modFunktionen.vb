@@ -7,6 +7,7 @@ Public Module modFunktionen
     ''' <summary>
     ''' Formatiert den Parameter in die Form: 0.00
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Function toStringN2(ByVal betrag As Decimal) As String
         ' N2 follows the current culture, so 1234.5 gives "1.234,50" under German settings and
         ' "1,234.50" under US settings.
@@ -58,5 +59,30 @@ Public Module modFunktionen
 
 
 #End Region
+
+#Region "Accessor names of RARuntime's indexed properties, as the files call them"
+    <System.Runtime.CompilerServices.Extension()>
+    Function get_RADat(ByVal rt As RARuntime, ByVal lIndex As Integer) As String
+        Return rt.RADat(lIndex)
+    End Function
+    <System.Runtime.CompilerServices.Extension()>
+    Function get_RAFileExist(ByVal rt As RARuntime, ByVal sPath As String) As Integer
+        Return rt.RAFileExist(sPath)
+    End Function
+    <System.Runtime.CompilerServices.Extension()>
+    Function get_RADirExist(ByVal rt As RARuntime, ByVal sPath As String) As Integer
+        Return rt.RADirExist(sPath)
+    End Function
+    <System.Runtime.CompilerServices.Extension()>
+    Function finanzbuchhaltung(ByVal rt As RARuntime) As Finanzbuchhaltung
+        Return New Finanzbuchhaltung
+    End Function
+#End Region
+
+    <System.Runtime.CompilerServices.Extension()>
+    Function ConvertToString(ByVal sText As String) As String
+        Return If(sText, String.Empty)
+    End Function
+
 
 End Module

@@ -2,7 +2,6 @@ Imports System.Collections.Generic
 Imports System.Data.SqlClient
 Imports System.Management
 Imports System.Windows.Forms
-Imports Microsoft.SqlServer.Server
 Imports Microsoft.Win32
 Imports Selvolio.ZV.Definitions
 Imports galvolin.common

@@ -891,6 +891,8 @@ Namespace Aktenkonto
             SaldoTrenner = 268435456
             Saldo = 1073741824
             Alle = 0
+            None = 0
+            Auskehrung = 2048
         End Enum
 
         <Browsable(False)>

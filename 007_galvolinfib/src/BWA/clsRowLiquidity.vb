@@ -231,7 +231,7 @@ Public NotInheritable Class clsViewRowLiquid
     ''' 1 Mar to 31 Mar, a posting on 15 Feb only raises the cumulative total.
     ''' </summary>
     Public WriteOnly Property setValuePerDate(ByVal dtCheck As Date, _
-                                              ByVal dtRange As clsFilterItem(Of Date), ByVal iMonat As Integer) As Decimal
+                                              ByVal dtRange As clsFilterItem(Of Date), ByVal iMonat As Integer) As Decimal Implements IViewRow.setValuePerDate
         Set(value As Decimal)
 
             ' The cumulative start follows von's year, not bis's year, so a range crossing New

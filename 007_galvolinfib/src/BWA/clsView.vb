@@ -249,7 +249,7 @@ Namespace BWA
 
                         ' Assigned for every SB-matching pair, zero included. A booking whose
                         ' account appears in several account rows counts in each of them.
-                        rowRowKonto.AddValue(datum, _Parent.Filter.dtDatum, _Parent.Filter.iMonat) = Value
+                        rowRowKonto.setValuePerDate(datum, _Parent.Filter.dtDatum, _Parent.Filter.iMonat) = Value
 
                     End If
 
@@ -323,7 +323,7 @@ Namespace BWA
 
                 If T.Equals(GetType(clsViewRowEA)) Then
 
-                    Dim groups As List(Of KontenFunktionsGruppe) = ktnFkt.Item(KontenFunktionsTyp.BWA, KontenFunktionsSubTyp.BWA_EA)
+                    Dim groups As List(Of KontenFunktionsGruppe) = ktnFkt(KontenFunktionsTyp.BWA, KontenFunktionsSubTyp.BWA_EA)
 
                     ' Accounts are assigned by matching the row name to a group name, ignoring
                     ' case, so each row name here must equal its group name.
@@ -380,7 +380,7 @@ Namespace BWA
 
                 ElseIf T.Equals(GetType(clsViewRowLiquid)) Then
 
-                    Dim groups As List(Of KontenFunktionsGruppe) = ktnFkt.Item(KontenFunktionsTyp.BWA, KontenFunktionsSubTyp.BWA_Liq)
+                    Dim groups As List(Of KontenFunktionsGruppe) = ktnFkt(KontenFunktionsTyp.BWA, KontenFunktionsSubTyp.BWA_Liq)
 
                     If KontenFunktionen.ShortAccountList = True Then
                         Me.Add(RowFactory(T, 1, eRowType.rtHeadline, "Liquiditätsbeiträge", String.Empty, Nothing))
@@ -413,7 +413,7 @@ Namespace BWA
                     End If
                 Else
 
-                    Dim groups As List(Of KontenFunktionsGruppe) = ktnFkt.Item(KontenFunktionsTyp.BWA, KontenFunktionsSubTyp.BWA_Std)
+                    Dim groups As List(Of KontenFunktionsGruppe) = ktnFkt(KontenFunktionsTyp.BWA, KontenFunktionsSubTyp.BWA_Std)
 
                     If KontenFunktionen.ShortAccountList = True Then
                         Me.Add(RowFactory(T, 1, eRowType.rtKonto, "Umsatzerlöse", String.Empty, groups))

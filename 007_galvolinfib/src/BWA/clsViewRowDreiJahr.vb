@@ -188,7 +188,7 @@ Namespace BWA
         ''' total. Dates outside every window are dropped. Nothing here resets the totals, so a
         ''' rerun needs a new row or the six properties set back to zero.
         ''' </summary>
-        Public WriteOnly Property setValuePerDate(ByVal dtCheck As Date, ByVal dtRange As clsFilterItem(Of Date), ByVal iMonat As Integer) As Decimal
+        Public WriteOnly Property setValuePerDate(ByVal dtCheck As Date, ByVal dtRange As clsFilterItem(Of Date), ByVal iMonat As Integer) As Decimal Implements IViewRow.setValuePerDate
             Set(value As Decimal)
                 ' The year to date starts on 1 January of the year of von, even when bis lies in a
                 ' later year.

@@ -251,7 +251,7 @@ Namespace BWA
             Return iI
         End Function
 
-        WriteOnly Property setValuePerDate(dtCheck As Date, dtRange As fib.Fibu.clsFilterItem(Of Date), iMonat As Integer) As Decimal
+        WriteOnly Property setValuePerDate(dtCheck As Date, dtRange As fib.Fibu.clsFilterItem(Of Date), iMonat As Integer) As Decimal Implements IViewRow.setValuePerDate
             Set(value As Decimal)
                 Dim dtYear As Date
 

@@ -296,7 +296,7 @@ Namespace BWA
         ''' Each assignment adds the value to the month of dtCheck. Nothing here resets the totals,
         ''' so a rerun needs a new row or all twelve fields set back to zero.
         ''' </summary>
-        Public WriteOnly Property setValuePerDate(ByVal dtCheck As Date, ByVal dtRange As clsFilterItem(Of Date), ByVal iMonat As Integer) As Decimal
+        Public WriteOnly Property setValuePerDate(ByVal dtCheck As Date, ByVal dtRange As clsFilterItem(Of Date), ByVal iMonat As Integer) As Decimal Implements IViewRow.setValuePerDate
             Set(value As Decimal)
                 ' The lower bound is 1 January, not von. With von 2024-04-01 and bis 2024-04-30,
                 ' postings from January to April all count, each in its own month.

@@ -304,7 +304,7 @@ Public NotInheritable Class clsViewRowKurzfrist
     ''' </summary>
     Public WriteOnly Property setValuePerDate(ByVal dtCheck As Date, _
                                               ByVal dtRange As clsFilterItem(Of Date), _
-                                              ByVal iMonat As Integer) As Decimal
+                                              ByVal iMonat As Integer) As Decimal Implements IViewRow.setValuePerDate
         Set(ByVal value As Decimal)
 
             Dim dtBeginOfYear As New Date(dtRange.von.Year, 1, 1)

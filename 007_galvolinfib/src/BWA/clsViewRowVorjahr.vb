@@ -230,7 +230,7 @@ Public NotInheritable Class clsViewRowVorjahr
     ''' </summary>
     Public WriteOnly Property setValuePerDate(ByVal dtCheck As Date, _
                                               ByVal dtRange As clsFilterItem(Of Date), _
-                                              ByVal iMonat As Integer) As Decimal
+                                              ByVal iMonat As Integer) As Decimal Implements IViewRow.setValuePerDate
         Set(ByVal value As Decimal)
 
             ' The cumulative windows below start on 1 January of von's year and of the year

@@ -20,6 +20,7 @@ Public Interface IViewRow
 
     Sub Calculate()
     Sub AddAccount(ByVal iAccount As Integer)
+    WriteOnly Property setValuePerDate(ByVal dtCheck As Date, ByVal dtRange As Fibu.clsFilterItem(Of Date), ByVal iMonat As Integer) As Decimal
 
 End Interface
 End Namespace

@@ -9,5 +9,8 @@ Public Class clsBetriebsergebnis
 
     Public Property lstAufwand As New List(Of String)
     Public Property lstErloes As New List(Of String)
+    ' Which of the two lists the operating result reads; set by the dialog that fills the lists.
+    Public Property bAufwand As Boolean
+    Public Property bErloes As Boolean
 End Class
 End Namespace

@@ -326,7 +326,7 @@ Namespace Kosten
             For Each KS As IKostenItem In m_Parent
                 If (KS.State And eKostenState.keStateChanged) = eKostenState.keStateChanged Then
                     If bLizenzZHII AndAlso TypeOf KS Is Zeithonorar Then
-                        changeCounter += SaveToZHII(CType(KS, galvolin.fib.Zeithonorar))
+                        changeCounter += SaveToZHII(CType(KS, Zeithonorar))
                     Else
                         Array.Clear(sSatz, 0, 9)
                         Array.Clear(sSatzLogOld, 0, 9)

@@ -496,7 +496,7 @@ Namespace Kosten
                         Zh.Betrag = System.Convert.ToDecimal(dr.Item(7))
                         ' Gross is net plus VAT at the rate valid on the entry date, rounded
                         ' commercially; for example net 100 at a rate of 19 gives 100 + 19 = 119.
-                        Zh.BruttoBetrag = Zh.Betrag + System.Convert.ToDecimal(ramain.RARuntime.Instance.RARundeKaufm(System.Convert.ToSingle(Zh.Betrag) * MwST_fuer_Datum(Zh.Datum) / 100))
+                        Zh.BruttoBetrag = Zh.Betrag + System.Convert.ToDecimal(RAMain.RARundeKaufm(System.Convert.ToSingle(Zh.Betrag) * MwST_fuer_Datum(Zh.Datum) / 100))
                         ' Prefixing "0" lets an empty invoice number parse as 0, which means not
                         ' billed; any positive number means billed.
                         Zh.abgerechnet = (System.Convert.ToInt32("0" & dr.Item(8).ToString) > 0)

@@ -62,7 +62,7 @@ Namespace Kosten
         ''' <summary>
         ''' <see cref="IKostenItem.ID"/>
         ''' </summary>
-        Private Property ID() As String Implements IKostenItem.ID
+        Friend Property ID() As String Implements IKostenItem.ID
             Get
                 Return _Id
             End Get
@@ -347,7 +347,7 @@ Namespace Kosten
         ''' <summary>
         ''' Status der Kosten 
         ''' </summary>
-        Private Property State() As eKostenState Implements IKostenItem.State
+        Friend Property State() As eKostenState Implements IKostenItem.State
             Get
                 Return _State
             End Get

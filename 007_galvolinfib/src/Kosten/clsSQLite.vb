@@ -534,7 +534,7 @@ Namespace Kosten
                     sVals = sVals & ToDbValue(Item.MwStSatz) & ", '" & If(K0.Waehrung = eWaehrung.wgEUR, "EUR", "DM") & "', " & (CInt(K0.State) Or 512) & ", " & If(K0.RgNr <> String.Empty, K0.RgNr, "0") & ", '" & SqlText(K0.DZ) & "', "
 
                     sColl = sColl & "sSource"
-                    sVals = sVals & "'" & If(g_eDataSource = DataSource.MDB, "File", "") & "'"
+                    sVals = sVals & "'" & If(g_eDataSource = eDataSource.dsFileSystem, "File", "") & "'"
 
                     ReDim sCommand(1)
                     sCommand(0) = "INSERT INTO tblKosten"

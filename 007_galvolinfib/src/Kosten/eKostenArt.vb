@@ -15,5 +15,8 @@ Public Enum eKostenArt
     dtOnline = 512
     dtAkto = 1024
     dtHonorarauslagen = 2048
+    dtNothing = 0
+    dtDefault = dtZeithonorar
+    keatKostenerfassung = dtAlle
 End Enum
 End Namespace

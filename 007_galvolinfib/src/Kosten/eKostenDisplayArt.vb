@@ -5,5 +5,6 @@ Namespace Kosten
 Public Enum eKostenDisplayArt
     stueck = 1
     netto = 2
+    [Default] = 0
 End Enum
 End Namespace

@@ -15,5 +15,9 @@ Public Enum eKostenState
     keStateChanged = 32         'Geändert
     keStateOhneAktenbezug = 64  ' Zusatz für Rechnungszeilen, die nicht gebucht werden; für einen Teil der Kosten wird explizit keine Akte angegeben
     keStateSaved = 512          'Gespeichert
+    None = 0
+    keStateNew = 1
+    keStateInserted = keStateNew
+    keStateArchived = 1024
 End Enum
 End Namespace

@@ -21,6 +21,8 @@ Public Enum eKostenUnterart
     dtsKopienGNotKG = 64
     dtsKopienGNotKG_Bu = 128
     dtsKopienGNotKG_A3 = 256
+    dtsEingangsGNotKG_A2 = 512
+    dtsEingangsGNotKG_A3 = 1024
 
     ' Reise
     dtsReiseSonst = 1

@@ -15,6 +15,12 @@ Public Module modCommon
         dsCloud
         dsSQLite
     End Enum
+    ' Result of SaveToZHII, added by the callers to their count of saved records.
+    Public Enum eDBErrors
+        spSuccess = 1
+        spNoResult = 0
+        spNoSBFound = spNoResult
+    End Enum
     Public RAMain As galvolin.common.ramain.RARuntime = galvolin.common.ramain.RARuntime.Instance
 
     Public colSachbearbeiter As New galvolin.stm.Sachbearbeiter.colSachbearbeiter
