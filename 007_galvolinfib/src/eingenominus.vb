@@ -8,4 +8,8 @@ Public Class eingenominus
     Public Function vergleichkonto(ByVal eintrag As Object) As Boolean
         Return CStr(eintrag.konto) = tkonto
     End Function
+
+    Public Function vergleichkontobez(ByVal konto As KontenZeile) As Boolean
+        Return konto.sKontonummer = tkonto
+    End Function
 End Class

@@ -17,6 +17,12 @@ Namespace Aktenkonto
         Public Delegate Sub SaldenBerechnetEventHandler(ByVal Salden As clsSalden)
         Public Event ReadingFile(ByVal sFile As String) Implements IAktoList.ReadingFile
         Public Event AddingAkte(ByVal sAkte As String) Implements IAktoList.AddingAkte
+
+        Public Sub AddRange(ByVal items As IEnumerable(Of clsAktoListItem))
+            For Each item As clsAktoListItem In items
+                Me.Add(item)
+            Next
+        End Sub
         Public Event Ready(ByVal iCount As Integer) Implements IAktoList.Ready
         Public Event Testing(ByVal sAkte As String, ByVal iCurrent As Integer, ByVal iCount As Integer) Implements IAktoList.Testing
         Public Event SaldenBerechnet As SaldenBerechnetEventHandler
