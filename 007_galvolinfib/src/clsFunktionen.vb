@@ -788,7 +788,9 @@ Public NotInheritable Class clsFunktionen
             End If
         End If
 
-        Return ramain.RARuntime.Instance.RAToAnsi(ramain.RARuntime.Instance.RADat(23)).Trim.Substring(0, ramain.RARuntime.Instance.RADat(23).Length - 1)
+        ' The stored name without its last character, counted on the trimmed name.
+        Dim sName As String = ramain.RARuntime.Instance.RAToAnsi(ramain.RARuntime.Instance.RADat(23)).Trim
+        Return sName.Substring(0, Math.Max(sName.Length - 1, 0))
 
     End Function
 
@@ -981,7 +983,10 @@ Public NotInheritable Class clsFunktionen
 
                 'Zinsen bis zum aktuellen Aktenzeilendatum (Zinsen berechnen)
                 If item.dtDatum > sAbZinsDatum Then
-                    gesamteVerzugszinsen += CalcAndAdd(engine, basisTabelle, sAbZinsDatum, item.dtDatum, sZinssatz, offeneGebuehren, settingsZinsen, lstVerzug, lstAkto)
+                    ' Only an open amount earns interest, as in the last period below.
+                    If Decimal.Compare(offeneGebuehren, 0) > 0 Then
+                        gesamteVerzugszinsen += CalcAndAdd(engine, basisTabelle, sAbZinsDatum, item.dtDatum, sZinssatz, offeneGebuehren, settingsZinsen, lstVerzug, lstAkto)
+                    End If
                     sAbZinsDatum = item.dtDatum
                 End If
 
