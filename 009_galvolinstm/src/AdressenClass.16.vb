@@ -278,6 +278,11 @@ Partial Public Class AdressenClass
         RMADR_STANDARDVERSCHLUESSELUNG = 1
         RMADR_PASSWORTVERSCHLUESSELUNG = 2
         RMADR_ADOBE_PASSWORTVERSCHLUESSELUNG = 4
+        ' The same values under the names the e-dispatch (Selvolio.Central.EVersand.CommunicationChannel) reads.
+        RMAVSZ_NONE = RMADR_KEINE_VERSCHLUESSELUNG
+        RMAVSZ_RMOK2 = RMADR_STANDARDVERSCHLUESSELUNG
+        RMAVSZ_USERPASS = RMADR_PASSWORTVERSCHLUESSELUNG
+        RMAVSZ_QRC = RMADR_ADOBE_PASSWORTVERSCHLUESSELUNG
     End Enum
 
     Private Enum WelcheAdressen As Integer
