@@ -1,0 +1,3 @@
+// Namespaces that the files of this folder name in using directives but that hold no type they use
+// (declared here so the directives resolve; none of them declares a type).
+namespace SELVOLIO.Central.UI.Dialogs.Services { }
