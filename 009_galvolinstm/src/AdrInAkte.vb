@@ -83,10 +83,10 @@ Public Class AdrInAkte
     ''' eAbgelegteAkten = -1 equals the numeric value of True.
     ''' </summary>
     Public Enum eAktenstatus
+        aktiv = eLaufendeAkten
         eLaufendeAkten = 0
         eAbgelegteAkten = -1
         eAlleAkten = 2
-        aktiv = eLaufendeAkten
     End Enum
     ''' <summary>
     ''' When True, Insert_Relation_AkteAdr writes without taking the "adrrel" lock.

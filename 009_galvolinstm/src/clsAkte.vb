@@ -55,15 +55,15 @@ Public Class clsAkte
     ''' </summary>
     Public Enum EnumAktentyp
         Nicht_Definiert = 0
-        Rechtsanwaltsakte = 1
-        Notarakte = 2
-        Insolvensakte = 3
-        Schlichtungsakte = 4
         Anwaltsakte = Rechtsanwaltsakte
         Notariatsakte = Notarakte
         Insolvenzakte = Insolvensakte
         Anwalt = Rechtsanwaltsakte
         Notariat = Notarakte
+        Rechtsanwaltsakte = 1
+        Notarakte = 2
+        Insolvensakte = 3
+        Schlichtungsakte = 4
     End Enum
 
 

@@ -28,17 +28,6 @@ Partial Public Class clsAktenroutinen
         RaLeseBetreff = 2 ^ 5
         RaLeseInfo = 2 ^ 6
         RaAlleDatenLesen = 2 ^ 7 - 1
-        RALeseKeineBeteiligte = 2 ^ 8
-        RALeseKeinenAktenstand = 2 ^ 9
-        RALeseOnlineAufschlag = 2 ^ 10
-        RALeseDiktatzeichenErsteller = 2 ^ 11
-        keine = 0
-        Readinit = 0
-        RaLeseBasisDetailPB = RaLesePB
-        LADE_STAMM = 0
-        ADRESSEN = 0
-        bolDaten = RaAlleDatenLesen
-        bolSQL_Daten = RaAlleDatenLesen
         alles_lesen = RaAlleDatenLesen
         ' Names 007 (accounting) reads files with.
         richtiggestellt = RaAlleDatenLesen
@@ -58,6 +47,17 @@ Partial Public Class clsAktenroutinen
         Nur_Anzahl = 2 ^ 12
         MitAktennummern = 2 ^ 13
         OhneLoeschMarkiertePfadCheck = 2 ^ 14
+        RALeseKeineBeteiligte = 2 ^ 8
+        RALeseKeinenAktenstand = 2 ^ 9
+        RALeseOnlineAufschlag = 2 ^ 10
+        RALeseDiktatzeichenErsteller = 2 ^ 11
+        keine = 0
+        Readinit = 0
+        RaLeseBasisDetailPB = RaLesePB
+        LADE_STAMM = 0
+        ADRESSEN = 0
+        bolDaten = RaAlleDatenLesen
+        bolSQL_Daten = RaAlleDatenLesen
     End Enum
 
 #Region "IstUnterAkte"
