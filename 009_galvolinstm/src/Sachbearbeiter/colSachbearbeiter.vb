@@ -8,10 +8,10 @@ Namespace Sachbearbeiter
   Public NotInheritable Class colSachbearbeiter
     Inherits CollectionBase
     Public Enum enumSachbearbeiterArt
+      RechtspflegerUndSachbearbeiter = AktenSachbearbeiter
       AktenSachbearbeiter = 1
       WiedervorlagenSB = 2
       KalenderSachbearbeiter = 3
-      RechtspflegerUndSachbearbeiter = AktenSachbearbeiter
     End Enum
     Private mHashListeBenutzerNr As New Hashtable
     Private mHashListeAkten As New Hashtable
