@@ -21,7 +21,8 @@ namespace galvolin.ui
 	/// <summary>Border style of XPFrame.</summary>
 	public enum XPFameStyle
 	{
-		Abgerundet,
+		NoTitleLine = 10,
+		Abgerundet = 0,
 		Rechteckig,
 		Klassik,
 		Transparent,
@@ -30,8 +31,7 @@ namespace galvolin.ui
 		XPFameFlat,
 		XPFameSilverMedium,
 		XP,
-		ColorByCaption,
-		NoTitleLine
+		ColorByCaption
 	}
 
 	public enum XPCaptionAlignment
