@@ -404,7 +404,7 @@ Public NotInheritable Class clsFunktionen
                         ' Subject lines can hold placeholders that are replaced with data from the
                         ' case before they are shown.
                         If .sBetreffMandant.Length > 0 Or .sBetreffGegner.Length > 0 Or .sBetreffRSV.Length > 0 Then
-                            Dim o As New galvolin.bu.wdm.XPlatzhalter(Nothing)
+                            Dim o As New galvolin.bu.wdm.XPlatzhalter(sAufruferInstanz:=Nothing)
 
                             o.xmodus = galvolin.bu.wdm.XPlatzhalter.XPLATZHALTER_BETRIEBSMODUS.ZV_BUCHEN
                             .sBetreffMandant = o.ReplaceRubrumWDM(clsAkte, .Aktennummer, .sBetreffMandant, "")

@@ -53,7 +53,7 @@ Public Class Betreffs
     Public Function HoleBetreff(ByVal Akte As String, ByVal Adresse As String, ByVal beteiligter As RABeteiligtenArt) As Boolean
         Dim piPos As Integer
         Dim pcBetreff As String = ""
-        Dim pXPlatzhalter As New galvolin.bu.wdm.XPlatzhalter(Nothing)
+        Dim pXPlatzhalter As New galvolin.bu.wdm.XPlatzhalter(sAufruferInstanz:=Nothing)
         Try
             Dim oAkte As clsAkte
             With New clsAktenroutinen
