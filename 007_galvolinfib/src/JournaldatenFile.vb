@@ -72,7 +72,7 @@ Partial Public Class JournaldatenFile
     ''' <summary>
     ''' Reads the journal file DAUyy of the year (seven lines a booking, as clsBuchenFile.Schreibebuchung writes
     ''' them) into JournalTab, numbering the rows in ID. With bDatenprüfen every booking is checked and the
-    ''' errors are logged. Group sums are formed by the reports, not here. False when the file is missing.
+    ''' errors are logged (SchreibeProtokoll). Group sums are formed by the reports, not here. False when the file is missing.
     ''' </summary>
     Public Function journalFillBinary(theBuchungsjahr As String, Optional bDatasetLöschen As Boolean = True, Optional bDatenprüfen As Boolean = False,
                           Optional bKeineMeldungOhneFehler As Boolean = True, Optional Gruppensumme As clsFunktionen.eJournalGruppensummen =
@@ -99,8 +99,8 @@ Partial Public Class JournaldatenFile
             m_FibuDS.JournalTab.AddJournalTabRow(neueZeile)
         Next
         If bDatenprüfen Then
+            ' The log is written; whether it is also shown, the caller's DataCheckErrMsg decides.
             If m_iFehler > 0 Then
-                DataCheckErrMsg = True
                 SchreibeProtokoll()
             ElseIf Not bKeineMeldungOhneFehler Then
                 MsgBox("Bei der Prüfung wurden keine Fehler gefunden.", MsgBoxStyle.Information, "Journalüberprüfung")
