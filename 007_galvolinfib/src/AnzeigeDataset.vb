@@ -56,51 +56,17 @@ Partial Public Class AnzeigeDataset
         End Get
     End Property
     Partial Public Class EUERechnungTabDataTable
-        Inherits Global.System.Data.TypedTableBase(Of EUERechnungTabRow)
+        Inherits TypTabelle(Of EUERechnungTabRow)
         Public Sub New()
-            Me.TableName = "EUERechnungTab"
-            Me.BeginInit()
-            Me.InitClass()
-            Me.EndInit()
+            MyBase.New("EUERechnungTab", {("Spalte0", GetType(String)), ("Spalte1", GetType(String)), ("Spalte2", GetType(String)), ("Spalte3", GetType(String)),
+                ("Spalte4", GetType(String)), ("Spalte5", GetType(String))})
         End Sub
-        Private Sub InitClass()
-            Me.Columns.Add("Spalte0", GetType(String))
-            Me.Columns.Add("Spalte1", GetType(String))
-            Me.Columns.Add("Spalte2", GetType(String))
-            Me.Columns.Add("Spalte3", GetType(String))
-            Me.Columns.Add("Spalte4", GetType(String))
-            Me.Columns.Add("Spalte5", GetType(String))
-        End Sub
-        Friend Sub InitVars()
-        End Sub
-        Public Overrides Function Clone() As Global.System.Data.DataTable
-            Return MyBase.Clone()
-        End Function
-        Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
-            Return New EUERechnungTabDataTable()
-        End Function
         Public Function NewEUERechnungTabRow() As EUERechnungTabRow
             Return CType(Me.NewRow(), EUERechnungTabRow)
         End Function
         Public Sub AddEUERechnungTabRow(ByVal row As EUERechnungTabRow)
             Me.Rows.Add(row)
         End Sub
-        Protected Overrides Function NewRowFromBuilder(ByVal builder As Global.System.Data.DataRowBuilder) As Global.System.Data.DataRow
-            Return New EUERechnungTabRow(builder)
-        End Function
-        Protected Overrides Function GetRowType() As Global.System.Type
-            Return GetType(EUERechnungTabRow)
-        End Function
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return Me.Rows.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As EUERechnungTabRow
-            Get
-                Return CType(Me.Rows(index), EUERechnungTabRow)
-            End Get
-        End Property
     End Class
     Partial Public Class EUERechnungTabRow
         Inherits Global.System.Data.DataRow
@@ -157,59 +123,19 @@ Partial Public Class AnzeigeDataset
         End Property
     End Class
     Partial Public Class SakoKontenblattTabDataTable
-        Inherits Global.System.Data.TypedTableBase(Of SakoKontenblattTabRow)
+        Inherits TypTabelle(Of SakoKontenblattTabRow)
         Public Sub New()
-            Me.TableName = "SakoKontenblattTab"
-            Me.BeginInit()
-            Me.InitClass()
-            Me.EndInit()
+            MyBase.New("SakoKontenblattTab", {("sortasc", GetType(String)), ("sortkonto", GetType(String)), ("Fiko", GetType(String)), ("Beleg", GetType(String)),
+                ("Datum", GetType(String)), ("Buchungstext", GetType(String)), ("Sako", GetType(String)), ("SB", GetType(String)),
+                ("Akz", GetType(String)), ("DZ", GetType(String)), ("Ausgaben", GetType(String)), ("Einnahmen", GetType(String)),
+                ("MwStSatz", GetType(String)), ("MwStBetrag", GetType(String))})
         End Sub
-        Private Sub InitClass()
-            Me.Columns.Add("sortasc", GetType(String))
-            Me.Columns.Add("sortkonto", GetType(String))
-            Me.Columns.Add("Fiko", GetType(String))
-            Me.Columns.Add("Beleg", GetType(String))
-            Me.Columns.Add("Datum", GetType(String))
-            Me.Columns.Add("Buchungstext", GetType(String))
-            Me.Columns.Add("Sako", GetType(String))
-            Me.Columns.Add("SB", GetType(String))
-            Me.Columns.Add("Akz", GetType(String))
-            Me.Columns.Add("DZ", GetType(String))
-            Me.Columns.Add("Ausgaben", GetType(String))
-            Me.Columns.Add("Einnahmen", GetType(String))
-            Me.Columns.Add("MwStSatz", GetType(String))
-            Me.Columns.Add("MwStBetrag", GetType(String))
-        End Sub
-        Friend Sub InitVars()
-        End Sub
-        Public Overrides Function Clone() As Global.System.Data.DataTable
-            Return MyBase.Clone()
-        End Function
-        Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
-            Return New SakoKontenblattTabDataTable()
-        End Function
         Public Function NewSakoKontenblattTabRow() As SakoKontenblattTabRow
             Return CType(Me.NewRow(), SakoKontenblattTabRow)
         End Function
         Public Sub AddSakoKontenblattTabRow(ByVal row As SakoKontenblattTabRow)
             Me.Rows.Add(row)
         End Sub
-        Protected Overrides Function NewRowFromBuilder(ByVal builder As Global.System.Data.DataRowBuilder) As Global.System.Data.DataRow
-            Return New SakoKontenblattTabRow(builder)
-        End Function
-        Protected Overrides Function GetRowType() As Global.System.Type
-            Return GetType(SakoKontenblattTabRow)
-        End Function
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return Me.Rows.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As SakoKontenblattTabRow
-            Get
-                Return CType(Me.Rows(index), SakoKontenblattTabRow)
-            End Get
-        End Property
     End Class
     Partial Public Class SakoKontenblattTabRow
         Inherits Global.System.Data.DataRow
@@ -330,57 +256,18 @@ Partial Public Class AnzeigeDataset
         End Property
     End Class
     Partial Public Class KasseTabDataTable
-        Inherits Global.System.Data.TypedTableBase(Of KasseTabRow)
+        Inherits TypTabelle(Of KasseTabRow)
         Public Sub New()
-            Me.TableName = "KasseTab"
-            Me.BeginInit()
-            Me.InitClass()
-            Me.EndInit()
+            MyBase.New("KasseTab", {("sortasc", GetType(String)), ("Datum", GetType(String)), ("Beleg", GetType(String)), ("Aktennummer", GetType(String)),
+                ("Buchungstext", GetType(String)), ("SaKo", GetType(String)), ("DZ", GetType(String)), ("MwSt", GetType(String)),
+                ("MwSt_Betrag", GetType(String)), ("Einnahme", GetType(String)), ("Ausgabe", GetType(String)), ("Saldo", GetType(String))})
         End Sub
-        Private Sub InitClass()
-            Me.Columns.Add("sortasc", GetType(String))
-            Me.Columns.Add("Datum", GetType(String))
-            Me.Columns.Add("Beleg", GetType(String))
-            Me.Columns.Add("Aktennummer", GetType(String))
-            Me.Columns.Add("Buchungstext", GetType(String))
-            Me.Columns.Add("SaKo", GetType(String))
-            Me.Columns.Add("DZ", GetType(String))
-            Me.Columns.Add("MwSt", GetType(String))
-            Me.Columns.Add("MwSt_Betrag", GetType(String))
-            Me.Columns.Add("Einnahme", GetType(String))
-            Me.Columns.Add("Ausgabe", GetType(String))
-            Me.Columns.Add("Saldo", GetType(String))
-        End Sub
-        Friend Sub InitVars()
-        End Sub
-        Public Overrides Function Clone() As Global.System.Data.DataTable
-            Return MyBase.Clone()
-        End Function
-        Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
-            Return New KasseTabDataTable()
-        End Function
         Public Function NewKasseTabRow() As KasseTabRow
             Return CType(Me.NewRow(), KasseTabRow)
         End Function
         Public Sub AddKasseTabRow(ByVal row As KasseTabRow)
             Me.Rows.Add(row)
         End Sub
-        Protected Overrides Function NewRowFromBuilder(ByVal builder As Global.System.Data.DataRowBuilder) As Global.System.Data.DataRow
-            Return New KasseTabRow(builder)
-        End Function
-        Protected Overrides Function GetRowType() As Global.System.Type
-            Return GetType(KasseTabRow)
-        End Function
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return Me.Rows.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As KasseTabRow
-            Get
-                Return CType(Me.Rows(index), KasseTabRow)
-            End Get
-        End Property
     End Class
     Partial Public Class KasseTabRow
         Inherits Global.System.Data.DataRow
@@ -485,53 +372,17 @@ Partial Public Class AnzeigeDataset
         End Property
     End Class
     Partial Public Class KontoauszugTabDataTable
-        Inherits Global.System.Data.TypedTableBase(Of KontoauszugTabRow)
+        Inherits TypTabelle(Of KontoauszugTabRow)
         Public Sub New()
-            Me.TableName = "KontoauszugTab"
-            Me.BeginInit()
-            Me.InitClass()
-            Me.EndInit()
+            MyBase.New("KontoauszugTab", {("sortasc", GetType(String)), ("Konto", GetType(String)), ("Auszug", GetType(String)), ("Blatt", GetType(String)),
+                ("Datum", GetType(String)), ("Buchungstext", GetType(String)), ("Einnahmen", GetType(String)), ("Ausgaben", GetType(String))})
         End Sub
-        Private Sub InitClass()
-            Me.Columns.Add("sortasc", GetType(String))
-            Me.Columns.Add("Konto", GetType(String))
-            Me.Columns.Add("Auszug", GetType(String))
-            Me.Columns.Add("Blatt", GetType(String))
-            Me.Columns.Add("Datum", GetType(String))
-            Me.Columns.Add("Buchungstext", GetType(String))
-            Me.Columns.Add("Einnahmen", GetType(String))
-            Me.Columns.Add("Ausgaben", GetType(String))
-        End Sub
-        Friend Sub InitVars()
-        End Sub
-        Public Overrides Function Clone() As Global.System.Data.DataTable
-            Return MyBase.Clone()
-        End Function
-        Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
-            Return New KontoauszugTabDataTable()
-        End Function
         Public Function NewKontoauszugTabRow() As KontoauszugTabRow
             Return CType(Me.NewRow(), KontoauszugTabRow)
         End Function
         Public Sub AddKontoauszugTabRow(ByVal row As KontoauszugTabRow)
             Me.Rows.Add(row)
         End Sub
-        Protected Overrides Function NewRowFromBuilder(ByVal builder As Global.System.Data.DataRowBuilder) As Global.System.Data.DataRow
-            Return New KontoauszugTabRow(builder)
-        End Function
-        Protected Overrides Function GetRowType() As Global.System.Type
-            Return GetType(KontoauszugTabRow)
-        End Function
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return Me.Rows.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As KontoauszugTabRow
-            Get
-                Return CType(Me.Rows(index), KontoauszugTabRow)
-            End Get
-        End Property
     End Class
     Partial Public Class KontoauszugTabRow
         Inherits Global.System.Data.DataRow
@@ -604,59 +455,19 @@ Partial Public Class AnzeigeDataset
         End Property
     End Class
     Partial Public Class UmsatzTabDataTable
-        Inherits Global.System.Data.TypedTableBase(Of UmsatzTabRow)
+        Inherits TypTabelle(Of UmsatzTabRow)
         Public Sub New()
-            Me.TableName = "UmsatzTab"
-            Me.BeginInit()
-            Me.InitClass()
-            Me.EndInit()
+            MyBase.New("UmsatzTab", {("sortasc", GetType(String)), ("sortMandant", GetType(String)), ("Mandant", GetType(String)), ("Adressnummer", GetType(Integer)),
+                ("Jahrgang", GetType(String)), ("Akten", GetType(String)), ("Aktenkurzbezeichnung", GetType(String)), ("Honorar_Eingang", GetType(String)),
+                ("Umsatz_Akte", GetType(String)), ("Fremdgeldbestand", GetType(String)), ("sortHonorar", GetType(Decimal)), ("sortAktenanzahl", GetType(Integer)),
+                ("sortUmsatz", GetType(Decimal)), ("sortFremdgeld", GetType(Decimal))})
         End Sub
-        Private Sub InitClass()
-            Me.Columns.Add("sortasc", GetType(String))
-            Me.Columns.Add("sortMandant", GetType(String))
-            Me.Columns.Add("Mandant", GetType(String))
-            Me.Columns.Add("Adressnummer", GetType(Integer))
-            Me.Columns.Add("Jahrgang", GetType(String))
-            Me.Columns.Add("Akten", GetType(String))
-            Me.Columns.Add("Aktenkurzbezeichnung", GetType(String))
-            Me.Columns.Add("Honorar_Eingang", GetType(String))
-            Me.Columns.Add("Umsatz_Akte", GetType(String))
-            Me.Columns.Add("Fremdgeldbestand", GetType(String))
-            Me.Columns.Add("sortHonorar", GetType(Decimal))
-            Me.Columns.Add("sortAktenanzahl", GetType(Integer))
-            Me.Columns.Add("sortUmsatz", GetType(Decimal))
-            Me.Columns.Add("sortFremdgeld", GetType(Decimal))
-        End Sub
-        Friend Sub InitVars()
-        End Sub
-        Public Overrides Function Clone() As Global.System.Data.DataTable
-            Return MyBase.Clone()
-        End Function
-        Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
-            Return New UmsatzTabDataTable()
-        End Function
         Public Function NewUmsatzTabRow() As UmsatzTabRow
             Return CType(Me.NewRow(), UmsatzTabRow)
         End Function
         Public Sub AddUmsatzTabRow(ByVal row As UmsatzTabRow)
             Me.Rows.Add(row)
         End Sub
-        Protected Overrides Function NewRowFromBuilder(ByVal builder As Global.System.Data.DataRowBuilder) As Global.System.Data.DataRow
-            Return New UmsatzTabRow(builder)
-        End Function
-        Protected Overrides Function GetRowType() As Global.System.Type
-            Return GetType(UmsatzTabRow)
-        End Function
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return Me.Rows.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As UmsatzTabRow
-            Get
-                Return CType(Me.Rows(index), UmsatzTabRow)
-            End Get
-        End Property
     End Class
     Partial Public Class UmsatzTabRow
         Inherits Global.System.Data.DataRow

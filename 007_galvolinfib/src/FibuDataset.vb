@@ -587,56 +587,18 @@ Partial Public Class FibuDataset
         End Property
     End Class
     Partial Public Class KontoTabDataTable
-        Inherits Global.System.Data.TypedTableBase(Of KontoTabRow)
+        Inherits TypTabelle(Of KontoTabRow)
         Public Sub New()
-            Me.TableName = "KontoTab"
-            Me.BeginInit()
-            Me.InitClass()
-            Me.EndInit()
+            MyBase.New("KontoTab", {("sSachkonto", GetType(String)), ("sBezeichnung", GetType(String)), ("sMwSt", GetType(String)), ("iArt", GetType(String)),
+                ("dAnfang", GetType(Decimal)), ("dZugang", GetType(Decimal)), ("dAbgang", GetType(Decimal)), ("dSaldo", GetType(Decimal)),
+                ("iAddisonKonto", GetType(Integer)), ("iAuszugsnummer", GetType(Integer)), ("bMitBlatt", GetType(Boolean))})
         End Sub
-        Private Sub InitClass()
-            Me.Columns.Add("sSachkonto", GetType(String))
-            Me.Columns.Add("sBezeichnung", GetType(String))
-            Me.Columns.Add("sMwSt", GetType(String))
-            Me.Columns.Add("iArt", GetType(String))
-            Me.Columns.Add("dAnfang", GetType(Decimal))
-            Me.Columns.Add("dZugang", GetType(Decimal))
-            Me.Columns.Add("dAbgang", GetType(Decimal))
-            Me.Columns.Add("dSaldo", GetType(Decimal))
-            Me.Columns.Add("iAddisonKonto", GetType(Integer))
-            Me.Columns.Add("iAuszugsnummer", GetType(Integer))
-            Me.Columns.Add("bMitBlatt", GetType(Boolean))
-        End Sub
-        Friend Sub InitVars()
-        End Sub
-        Public Overrides Function Clone() As Global.System.Data.DataTable
-            Return MyBase.Clone()
-        End Function
-        Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
-            Return New KontoTabDataTable()
-        End Function
         Public Function NewKontoTabRow() As KontoTabRow
             Return CType(Me.NewRow(), KontoTabRow)
         End Function
         Public Sub AddKontoTabRow(ByVal row As KontoTabRow)
             Me.Rows.Add(row)
         End Sub
-        Protected Overrides Function NewRowFromBuilder(ByVal builder As Global.System.Data.DataRowBuilder) As Global.System.Data.DataRow
-            Return New KontoTabRow(builder)
-        End Function
-        Protected Overrides Function GetRowType() As Global.System.Type
-            Return GetType(KontoTabRow)
-        End Function
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return Me.Rows.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As KontoTabRow
-            Get
-                Return CType(Me.Rows(index), KontoTabRow)
-            End Get
-        End Property
     End Class
     Partial Public Class KontoTabRow
         Inherits Global.System.Data.DataRow
@@ -739,7 +701,6 @@ Partial Public Class FibuDataset
             End Set
         End Property
     End Class
-
     ' The names under which the EÜR pieces read a journal row: the booking date, the finance account, the
     ' account of an income or of an expense, and the record kind (AR income, AUG expense).
     Partial Public Class JournalTabRow

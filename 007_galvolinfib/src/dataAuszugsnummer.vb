@@ -22,48 +22,16 @@ Partial Public Class dataAuszugsnummer
         End Get
     End Property
     Partial Public Class AuszugsnummerDataTable
-        Inherits Global.System.Data.TypedTableBase(Of AuszugsnummerRow)
+        Inherits TypTabelle(Of AuszugsnummerRow)
         Public Sub New()
-            Me.TableName = "Auszugsnummer"
-            Me.BeginInit()
-            Me.InitClass()
-            Me.EndInit()
+            MyBase.New("Auszugsnummer", {("Finanzkonto", GetType(Integer)), ("LetzteAuszugsnummer", GetType(Integer)), ("bMitBlatt", GetType(Boolean))})
         End Sub
-        Private Sub InitClass()
-            Me.Columns.Add("Finanzkonto", GetType(Integer))
-            Me.Columns.Add("LetzteAuszugsnummer", GetType(Integer))
-            Me.Columns.Add("bMitBlatt", GetType(Boolean))
-        End Sub
-        Friend Sub InitVars()
-        End Sub
-        Public Overrides Function Clone() As Global.System.Data.DataTable
-            Return MyBase.Clone()
-        End Function
-        Protected Overrides Function CreateInstance() As Global.System.Data.DataTable
-            Return New AuszugsnummerDataTable()
-        End Function
         Public Function NewAuszugsnummerRow() As AuszugsnummerRow
             Return CType(Me.NewRow(), AuszugsnummerRow)
         End Function
         Public Sub AddAuszugsnummerRow(ByVal row As AuszugsnummerRow)
             Me.Rows.Add(row)
         End Sub
-        Protected Overrides Function NewRowFromBuilder(ByVal builder As Global.System.Data.DataRowBuilder) As Global.System.Data.DataRow
-            Return New AuszugsnummerRow(builder)
-        End Function
-        Protected Overrides Function GetRowType() As Global.System.Type
-            Return GetType(AuszugsnummerRow)
-        End Function
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return Me.Rows.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As AuszugsnummerRow
-            Get
-                Return CType(Me.Rows(index), AuszugsnummerRow)
-            End Get
-        End Property
     End Class
     Partial Public Class AuszugsnummerRow
         Inherits Global.System.Data.DataRow
