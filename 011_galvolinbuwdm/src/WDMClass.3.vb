@@ -329,7 +329,7 @@ Partial Public Class WDMClass
     End Function
 #End Region
 
-    Private Sub _DeleteMaske_UpdateVars(ByVal lMaskenId As Integer, ByVal connection As Common.DbConnection, ByVal transaction As Common.DbTransaction)
+    Private Sub _DeleteMaske_UpdateVars(ByVal lMaskenId As Integer, ByVal connection As System.Data.Common.DbConnection, ByVal transaction As System.Data.Common.DbTransaction)
         ' Matches variables whose sUsed holds the id in angle brackets. For lMaskenId 17 the
         ' pattern is '%<17>%', which finds "<17>" but not "<170>" or "<117>".
         Dim query = "[sUsed] LIKE '%<{0}>%'"
@@ -365,7 +365,7 @@ Partial Public Class WDMClass
 
     End Sub
 
-    Private Sub _DeleteMaske_DeleteMaske(ByVal lMaskenId As Integer, ByVal connection As Common.DbConnection, ByVal transaction As Common.DbTransaction)
+    Private Sub _DeleteMaske_DeleteMaske(ByVal lMaskenId As Integer, ByVal connection As System.Data.Common.DbConnection, ByVal transaction As System.Data.Common.DbTransaction)
         Using cmd = connection.CreateCommand()
             cmd.CommandType = CommandType.Text
             ' The id is an Integer, so it needs no quoting in the SQL text.

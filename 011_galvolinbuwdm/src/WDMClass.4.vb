@@ -24,53 +24,6 @@ Imports galvolin.common.routines.Converter
 Imports galvolin.common.[in]
 
 Partial Public Class WDMClass
-    ''' <summary>
-    ''' Earliest file year for which a per-year store is used; see GetDaten.
-    ''' </summary>
-    Private Const MINJAHRGANG As Int32 = 2022
-
-    Private msDBBaseName As String
-
-    Private mProgMode As WDMPROGMODES
-
-#Region "static objects"
-
-    ''' <summary>
-    ''' Zur Identifizierung, daß eine WDM-Datenbank ausreichend aktuell ist
-    ''' </summary>
-    Private mbRootDBChecked As Boolean
-    Private mVNSortOrder As eVARNAMESORTORDER
-    Private RootDBName As String
-    ''' <summary>
-    ''' Es wurden Daten gelesen. Diese müssen später aus Laufzeitgründen
-    ''' als Datei geöffnet werden.
-    ''' </summary>
-    Private mbDataRead As Boolean
-    ''' <summary>
-    ''' Datum des letzten Writes in die WDM-DB
-    ''' </summary>
-    Private vLastWrite As Object
-    Private mbLicence As Boolean
-#End Region 'static objects
-
-    ''' <summary>
-    ''' Name of the store in use. Each method sets it before opening a connection and clears it
-    ''' afterwards.
-    ''' </summary>
-    Private msDBName As String
-    Private mbSQL As Boolean
-
-    Private Tracer As XPTrace
-    Friend _Tracer As clsTraceNet
-
-    Friend _DataProvider As IWDMSQLDataProvider
-
-    Public Masken As colWDMMasken
-    Public Daten As colWdmDaten
-    Public PoolList As colWdmPools
-
-    Public Event QueryDeletePool As QueryDeletePoolEventHandler
-    Public Event MaskenListeChanged As MaskenListeChangedEventHandler
 
 #Region "Creating / Deleting Pools"
 

@@ -9,8 +9,6 @@ Imports galvolin.common.ramain
 
 Partial Public Class WDMClass
 
-    Private Const PWD As String = "RA"
-
 
     Private Sub CreateTableMasken_SQL(ByVal connDB As DbConnection, ByVal bMsg As Boolean)
         Try

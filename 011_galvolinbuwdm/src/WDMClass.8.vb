@@ -37,7 +37,7 @@ Partial Public Class WDMClass
                             ' C:\DATA\ROOT.NEU and later C:\DATA\ROOT.SAV.
                             msDBName = Replace(RootDBName, ".MDB", ".NEU")
                             CreateMDB(msDBName)
-                            Using connMIS = New OleDbConnection("Provider=" & JETPROVIDER & ";Data Source=" & Replace(RootDBName, ".MDB", ".NEU") & ";Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER;")
+                            Using connMIS = New OleDbConnection("Provider=" & JETPROVIDER & ";Data Source=" & Replace(RootDBName, ".MDB", ".NEU") & ";Jet OLEDB:Database Password=" & PWD & ";")
                                 connMIS.Open()
                                 CreateTablePool(connMIS, False)
                                 CreateTableMasken(connMIS, False, True)
@@ -236,7 +236,7 @@ Partial Public Class WDMClass
                             ' it.
                             msDBName = Me(lPoolId, 0)
                             CreateMDB(Replace(msDBName, ".MDB", ".NEU"))
-                            Using connMIS = New OleDbConnection("Provider=" & JETPROVIDER & ";Data Source=" & Replace(msDBName, ".MDB", ".NEU") & ";Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER;")
+                            Using connMIS = New OleDbConnection("Provider=" & JETPROVIDER & ";Data Source=" & Replace(msDBName, ".MDB", ".NEU") & ";Jet OLEDB:Database Password=" & PWD & ";")
                                 connMIS.Open()
                                 CreateTableMasken(connMIS, False, False)
                                 CreateTableVars(connMIS, False)
@@ -351,7 +351,7 @@ Partial Public Class WDMClass
                             Rename(Replace(Me(lPoolId, 0), ".MDB", ".NEU"), Me(lPoolId, 0))
                         Case 3
                             msDBName = Me(lPoolId, 0)
-                            Using connMIS = New OleDbConnection("Provider=" & JETPROVIDER & ";Data Source=" & msDBName & ";Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER;")
+                            Using connMIS = New OleDbConnection("Provider=" & JETPROVIDER & ";Data Source=" & msDBName & ";Jet OLEDB:Database Password=" & PWD & ";")
                                 connMIS.Open()
                                 'Sicherung eintragen
                                 Using cmand As DbCommand = connMIS.CreateCommand

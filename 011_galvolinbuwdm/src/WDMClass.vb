@@ -17,8 +17,6 @@ Partial Public Class WDMClass
     Private Const VERSION_ROOTDB As Integer = 3
     Private Const VERSION_POOLDB As Integer = 4
 
-    Private Const PWD As String = "YOUR_DB_PASSWORD"
-
     ''' <summary>
     ''' From this year group on, each year group of a pool gets its own file.
     ''' </summary>

@@ -364,7 +364,7 @@ Public Class frmUIGetMSKName
             End If
             ' This applies only when the general type frame is still in use.
             If frVarType.Enabled Then
-                If UIVars.RA2008A52DBD59 Then
+                If UIVars.RA2008 Then
                     optVarType7.Visible = True
                 End If
             End If

@@ -802,7 +802,7 @@ Public Class WDMVars
           Case WDMDatenClass.VARTYPES.VAR_CHECKBOX
             NewItem.SubItems(2).Text = "Ja/Nein-Checkbox"
           Case WDMDatenClass.VARTYPES.VAR_IFBEDINGUNG
-            If UIVars.RA2008A52DBD59() Then
+            If UIVars.RA2008() Then
               NewItem.SubItems(2).Text = "Ja/Nein-Checkbox für Textbausteine"
               NewItem.Checked = True
             End If
