@@ -39,6 +39,11 @@ Partial Public Class clsAktenroutinen
         ADRESSEN = 0
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
+        alles = RaAlleDatenLesen
+        LESEN_NR = 0
+        RAL_READ_ONLY = 0
+        raMitBeteiligten = 0
+        loadWithAbrevationOnly = RALeseKeineBeteiligte
     End Enum
 
 #Region "IstUnterAkte"

@@ -11,6 +11,7 @@ Namespace Sachbearbeiter
       AktenSachbearbeiter = 1
       WiedervorlagenSB = 2
       KalenderSachbearbeiter = 3
+      BeaAnwalt = AktenSachbearbeiter
     End Enum
     Private mHashListeBenutzerNr As New Hashtable
     Private mHashListeAkten As New Hashtable
