@@ -1017,6 +1017,10 @@ Namespace RAVersionControl
             TimeToMigrateIsDue = &H2400
             MigrationOnGoing = 4
             VersionJump = &H1004
+            VersionPrecedes = MigrationPending
+            VersionSucceeds = NeedToMigrate
+            VersionIgnored = TimeToMigrateIsDue
+            TargetVersionIgnored = Obsolete
 
         End Enum
 
@@ -1033,6 +1037,7 @@ Namespace RAVersionControl
             MigrationTimeDue = 32
 
             TimeDueMigrationCouldProceed = MigrationTimeDue Or MigrationCouldProceed
+            RequestGranted = MigrationCouldProceed
 
         End Enum
 #End Region
