@@ -30,7 +30,10 @@ namespace galvolin.ui
 		XPFameFlat,
 		XPFameSilverMedium,
 		XP,
-		ColorByCaption
+		ColorByCaption,
+		Standard = Abgerundet,
+		SubFrame = Rechteckig,
+		Flat = XPFameFlat
 	}
 
 	public enum XPCaptionAlignment

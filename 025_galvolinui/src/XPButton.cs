@@ -117,7 +117,12 @@ namespace galvolin.ui
             HMNACHRICHTEN,
             HMBERECHNUNGEN,
             HMZV,
-            Standard
+            Standard,
+            btnUserdefined = User,
+            STD_BTN_CHECK = Okay,
+            msogrcoloStart = Go,
+            msogrcoloAbbrechen = Abbruch,
+            msogrcoloDrucken = Drucken
         }
         public enum BtnStyle
         {

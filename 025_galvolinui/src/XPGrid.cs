@@ -116,6 +116,8 @@ namespace galvolin.ui
 			return Rows.Add(cells);
 		}
 
+		public int AddItem(string[] cells) => AddItem(string.Join("\t", cells));
+
 		private string _searchText = "";
 
 		/// <summary>
