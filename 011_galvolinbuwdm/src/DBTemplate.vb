@@ -201,7 +201,7 @@ Public Class DBTemplate
                             ' Variable exists (merge with template from database):
                             ' Adjust the type and remark from the database to the existing variable
                             ' Type
-                            If wc.Daten(varName).VarTyp <> varTyp AndAlso wc.Daten(varName).VarTyp = WDMDatenClass.VARTYPES.unknown Then
+                            If wc.Daten(varName).VarTyp <> varTyp AndAlso wc.Daten(varName).VarTyp = WDMDatenClass.VARTYPES.VAR_UNDEFINED Then
                                 wc.Daten(varName).AdminVarTyp = varTyp
                             End If
                             ' Remark

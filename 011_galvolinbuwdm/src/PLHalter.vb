@@ -345,7 +345,7 @@ Friend Module PLHalter
                         blank = 0
                         If (InStr(klammerwert, " ") > 0) Then blank = 1
                         schreibklammeraufwert = Trim$(klammerwert)
-                        If InStr(klammerwert, Chr$(0)) > 0 Then
+                        If InStr(klammerwert, Chr(0)) > 0 Then
                             Exit While
                         End If
                         ' Blanking the bracket keeps the line length and the positions pos1 and
@@ -387,7 +387,7 @@ Friend Module PLHalter
                                 Else
                                     If patz = 17 Or patz = 27 Or patz = 37 Or patz = 47 Then ' Strasse
                                         wert = rubtext(patz)
-                                        cvar = InStr(wert, Chr$(255))
+                                        cvar = InStr(wert, Chr(255))
                                         If UCase(Mid$(schreibklammeraufwert, 4, 1)) = "T" Then
                                             If cvar > 0 Then
                                                 wert = Left$(wert, cvar - 1)

@@ -688,11 +688,11 @@ Partial Public Class WDMClass
 
             If Not String.IsNullOrEmpty(sAktenNr) Then
                 Try
-                    Dim oAkt As stm.clsAkte
+                    Dim oAkt As galvolin.stm.clsAkte
                     ' Any failure in the year lookup is swallowed. AktenJahrgang then stays 0,
                     ' which keeps the per-year store out of play.
-                    oAkt = New stm.clsAktenroutinen().getakte_net(sAktenNr,
-                                                                  stm.clsAktenroutinen.raEnumlleseart.LESEN_NR,
+                    oAkt = New galvolin.stm.clsAktenroutinen().getakte_net(sAktenNr,
+                                                                  galvolin.stm.clsAktenroutinen.raEnumlleseart.LESEN_NR,
                                                                   True)
                     Daten.AktenJahrgang = oAkt.lAktenJahrgang
                 Catch

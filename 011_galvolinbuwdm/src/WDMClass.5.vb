@@ -251,7 +251,7 @@ Partial Public Class WDMClass
 
                 ' One AktenNr row is enough to prove data exists.
                 Using connCommand As System.Data.Common.DbCommand =
-                    CommandBuilder.CreateSelectCommand(connDb, _DataProvider.TBLDATEN, commandParameterList, {"AktenNr"}, 1)
+                    CommandBuilder.CreateSelectCommand(connDb, _DataProvider.TBLDATEN, {"AktenNr"}, commandParameterList, 1)
 
                     Using ReadCom As System.Data.Common.DbDataReader = connCommand.ExecuteReader()
                         If ReadCom.HasRows Then

@@ -61,7 +61,7 @@ done:
     Private Function _DeleteDaten(lPoolId As Integer, items As IEnumerable(Of String)) As Integer
         Dim cntTarget As Integer
 
-        msDBName = GetDBName(lPoolId)
+        msDBName = PoolDBName(lPoolId)
 
         Using dbConn = _DataProvider.GetConnection(_DataProvider.GetPoolConnectionString(lPoolId), False)
             Dim params = _CreateWhereCommandParameterList(lPoolId, True)
@@ -90,7 +90,7 @@ done:
         If Not mbLicence Then Return lstTarget
 
         CheckInit()
-        msDBName = GetDBName(lPoolId)
+        msDBName = PoolDBName(lPoolId)
 
         Using dbConn = _DataProvider.GetConnection(_DataProvider.GetPoolConnectionString(lPoolId), False)
             Dim params = _CreateWhereCommandParameterList(lPoolId, True)
@@ -177,7 +177,7 @@ done:
         ' to 0, the main database. Example: 2021 becomes 0, while 2023 keeps its own file if
         ' supplements are on. This overwrites Daten.AktenJahrgang.
         If Daten.AktenJahrgang < MINJAHRGANG OrElse Not CanUseSupplementDBs() Then Daten.AktenJahrgang = 0
-        msDBName = GetDBName(Daten.PoolID, Daten.AktenJahrgang)
+        msDBName = PoolDBName(Daten.PoolID, Daten.AktenJahrgang)
 
         Using dbConn = _DataProvider.GetConnection(_DataProvider.GetPoolConnectionString(Daten.PoolID, Daten.AktenJahrgang), False)
             ' The stale-row delete and every upsert share this transaction. If anything throws
@@ -243,7 +243,7 @@ done:
             Dim nLastMaske As Integer = 0
 
             Try
-                msDBName = GetDBName(lPoolId)
+                msDBName = PoolDBName(lPoolId)
                 Using dbConn = _DataProvider.GetConnection(_DataProvider.GetPoolConnectionString(lPoolId), False)
                     Dim params = _CreateWhereCommandParameterList(lPoolId, True)
                     params.Add(New CommandParameter("AktenNr", sAktenNr))
@@ -272,7 +272,7 @@ done:
             CheckInit()
 
             Try
-                msDBName = GetDBName(lPoolId)
+                msDBName = PoolDBName(lPoolId)
                 Using dbConn = _DataProvider.GetConnection(_DataProvider.GetPoolConnectionString(lPoolId), False)
                     Using dbTrans = dbConn.BeginTransaction()
                         _SaveVarValue(dbTrans, lPoolId, sAktenNr, "LastMaske", value.ToString())

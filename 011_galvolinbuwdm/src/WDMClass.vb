@@ -150,7 +150,7 @@ Partial Public Class WDMClass
     ''' <param name="lPoolId">The number of the pool.</param>
     ''' <param name="AktenJahrgang">The year group of the files.</param>
     ''' <value>Empty string if DB is set to SQL.</value>
-    Private ReadOnly Property PoolDBName(lPoolId As Integer, Optional AktenJahrgang As Integer = 0) As String
+    Default Friend ReadOnly Property PoolDBName(lPoolId As Integer, Optional AktenJahrgang As Integer = 0) As String
         Get
             If mbSQL Then
                 Return String.Empty

@@ -186,7 +186,7 @@ Public Class WDMMaskenClass
     ''' <summary>
     ''' Distinct from wdm.MaskenText(MaskenId), which the template lookups below read.
     ''' </summary>
-    Friend Property MaskenText As String
+    Friend Property MaskenText As String Implements IWDMMaske.MaskenText
 
     ''''' <summary>
     ''''' Hier werden alle Variablen geholt, die in der Maske als Template vorhanden sind (Datenquelle: Maske)

@@ -35,6 +35,7 @@ Public Interface IWDMMaske
     Property Status As WDMMaskenClass.eMSKSTATUS
     Property Publisher As String
     Property LastChanged As Object
+    Property MaskenText As String
     Function GetAllVariableNamesFromTemplate(wdm As WDMClass) As IEnumerable(Of String)
     Function GetAllVariableNames(wdm As WDMClass) As IEnumerable(Of String)
 End Interface

@@ -195,7 +195,7 @@ Public Class XAkte
 
             myAkte = New clsAktenroutinen
 
-            cAkte = myAkte.getakte_net(value)
+            cAkte = myAkte.getakte_net(value, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen)
 
             ' File not found: the previous file's fields and ID remain in place.
             If cAkte.sAktennummer Is Nothing Then

@@ -22,6 +22,10 @@ Friend Class clsTraceNet
         MyBase.New(sTraceNameDummy, trace)
     End Sub
 
+    Public Overloads Sub LogErr(ByVal ex As Exception)
+        LogError(ex)
+    End Sub
+
 #End Region
 
 End Class

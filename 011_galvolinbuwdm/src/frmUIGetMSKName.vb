@@ -652,7 +652,7 @@ Public Class frmUIGetMSKName
             Case Else
                 ' A plain Enter in a text box moves to the next control instead of confirming the
                 ' dialog.
-                If e.KeyCode = Keys.Enter And Not e.Shift And Not e.Control And Not e.Alt And TypeOf Me.ActiveControl Is ui.XPTextBox Then
+                If e.KeyCode = Keys.Enter And Not e.Shift And Not e.Control And Not e.Alt And TypeOf Me.ActiveControl Is galvolin.ui.XPTextBox Then
                     e.Handled = True
                     SendKeys.Send("{TAB}")
                 End If
@@ -676,7 +676,7 @@ Public Class frmUIGetMSKName
     Private Sub frmUIGetMSKName_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' This swallows the Enter character that KeyDown already turned into Tab, so the text box
         ' does not receive it.
-        If e.KeyChar = Chr(Keys.Enter) And TypeOf Me.ActiveControl Is ui.XPTextBox Then
+        If e.KeyChar = Chr(Keys.Enter) And TypeOf Me.ActiveControl Is galvolin.ui.XPTextBox Then
             e.Handled = True
         End If
     End Sub

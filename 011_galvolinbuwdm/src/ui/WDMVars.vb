@@ -289,7 +289,7 @@ Public Class WDMVars
         End If
       End If
 
-      XpBtnVarSearch.Visible = ((m_Suche And wdm.WDMClass.EnumSuche.Suche_Button) <> 0)
+      XpBtnVarSearch.Visible = ((m_Suche And WDMClass.EnumSuche.Suche_Button) <> 0)
 
 
     End Set
@@ -486,7 +486,7 @@ Public Class WDMVars
     sValueString = String.Empty
 
     ' init Backcolor
-    If common.BE_Lib.AufParameterAktiv(60024) Then
+    If BE_Lib.AufParameterAktiv(60024) Then
       Me.BackColor = Color.White
       Me.Panel1.BackColor = Color.White
       Me.CrtlWDMSearch1.BackColor = Color.White
@@ -989,7 +989,7 @@ Public Class WDMVars
     'Beim Zurückkehren aus einem anderen Pool :  
     FillTree()
 
-    If common.BE_Lib.AufParameterAktiv(50004) Then
+    If BE_Lib.AufParameterAktiv(50004) Then
       tsVars.Refresh()
     End If
   End Sub
@@ -2131,7 +2131,7 @@ Public Class WDMVars
       RaiseEvent OnVars(Me, New WDMVarsEventArgs(lPool, lDummy))
     Catch ex As Exception
       If Me.oTrace.RADebugFlag(galvolin.common.contracts.XPtraceSysDebug.Exeptions) Then oTrace.Monitor("FillTree", "Fehler", ex.Message)
-      common.BE_Lib.GenerateError(Err.Number, "WDMVars.FillTree")
+      BE_Lib.GenerateError(Err.Number, "WDMVars.FillTree")
       ' After a failure tree 0 stays empty rather than half filled.
       Me.treeVars(0).Nodes.Clear()
     Finally
@@ -2346,7 +2346,7 @@ Public Class WDMVars
       Node = Nothing
     Catch ex As Exception
       ' Errors are reported through GenerateError, and the function then returns Nothing.
-      common.BE_Lib.GenerateError(Err.Number, "WDMVars.CreateNode_New")
+      BE_Lib.GenerateError(Err.Number, "WDMVars.CreateNode_New")
     End Try
   End Function
 
