@@ -1,0 +1,69 @@
+Imports galvolin.bu.wdm
+Imports galvolin.stm
+
+''' <summary>Commands of 011_galvolinbuwdm: the WDM store of a program mode (runs up to its Jet/OLE DB call), the date
+''' formats of the letter placeholders, the recipient block of a letter, and the name dialog of masks.</summary>
+Public Module Cmd011
+
+    <Command("wdm-open", "[wdm|azubi|vollzug|euro]  WDMClass: licence, Status (WDM.LOG), then the mode's store (Jet: runs up to OLE DB)")>
+    Public Function Open011(args As String()) As Integer
+        Dim wdm As New WDMClass()
+        Console.WriteLine("Status = " & wdm.Status() & " (ready: " & (wdm.Status() = WDMClass.eWDMSTATUS.WDMSTAT_READY) & ")")
+        Dim mode = WDMClass.WDMPROGMODES.MODE_WDM
+        If args.Length > 0 Then mode = CType([Enum].Parse(GetType(WDMClass.WDMPROGMODES), "MODE_" & args(0), True), WDMClass.WDMPROGMODES)
+        Try
+            wdm.WDMProgMode = mode
+        Catch ex As Exception
+            Console.WriteLine("WDMProgMode = " & mode.ToString() & ": " & ex.GetType().Name & ": " & ex.Message &
+                              If(ex.InnerException Is Nothing, "", " <- " & ex.InnerException.GetType().Name & ": " & ex.InnerException.Message))
+            Return 1
+        End Try
+        Console.WriteLine("WDMProgMode = " & wdm.WDMProgMode.ToString() & ", Kennzeichen '" & wdm.ProgMode2Kennzeichen & "' (licensed: " & (wdm.WDMProgMode <> 0) & ")")
+        Return 0
+    End Function
+
+    <Command("wdm-date", "<yyyy-MM-dd>  a date as the letter placeholders write it (RADatumsformat)")>
+    Public Function Date011(args As String()) As Integer
+        Need(args, 1, "wdm-date <yyyy-MM-dd>")
+        Dim d = Date.ParseExact(args(0), "yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Console.WriteLine("DatumsFormat = " & RADatumsformat.DatumsFormat & ", placeholder = " & RADatumsformat.PlatzhalterDollar6)
+        Console.WriteLine("GibRADatum = " & RADatumsformat.GibRADatum(d))
+        For Each kind As RADatumsformat.ENUM_PARAMETER In [Enum].GetValues(GetType(RADatumsformat.ENUM_PARAMETER))
+            Dim fmt = RADatumsformat.GibPlatzhalterDatumsFormat(kind)
+            Console.WriteLine(kind.ToString() & " = " & fmt & " -> " & Format(d, fmt))
+        Next
+        Return 0
+    End Function
+
+    <Command("wdm-din", "<first-name> <name> <street> <postcode> <town> [country-code]  recipient block of a letter (xBriefdateiPH.WerteAus)")>
+    Public Function Din011(args As String()) As Integer
+        Need(args, 5, "wdm-din <first-name> <name> <street> <postcode> <town> [country-code]")
+        Dim adr As New Adresse With {.Vor = args(0), .Nam = args(1), .Stra = args(2), .PLZ = args(3), .OrtNam = args(4)}
+        If args.Length > 5 Then adr.Alkz = args(5)
+        Dim ph As New xBriefdateiPH With {.bdoAdresse = adr}
+        Dim data = ph.WerteAus()
+        Console.WriteLine(data.sDINPlatzhalter.Replace(vbCrLf, " | "))
+        Console.WriteLine("$4 = " & data.sDollar4 & ", $4a = " & data.sDollar4a & ", $4b = " & data.sDollar4b)
+        Return 0
+    End Function
+
+    <Command("wdm-maskname", "<name> <description> [pool] [close-ms]  the name dialog of a new mask (frmUIGetMSKName.GetMaskenName) -> OK or cancelled")>
+    Public Function MaskName011(args As String()) As Integer
+        Need(args, 2, "wdm-maskname <name> <description> [pool] [close-ms]")
+        Using frm As New frmUIGetMSKName()
+            Dim ms = If(args.Length > 2 AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
+            If ms > 0 Then
+                Dim timer As New Timer With {.Interval = ms}
+                AddHandler timer.Tick, Sub()
+                                           timer.Dispose()
+                                           frm.Close()
+                                       End Sub
+                timer.Start()
+            End If
+            Dim pool = If(args.Length > 2 AndAlso Not IsNumeric(args(2)), args(2), Nothing)
+            Console.WriteLine("GetMaskenName = " & frm.GetMaskenName(args(0), args(1), True, pool))
+        End Using
+        Return 0
+    End Function
+End Module
