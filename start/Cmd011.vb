@@ -22,6 +22,17 @@ Public Module Cmd011
         Return 0
     End Function
 
+    <Command("wdm-vars", "[part-of-name]  the text variables every file offers (WDMClass.GetDaten without a pool): count, then name, type, description = value")>
+    Public Function Vars011(args As String()) As Integer
+        Dim wdm As New WDMClass()
+        wdm.GetDaten(0)
+        Console.WriteLine(wdm.Daten.Count & " variables")
+        For Each v In wdm.Daten.Values.Where(Function(x) args.Length = 0 OrElse x.Name.IndexOf(args(0), StringComparison.OrdinalIgnoreCase) >= 0)
+            Console.WriteLine(v.Name & " (" & v.VarTyp.ToString() & "): " & v.Beschreibung & If(String.IsNullOrEmpty(v.Value), "", " = " & v.Value))
+        Next
+        Return 0
+    End Function
+
     <Command("wdm-date", "<yyyy-MM-dd>  a date as the letter placeholders write it (RADatumsformat)")>
     Public Function Date011(args As String()) As Integer
         Need(args, 1, "wdm-date <yyyy-MM-dd>")
