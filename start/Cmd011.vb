@@ -33,6 +33,15 @@ Public Module Cmd011
         Return 0
     End Function
 
+    <Command("wdm-replace", "<file-number|Start> <text> [mask]  replaces the text variables of a letter (XPlatzhalter.ReplaceWDM); Start (the start licence) marks the unknown ones")>
+    Public Function Replace011(args As String()) As Integer
+        Need(args, 2, "wdm-replace <file-number|Start> <text> [mask]")
+        Using ph As New XPlatzhalter()
+            Console.WriteLine(ph.ReplaceWDM(args(0), args(1), If(args.Length > 2, args(2), "")))
+        End Using
+        Return 0
+    End Function
+
     <Command("wdm-date", "<yyyy-MM-dd>  a date as the letter placeholders write it (RADatumsformat)")>
     Public Function Date011(args As String()) As Integer
         Need(args, 1, "wdm-date <yyyy-MM-dd>")

@@ -61,7 +61,7 @@ Partial Public Class WDMClass
     ''' Values of Status (entry Run of section "* Wizard *" in WDM.LOG).
     ''' </summary>
     Public Enum eWDMSTATUS
-        WDMSTAT_READY = 1
+        WDMSTAT_READY = 2
     End Enum
 
 End Class
