@@ -68,6 +68,30 @@ Public Module Cmd011
         Return 0
     End Function
 
+    <Command("wdm-picker", "[variable] [close-ms]  the variable picker (ui.WDMVariables: user, file and office tabs) with a variable selected; prints the variables inserted")>
+    Public Function Picker011(args As String()) As Integer
+        Using frm As New Form With {.Text = "WDM-Textvariablen", .Width = 420, .Height = 560}
+            Dim picker As New galvolin.bu.wdm.ui.WDMVariables With {.Dock = DockStyle.Fill}
+            frm.Controls.Add(picker)
+            AddHandler picker.OnInsertVar, Sub(sender, e) Console.WriteLine("insert " & e.VarName & " (" & e.VarType.ToString() & "): " & e.VarBeschreibung)
+            AddHandler frm.Shown, Sub()
+                                      Console.WriteLine("Initialize = " & picker.Initialize())
+                                      If args.Length > 0 AndAlso Not IsNumeric(args(0)) Then picker.SelectedVar(args(0))
+                                  End Sub
+            Dim ms = If(args.Length > 0 AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
+            If ms > 0 Then
+                Dim timer As New Timer With {.Interval = ms}
+                AddHandler timer.Tick, Sub()
+                                           timer.Dispose()
+                                           frm.Close()
+                                       End Sub
+                timer.Start()
+            End If
+            frm.ShowDialog()
+        End Using
+        Return 0
+    End Function
+
     <Command("wdm-maskname", "<name> <description> [pool] [close-ms]  the name dialog of a new mask (frmUIGetMSKName.GetMaskenName) -> OK or cancelled")>
     Public Function MaskName011(args As String()) As Integer
         Need(args, 2, "wdm-maskname <name> <description> [pool] [close-ms]")

@@ -182,6 +182,17 @@ Public Class Part011Tests
     End Sub
 
     <Fact>
+    Public Sub PickerOffersTheVariablesOfItsStore()
+        Using picker As New galvolin.bu.wdm.ui.WDMVariables()
+            Assert.True(picker.Initialize())
+            Assert.Empty(picker.GetWDMVars(0))
+            picker.WDM = New WDMClass()
+            Assert.Contains(picker.GetWDMVars(0), Function(v) v.Name = "RAW$AktDatum")
+            Assert.ThrowsAny(Of Exception)(Sub() picker.WDM = New WDMClass())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MaskNameDialogClosedWithoutOkIsCancelled()
         Using frm As New frmUIGetMSKName()
             Dim timer As New Timer With {.Interval = 500}
