@@ -92,6 +92,27 @@ Public Module Cmd011
         Return 0
     End Function
 
+    <Command("wdm-search", "[close-ms]  the variable search dialog over the variable list (ui.frmVarSearch.DoVarSearch); prints the variables inserted")>
+    Public Function Search011(args As String()) As Integer
+        Dim wdm As New WDMClass()
+        wdm.GetDaten(0)
+        Using frm As New galvolin.bu.wdm.ui.frmVarSearch()
+            AddHandler frm.OnInsertVar, Sub(sender, e) Console.WriteLine("insert " & e.VarName & ": " & e.Bezeichnung)
+            Dim ms = If(args.Length > 0 AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
+            If ms > 0 Then
+                Dim timer As New Timer With {.Interval = ms}
+                AddHandler timer.Tick, Sub()
+                                           timer.Dispose()
+                                           frm.Close()
+                                       End Sub
+                timer.Start()
+            End If
+            frm.DoVarSearch(wdm, New galvolin.ui.RAPrinter(), Nothing)
+            Console.WriteLine("closed")
+        End Using
+        Return 0
+    End Function
+
     <Command("wdm-maskname", "<name> <description> [pool] [close-ms]  the name dialog of a new mask (frmUIGetMSKName.GetMaskenName) -> OK or cancelled")>
     Public Function MaskName011(args As String()) As Integer
         Need(args, 2, "wdm-maskname <name> <description> [pool] [close-ms]")
