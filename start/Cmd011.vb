@@ -1,9 +1,22 @@
 Imports galvolin.bu.wdm
 Imports galvolin.stm
 
-''' <summary>Commands of 011_galvolinbuwdm: the WDM store of a program mode (runs up to its Jet/OLE DB call), the date
-''' formats of the letter placeholders, the recipient block of a letter, and the name dialog of masks.</summary>
+''' <summary>Commands of 011_galvolinbuwdm: the WDM store of a program mode (runs up to its Jet/OLE DB call), the variable
+''' list, placeholder replacement, the date formats of the placeholders, the recipient block of a letter, and the dialogs
+''' (variable picker and search, mask name; a last number argument closes them after that many ms).</summary>
 Public Module Cmd011
+
+    ''' <summary>Closes the dialog after the number of ms that a last number argument gives (beyond the first required ones).</summary>
+    Private Sub CloseAfter011(frm As Form, args As String(), required As Integer)
+        Dim ms = If(args.Length > required AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
+        If ms <= 0 Then Return
+        Dim timer As New Timer With {.Interval = ms}
+        AddHandler timer.Tick, Sub()
+                                   timer.Dispose()
+                                   frm.Close()
+                               End Sub
+        timer.Start()
+    End Sub
 
     <Command("wdm-open", "[wdm|azubi|vollzug|euro]  WDMClass: licence, Status (WDM.LOG), then the mode's store (Jet: runs up to OLE DB)")>
     Public Function Open011(args As String()) As Integer
@@ -78,15 +91,7 @@ Public Module Cmd011
                                       Console.WriteLine("Initialize = " & picker.Initialize())
                                       If args.Length > 0 AndAlso Not IsNumeric(args(0)) Then picker.SelectedVar(args(0))
                                   End Sub
-            Dim ms = If(args.Length > 0 AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
-            If ms > 0 Then
-                Dim timer As New Timer With {.Interval = ms}
-                AddHandler timer.Tick, Sub()
-                                           timer.Dispose()
-                                           frm.Close()
-                                       End Sub
-                timer.Start()
-            End If
+            CloseAfter011(frm, args, 0)
             frm.ShowDialog()
         End Using
         Return 0
@@ -98,15 +103,7 @@ Public Module Cmd011
         wdm.GetDaten(0)
         Using frm As New galvolin.bu.wdm.ui.frmVarSearch()
             AddHandler frm.OnInsertVar, Sub(sender, e) Console.WriteLine("insert " & e.VarName & ": " & e.Bezeichnung)
-            Dim ms = If(args.Length > 0 AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
-            If ms > 0 Then
-                Dim timer As New Timer With {.Interval = ms}
-                AddHandler timer.Tick, Sub()
-                                           timer.Dispose()
-                                           frm.Close()
-                                       End Sub
-                timer.Start()
-            End If
+            CloseAfter011(frm, args, 0)
             frm.DoVarSearch(wdm, New galvolin.ui.RAPrinter(), Nothing)
             Console.WriteLine("closed")
         End Using
@@ -117,15 +114,7 @@ Public Module Cmd011
     Public Function MaskName011(args As String()) As Integer
         Need(args, 2, "wdm-maskname <name> <description> [pool] [close-ms]")
         Using frm As New frmUIGetMSKName()
-            Dim ms = If(args.Length > 2 AndAlso IsNumeric(args.Last()), CInt(args.Last()), 0)
-            If ms > 0 Then
-                Dim timer As New Timer With {.Interval = ms}
-                AddHandler timer.Tick, Sub()
-                                           timer.Dispose()
-                                           frm.Close()
-                                       End Sub
-                timer.Start()
-            End If
+            CloseAfter011(frm, args, 2)
             Dim pool = If(args.Length > 2 AndAlso Not IsNumeric(args(2)), args(2), Nothing)
             Console.WriteLine("GetMaskenName = " & frm.GetMaskenName(args(0), args(1), True, pool))
         End Using
