@@ -35,6 +35,14 @@ Public Class XPlatzhalter
     Public Enum XPLATZHALTER_BETRIEBSMODUS As Short
         XPLATZHALTER_BETRIEBSMODUS_NORMAL = 1
         XPLATZHALTER_BETRIEBSMODUS_NUR_RUBRUM = 0
+        Standard = XPLATZHALTER_BETRIEBSMODUS_NORMAL
+        ' Modes of callers that fill texts without a user (bookings, subjects, sending): an empty
+        ' value leaves no "??" stop mark.
+        ZV_BUCHEN = 3
+        REPORTING_TEXTVERARBEITUNG = 4
+        RUNNING_BACKGROUND = 5
+        PLATZHALTER_AKTE = 6
+        GlobalWithWDM = 7
     End Enum
 
 
