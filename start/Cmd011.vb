@@ -55,6 +55,20 @@ Public Module Cmd011
         Return 0
     End Function
 
+    <Command("wdm-log", "<info|warning|error> <message>  writes a line to the WDM log (TraceLogger, log4net) and prints the log's last line")>
+    Public Function Log011(args As String()) As Integer
+        Need(args, 2, "wdm-log <info|warning|error> <message>")
+        Select Case args(0).ToLowerInvariant()
+            Case "error" : TraceLogger.LogError(args(1))
+            Case "warning" : TraceLogger.LogWarning(args(1))
+            Case Else : TraceLogger.LogInfo(args(1))
+        End Select
+        log4net.LogManager.Shutdown()
+        Console.WriteLine(TraceLogger.OutputFilename)
+        Console.WriteLine(IO.File.ReadAllLines(TraceLogger.OutputFilename).Last())
+        Return 0
+    End Function
+
     <Command("wdm-date", "<yyyy-MM-dd>  a date as the letter placeholders write it (RADatumsformat)")>
     Public Function Date011(args As String()) As Integer
         Need(args, 1, "wdm-date <yyyy-MM-dd>")
