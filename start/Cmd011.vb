@@ -63,7 +63,6 @@ Public Module Cmd011
             Case "warning" : TraceLogger.LogWarning(args(1))
             Case Else : TraceLogger.LogInfo(args(1))
         End Select
-        log4net.LogManager.Shutdown()
         Console.WriteLine(TraceLogger.OutputFilename)
         Console.WriteLine(IO.File.ReadAllLines(TraceLogger.OutputFilename).Last())
         Return 0

@@ -182,6 +182,17 @@ Public Class Part011Tests
     End Sub
 
     <Fact>
+    Public Sub LogLineGoesToTheWdmLogWithUserAndLevel()
+        Dim text = "Maske fehlt " & Guid.NewGuid().ToString("N")
+        TraceLogger.LogWarning(text)
+        Using r As New StreamReader(New FileStream(TraceLogger.OutputFilename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Dim line = r.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Last(Function(l) l.Contains(text))
+            Assert.Contains(" WARN ", line)
+            Assert.Contains("Benutzer=1", line)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PickerOffersTheVariablesOfItsStore()
         Using picker As New galvolin.bu.wdm.ui.WDMVariables()
             Assert.True(picker.Initialize())
