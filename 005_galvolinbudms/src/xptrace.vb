@@ -102,7 +102,7 @@ Friend Module xptraceExtensions
         Dim lstLong = text.SplitToEqualPieces(148, True)
         Dim lstPuffer As New List(Of String())(lstLong.Count)
 
-        For Each data In lstLong
+        For Each data As String In lstLong
             Dim lstShort(3) As String
 
             Dim iSVis = 0

@@ -23,7 +23,7 @@ Namespace General
             _dbgFlag = If(Debugger.IsAttached, XPtraceAssemblyDebug.XPTraceBreakOnEnter, XPtraceAssemblyDebug.TraceIsEnabled)
 
             _sTraceName = sTraceName
-            _oTrace = New XPTrace(sTraceName, _dbgFlag)
+            _oTrace = New Global.galvolin.common.xptrace.XPTrace(sTraceName, _dbgFlag)
         End Sub
 
         <DebuggerStepThrough()> _
@@ -31,7 +31,7 @@ Namespace General
             _dbgFlag = dbgFlag
 
             _sTraceName = sTraceName
-            _oTrace = New XPTrace(sTraceName, _dbgFlag)
+            _oTrace = New Global.galvolin.common.xptrace.XPTrace(sTraceName, _dbgFlag)
         End Sub
 
         ''' <summary>
@@ -39,7 +39,7 @@ Namespace General
         ''' Nothing, because its AssemblyDebug is read here.
         ''' </summary>
         <DebuggerStepThrough()> _
-        Sub New(sTraceNameDummy As String, trace As XPTrace)
+        Sub New(sTraceNameDummy As String, trace As Global.galvolin.common.xptrace.XPTrace)
             _dbgFlag = trace.AssemblyDebug
 
             _sTraceName = sTraceNameDummy
@@ -139,15 +139,15 @@ Namespace General
             ' Only a non-empty path switches the shared output options. These options affect every
             ' XPTrace in the process.
             If Not String.IsNullOrEmpty(traceTempPath) Then
-                XPTrace.OutputFile = String.Empty
-                XPTrace.ShareOutputFileWithOtherProcesses = False
-                XPTrace.TraceOutputOption = XPTraceOutput.Text Or XPTraceOutput.Custom
+                Global.galvolin.common.xptrace.XPTrace.OutputFile = String.Empty
+                Global.galvolin.common.xptrace.XPTrace.ShareOutputFileWithOtherProcesses = False
+                Global.galvolin.common.xptrace.XPTrace.TraceOutputOption = XPTraceOutput.Text Or XPTraceOutput.Custom
             End If
         End Sub
 
         Private _sTraceName As String = "DMS"
         Private _dbgFlag As XPtraceAssemblyDebug
-        Private _oTrace As XPTrace = Nothing
+        Private _oTrace As Global.galvolin.common.xptrace.XPTrace = Nothing
 
 #Region "Dispose"
         Private disposedValue As Boolean  ' Per rilevare chiamate ridondanti
