@@ -1,0 +1,282 @@
+Imports System.IO
+Imports galvolin.common.ramain
+Imports galvolin.bu.dms.General
+Imports galvolin.bu.dms.RAM
+
+''' <summary>
+''' Shared state of the DMS: its settings, the pool helpers and the trace queue.
+''' </summary>
+Public Module Main
+
+    Private ReadOnly _lock As New Object
+    Private _settings As Settings
+
+    ''' <summary>One queue thread for all trace output of the DMS.</summary>
+    Friend _TraceThread As CQueuedActionsThread = New CQueuedActionsThread() With {.InvokeAsync = True}
+
+    ''' <summary>The control characters 0 to 31.</summary>
+    Public ReadOnly Chars0To31 As Char() = Enumerable.Range(0, 32).Select(Function(i) ChrW(i)).ToArray
+
+    ''' <summary>DbType of a .NET column type (GetSchemaTable's DataType).</summary>
+    Public ReadOnly typeMap As New Dictionary(Of Type, DbType) From {
+        {GetType(Byte), DbType.Byte}, {GetType(SByte), DbType.SByte}, {GetType(Short), DbType.Int16},
+        {GetType(UShort), DbType.UInt16}, {GetType(Integer), DbType.Int32}, {GetType(UInteger), DbType.UInt32},
+        {GetType(Long), DbType.Int64}, {GetType(ULong), DbType.UInt64}, {GetType(Single), DbType.Single},
+        {GetType(Double), DbType.Double}, {GetType(Decimal), DbType.Decimal}, {GetType(Boolean), DbType.Boolean},
+        {GetType(String), DbType.String}, {GetType(Char), DbType.StringFixedLength}, {GetType(Guid), DbType.Guid},
+        {GetType(DateTime), DbType.DateTime}, {GetType(DateTimeOffset), DbType.DateTimeOffset},
+        {GetType(TimeSpan), DbType.Time}, {GetType(Byte()), DbType.Binary}, {GetType(Object), DbType.Object}}
+
+    Friend ReadOnly Property Settings As Settings
+        Get
+            Initialize()
+            Return _settings
+        End Get
+    End Property
+
+    ''' <summary>Creates the settings of the DMS once.</summary>
+    Public Sub Initialize()
+        SyncLock _lock
+            If _settings Is Nothing Then _settings = New Settings()
+        End SyncLock
+    End Sub
+
+    Public Function GetShortPool(poolPath As String) As String
+        Return CDatenPool.GetShortPool(poolPath)
+    End Function
+
+    Public Function GetShortPool(datPath As String, poolPath As String) As String
+        Return CDatenPool.GetShortPool(datPath, poolPath)
+    End Function
+
+    Public Function GetPoolPathFromShort(shortpool As String) As String
+        Return CDatenPool.GetPoolPathFromShort(shortpool)
+    End Function
+
+    ''' <summary>True for "X:\..." and "\\server\...".</summary>
+    Public Function IsPathAbsolute(path As String) As Boolean
+        If String.IsNullOrEmpty(path) Then Return False
+        Return path.StartsWith("\\") OrElse path.StartsWith("/") OrElse (path.Length > 2 AndAlso path(1) = ":"c AndAlso (path(2) = "\"c OrElse path(2) = "/"c))
+    End Function
+
+    Public Function IsPoolValid(poolPath As String) As Boolean
+        Return Not String.IsNullOrEmpty(poolPath) AndAlso CDatenPool.existPool(poolPath)
+    End Function
+
+    ''' <summary>True for a path below the temp folder of the user or of the DMS.</summary>
+    Public Function IsTempPath(path As String) As Boolean
+        If String.IsNullOrEmpty(path) Then Return False
+        Dim full = IO.Path.GetFullPath(path)
+        Return full.StartsWith(IO.Path.GetTempPath(), StringComparison.OrdinalIgnoreCase) OrElse
+               full.StartsWith(IO.Path.GetFullPath(galvolin.bu.Tools.GetTempPath()), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Public Function GetKundenNummer() As String
+        Return Settings.Kundennummer
+    End Function
+
+    ''' <summary>Reads (or with Schreiben writes) an Integer value below the SELVOLIO key SuperKey of the user.</summary>
+    Public Sub EintragRegistry(Key As String, ByRef Entry As Integer, Schreiben As Boolean, Optional SuperKey As String = "Aktenarchiv")
+        Dim reg As New RAclsRegistry
+        If Schreiben Then
+            reg.WriteUserInformationLong(SuperKey, Key, Entry)
+        Else
+            reg.QueryUserInformationLong(SuperKey, Key, Entry)
+        End If
+    End Sub
+
+End Module
+
+#Region "Delegates"
+Public Delegate Sub ProgressEventHandler(sender As Object, e As ProgressEventArgs)
+Public Delegate Sub InfoEventHandler(sender As Object, e As InfoEventArgs)
+Public Delegate Sub ErrorEventHandler(sender As Object, e As ErrorEventArgs)
+Public Delegate Sub DMSDocumentEventHandler(sender As Object, e As Data.DMSDocumentEventArgs)
+Public Delegate Sub DMSDocumentQueryEventHandler(sender As Object, e As Data.DMSDocumentQueryEventArgs)
+#End Region
+
+#Region "Interfaces"
+''' <summary>A class that reports its progress.</summary>
+Public Interface IProgress
+    Event Progress As ProgressEventHandler
+End Interface
+
+Public Interface IDataChanged
+    Property DataChanged As Boolean
+End Interface
+
+Public Interface IFileChangeWatcher
+    Event FileChanged As EventHandler
+    ReadOnly Property File As String
+End Interface
+#End Region
+
+#Region "Enums"
+''' <summary>Direction of a document. The names after the first five are other names of these.</summary>
+Public Enum EingangAusgangModi
+    Keine = 0
+    Eingang = 1
+    Ausgang = 2
+    Intern = 3
+    Auto = 4
+    von = Eingang
+    an = Ausgang
+    Unbekannt = Keine
+    Undefiniert = Keine
+    Unbestimmt = Keine
+    Unspecified = Keine
+    Unspezifisch = Keine
+    Unknown = Keine
+    NichtBestimmt = Keine
+    NichtInitialisiert = Keine
+    RichtungUnbestimmt = Keine
+    Neutral = Keine
+    WiedervorlageAbAtDokumentdatum = Keine
+    Postausgang = Ausgang
+    Interner_Eingang = Intern
+    DefaultSetting = Auto
+    SelectionMode = Auto
+    AngezeigtText = Auto
+    Beide = Auto
+    Ausgang_Eingang = Auto
+End Enum
+
+''' <summary>Kind of sender or recipient. The names after the first eight are other names of these.</summary>
+Public Enum EmpfaengerArt
+    Undefiniert = 0
+    Mandant = 1
+    Gericht = 2
+    GegnerBevollmaechtigter = 3
+    Dritte = 4
+    Sachbearbeiter = 5
+    Rechtsanwalt = 6
+    Versicherer = 7
+    Absendend = 8
+    Gegner = 9
+    Keine = Undefiniert
+    Unbekannt = Undefiniert
+    Nicht_bestimmt = Undefiniert
+    Sonstige = Dritte
+    Dritter = Dritte
+    Mandantenempfaenger = Mandant
+    GegnerOderBevollmaechtigter = GegnerBevollmaechtigter
+    GegnerbevollmaechtigterBeteiligteStelle = GegnerBevollmaechtigter
+    RechtsanwaeltID = Rechtsanwalt
+    Sender = Absendend
+End Enum
+
+''' <summary>Party groups of the document list.</summary>
+Public Enum EmpfaengerArten
+    NichtZugeordnet = 0
+    Mandant = 1
+    Gericht = 2
+    Gegner = 3
+    Drittbeteiligter = 4
+End Enum
+
+''' <summary>Program module that created a document.</summary>
+Public Enum SourceModule
+    NotSet = 0
+    Main = 1
+    Aktenverwaltung = 2
+    AktenKontenblatt = 3
+    FiBu = 4
+    Gebühren = 5
+    Insolvenzmanager = 6
+    KTV = 7
+    Word = 8
+    Notariat = 9
+    OffenePosten = 10
+    Verfahrensmanager = 11
+    ZV100 = 12
+    Berechnungen = 13
+    NAWA = 14
+    OpenOffice = 15
+    LotusNotes = 16
+    EPostfach = 17
+    AW100 = 18
+    BlattAkte = 19
+    DOKUMANZ_Allgemein = 20
+    EingangDMSCore = 21
+    Unknown = NotSet
+    Unbekannt = NotSet
+    Postfach = EPostfach
+    ZV = ZV100
+    Blatt = BlattAkte
+End Enum
+
+''' <summary>Route of a document (DKS).</summary>
+Public Enum TEnumDKSWeg
+    Keine = 0
+    Fax = 1
+    Post = 2
+    EMail = 3
+    Direkt = 4
+    BeA = 5
+    WebAkte = 6
+    GoApp = 7
+    EBrief = 8
+    SupportMeldung = 9
+    EmailMandantenportal = 10
+    NONE = Keine
+    Kein = Keine
+End Enum
+
+''' <summary>State of the full-text search (flags; negative values read as NotActive).</summary>
+<Flags>
+Public Enum FullTextActivationState
+    NotActive_autoPause = -1
+    NotActive = 0
+    Active = 1
+    Paused = 2
+    Reset = 4
+    pause_requested = 8
+    Reset_requested = 16
+    UserSetting = Active Or Paused
+End Enum
+
+''' <summary>Formats a document is kept in (flags).</summary>
+<Flags>
+Public Enum EAkteDocumentType
+    ea = 0
+    Text = 1
+    Pdf = 2
+    Grafik = 4
+    TextArchiv = 8
+    MSG = 16
+    XMLBinary = 32
+    PDFA = 64
+    EAkteDisabled = 128
+    MainFlags = Text Or Pdf Or Grafik
+    TextAndPDF = Text Or Pdf
+    GrafikText = Grafik Or Text
+    OnlyText = Text
+    OnlyPDF = Pdf
+    PdfOnly = Pdf
+    IMAGE = Grafik
+    RODText = Text Or Pdf
+    RODTextGesamt = Text
+    RODPDF = Pdf
+End Enum
+
+Public Enum CaseFileEncryptionStatus
+    Disabled = 0
+    Enabled = 1
+End Enum
+
+Public Enum EnumSaveDestinations
+    DMS = 0
+    ELO = 1
+End Enum
+
+Public Enum DMSFileType
+    Undefined = 0
+    DDFile = 1
+    ArchiveFile = 2
+    ElseFile = 3
+End Enum
+
+Public Enum EnumProgrammMode
+    EAkte = 0
+End Enum
+#End Region
