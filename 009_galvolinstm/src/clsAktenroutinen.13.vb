@@ -39,6 +39,7 @@ Partial Public Class clsAktenroutinen
         ADRESSEN = 0
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
+        getakte_ohne_einbehalt = RaLesePB
     End Enum
 
 #Region "IstUnterAkte"

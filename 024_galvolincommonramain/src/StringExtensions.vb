@@ -264,6 +264,11 @@ Public Module StringExtensions
    End Function
 
    <Runtime.CompilerServices.Extension()> _
+   Public Function RAReplace(ByVal originalString As String, ByVal oldChar As Char, ByVal newValue As String) As String
+     Return originalString.Replace(New String(oldChar, 1), newValue)
+   End Function
+
+   <Runtime.CompilerServices.Extension()> _
    Public Function RAReplace(ByVal originalString As String, ByVal oldChars As Char(), ByVal newValue As String) As String
      ' Each replacement runs on the previous result. If newValue contains a later character, that
      ' character is replaced again.

@@ -114,11 +114,14 @@ namespace galvolin.common.razip
 		public override bool Zip(List<string> fileNames, string targetZipFile, string password) { return Zip(fileNames, targetZipFile, password, false); }
 		public override bool Zip(List<string> fileNames, string targetZipFile) { return Zip(fileNames, targetZipFile, null, false); }
 
-		private static bool Save(string targetZipFile, string password, Action<ZipFile> fill)
+		/// <summary>The compression of the archives this zipper writes.</summary>
+		protected Ionic.Zlib.CompressionLevel Level = Ionic.Zlib.CompressionLevel.Default;
+
+		private bool Save(string targetZipFile, string password, Action<ZipFile> fill)
 		{
 			if (File.Exists(targetZipFile))
 				File.Delete(targetZipFile);
-			using (var zip = new ZipFile())
+			using (var zip = new ZipFile { CompressionLevel = Level })
 			{
 				if (!string.IsNullOrEmpty(password))
 					zip.Password = password;

@@ -994,6 +994,7 @@ Namespace RAVersionControl
             ShouldUpdateToTargetVersion = &H800
             ShouldMigrateCummulativeVersion = &H1000
             MustMigrateToTargetVersion = &H2000
+            None = NOP
         End Enum
 
         ''' <summary>
@@ -1017,6 +1018,11 @@ Namespace RAVersionControl
             TimeToMigrateIsDue = &H2400
             MigrationOnGoing = 4
             VersionJump = &H1004
+            NewVersionAvailable = NeedToMigrate
+            NewVersionAvailableWithFallback = MigrationPending
+            MigrationOverdue = TimeToMigrateIsDue
+            Ongoing = MigrationOnGoing
+            ObsoleteButNotUpdated = Obsolete
 
         End Enum
 
@@ -1033,6 +1039,8 @@ Namespace RAVersionControl
             MigrationTimeDue = 32
 
             TimeDueMigrationCouldProceed = MigrationTimeDue Or MigrationCouldProceed
+            CanStartMigration = MigrationCouldProceed
+            WaitingForOtherVersions = AtLeastOneOlderVersionIsStillRunning
 
         End Enum
 #End Region
