@@ -18,3 +18,11 @@ Public Interface IGoImport
     Function GetImportedFileDate(path As String) As Date
     Sub SetImportedFileDate(path As String, importdate As Date)
 End Interface
+
+Namespace Global.System.ComponentModel
+    ''' <summary>A job the user can stop, and that asks before it waits for a lock.</summary>
+    Public Interface ICancelableComponent
+        Event WaitingForLock As CancelEventHandler
+        Property Cancel As Boolean
+    End Interface
+End Namespace
