@@ -32,22 +32,34 @@ Namespace tvp
         ''' <summary>Returns the path of the new PDF (a temporary file).</summary>
         Public Function CreatePDF(ByVal inputFile As String, ByVal dateReplacement As String) As String
             Dim outputFile As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetFileNameWithoutExtension(inputFile) & "_" & Guid.NewGuid().ToString("N") & ".pdf")
+            WithDocument(inputFile, Function(doc)
+                                        FreezeDateFields(doc, dateReplacement)
+                                        doc.ExportAsFixedFormat(OutputFileName:=outputFile, ExportFormat:=wdFormatPDF)
+                                        Return True
+                                    End Function)
+            Return outputFile
+        End Function
+
+        ''' <summary>Opens the document read-only, runs work on it and closes it without saving.</summary>
+        Friend Function WithDocument(Of T)(ByVal inputFile As String, ByVal work As Func(Of Object, T)) As T
             Dim doc As Object = Word.Documents.Open(FileName:=inputFile, ConfirmConversions:=False, ReadOnly:=True, AddToRecentFiles:=False, Visible:=False)
             Try
-                If dateReplacement IsNot Nothing Then
-                    For Each fld As Object In doc.Fields
-                        If CInt(fld.Type) = wdFieldDate Then
-                            fld.Result.Text = dateReplacement
-                            fld.Unlink()
-                        End If
-                    Next
-                End If
-                doc.ExportAsFixedFormat(OutputFileName:=outputFile, ExportFormat:=wdFormatPDF)
+                Return work(doc)
             Finally
                 doc.Close(SaveChanges:=wdDoNotSaveChanges)
             End Try
-            Return outputFile
         End Function
+
+        ''' <summary>Replaces the DATE fields by the given text (none when it is Nothing).</summary>
+        Friend Shared Sub FreezeDateFields(ByVal doc As Object, ByVal dateReplacement As String)
+            If dateReplacement Is Nothing Then Return
+            For Each fld As Object In doc.Fields
+                If CInt(fld.Type) = wdFieldDate Then
+                    fld.Result.Text = dateReplacement
+                    fld.Unlink()
+                End If
+            Next
+        End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
             If _word IsNot Nothing Then

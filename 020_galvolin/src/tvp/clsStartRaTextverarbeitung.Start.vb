@@ -18,6 +18,13 @@ Partial Public Class clsStartRaTextverarbeitung
     ''' <summary>The started word processor's automation object.</summary>
     Public Property oTextverarbeitung As Object
 
+    Private ReadOnly _DokumenteZumOeffnen As New List(Of String)
+
+    ''' <summary>A document the word processor opens when StarteEineTextverarbeitung has started it.</summary>
+    Public Sub AddDokumentZumOeffnen(ByVal sDateiname As String)
+        _DokumenteZumOeffnen.Add(sDateiname)
+    End Sub
+
     Public Function StarteEineTextverarbeitung(ByVal eTextverarbeitung As raTextverarbeitung, ByVal eStartoption As WindowStyle) As Boolean
         Dim sProgId As String
         Select Case eTextverarbeitung
@@ -41,6 +48,9 @@ Partial Public Class clsStartRaTextverarbeitung
         Try
             oTextverarbeitung.Visible = (eStartoption <> WindowStyle.Hide)
             WordVersion = CInt(Val(oTextverarbeitung.Version))
+            For Each sDokument In _DokumenteZumOeffnen
+                oTextverarbeitung.Documents.Open(FileName:=sDokument)
+            Next
             wdReturn = wdResultwert.wdResult_Ok_Word
         Catch ex As Exception
             wdReturn = wdResultwert.wdResult_KeineKommunikationMitTV
@@ -54,6 +64,9 @@ Partial Public Class clsStartRaTextverarbeitung
         raTV_Winword = 1
         raTV_Kanzleitextverarbeitung = 2
         raTV_keine = 4
+        Word = raTV_Winword
+        raTVRAW = raTV_bevorzugt
+        open4jet = raTV_Kanzleitextverarbeitung
     End Enum
 
     Public Enum WindowStyle
@@ -72,6 +85,9 @@ Partial Public Class clsStartRaTextverarbeitung
         wdResult_KeineKommunikationMitTV = -2
         wdResult_CreateObjectFailed = -4
         wdResult_SchnittstelleNichtEingerichtet = -5
+        ufOK = wdResult_Ok_Word
+        ''' <summary>The word processor answers, but did not take the job yet.</summary>
+        ufNurVerbindungAufgebaut = 1
     End Enum
 End Class
 End Namespace
