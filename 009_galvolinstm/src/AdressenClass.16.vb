@@ -278,6 +278,17 @@ Partial Public Class AdressenClass
         RMADR_STANDARDVERSCHLUESSELUNG = 1
         RMADR_PASSWORTVERSCHLUESSELUNG = 2
         RMADR_ADOBE_PASSWORTVERSCHLUESSELUNG = 4
+        rZustellungsverschluesselung_keine = RMADR_KEINE_VERSCHLUESSELUNG
+    End Enum
+
+    ''' <summary>The bits of RAADRZUSTELLUNG under the names of the channel settings.</summary>
+    Public Enum RMADRZUSTELLUNG As Integer
+        rZustellung_SendAnEMail = RAADRZUSTELLUNG.RAADRZUSTELLUNG_E_MAIL
+        rZustellung_ElektronischerBrief = RAADRZUSTELLUNG.RAADRZUSTELLUNG_RA_E_POST
+        rZustellung_ElektronischerBriefVerschluesseln = RAADRZUSTELLUNG.RAADRZUSTELLUNG_E_BRIEF_VERSCHLUESSELT
+        rZustellung_SendAnWebAkte = RAADRZUSTELLUNG.RAADRZUSTELLUNG_WEB_AKTE
+        rZustellung_SendAnGoApp = RAADRZUSTELLUNG.RAADRZUSTELLUNG_E_MAIL_GO_MANDANTEN_APP
+        rZustellung_SendAnGerichtsApp = RAADRZUSTELLUNG.RAADRZUSTELLUNG_GO_APP
     End Enum
 
     Private Enum WelcheAdressen As Integer

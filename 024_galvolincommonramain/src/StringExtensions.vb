@@ -10,6 +10,8 @@ Public Module StringExtensions
 		All
 		''' <summary>Contains()-Methode gibt 'true' zurück, wenn der Suchbegriff MINDESTENS EINEN der Teilbegriffe enthält</summary>
 		OneOrMore
+		''' <summary>Contains() gives True when the text starts with one of the terms.</summary>
+		StartsWith
 	End Enum
 
 	<System.Runtime.CompilerServices.Extension> _
@@ -76,6 +78,8 @@ Public Module StringExtensions
 				' Duplicate terms are each counted. An empty search array gives True for All
 				' and False for OneOrMore.
 				Return (itemsfound.Count = search.Length)
+			Case SearchCriterion.StartsWith
+				Return search.Any(Function(s) text.StartsWith(s, StringComparison.Ordinal))
 			Case Else
 				Return (itemsfound.Count > 0)
 		End Select
@@ -102,6 +106,8 @@ Public Module StringExtensions
 		Select Case criterion
 			Case SearchCriterion.All
 				Return (itemsfound.Count = search.Length)
+			Case SearchCriterion.StartsWith
+				Return search.Any(Function(s) text.StartsWith(s, comparison))
 			Case Else
 				Return (itemsfound.Count > 0)
 		End Select
