@@ -42,6 +42,8 @@ Public Enum StreamType
     ''' MIME: text/plain
     ''' </summary>
     PlainAnsiText = 1
+    Text = PlainAnsiText
+    txt = PlainAnsiText
 
     ''' <summary>
     ''' Rich Text Format 

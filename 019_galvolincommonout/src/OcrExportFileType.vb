@@ -8,6 +8,7 @@ Public Enum OcrExportFileType
     RTF
     Doc
     Docx
+    Txt = Text
 
 
 End Enum

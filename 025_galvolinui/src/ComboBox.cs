@@ -16,7 +16,7 @@ namespace galvolin.ui
 	public enum BtnIds
 	{	idInfo, idHilfe, idSuchen, idKurzfilm, idClip, idBenutzer, idAbbruch, idOK, Count, den_Neue_Seite }
 	public enum BoxStyle { Round, Rect }
-	public enum ComfoBoxColorShape { Rectangle, FilledCircle }
+	public enum ComfoBoxColorShape { Rectangle, FilledCircle, Hinterlegt = Rectangle, Bounce = FilledCircle }
 
 	/// <summary>
 	/// Methods must stay in this exact order, because COM calls them by vtable slot. The interface
@@ -154,7 +154,14 @@ namespace galvolin.ui
 		FirstColumn,
 		AnyColumn,
 		FirstColumnSubstring,
-		AnyColumnSubstring
+		AnyColumnSubstring,
+		// Names the DMS (004) sets the filter under.
+		KeinFilterDropdown = None,
+		Ecke_unten_Rechts = None,
+		StartWith = FirstColumn,
+		StartsWith = FirstColumn,
+		UmStart = FirstColumn,
+		SurpriseMeBaby = AnyColumnSubstring
 	}
 
 	/// <summary>

@@ -30,7 +30,13 @@ namespace galvolin.ui
 		XPFameFlat,
 		XPFameSilverMedium,
 		XP,
-		ColorByCaption
+		ColorByCaption,
+		// Names the DMS (004) sets the style under.
+		Standard = Abgerundet,
+		Normal = Rechteckig,
+		Background = Transparent,
+		XPAbschlussPanel = TaskpanePanel,
+		XppLainPanel = XPFameFlat
 	}
 
 	public enum XPCaptionAlignment

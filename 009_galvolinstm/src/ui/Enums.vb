@@ -41,6 +41,8 @@ Public Enum TooltipFormatEnum
     ''' </summary>
     FormatAktenBezeichnungenKurzUndLang = 3
     Custom = 4
+    TooltipFormatAktennummer = [Default]
+    TooltipFormatText = Custom
 
 End Enum
 
@@ -80,6 +82,12 @@ Public Enum AktenFehlerNummerEnum
     Akte_abgelegt = 10
     Akte_nicht_reaktiviert = 11
     KeineBerechtigungWegenVertrauensstellung = 12
+    ' Names the DMS (004) reads the state under; TreeRechercheFehler: the case file search failed.
+    NoError = KeinFehler
+    AkteVorhanden = KeinFehler
+    AktenNummerLeer = Aktennummer_fehlt
+    AkteNichtAngelegt = Akte_nicht_angelegt
+    TreeRechercheFehler = 13
 End Enum
 
 Public Enum AktenNrVorschlagEnum

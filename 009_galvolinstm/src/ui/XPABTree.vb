@@ -3001,6 +3001,8 @@ Public Class XPABTree
         InstanzVorschlagen = 128
         ZVStammdaten = 256
         KeinAuswahlmodus = 512
+        pAlle = AlleBeteiligten
+        pVertreter = RAGegnerBevollmächtigter
     End Enum
 
     ''' <summary>
