@@ -25,14 +25,15 @@ Namespace IFilter
                     Return conversion.ExtractTextFromPDF(filename)
                 End Using
             End If
-            ' Without a byte order mark the file is read in the system's code page (Windows-1252 here).
-            Dim text = File.ReadAllText(filename, Encoding.Default)
+            ' Without a byte order mark the file is read as Windows-1252, as are RTF's \'xx escapes.
+            Dim ansi = Encoding.GetEncoding(1252)
+            Dim text = File.ReadAllText(filename, ansi)
             If Markup.Contains(ext) Then
                 text = Regex.Replace(text, "<(script|style)[^>]*>.*?</\1>", " ", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
                 text = WebUtility.HtmlDecode(Regex.Replace(text, "<[^>]*>", " "))
             ElseIf ext = ".rtf" Then
                 text = Regex.Replace(text, "\{\\(fonttbl|colortbl|stylesheet|info)([^{}]|\{[^{}]*\})*\}", "")
-                text = Regex.Replace(text, "\\'([0-9a-fA-F]{2})", Function(m) Encoding.Default.GetString({Convert.ToByte(m.Groups(1).Value, 16)}))
+                text = Regex.Replace(text, "\\'([0-9a-fA-F]{2})", Function(m) ansi.GetString({Convert.ToByte(m.Groups(1).Value, 16)}))
                 text = Regex.Replace(text, "\\(par|line)\b ?", vbCrLf)
                 text = Regex.Replace(text, "\{\\\*[^{}]*\}|\\[a-zA-Z]+-?\d* ?|[{}]", "")
             End If
