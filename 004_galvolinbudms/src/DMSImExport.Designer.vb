@@ -184,14 +184,14 @@ Partial Class DMSImExport
     Me.PerformLayout()
 
   End Sub
-  Friend WithEvents XpToolBar1 As ui.XPToolBar
-  Friend WithEvents XpsAbschluss1 As ui.XPSAbschluss
+  Friend WithEvents XpToolBar1 As Global.galvolin.ui.XPToolBar
+  Friend WithEvents XpsAbschluss1 As Global.galvolin.ui.XPSAbschluss
   Friend WithEvents FolderBrowserDialog1 As FolderBrowserDialog
-  Friend WithEvents XpFrame1 As ui.XPFrame
-  Friend WithEvents XpFrame2 As ui.XPFrame
-  Friend WithEvents XpFrame4 As ui.XPFrame
-  Friend WithEvents txtDestFolder As ui.XPTextBox
-  Friend WithEvents btnBrowseFolder As ui.XPButton
-  Friend WithEvents frameAkten As ui.XPFrame
+  Friend WithEvents XpFrame1 As Global.galvolin.ui.XPFrame
+  Friend WithEvents XpFrame2 As Global.galvolin.ui.XPFrame
+  Friend WithEvents XpFrame4 As Global.galvolin.ui.XPFrame
+  Friend WithEvents txtDestFolder As Global.galvolin.ui.XPTextBox
+  Friend WithEvents btnBrowseFolder As Global.galvolin.ui.XPButton
+  Friend WithEvents frameAkten As Global.galvolin.ui.XPFrame
   Friend WithEvents TreeAkten As TreeView
 End Class

@@ -2,7 +2,7 @@ Imports System.IO
 Imports galvolin.bu.dms.Data.DataSources
 
 Friend Class DMSImExport
-  Inherits ui.XPForm
+  Inherits Global.galvolin.ui.XPForm
 
   Private m_CountChecks As Integer = 0
   Private m_bExporting As Boolean

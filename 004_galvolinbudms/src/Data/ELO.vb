@@ -214,7 +214,7 @@ Namespace Data
         ''' BETEILIGTER number lLaufindex; otherwise it is element 17 of VERSCHLAGWORTUNG. In both
         ''' cases lLaufindex must be a valid index into Beteiligte.
         ''' </summary>
-        Private Sub Beteiligten_hinzufügen(xmldoc As XmlDocument, Beteiligtenart As stm.RABeteiligtenArt,
+        Private Sub Beteiligten_hinzufügen(xmldoc As XmlDocument, Beteiligtenart As Global.galvolin.stm.RABeteiligtenArt,
                                            lLaufindex As Integer, bBeteiligtenliste As Boolean, adresse As Integer)
             Dim iAdrNr As Integer
             Dim iLevel1 As Integer
@@ -233,19 +233,19 @@ Namespace Data
                 .AppendChild(xmldoc.CreateElement("ART"))
 
                 Select Case Beteiligtenart
-                    Case stm.RABeteiligtenArt.Mandant_1
+                    Case Global.galvolin.stm.RABeteiligtenArt.Mandant_1
                         .ChildNodes.Item(0).InnerText = "Mandant"
-                    Case stm.RABeteiligtenArt.Gegner_2
+                    Case Global.galvolin.stm.RABeteiligtenArt.Gegner_2
                         .ChildNodes.Item(0).InnerText = "Gegner"
-                    Case stm.RABeteiligtenArt.Rechtsschutz_3
+                    Case Global.galvolin.stm.RABeteiligtenArt.Rechtsschutz_3
                         .ChildNodes.Item(0).InnerText = "Rechtsschutz"
                     ' The opposing counsel also counts as a correspondence address.
-                    Case stm.RABeteiligtenArt.Korrespondenzadres_4, stm.RABeteiligtenArt.Gegner_Anwalt_32
+                    Case Global.galvolin.stm.RABeteiligtenArt.Korrespondenzadres_4, Global.galvolin.stm.RABeteiligtenArt.Gegner_Anwalt_32
                         .ChildNodes.Item(0).InnerText = "Korrespondenzadresse"
-                    Case stm.RABeteiligtenArt.Gericht_6, stm.RABeteiligtenArt.Gericht_der_1_Instanz_15, stm.RABeteiligtenArt.Gericht_der_2_Instanz_16,
-                         stm.RABeteiligtenArt.Gericht_der_3_Instanz_17
+                    Case Global.galvolin.stm.RABeteiligtenArt.Gericht_6, Global.galvolin.stm.RABeteiligtenArt.Gericht_der_1_Instanz_15, Global.galvolin.stm.RABeteiligtenArt.Gericht_der_2_Instanz_16,
+                         Global.galvolin.stm.RABeteiligtenArt.Gericht_der_3_Instanz_17
                         .ChildNodes.Item(0).InnerText = "Gericht"
-                    Case stm.RABeteiligtenArt.Gegner_bevollmächtigter_9
+                    Case Global.galvolin.stm.RABeteiligtenArt.Gegner_bevollmächtigter_9
                         .ChildNodes.Item(0).InnerText = "Gegner/Bevollmächtigter"
                     Case Else
                         .ChildNodes.Item(0).InnerText = "Weiterer Beteiligter"
@@ -258,7 +258,7 @@ Namespace Data
                 'Adressnummer.
                 .AppendChild(xmldoc.CreateElement("ADR_NR"))
 
-                Dim cAdre As New stm.Adresse
+                Dim cAdre As New Global.galvolin.stm.Adresse
                 Dim lAdrNr As Integer
 
                 If bBeteiligtenliste = True Then
@@ -271,7 +271,7 @@ Namespace Data
 
                 .ChildNodes.Item(2).InnerText = lAdrNr.ToString
 
-                Dim con As New stm.AdressenClass() With {.GetrennteAusgabedesNamens = True, .AdressDLL_KeinAustausch = True}
+                Dim con As New Global.galvolin.stm.AdressenClass() With {.GetrennteAusgabedesNamens = True, .AdressDLL_KeinAustausch = True}
                 con.GetAdresse(lAdrNr.ToString, cAdre, "", "", True, True)
 
                 'Adresse Vorname und Nachname.

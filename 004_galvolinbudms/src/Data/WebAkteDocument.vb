@@ -17,7 +17,7 @@ Namespace Data
         Private m_DataSource As DataSources.DMSDocumentDataSourceBase
 
 
-        <ComponentModel.EditorBrowsable(ComponentModel.EditorBrowsableState.Advanced), ComponentModel.Browsable(False)>
+        <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Advanced), Global.System.ComponentModel.Browsable(False)>
         Public Property AssociatedDMSDocument As DMSDocumentFields
 
         Public Property CreateArchivCopy As Boolean
@@ -47,7 +47,7 @@ Namespace Data
         Public Property EingangAusgangModus As EingangAusgangModi
             Get
                 If AssociatedDMSDocument Is Nothing Then
-                    Return Data.EingangAusgangModi.Interner_Eingang
+                    Return EingangAusgangModi.Interner_Eingang
                 End If
 
                 Return AssociatedDMSDocument.EingangAusgangModus
@@ -79,7 +79,7 @@ Namespace Data
                 End If
             End Set
         End Property
-        Private m_eEmpfaengerArt As EmpfaengerArt = Data.EmpfaengerArt.Unbekannt
+        Private m_eEmpfaengerArt As EmpfaengerArt = EmpfaengerArt.Unbekannt
 
         Public Property SourceModule As SourceModule
             Get
@@ -1701,7 +1701,7 @@ Namespace Data
 
         End Sub
 
-        Private Function GetSendRubrum(Akte As stm.clsAkte) As String
+        Private Function GetSendRubrum(Akte As Global.galvolin.stm.clsAkte) As String
 
             'Versicherungsdaten holen
 
@@ -1747,7 +1747,7 @@ Namespace Data
                     ' User cases have no rubrum and give an empty string.
                     If Data.Aktennummer.IstBenutzerAkte(Akte) = False Then
                         Dim sAKTR As New stm.clsAktenroutinen
-                        Dim stmAkte As stm.clsAkte
+                        Dim stmAkte As Global.galvolin.stm.clsAkte
                         stmAkte = sAKTR.getakte_net(Akte, CType(64, stm.clsAktenroutinen.raEnumlleseart), False)
 
                         Return GetSendRubrum(stmAkte)

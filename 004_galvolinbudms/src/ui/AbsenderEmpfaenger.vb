@@ -680,11 +680,11 @@ Public Class AbsenderEmpfaenger
         Get
             Select Case SelectedImagePic
                 Case EnumEingangAusgangPics.Ausgang_Dritte, EnumEingangAusgangPics.Ausgang_GegnerBevollmaechtigten, EnumEingangAusgangPics.Ausgang_Gericht, EnumEingangAusgangPics.Ausgang_Mandant
-                    Return (galvolin.bu.dms.ui.EingangAusgangModi.Ausgang)
+                    Return (EingangAusgangModi.Ausgang)
                 Case EnumEingangAusgangPics.Eingang_Dritte, EnumEingangAusgangPics.Eingang_GegnerBevollmaechtigten, EnumEingangAusgangPics.Eingang_Gericht, EnumEingangAusgangPics.Eingang_Mandant
-                    Return (galvolin.bu.dms.ui.EingangAusgangModi.Eingang)
+                    Return (EingangAusgangModi.Eingang)
                 Case Else
-                    Return (galvolin.bu.dms.ui.EingangAusgangModi.Unknown)
+                    Return (EingangAusgangModi.Unknown)
             End Select
         End Get
     End Property

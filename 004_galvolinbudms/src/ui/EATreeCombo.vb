@@ -297,7 +297,7 @@ Partial Public Class EATreeCombo
         End Property
 
         <System.Obsolete("Stattdessen PoolPath verwenden")>
-        <ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)>
+        <Global.System.ComponentModel.DesignerSerializationVisibility(Global.System.ComponentModel.DesignerSerializationVisibility.Hidden)>
         Public Property Datenpool() As String
             Get
                 If m_EATree IsNot Nothing Then
@@ -314,9 +314,9 @@ Partial Public Class EATreeCombo
             End Set
         End Property
 
-        <ComponentModel.Browsable(False)>
-        <ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)>
-        <ComponentModel.DefaultValue("")>
+        <Global.System.ComponentModel.Browsable(False)>
+        <Global.System.ComponentModel.DesignerSerializationVisibility(Global.System.ComponentModel.DesignerSerializationVisibility.Hidden)>
+        <Global.System.ComponentModel.DefaultValue("")>
         Public Property PoolPath() As String
             Get
                 If m_EATree IsNot Nothing Then
@@ -460,9 +460,9 @@ Partial Public Class EATreeCombo
     End Property
 
     <System.Obsolete("Stattdessen PoolPath verwenden")>
-    <ComponentModel.Browsable(False)>
-    <ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)>
-    <ComponentModel.DefaultValue("")>
+    <Global.System.ComponentModel.Browsable(False)>
+    <Global.System.ComponentModel.DesignerSerializationVisibility(Global.System.ComponentModel.DesignerSerializationVisibility.Hidden)>
+    <Global.System.ComponentModel.DefaultValue("")>
     Public Property Datenpool() As String
         Get
             Return m_Combo.Datenpool
@@ -472,9 +472,9 @@ Partial Public Class EATreeCombo
         End Set
     End Property
 
-    <ComponentModel.Browsable(False)>
-    <ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)>
-    <ComponentModel.DefaultValue("")>
+    <Global.System.ComponentModel.Browsable(False)>
+    <Global.System.ComponentModel.DesignerSerializationVisibility(Global.System.ComponentModel.DesignerSerializationVisibility.Hidden)>
+    <Global.System.ComponentModel.DefaultValue("")>
     Public Property PoolPath() As String
         Get
             Return m_Combo.PoolPath
@@ -484,7 +484,7 @@ Partial Public Class EATreeCombo
         End Set
     End Property
 
-    <ComponentModel.DefaultValue(15)>
+    <Global.System.ComponentModel.DefaultValue(15)>
     Public Shadows Property ItemHeight As Integer
         Get
             Return m_Combo.ItemHeight

@@ -757,7 +757,7 @@ Namespace ui
         ''' <param name="myAkte"></param>
         ''' <returns>Anzahl der Zeilen</returns>
         ''' <remarks></remarks>
-        Friend Function FuelleBeteiligtenBox(ByRef myAkte As stm.clsAkte) As Integer
+        Friend Function FuelleBeteiligtenBox(ByRef myAkte As Global.galvolin.stm.clsAkte) As Integer
 
             ' Adds rows for the parties of myAkte to ColBeteiligte and returns the number of rows;
             ' earlier rows are not cleared. With NurMandanten only clients get rows. When e-mails
@@ -766,11 +766,11 @@ Namespace ui
             ' address and its contacts.
             Dim strAuswahlKuerzel        As String
             Dim strKuerzel               As String
-            Dim nextBet                  As stm.clsAktenbeteiligter
+            Dim nextBet                  As Global.galvolin.stm.clsAktenbeteiligter
             Dim nextAnsP                 As stm.clsAnsprechpartner
-            Dim oAdresse                 As stm.Adresse = Nothing
+            Dim oAdresse                 As Global.galvolin.stm.Adresse = Nothing
             Dim strAdress                As String
-            Dim lAktenTyp                As stm.clsAkte.EnumAktentyp
+            Dim lAktenTyp                As Global.galvolin.stm.clsAkte.EnumAktentyp
             Dim strStatus                As String = String.Empty
             Dim lZeile                   As Integer
             Dim lHilfe                   As Integer
@@ -798,7 +798,7 @@ Namespace ui
             Dim arrAnsPrPerMail() As AnsprechPrEMail = Nothing
             Dim lRow            As Integer
             Dim bSonderformat   As Boolean
-            Dim oAddress        As New stm.AdressenClass
+            Dim oAddress        As New Global.galvolin.stm.AdressenClass
 
             Try
                 lAktenTyp = myAkte.lAktenTyp
@@ -825,8 +825,8 @@ Namespace ui
                     ' for parties without e-mail.
                     bSonderformat = NurMandanten And ((ml_WelcheDaten And Beteiligtendaten.BDAdressNr) = Beteiligtendaten.BDAdressNr)
 
-                    For lRow = 0 To CType(myAkte.colAktenbeteiligte, List(Of stm.clsAktenbeteiligter)).Count() - 1
-                        nextBet = CType(myAkte.colAktenbeteiligte, List(Of stm.clsAktenbeteiligter))(lRow)
+                    For lRow = 0 To CType(myAkte.colAktenbeteiligte, List(Of Global.galvolin.stm.clsAktenbeteiligter)).Count() - 1
+                        nextBet = CType(myAkte.colAktenbeteiligte, List(Of Global.galvolin.stm.clsAktenbeteiligter))(lRow)
                         strAdress = nextBet.lAdressnummer.ToString()
                         oAddress.GetAdresse(strAdress, oAdresse, "", "", True, False)
                         ' Parties whose address does not load (empty Nr) get no row and are not
@@ -1303,8 +1303,8 @@ Namespace ui
         ''' follow the flags in ml_WelcheDaten: address number, Kürzel, court code, label, e-mail
         ''' and subject.
         ''' </summary>
-        Private Sub AddBeteiligter(ByVal oAdresse As stm.Adresse,
-                                   ByVal nextBet As stm.clsAktenbeteiligter,
+        Private Sub AddBeteiligter(ByVal oAdresse As Global.galvolin.stm.Adresse,
+                                   ByVal nextBet As Global.galvolin.stm.clsAktenbeteiligter,
                                    ByVal sBezeichnung As String,
                                    ByVal sNBKuerzel As String,
                                    ByVal bAlleMandanten As Boolean,
@@ -1314,7 +1314,7 @@ Namespace ui
                                    ByVal sEmail As String,
                                    ByVal sAnredeM As String,
                                    ByVal sEmailHerkunft As String,
-                                   ByVal lAktenType As stm.clsAkte.EnumAktentyp)
+                                   ByVal lAktenType As Global.galvolin.stm.clsAkte.EnumAktentyp)
 
             Dim oNewBeteil As New clsAktenBet
             Dim bPrint As Boolean
@@ -1468,7 +1468,7 @@ Namespace ui
         ''' oAdresse is ByRef and may hold another address on return, so callers reload the party's
         ''' address. Returns the representative's number, or an empty string when the search stops.
         ''' </summary>
-        Private Function GetLetztenVertreter(AdressenClass As stm.AdressenClass, ByRef oAdresse As stm.Adresse) As String
+        Private Function GetLetztenVertreter(AdressenClass As Global.galvolin.stm.AdressenClass, ByRef oAdresse As Global.galvolin.stm.Adresse) As String
             Dim strVertres As String
             Dim id As String
             Dim oldAdrs As String

@@ -157,7 +157,7 @@ Namespace Data.DataSources
             End Get
         End Property
 
-        Protected Overrides Function GetDateFilter(cmd As Common.DbCommand, options As DocumentsSearchOptions) As String
+        Protected Overrides Function GetDateFilter(cmd As Global.System.Data.Common.DbCommand, options As DocumentsSearchOptions) As String
 
             Dim sDateFrom As String = String.Empty
             Dim sDateTo As String = String.Empty
@@ -307,7 +307,7 @@ Namespace Data.DataSources
 
         Public Overrides Function WriteConnectionConnect() As Boolean
 
-            Dim conWrite As Common.DbConnection
+            Dim conWrite As Global.System.Data.Common.DbConnection
 
             ' Read-only users never get a write connection. The current Connection is replaced
             ' only when the new one has opened.
@@ -354,7 +354,7 @@ Namespace Data.DataSources
             Return True
         End Function
 
-        Protected Overrides Sub SetDBLockingTimeout(con As Common.DbConnection)
+        Protected Overrides Sub SetDBLockingTimeout(con As Global.System.Data.Common.DbConnection)
             '' Nothing to do, Jet DB does not support this feature
         End Sub
 
@@ -368,7 +368,7 @@ Namespace Data.DataSources
 
                 Try
                     Using sqlConn As IConnectionCreator = CreatConnectionCreator()
-                        Using cmd As Common.DbCommand = sqlConn.CreateCommand
+                        Using cmd As Global.System.Data.Common.DbCommand = sqlConn.CreateCommand
 
                             dateFrom = dateFrom.Date
                             ' This makes a half-open range over whole days: dateFrom starts at
@@ -413,7 +413,7 @@ Namespace Data.DataSources
         Protected Overrides Sub SetIdentityInsert(tblname As String, bOn As Boolean)
         End Sub
 
-        Protected Overrides Function PerformInsertion(cmd As Common.DbCommand) As Integer
+        Protected Overrides Function PerformInsertion(cmd As Global.System.Data.Common.DbCommand) As Integer
             Dim recAffected As Integer = 0
             Const iTimeout As Integer = 10
             ' An OleDbException is retried up to 10 times with a random 500-1500 ms pause, so that
@@ -549,7 +549,7 @@ Namespace Data.DataSources
             Using New WriteConnection(Me)
                 Me.BeginTransaction()
                 Try
-                    Using cmd As Common.DbCommand = Me.Connection.CreateCommand
+                    Using cmd As Global.System.Data.Common.DbCommand = Me.Connection.CreateCommand
                         Dim stringBuilder As New StringBuilder()
 
                         stringBuilder.Append("CREATE ")
@@ -633,7 +633,7 @@ Namespace Data.DataSources
             Me._RollbackTransactions()
         End Sub
 
-        Protected Overrides Sub SetTransactionIfNecessary(cmd As Common.DbCommand, bReadOP As Boolean)
+        Protected Overrides Sub SetTransactionIfNecessary(cmd As Global.System.Data.Common.DbCommand, bReadOP As Boolean)
 
             ' A command on another connection cannot join this transaction, so it runs outside of
             ' it.

@@ -14,13 +14,13 @@ Namespace Data.DataSources
         Implements IDataSourceVB6Bridge
         Implements IAkteChangeInfo
 
-        Friend Property Connection As Common.DbConnection
+        Friend Property Connection As Global.System.Data.Common.DbConnection
 
         ''' <summary>
         ''' Builds one parameter per column of the reader's current row, in column order. Type and
         ''' size come from the target's definition of the same column in tabelname.
         ''' </summary>
-        Private Function DataReaderValuesToParameter(ByVal dsTarget As DMSDocumentSource_SQL, ByVal tabelname As String, rdr As Common.DbDataReader) As List(Of CommandParameter)
+        Private Function DataReaderValuesToParameter(ByVal dsTarget As DMSDocumentSource_SQL, ByVal tabelname As String, rdr As Global.System.Data.Common.DbDataReader) As List(Of CommandParameter)
             Dim retrdr As New List(Of CommandParameter)(rdr.FieldCount)
 
             For i = 0 To rdr.FieldCount - 1
@@ -164,7 +164,7 @@ Namespace Data.DataSources
 
         Friend Overrides Function GetEATreeNodeItemCollection(sParentNodeID As String) As EATreeNodeItemCollection
             Using ConnCreate As IConnectionCreator = CreatConnectionCreator()
-                Using Command As Common.DbCommand = ConnCreate.CreateCommand
+                Using Command As Global.System.Data.Common.DbCommand = ConnCreate.CreateCommand
                     With Command
                         ' The left join keeps nodes without a text row. Their FolderName becomes
                         ' an empty string and they sort by the database's placement of NULL.
@@ -184,7 +184,7 @@ Namespace Data.DataSources
                         Dim Item As EATreeNodeItem
                         items = New EATreeNodeItemCollection
                         Tools.EA_DeBug("EATreeGetChildNodes", "ExecuteReader")
-                        Using ReadDataReader As Common.DbDataReader = .ExecuteReader
+                        Using ReadDataReader As Global.System.Data.Common.DbDataReader = .ExecuteReader
                             While ReadDataReader.Read
                                 Item = New EATreeNodeItem
                                 Item.FolderID = ReadDataReader.GetValue("IDNode", 0)
@@ -204,14 +204,14 @@ Namespace Data.DataSources
 
         Friend Overrides Function CountEATreeEntries() As Integer
             Using ConnCreate As IConnectionCreator = CreatConnectionCreator()
-                Using Command As Common.DbCommand = ConnCreate.CreateCommand
+                Using Command As Global.System.Data.Common.DbCommand = ConnCreate.CreateCommand
                     With Command
                         .CommandText = "SELECT COUNT(IDNode) AS Anzahl From tblElo_TreeNodes;"
                         .CommandType = CommandType.Text
 
                         Tools.EA_DeBug("CountEATreeEntries", "ExecuteReader")
                         Dim Anzahl As Integer = 0
-                        Using ReadDataReader As Common.DbDataReader = .ExecuteReader
+                        Using ReadDataReader As Global.System.Data.Common.DbDataReader = .ExecuteReader
                             ' COUNT always returns exactly one row, so Read is not checked. Nodes
                             ' with a NULL IDNode are not counted.
                             ReadDataReader.Read()
@@ -232,7 +232,7 @@ Namespace Data.DataSources
         ''' </summary>
         Friend Overrides Function GetEATreeTopNEntry(iTopN As Integer, iMinNodeID As Integer) As EATreeNodeItemCollection
             Using ConnCreate As IConnectionCreator = CreatConnectionCreator()
-                Using Command As Common.DbCommand = ConnCreate.CreateCommand
+                Using Command As Global.System.Data.Common.DbCommand = ConnCreate.CreateCommand
                     With Command
                         .CommandText = getSelectWith_TOP_Clause(
                             "tblElo_TreeNodes.*, " &
@@ -257,7 +257,7 @@ Namespace Data.DataSources
                         Dim Item As EATreeNodeItem
                         items = New EATreeNodeItemCollection
                         Tools.EA_DeBug("GetEATreeTopNEntry", "ExecuteReader")
-                        Using ReadDataReader As Common.DbDataReader = .ExecuteReader
+                        Using ReadDataReader As Global.System.Data.Common.DbDataReader = .ExecuteReader
                             While ReadDataReader.Read
                                 Item = New EATreeNodeItem
                                 Item.FolderID = ReadDataReader.GetValue("IDNode", 0)
@@ -282,7 +282,7 @@ Namespace Data.DataSources
             Dim Text As String = String.Empty
 
             Using ConnCreate As IConnectionCreator = CreatConnectionCreator()
-                Using Command As Common.DbCommand = ConnCreate.CreateCommand
+                Using Command As Global.System.Data.Common.DbCommand = ConnCreate.CreateCommand
                     With Command
                         .CommandText = getSelectWith_TOP_Clause(
                         "tblElo_Text.Text From tblElo_Text " &
@@ -299,7 +299,7 @@ Namespace Data.DataSources
                         Dim iFieldIndex As Int32 = 0
 
                         Tools.EA_DeBug("EATreeGetTextFromID", "ExecuteReader")
-                        Using ReadDataReader As Common.DbDataReader = .ExecuteReader
+                        Using ReadDataReader As Global.System.Data.Common.DbDataReader = .ExecuteReader
                             If ReadDataReader.Read Then
                                 With ReadDataReader
                                     iFieldIndex = .GetOrdinal("Text")
@@ -419,7 +419,7 @@ Namespace Data.DataSources
         ''' </summary>
         Private Function GetFolderTextID(text As String) As Integer
             Using ConnCreate As IConnectionCreator = CreatConnectionCreator()
-                Using Command As Common.DbCommand = CommandBuilder.CreateSelectCommand(
+                Using Command As Global.System.Data.Common.DbCommand = CommandBuilder.CreateSelectCommand(
                                           ConnCreate,
                                           "tblElo_Text",
                                           {"[IDText]"},
@@ -494,7 +494,7 @@ Namespace Data.DataSources
             If Not String.IsNullOrEmpty(folderID) Then
                 If Not IsRootFolder(folderID) Then
                     Using ConnCreate As IConnectionCreator = CreatConnectionCreator()
-                        Using Command As Common.DbCommand = ConnCreate.CreateCommand
+                        Using Command As Global.System.Data.Common.DbCommand = ConnCreate.CreateCommand
                             With Command
                                 .CommandText = getSelectWith_TOP_Clause("tblElo_TreeNodes.IDParentNode From tblElo_TreeNodes WHERE (IDNode=@IDNode)", 1, False) & ";"
                                 .CommandType = CommandType.Text
@@ -567,7 +567,7 @@ Namespace Data.DataSources
             ' gives an empty string.
             Dim foldername As String = Nothing
             Using ConnCreate As IConnectionCreator = CreatConnectionCreator()
-                Using Command As Common.DbCommand = ConnCreate.CreateCommand
+                Using Command As Global.System.Data.Common.DbCommand = ConnCreate.CreateCommand
                     With Command
                         .CommandText = "SELECT tblElo_Text.Text From tblElo_TreeNodes " &
                                        "left join tblElo_Text " &
@@ -579,7 +579,7 @@ Namespace Data.DataSources
                         AddNewParameter(
                            .Parameters, "@NodeID", DbType.Int32, 4, ParameterDirection.Input, "", DataRowVersion.Default, folderid)
                         Tools.EA_DeBug("GetFolderName", "ExecuteReader")
-                        Using r As Common.DbDataReader = .ExecuteReader
+                        Using r As Global.System.Data.Common.DbDataReader = .ExecuteReader
                             If r.Read Then
                                 foldername = r.GetValue("Text", String.Empty)
                             End If

@@ -499,27 +499,27 @@ Namespace Data.DataSources
             Return 0
         End Function
 
-        Friend Overrides Function WebAkteAddDMSDocument(ByVal cAkte As DMSData.Aktennummer, ByVal cWebAkteID As DMSData.WebAkte.CWebAkteID, ByVal DMSDocumentRecordID As Integer, ByVal lNodeID As Integer, ByVal sType As String, ByVal sChilds As String, ByVal sHeader As String, ByVal sIsNew As String) As Integer
+        Friend Overrides Function WebAkteAddDMSDocument(ByVal cAkte As Aktennummer, ByVal cWebAkteID As WebAkte.CWebAkteID, ByVal DMSDocumentRecordID As Integer, ByVal lNodeID As Integer, ByVal sType As String, ByVal sChilds As String, ByVal sHeader As String, ByVal sIsNew As String) As Integer
             Return 0
         End Function
 
-        Friend Overrides Function WebAkteDeleteWebAkte(ByVal WebAkteID As DMSData.WebAkte.CWebAkteID) As Boolean
+        Friend Overrides Function WebAkteDeleteWebAkte(ByVal WebAkteID As WebAkte.CWebAkteID) As Boolean
             Return False
         End Function
 
-        Friend Overrides Function WebAkteDeleteWebAkteAccess(ByVal WebAkteID As DMSData.WebAkte.CWebAkteID, ByVal User As galvolin.bu.dms.Data.WebAkteUser) As Boolean
+        Friend Overrides Function WebAkteDeleteWebAkteAccess(ByVal WebAkteID As WebAkte.CWebAkteID, ByVal User As galvolin.bu.dms.Data.WebAkteUser) As Boolean
             Return False
         End Function
 
-        Friend Overrides Function WebAkteGetWebAkte(ByVal AkteNr As DMSData.Aktennummer) As DMSData.WebAkte.CWebAkteID
+        Friend Overrides Function WebAkteGetWebAkte(ByVal AkteNr As Aktennummer) As WebAkte.CWebAkteID
             Return Nothing
         End Function
 
-        Friend Overrides Function WebAkteGetWebAkte(ByVal WebAkteID As DMSData.WebAkte.CWebAkteID) As DMSData.Aktennummer
+        Friend Overrides Function WebAkteGetWebAkte(ByVal WebAkteID As WebAkte.CWebAkteID) As Aktennummer
             Return Nothing
         End Function
 
-        Friend Overrides Function WebAkteGetWebAkteUserAccess(ByVal WebAkteID As DMSData.WebAkte.CWebAkteID) As WebAkteUserCollection
+        Friend Overrides Function WebAkteGetWebAkteUserAccess(ByVal WebAkteID As WebAkte.CWebAkteID) As WebAkteUserCollection
             Return Nothing
         End Function
 

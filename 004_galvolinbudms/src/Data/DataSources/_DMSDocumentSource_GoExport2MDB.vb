@@ -204,7 +204,7 @@ Namespace Data.DataSources
             End Get
         End Property
 
-        Protected Overrides Function OpenConnection(con As Common.DbConnection, Optional cm As ConnectionOpenMode = ConnectionOpenMode.ReadOnly) As Common.DbConnection
+        Protected Overrides Function OpenConnection(con As Global.System.Data.Common.DbConnection, Optional cm As ConnectionOpenMode = ConnectionOpenMode.ReadOnly) As Global.System.Data.Common.DbConnection
             ' Read-only users and a failed file check both get Nothing instead of a connection.
             ' Callers must test for Nothing before using the result.
             If Main.Settings.IsReadOnlyUser Then
@@ -243,7 +243,7 @@ Namespace Data.DataSources
                                 1, "", False)
 
                 Dim dt As New DataTable
-                Using adapter As Common.DbDataAdapter = DBProviderFactory.CreateDataAdapter()
+                Using adapter As Global.System.Data.Common.DbDataAdapter = DBProviderFactory.CreateDataAdapter()
                     adapter.SelectCommand = cmd
                     adapter.Fill(dt)
                     ' Only the first row counts. A further row with the same key is ignored.
@@ -510,7 +510,7 @@ Namespace Data.DataSources
                                 },
                                 1, "", False)
                 Dim dt As New DataTable
-                Using adapter As Common.DbDataAdapter = DBProviderFactory.CreateDataAdapter()
+                Using adapter As Global.System.Data.Common.DbDataAdapter = DBProviderFactory.CreateDataAdapter()
                     adapter.SelectCommand = cmd
                     adapter.Fill(dt)
                     ' Only the first row counts. A further row with the same key is ignored.
