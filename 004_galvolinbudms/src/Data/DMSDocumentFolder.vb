@@ -665,7 +665,7 @@ Namespace Data
 #Region "IProgress"
         Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 
-        Private Sub OnProgress(e As ProgressEventArgs) Implements IProgress.OnProgress
+        Private Sub OnProgress(e As ProgressEventArgs)
             RaiseEvent Progress(Me, e)
 		End Sub
 

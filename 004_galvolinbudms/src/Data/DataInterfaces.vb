@@ -65,6 +65,7 @@ Namespace Data.FileSystem
     ''' <summary>Folder operations of the DMS file system.</summary>
     Public Interface IDirectory
         Sub Delete(path As String, recursive As Boolean)
+        Sub Delete(path As String)
         Sub SetCreationTimeUtc(path As String, creationTime As Date)
         Sub SetLastAccessTimeUtc(path As String, lastAccessTimeUtc As Date)
         Sub SetLastWriteTimeUtc(path As String, lastWriteTime As Date)
@@ -75,6 +76,7 @@ Namespace Data.FileSystem
         Function GetFiles(path As String, searchPattern As String, searchOption As System.IO.SearchOption) As String()
         Function GetDirectories(path As String, searchPattern As String, searchOption As System.IO.SearchOption) As String()
         Function Exists(path As String) As Boolean
+        Function Exists(path As String, searchPattern As String) As Boolean
         Function GetCreationTimeUtc(path As String) As Date
         Function GetLastAccessTimeUtc(path As String) As Date
         Function GetLastWriteTimeUtc(path As String) As Date

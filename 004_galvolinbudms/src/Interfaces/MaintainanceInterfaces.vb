@@ -9,9 +9,9 @@ Namespace Interfaces
         ReadOnly Property ProgressCount As Integer
     End Interface
 
-    ''' <summary>A maintenance job as the maintenance service runs it.</summary>
+    ''' <summary>A maintenance job as CheckIndexes implements it.</summary>
     Public Interface IMaintainanceJob
-        Inherits IMaintainanceJobBase
+        Inherits IMaintainanceJobBase, ILongRunningJob
         Event WaitingForLock As CancelEventHandler
     End Interface
 
@@ -32,25 +32,14 @@ Namespace Interfaces
         Property Cancel As Boolean
     End Interface
 
+    ''' <summary>A job with properties that can be cancelled.</summary>
     Public Interface ILongRunningJob
         Inherits IMaintainanceJobProperties, ICancelable
     End Interface
 
+    ''' <summary>The parts of a maintenance job that the service calls.</summary>
     Public Interface IJob
-        Inherits IMaintainanceJobProperties, ICancelable
-        ReadOnly Property Name As String
-        ReadOnly Property DisplayName As String
-        ReadOnly Property CanExecute As Boolean
-        Function Execute() As Boolean
-    End Interface
-
-End Namespace
-
-Namespace buisnessLogic
-
-    Public Interface IMaintainanceProgressbase
-        Event WaitingForLock As CancelEventHandler
-        Event Progress As ProgressEventHandler
+        Inherits IMaintainanceJobBase, ILongRunningJob
     End Interface
 
 End Namespace

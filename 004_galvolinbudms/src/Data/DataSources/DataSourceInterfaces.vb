@@ -48,6 +48,7 @@ Namespace Data.DataSources
     Public Interface IAkteChangeInfo
         Property ArchivFilesRelativeSubDir As String
         Function DocHasChanged(AktenNr As Aktennummer) As DateTime
+        Function DocHasChanged(doc As DMSDocumentFields) As DateTime
         Function GetAkteLastChangedDate(AktenNr As Aktennummer) As DateTime
         Function GetAktenDummyDoc(AktenNr As Aktennummer) As DMSDocumentFields
         Function PutAktenDummyDoc(doc As DMSDocumentFields) As Integer

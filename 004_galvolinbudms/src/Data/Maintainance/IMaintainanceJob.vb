@@ -9,16 +9,9 @@ Namespace Data.Maintainance
     ''' </summary>
     Public Interface IMaintainanceJob
 
-        ReadOnly Property Name() As String
-        ReadOnly Property DisplayName() As String
-        ReadOnly Property CanExecute() As Boolean
-        ReadOnly Property WhyCannotExecute() As String
-        ReadOnly Property DataSource() As DMSDocumentDataSourceBase
+        Inherits Interfaces.IJob
 
-        Function Execute() As Boolean
-        Function GetProperty(ByVal propertyName As String) As Object
-        Sub SetProperty(ByVal propertyName As String, ByVal value As Object)
-        Property Cancel() As Boolean
+        ReadOnly Property DataSource() As DMSDocumentDataSourceBase
 
         ''' <summary>
         ''' In the shown jobs, a handler that sets e.Cancel here also sets the job's Cancel.

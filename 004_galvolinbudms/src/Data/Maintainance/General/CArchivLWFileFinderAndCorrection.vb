@@ -82,7 +82,7 @@ Namespace Data.Maintainance.General
         Public Sub SetProperty(ByVal propertyName As String, ByVal value As Object) Implements IMaintainanceJob.SetProperty
         End Sub
 
-        Public Property Cancel As Boolean Implements IProgress.Cancel
+        Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
             Get
                 Return _Cancel.Value
             End Get

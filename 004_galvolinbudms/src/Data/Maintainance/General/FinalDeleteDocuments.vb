@@ -71,7 +71,7 @@ Namespace Data.Maintainance.General
 
         End Sub
 
-        Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel, IProgress.Cancel
+        Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
             Get
                 Return _Cancel.Value
             End Get

@@ -46,11 +46,11 @@ Public Class MoveFilesToNewFileSystemStructure
 
     Friend Const _NAME As String = "MoveFilesToNewFileSystemStructure"
 
-    Public Event DocumentProgress As ProgressEventHandler Implements IProgress.DocumentProgress
-    Public Event AktenProgress As ProgressEventHandler Implements IProgress.AktenProgress
-    Public Event FileMovedProgress As InfoEventHandler Implements IProgress.FileMovedProgress
-    Public Event ErrorInfo As ErrorEventHandler Implements IProgress.ErrorInfo
-    Public Event Progress As ProgressEventHandler Implements IMaintainanceJob.Progress
+    Public Event DocumentProgress As ProgressEventHandler
+    Public Event AktenProgress As ProgressEventHandler
+    Public Event FileMovedProgress As InfoEventHandler
+    Public Event ErrorInfo As ErrorEventHandler
+    Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 
 #Region "--- IMaintainanceJob impl. ---"
     Public ReadOnly Property CanExecute As Boolean Implements IMaintainanceJob.CanExecute
@@ -77,7 +77,7 @@ Public Class MoveFilesToNewFileSystemStructure
         End Get
     End Property
 
-    Public ReadOnly Property WhyCannotExecute As String Implements galvolin.bu.dms.Data.Maintainance.General.IMaintainanceJob.WhyCannotExecute
+    Public ReadOnly Property WhyCannotExecute As String Implements IMaintainanceJob.WhyCannotExecute
         Get
             Return _reason
         End Get
@@ -1133,7 +1133,7 @@ Public Class MoveFilesToNewFileSystemStructure
 #End Region
 
 
-    Public Property Cancel As Boolean Implements galvolin.bu.dms.Data.Maintainance.General.IProgress.Cancel
+    Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
         Get
             Return _Cancel.Value
         End Get

@@ -119,7 +119,7 @@ Namespace Data.Maintainance.General
             End Get
         End Property
 
-        Public Function Execute() As Boolean Implements IMaintainanceJob.DoWork
+        Public Function Execute() As Boolean Implements IMaintainanceJob.Execute
             Return Invoke()
         End Function
 

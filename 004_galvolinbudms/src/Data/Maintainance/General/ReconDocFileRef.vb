@@ -51,11 +51,11 @@ Namespace Data.Maintainance.General
          End Get
       End Property
 
-      Public Event OnProgress As ProgressEventHandler Implements IProgress.OnProgress
-      Public Event OnInfo As InfoEventHandler Implements IProgress.OnInfo
-      Public Event OnActionInfo As InfoEventHandler Implements IProgress.OnActionInfo
-      Public Event OnError As ErrorEventHandler Implements IProgress.OnError
-      Public Event OnTaskComplete As InfoEventHandler Implements IProgress.OnTaskComplete
+      Public Event OnProgress As ProgressEventHandler Implements IProgress.Progress
+      Public Event OnInfo As InfoEventHandler
+      Public Event OnActionInfo As InfoEventHandler
+      Public Event OnError As ErrorEventHandler
+      Public Event OnTaskComplete As InfoEventHandler
 
       Public ReadOnly Property CanExecute As Boolean Implements IMaintainanceJob.CanExecute
          Get
@@ -118,7 +118,7 @@ Namespace Data.Maintainance.General
       ''' Raised together with OnProgress in ProgressEventRaiser, so both event sets get the same
       ''' progress.
       ''' </summary>
-      Public Event Progress As ProgressEventHandler Implements IMaintainanceJob.Progress
+      Public Event Progress As ProgressEventHandler
 #Enable Warning
 
       Private Function Invoke() As Boolean

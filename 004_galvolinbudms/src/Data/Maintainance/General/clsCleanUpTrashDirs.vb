@@ -71,7 +71,7 @@ Public Class clsCleanUpTrashDirs
 
     End Sub
 
-    Public Property Cancel As Boolean Implements IProgress.Cancel
+    Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
         Get
             Return _Cancel.Value
         End Get

@@ -111,7 +111,7 @@ Public Class clsRepairTreeNodeTable
         End Get
     End Property
 
-    Public Property Cancel() As Boolean Implements IMaintainanceJob.Cancel, IProgress.Cancel
+    Public Property Cancel() As Boolean Implements IMaintainanceJob.Cancel
         Get
             Return _Cancel.Value
         End Get

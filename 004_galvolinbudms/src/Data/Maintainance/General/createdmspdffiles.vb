@@ -108,7 +108,7 @@ Public Class CreateDmsPdfFiles
         End Get
     End Property
 
-    Public Property Cancel() As Boolean Implements IMaintainanceJob.Cancel, IProgress.Cancel
+    Public Property Cancel() As Boolean Implements IMaintainanceJob.Cancel
         Get
             Return _cancel.Value
         End Get

@@ -23,7 +23,7 @@ Namespace Data.Maintainance.SQL
 
 	Private actions As LinkedList(Of Action)
 	Public Event WaitingForLock(sender As Object, e As CancelEventArgs) Implements galvolin.bu.dms.Interfaces.IMaintainanceJob.WaitingForLock
-	Public Event Progress(obj As galvolin.bu.dms.Interfaces.IProgressEx, eventArgs As ProgressEventArgs) Implements galvolin.bu.dms.Interfaces.IProgressEx.Progress
+	Public Event Progress(sender As Object, eventArgs As ProgressEventArgs) Implements galvolin.bu.dms.Interfaces.IProgressEx.Progress
 	Private _ForceIndexNewCreation As Boolean
 	Private _bApplyPrimaryKey As Boolean = False
 	Private _bApplyUnique As Boolean = False

@@ -68,7 +68,7 @@ Namespace Data.Maintainance.SQL
     Public Sub SetProperty(propertyName As String, value As Object)
     End Sub
 
-    Public Event WaitingForLock(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Implements buisnessLogic.IMaintainanceProgressbase.WaitingForLock
+    Public Event WaitingForLock(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Implements IMaintainanceJob.WaitingForLock
 
 
     ''' <summary>
@@ -89,7 +89,7 @@ Namespace Data.Maintainance.SQL
       End Get
     End Property
 
-    Public Event Progress(ByVal sender As Object, ByVal e As ProgressEventArgs) Implements buisnessLogic.IMaintainanceProgressbase.Progress
+    Public Event Progress(ByVal sender As Object, ByVal e As ProgressEventArgs) Implements IProgress.Progress
 
 #End Region
 

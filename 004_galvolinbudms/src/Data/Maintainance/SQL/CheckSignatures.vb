@@ -74,7 +74,7 @@ Namespace Data.Maintainance.SQL
         Public Sub SetProperty(propertyName As String, value As Object) Implements IMaintainanceJob.SetProperty
         End Sub
 
-        Public Property Cancel As Boolean Implements IProgressEx.Cancel
+        Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
             Get
                 Return _Cancel.Value
             End Get

@@ -56,21 +56,21 @@ Namespace Data.Maintainance.SQL
                 New Tuple(Of String, String)("VERSION", "Versionstabelle")
             }
 
-        Public Function Execute() As Boolean Implements IConvert.Execute
+        Public Function Execute() As Boolean Implements IMaintainanceJob.Execute
             Return Me.Invoke
         End Function
 
-        ReadOnly Property WhyCannotExecute As String Implements IConvert.WhyCannotExecute
+        ReadOnly Property WhyCannotExecute As String Implements IMaintainanceJob.WhyCannotExecute
             Get
                 Return _reason
             End Get
         End Property
 
-        Public Function GetProperty(propertyName As String) As Object Implements IConvert.GetProperty
+        Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
             Return Nothing
         End Function
 
-        Public Sub SetProperty(propertyName As String, value As Object) Implements IConvert.SetProperty
+        Public Sub SetProperty(propertyName As String, value As Object) Implements IMaintainanceJob.SetProperty
 
         End Sub
 
