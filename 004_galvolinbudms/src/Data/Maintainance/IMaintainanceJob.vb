@@ -10,14 +10,6 @@ Namespace Data.Maintainance
     Public Interface IMaintainanceJob
 
         Inherits Interfaces.IJob
-
-        ReadOnly Property DataSource() As DMSDocumentDataSourceBase
-
-        ''' <summary>
-        ''' In the shown jobs, a handler that sets e.Cancel here also sets the job's Cancel.
-        ''' </summary>
-        Event WaitingForLock As CancelEventHandler
-
     End Interface
 
 End Namespace

@@ -26,7 +26,7 @@ Namespace Data.Maintainance.General
         Private _reason As String
         Private _Cancel As New SyncValue(Of Boolean)
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
         Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 
         Public Sub New(ds As DMSDocumentDataSourceBase, aktenNr As Aktennummer)

@@ -20,7 +20,7 @@ Namespace Data.Maintainance.General
 
         Friend Const _NAME As String = "FinalDeleteDocuments"
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
 
         Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 

@@ -75,7 +75,7 @@ Namespace Data.Maintainance.General
             End Get
         End Property
 
-        Public Event WaitingForLock As CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As CancelEventHandler
         Public Event Progress(ByVal obj As Object, ByVal remove As ProgressEventArgs) Implements IProgress.Progress
         Public Property EWFProtocol As EWFProtocol Implements ISupportsEWFProtocolLog.EWFProtocol
 

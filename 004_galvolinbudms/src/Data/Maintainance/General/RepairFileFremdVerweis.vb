@@ -33,7 +33,7 @@ Namespace Data.Maintainance.General
 
 #Region "Eigenschaften"
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
         Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 #End Region
 
@@ -92,7 +92,7 @@ Namespace Data.Maintainance.General
             End Set
         End Property
 
-        Public ReadOnly Property DataSource As DataSources.DMSDocumentDataSourceBase Implements IMaintainanceJob.DataSource
+        Public ReadOnly Property DataSource As DataSources.DMSDocumentDataSourceBase
             Get
                 Return _dataSource
             End Get

@@ -68,7 +68,7 @@ Namespace Data.Maintainance.SQL
     Public Sub SetProperty(propertyName As String, value As Object)
     End Sub
 
-    Public Event WaitingForLock(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Implements IMaintainanceJob.WaitingForLock
+    Public Event WaitingForLock(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
 
 
     ''' <summary>

@@ -94,7 +94,7 @@ Namespace Data.Maintainance.SQL
       End Set
     End Property
 
-    Public ReadOnly Property DataSource As DataSources.DMSDocumentDataSourceBase Implements IMaintainanceJob.DataSource
+    Public ReadOnly Property DataSource As DataSources.DMSDocumentDataSourceBase
       Get
         Return _dataSource
       End Get

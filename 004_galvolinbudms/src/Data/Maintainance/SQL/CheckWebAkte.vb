@@ -76,7 +76,7 @@ Namespace Data.Maintainance.SQL
       End Set
     End Property
 
-    Public ReadOnly Property DataSource As DMSDocumentDataSourceBase Implements IMaintainanceJob.DataSource
+    Public ReadOnly Property DataSource As DMSDocumentDataSourceBase
       Get
         Return _dataSource
       End Get

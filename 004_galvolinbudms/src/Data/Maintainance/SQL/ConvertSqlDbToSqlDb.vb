@@ -83,7 +83,7 @@ Namespace Data.Maintainance.SQL
             End Set
         End Property
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
 
         Public Event Progress As ProgressEventHandler Implements IProgressEx.Progress
 
@@ -279,7 +279,7 @@ Namespace Data.Maintainance.SQL
             End Get
         End Property
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
 
         Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
             Return Nothing

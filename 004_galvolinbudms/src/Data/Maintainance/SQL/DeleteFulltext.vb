@@ -25,7 +25,7 @@ Namespace Data.Maintainance.SQL
 
         Private _Cancel As New SyncValue(Of Boolean)
         Private _tracer As clsTraceNet
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
 
         Public Sub New(ByVal ds As DMSDocumentSource_SQL)
             _dataSource = ds
@@ -94,7 +94,7 @@ Namespace Data.Maintainance.SQL
             End Get
         End Property
 
-        Public ReadOnly Property DataSource() As DMSDocumentDataSourceBase Implements IMaintainanceJob.DataSource
+        Public ReadOnly Property DataSource() As DMSDocumentDataSourceBase
             Get
                 Return _dataSource
             End Get

@@ -56,7 +56,7 @@ Friend Class InitDBNullFields
 
     Private _Cancel As New SyncValue(Of Boolean)
     Private _tracer As clsTraceNet
-    Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+    Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
     Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 
     Public Sub New(ByVal ds As DMSDocumentSource_SQL)
@@ -111,7 +111,7 @@ Friend Class InitDBNullFields
         End Get
     End Property
 
-    Public ReadOnly Property DataSource() As DMSDocumentDataSourceBase Implements IMaintainanceJob.DataSource
+    Public ReadOnly Property DataSource() As DMSDocumentDataSourceBase
         Get
             Return _dataSource
         End Get
