@@ -345,6 +345,9 @@ Namespace Data
             eSignature_p7s = 40
             <Browsable(False)>
             eSignature_p7m = 400
+            ISRParameterFile = 5
+            Unknown = eUnknown
+            None = eUnknown
         End Enum
 
 

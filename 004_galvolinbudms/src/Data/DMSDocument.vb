@@ -13,17 +13,6 @@ Partial Public Class DMSDocument
     Implements IDisposable
 
 #Region " Konstanten"
-    ''' <summary>
-    ''' Parts of an attribute file name as parsed by getAttrFileInfo. The defaults stay when nothing
-    ''' matched.
-    ''' </summary>
-    Public Class TAttributeFileInfo
-        Public sARBaseName As String = ""
-        Public sOrgExt As String = ""
-        Public eType As TAttributeFileType = TAttributeFileType.eEingangsStempel
-        Public iVersion As Integer = 0
-    End Class
-
     Private Shared _tAttrFileMigrationSpan As TimeSpan
     Private Shared _tAttrFileStartDate As DateTime
 

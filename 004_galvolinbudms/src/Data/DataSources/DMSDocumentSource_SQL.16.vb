@@ -16,7 +16,7 @@ Namespace Data.DataSources
 
 #Region "Variables and Properties"
 
-        Public Overrides Property ArchivFilesRelativeSubDir As String
+        Public Overrides Property ArchivFilesRelativeSubDir As String Implements IAkteChangeInfo.ArchivFilesRelativeSubDir
             Get
                 Return _ArchivFilesRelativeSubDir
             End Get

@@ -135,8 +135,6 @@ Namespace Data.DataSources
             End Using
         End Function
 
-        Public Event WriteProtocol As EventHandler(Of ProtocolEventArgs) Implements IProtocolEvents.WriteProtocol
-
         Private Sub OnProtocol(e As ProtocolEventArgs, info As String, state As String)
             e.InfoText = info
             e.State = state

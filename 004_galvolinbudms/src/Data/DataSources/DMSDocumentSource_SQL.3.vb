@@ -14,8 +14,6 @@ Namespace Data.DataSources
         Implements IDataSourceVB6Bridge
         Implements IAkteChangeInfo
 
-        Friend Property Connection As Global.System.Data.Common.DbConnection
-
         ''' <summary>
         ''' Builds one parameter per column of the reader's current row, in column order. Type and
         ''' size come from the target's definition of the same column in tabelname.

@@ -39,10 +39,6 @@ Namespace Data.DataSources
         Friend Property Connection As System.Data.Common.DbConnection
 
 
-        ''' <summary>
-        ''' Gets / sets the relative subdir for DocumentArchives
-        ''' </summary>
-        Public Overrides Property ArchivFilesRelativeSubDir As String Implements IAkteChangeInfo.ArchivFilesRelativeSubDir
 
 
 #End Region
