@@ -9,7 +9,7 @@ Namespace Data.DataSources
     Partial Friend Class DMSDocumentSource_SQL
         Inherits DMSDocumentDataSourceBase
 
-        Friend Overrides Sub QueryVerfuegungen(ByVal doclist As System.Collections.Generic.IEnumerable(Of galvolin.bu.dms.Data.DataSources.DMSDocumentFields))
+        Friend Overrides Sub QueryVerfuegungen(ByVal doclist As System.Collections.Generic.IEnumerable(Of DMSDocumentFields))
             Dim docRecordIDs = doclist.Select(Function(item) item.RecordID)
             ' An empty document list returns before any database query.
             If docRecordIDs Is Nothing OrElse docRecordIDs.Count = 0 Then Exit Sub
@@ -111,7 +111,7 @@ Namespace Data.DataSources
 
         End Sub
 
-        Friend Overrides Sub QueryNotizen(ByVal doclist As System.Collections.Generic.IEnumerable(Of galvolin.bu.dms.Data.DataSources.DMSDocumentFields))
+        Friend Overrides Sub QueryNotizen(ByVal doclist As System.Collections.Generic.IEnumerable(Of DMSDocumentFields))
 
             Dim docRecordIDs = doclist.Select(Function(item) item.RecordID)
 

@@ -536,7 +536,7 @@ Namespace Data.DataSources
 
 #Region "Notizen gehören nicht zur Aufgabe des XML-Dokumenten-Servers"
 
-        Friend Overrides Function SaveNotiz(ByVal notiz As DMSData.DMSDocumentNotiz) As Integer
+        Friend Overrides Function SaveNotiz(ByVal notiz As DMSDocumentNotiz) As Integer
             Return 0
         End Function
 
