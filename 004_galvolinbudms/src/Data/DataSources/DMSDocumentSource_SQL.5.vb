@@ -33,10 +33,6 @@ Namespace Data.DataSources
 
 #Region "Properties specific to DMSDocumentSource_SQL "
 
-        ''' <summary>
-        ''' The cached write commands are created on this connection.
-        ''' </summary>
-        Friend Property Connection As System.Data.Common.DbConnection
 
 
 

@@ -151,7 +151,7 @@ Namespace Data.Maintainance.SQL
             End Using
         End Sub
 
-        Private Sub _SaveAsLostFile(e As CollectLostFiles.HandleLostFileEventArgs, akte As clsMDIAkte.Aktennummer)
+        Private Sub _SaveAsLostFile(e As CollectLostFiles.HandleLostFileEventArgs, akte As Aktennummer)
 
             Dim ds As DataSources.DMSDocumentDataSourceBase = DataSource
             ' rename file and move to .waisen auf site of archiv
@@ -177,7 +177,7 @@ Namespace Data.Maintainance.SQL
         ''' Expects a non-null akte, because akte.AktenSachbearbeiter and akte.PoolPath are read
         ''' without a check.
         ''' </summary>
-        Private Sub _SaveToEAkte(e As CollectLostFiles.HandleLostFileEventArgs, akte As clsMDIAkte.Aktennummer)
+        Private Sub _SaveToEAkte(e As CollectLostFiles.HandleLostFileEventArgs, akte As Aktennummer)
 
             Dim id As Integer = 0
 
