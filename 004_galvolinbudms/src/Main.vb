@@ -106,6 +106,7 @@ Public Interface IDataChanged
 End Interface
 
 Public Interface IFileChangeWatcher
+    Inherits IDisposable
     Event FileChanged As EventHandler
     ReadOnly Property File As String
 End Interface

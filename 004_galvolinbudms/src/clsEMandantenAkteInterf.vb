@@ -10,7 +10,7 @@ Imports System.Collections.Generic
 ''' </summary>
 Public Class clsEMandantenAkteInterf
     'REGION Static Variables
-    Private Shared _tracer As New galvolin.common.clsTraceNet("clsEMandantenAkteInterf")
+    Private Shared _tracer As New clsTraceNet("clsEMandantenAkteInterf")
     'REGION Instance Variables
     Private _dicExtendedParam As New Dictionary(Of String, String)
     Private _aktenNr As dms.Data.Aktennummer = Nothing

@@ -308,6 +308,10 @@ Namespace Data
     End Property
 
     <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)> _
+    Public Function Contains(ByVal item As System.Collections.Generic.KeyValuePair(Of TKey, TValue)) As Boolean Implements System.Collections.Generic.ICollection(Of System.Collections.Generic.KeyValuePair(Of TKey, TValue)).Contains
+      Return ContainsKey(item.Key) AndAlso Object.Equals(Me.Item(item.Key), item.Value)
+    End Function
+
     Public Overloads Function Remove(ByVal item As System.Collections.Generic.KeyValuePair(Of TKey, TValue)) As Boolean Implements System.Collections.Generic.ICollection(Of System.Collections.Generic.KeyValuePair(Of TKey, TValue)).Remove
       If Contains(item) Then
         Return Remove(item.Key)

@@ -300,7 +300,7 @@ Namespace Data
     ''' Gibt zurück, ob dieser Index sich in einer Transaktion befindet.
     ''' </summary>
     ''' <returns></returns>  
-    Public Function IsInTransaction() As Boolean
+    Public Function IsInTransaction() As Boolean Implements galvolin.bu.dms.Data.DataSources.ITransaction.IsInTransaction
       Dim bolResult As Boolean
       _ReaderWriterLock.AcquireReaderLock(_timeout)
       If _ReaderWriterLock.IsReaderLockHeld Then

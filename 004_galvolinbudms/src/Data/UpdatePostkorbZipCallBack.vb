@@ -17,7 +17,7 @@ Namespace Data
         Public Property ShortDatenpool As String
         Public Property BenutzerKorb As Short
         Public Property PointOfViewOfUserID As Short
-        Public Property CallBackCreator As CallBackCreator = New CallBackCreator
+        Public Property CallBackCreator As CallBackCreator = New CallBackCreator Implements ICallback.CallBackCreator
 
         ''' <summary>
         ''' Nothing is held that needs releasing.

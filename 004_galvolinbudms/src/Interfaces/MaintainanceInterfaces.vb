@@ -48,7 +48,7 @@ Namespace Data.Maintainance
 
     ''' <summary>A job that writes the EWF protocol it is handed.</summary>
     Public Interface ISupportsEWFProtocolLog
-        Property EWFProtocol As SELVOLIO.Central.EWF.Protocol.EWFProtocol
+        WriteOnly Property EWFProtocol As SELVOLIO.Central.EWF.Protocol.EWFProtocol
     End Interface
 
 End Namespace

@@ -149,8 +149,8 @@ Public Class RAPreview
     Private _Pages As PanelMatrix
     Private _previewsize As Size
 
-    Private _FileConversion As FileConversion
-    Private ReadOnly Property FileConversion As FileConversion
+    Private _FileConversion As Global.galvolin.common.out.FileConversion
+    Private ReadOnly Property FileConversion As Global.galvolin.common.out.FileConversion
         Get
             If _FileConversion Is Nothing Then
                 _FileConversion = New FileConversion

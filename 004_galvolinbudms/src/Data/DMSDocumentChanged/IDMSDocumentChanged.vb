@@ -151,7 +151,7 @@ Public Class AktenAblageCallbackBase
 		Return False
 	End Function
 
-	Sub Serialize(ByVal file As String)
+	Sub Serialize(ByVal file As String) Implements ICallback.Serialize
 		XMLFileSerialization.SerializeType(Of AktenAblageCallbackBase)(Me, file)
 	End Sub
 

@@ -430,7 +430,7 @@ Namespace Data.Maintainance.General
             Cancel = e.Cancel
         End Sub
 
-        Public Property Cancel As Boolean
+        Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
             Get
                 Return _Cancel.Value
             End Get

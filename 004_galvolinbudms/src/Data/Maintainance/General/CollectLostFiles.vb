@@ -373,7 +373,7 @@ Namespace Data.Maintainance.General
         ''' <summary>
         ''' gibt an ob die Verarbeitung nach punctum ( Dateientscheiden) unterbrochen werden soll
         ''' </summary>
-        Public Property Cancel() As Boolean Implements IJob.Cancel, IMaintainanceJob.Cancel
+        Public Property Cancel() As Boolean Implements IMaintainanceJob.Cancel
             Get
                 Return _Cancel.Value
             End Get

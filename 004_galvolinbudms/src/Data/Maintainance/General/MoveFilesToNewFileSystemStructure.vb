@@ -37,7 +37,7 @@ Public Class MoveFilesToNewFileSystemStructure
     Private _dataSource As DataSources.DMSDocumentDataSourceBase
     Private Const REASON As String = "Dienst ist bereits durch einen anderen Prozess gesperrt"
     Private _logger As Logger
-    Private _tracer As Global.talrevik.central.trace.utility.clsTraceNet
+    Private _tracer As clsTraceNet
     Private _HandleFileLock As DMSSystemLock
     Private _Cancel As New SyncValue(Of Boolean)()
     Private _directoriesToCheck As HashSet(Of String)
@@ -83,11 +83,11 @@ Public Class MoveFilesToNewFileSystemStructure
         End Get
     End Property
 
-    Public Function GetProperty(propertyName As String) As Object
+    Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
         Return Nothing
     End Function
 
-    Public Sub SetProperty(propertyName As String, value As Object)
+    Public Sub SetProperty(propertyName As String, value As Object) Implements IMaintainanceJob.SetProperty
     End Sub
 #End Region
 

@@ -7,7 +7,7 @@ Imports galvolin.common.tools
 Imports sqlInterface
 
 Namespace Data.Maintainance.General
-    <JobName(_NAME)>
+    <JobName(RepairFileFremdVerweis._NAME)>
     Public Class RepairFileFremdVerweis
         Inherits CRAWEAkteMaintananceBase
         Implements IMaintainanceJob

@@ -50,7 +50,7 @@ Namespace Data.Maintainance.MDB
         End Property
 
 #Region "Fortschritt"
-        Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements System.ComponentModel.ICancelableComponent.WaitingForLock
+        Event WaitingForLock As System.ComponentModel.CancelEventHandler
 
         Private C_PROGRESS_MAX As Integer = 100
 
@@ -198,7 +198,7 @@ Namespace Data.Maintainance.MDB
             End Get
         End Property
 
-        Public Property Cancel() As Boolean Implements System.ComponentModel.ICancelableComponent.Cancel
+        Public Property Cancel() As Boolean Implements IMaintainanceJob.Cancel
             Get
                 Return _Cancel.Value
             End Get

@@ -291,7 +291,7 @@ Namespace Data.Maintainance.SQL
         End Sub
 
 #Region "IProgress"
-        Public Event Progress As ProgressEventHandler
+        Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 #End Region
     End Class
 End Namespace

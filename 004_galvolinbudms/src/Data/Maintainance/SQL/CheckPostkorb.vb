@@ -14,7 +14,7 @@ Namespace Data.Maintainance.SQL
   ''' status in tblElo_AktenArchiv. Notes with DATEINAME '?' are placeholders, and only Art strictly
   ''' between -1000 and 1000 is touched.
   ''' </summary>
-  <JobName(_NAME)>
+  <JobName(CheckPostkorb._NAME)>
   Friend Class CheckPostkorb
     Implements IMaintainanceJob, IProgress
 #Region "Fields"
@@ -61,11 +61,11 @@ Namespace Data.Maintainance.SQL
       End Get
     End Property
 
-    Public Function GetProperty(propertyName As String) As Object
+    Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
       Return Nothing
     End Function
 
-    Public Sub SetProperty(propertyName As String, value As Object)
+    Public Sub SetProperty(propertyName As String, value As Object) Implements IMaintainanceJob.SetProperty
     End Sub
 
     Public Event WaitingForLock(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)

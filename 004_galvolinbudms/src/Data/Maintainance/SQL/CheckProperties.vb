@@ -50,27 +50,27 @@ Namespace Data.Maintainance.SQL
       _dataSource = ds
     End Sub
 
-    Public ReadOnly Property CanExecute() As Boolean Implements IProvider.CanExecute
+    Public ReadOnly Property CanExecute() As Boolean Implements IMaintainanceJob.CanExecute
       Get
         Return True
       End Get
     End Property
-    Public ReadOnly Property DisplayName() As String Implements IProvider.DisplayName
+    Public ReadOnly Property DisplayName() As String Implements IMaintainanceJob.DisplayName
       Get
         Return "DB-Feldformat prüfen"
       End Get
     End Property
 
-    Public Function Execute() As Boolean Implements talrevik.business.documentmanager.Interfaces.IProvider.Execute
+    Public Function Execute() As Boolean Implements IMaintainanceJob.Execute
       Return Invoke()
     End Function
-    Public ReadOnly Property Name() As String Implements IProvider.Name
+    Public ReadOnly Property Name() As String Implements IMaintainanceJob.Name
       Get
         Return _NAME
       End Get
     End Property
 
-    Public ReadOnly Property WhyCannotExecute() As String Implements IProvider.WhyCannotExecute
+    Public ReadOnly Property WhyCannotExecute() As String Implements IMaintainanceJob.WhyCannotExecute
       Get
         ' This holds the reason from the last failed run; a later successful run does not clear
         ' it.
@@ -78,10 +78,10 @@ Namespace Data.Maintainance.SQL
       End Get
     End Property
 
-    Public Function GetProperty(propertyName As String) As Object Implements IProvider.GetProperty
+    Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
       Return Nothing
     End Function
-    Public Sub SetProperty(propertyName As String, value As Object) Implements IProvider.SetProperty
+    Public Sub SetProperty(propertyName As String, value As Object) Implements IMaintainanceJob.SetProperty
 
     End Sub
     Public Event WaitingForLock As System.ComponentModel.CancelEventHandler

@@ -24,7 +24,7 @@ Namespace Data.Maintainance.SQL
         Private _tracer As clsTraceNet
         Private _Cancel As New SyncValue(Of Boolean)
         Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
-        Public Event Progress(sender As Object, e As ProgressEventArgs) Implements IProgress.Progress
+        Public Event Progress(sender As Object, e As ProgressEventArgs) Implements IProgressEx.Progress
         Private _ProgressCount As Integer
         ''' <summary>
         ''' Two documents count as equal when they share parent record and folder and were inserted

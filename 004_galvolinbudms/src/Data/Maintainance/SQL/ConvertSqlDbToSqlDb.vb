@@ -56,6 +56,10 @@ Namespace Data.Maintainance.SQL
                 New Tuple(Of String, String)("VERSION", "Versionstabelle")
             }
 
+        Public MustOverride ReadOnly Property Name As String Implements IMaintainanceJob.Name
+        Public MustOverride ReadOnly Property DisplayName As String Implements IMaintainanceJob.DisplayName
+        Public MustOverride ReadOnly Property CanExecute As Boolean Implements IMaintainanceJob.CanExecute
+
         Public Function Execute() As Boolean Implements IMaintainanceJob.Execute
             Return Me.Invoke
         End Function
