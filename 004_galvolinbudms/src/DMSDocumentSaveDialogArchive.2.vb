@@ -11,8 +11,6 @@ Imports galvolin.common.ramain
 Partial Class DMSDocumentSaveDialogArchive
     Inherits galvolin.ui.XPForm
 
-    Private Property grdAttachments As DataGridView
-
 #Region "DataSource eines zu archivierenden DMSDokumentes in temp. Dateiliste aufnehmen"
     Private Sub deleteAllTmpFiles()
         For Each stmpFile As String In _lstFile2Delete

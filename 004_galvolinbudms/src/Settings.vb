@@ -1,4 +1,4 @@
-Imports Ra = galvolin.common.ramain
+Imports RAMain = galvolin.common.ramain
 
 Class Settings
 
@@ -9,7 +9,7 @@ Class Settings
     ''' Filled from the runtime pool path when the instance is created; sPool returns it unchanged
     ''' unless it is empty.
     ''' </summary>
-    Private m_sPool As String = RA.RARuntime.Instance.RAPlatz.sPoolPath
+    Private m_sPool As String = RAMain.RARuntime.Instance.RAPlatz.sPoolPath
     Private m_sWebPool As String = String.Empty
     Private m_iConnectionTimeout As Integer = 0
     Private m_iCommandTimeout As Integer = 0
@@ -60,7 +60,7 @@ Class Settings
 
     Sub New()
         Dim sNameKurz As String = ""
-        With RA.RARuntime.Instance
+        With RAMain.RARuntime.Instance
             ' Decodes the customer number fields once at construction; the three properties below
             ' only return these values.
             .RAErzeuge_KdNr(.RADat(199), _Kundennummer, sNameKurz, _lKundenNummer, _lKundenJahrgang)
@@ -76,7 +76,7 @@ Class Settings
     Public ReadOnly Property sDMSArchivPath() As String
         Get
             If m_sDMSArchivPath = String.Empty Then
-                With RA.RARuntime.Instance
+                With RAMain.RARuntime.Instance
                     ' Unless this runtime value starts with "?", its leading character (RALeft(1))
                     ' replaces the first character of the data path. Example: a value beginning
                     ' with "e" and data path "c:\ra\dat" give "e:\ra\dat\". Substring(1) needs a
@@ -142,7 +142,7 @@ Class Settings
         Get
             ' Nullable so the runtime check runs only once; the trace still fires on every read.
             If m_bSQLServer Is Nothing Then
-                m_bSQLServer = RA.RARuntime.Instance.RAbWelcherKonvertierungsStand(galvolin.common.contracts.Konvertierungsstand.ktsSQL_EAKTE)
+                m_bSQLServer = RAMain.RARuntime.Instance.RAbWelcherKonvertierungsStand(galvolin.common.contracts.Konvertierungsstand.ktsSQL_EAKTE)
             End If
             clsDebug.Trace("bSQLServer", m_bSQLServer.ToString)
             Return m_bSQLServer
@@ -159,7 +159,7 @@ Class Settings
     ''' </summary>
     Private ReadOnly Property DMSIniPath() As String
         Get
-            With RA.RARuntime.Instance.RAPlatz
+            With RAMain.RARuntime.Instance.RAPlatz
                 ' A file named "datum" in the data directory selects "<dat>\benutzer". Otherwise
                 ' every "winexe" in the exe path is replaced, case-sensitively. Example:
                 ' "c:\ra\winexe" becomes "c:\ra\benutzer".
@@ -178,7 +178,7 @@ Class Settings
     ''' </summary>
     Private ReadOnly Property DMSPoolIniPath() As String
         Get
-            With RA.RARuntime.Instance.RAPlatz
+            With RAMain.RARuntime.Instance.RAPlatz
                 If IO.File.Exists(IO.Path.Combine(.sPoolPath, "datum")) Then
                     Return IO.Path.Combine(.sPoolPath, "benutzer")
                 Else
@@ -224,7 +224,7 @@ Class Settings
     ''' not.
     ''' </summary>
     Private Sub Checkfile(ByVal sSection As String, ByRef sFile As String)
-        Dim Bnr As String = RA.RARuntime.Instance.RABenutzer.lNummer.ToString
+        Dim Bnr As String = RAMain.RARuntime.Instance.RABenutzer.lNummer.ToString
         sFile = sFile.ToLower
         If sFile.Equals(Me.g_sEloAktIni) Or sFile.Equals(Me.g_sPoolEloAktIni) Then
             Dim sPoolDir As String = IO.Path.GetDirectoryName(Me.g_sPoolEloAktIni)
@@ -247,7 +247,7 @@ Class Settings
         ' "p:\pool\benutzer" with "12" gives "p:\pool\benutzer\12\EAkte_B12.INI". An empty or null
         ' number falls back to the current user.
         Dim sFile = sIniPath & IO.Path.DirectorySeparatorChar & "{0}" & IO.Path.DirectorySeparatorChar & "EAkte_B{0}.INI"
-        If String.IsNullOrEmpty(sBenutzernummer) Then Return String.Format(sFile, RA.RARuntime.Instance.RABenutzer.lNummer.ToString)
+        If String.IsNullOrEmpty(sBenutzernummer) Then Return String.Format(sFile, RAMain.RARuntime.Instance.RABenutzer.lNummer.ToString)
         Return String.Format(sFile, sBenutzernummer)
 
     End Function
@@ -261,17 +261,17 @@ Class Settings
         ' All six profile wrappers call Checkfile first so that reads and writes land in the same
         ' file; a new wrapper that skips it would read one ini and write another.
         Checkfile(sSection, sIniDatei)
-        Return RA.RARuntime.Instance.RAGetProfileInteger(sSection, sEntry, iDefault, sIniDatei)
+        Return RAMain.RARuntime.Instance.RAGetProfileInteger(sSection, sEntry, iDefault, sIniDatei)
     End Function
 
     Public Function RAGetProfileBoolean(ByVal sSection As String, ByVal sEntry As String, ByVal bDefault As Boolean, ByVal sIniDatei As String) As Boolean
         Checkfile(sSection, sIniDatei)
-        Return RA.RARuntime.Instance.RAGetProfileBoolean(sSection, sEntry, bDefault, sIniDatei)
+        Return RAMain.RARuntime.Instance.RAGetProfileBoolean(sSection, sEntry, bDefault, sIniDatei)
     End Function
 
     Public Function RAGetProfile(ByVal sSection As String, ByVal sEntry As String, ByVal sDefault As String, ByVal sIniDatei As String) As String
         Checkfile(sSection, sIniDatei)
-        Return RA.RARuntime.Instance.RAGetProfile(sSection, sEntry, sDefault, sIniDatei)
+        Return RAMain.RARuntime.Instance.RAGetProfile(sSection, sEntry, sDefault, sIniDatei)
     End Function
 
     ' Lustig, das gleiche wie in RAGetProfileInteger
@@ -281,17 +281,17 @@ Class Settings
     ' immer 32EloAkt verlangen :-)
     Public Sub RAPutProfileInteger(ByVal sSection As String, ByVal sEntry As String, ByVal iInhalt As Integer, ByVal sIniDatei As String)
         Checkfile(sSection, sIniDatei)
-        RA.RARuntime.Instance.RAPutProfileInteger(sSection, sEntry, iInhalt, sIniDatei)
+        RAMain.RARuntime.Instance.RAPutProfileInteger(sSection, sEntry, iInhalt, sIniDatei)
     End Sub
 
     Public Sub RAPutProfileBoolean(ByVal sSection As String, ByVal sEntry As String, ByVal bInhalt As Boolean, ByVal sIniDatei As String)
         Checkfile(sSection, sIniDatei)
-        RA.RARuntime.Instance.RAPutProfileBoolean(sSection, sEntry, bInhalt, sIniDatei)
+        RAMain.RARuntime.Instance.RAPutProfileBoolean(sSection, sEntry, bInhalt, sIniDatei)
     End Sub
 
     Public Sub RAPutProfile(ByVal sSection As String, ByVal sEntry As String, ByVal sInhalt As String, ByVal sIniDatei As String)
         Checkfile(sSection, sIniDatei)
-        RA.RARuntime.Instance.RAPutProfile(sSection, sEntry, sInhalt, sIniDatei)
+        RAMain.RARuntime.Instance.RAPutProfile(sSection, sEntry, sInhalt, sIniDatei)
     End Sub
 
     ''' <summary>
@@ -313,7 +313,7 @@ Class Settings
             ' names, it is not lowercased.
             Static _MboxIni As String
             If String.IsNullOrEmpty(_MboxIni) Then
-                _MboxIni = $"{RA.RARuntime.Instance.RAPlatz.sPoolPath}\Benutzer\{RA.RARuntime.Instance.RABenutzer.lNummer}\-mbox.ini"
+                _MboxIni = $"{RAMain.RARuntime.Instance.RAPlatz.sPoolPath}\Benutzer\{RAMain.RARuntime.Instance.RABenutzer.lNummer}\-mbox.ini"
             End If
             Return _MboxIni
         End Get
@@ -353,7 +353,7 @@ Class Settings
     Public ReadOnly Property IniName_PP_EloAkte() As String
         Get
             If m_sIniName_EloAkte = String.Empty Then
-                m_sIniName_EloAkte = IO.Path.Combine(IO.Path.Combine(RA.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), "EloAkte.ini").ToLower()
+                m_sIniName_EloAkte = IO.Path.Combine(IO.Path.Combine(RAMain.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), "EloAkte.ini").ToLower()
             End If
             Return m_sIniName_EloAkte
         End Get
@@ -375,7 +375,7 @@ Class Settings
     Public ReadOnly Property IniName_DP_32EAkte() As String
         Get
             If m_sIniName_32EAkte = String.Empty Then
-                m_sIniName_32EAkte = IO.Path.Combine(IO.Path.Combine(IO.Path.Combine(RA.RARuntime.Instance.RAPlatz.sDatPath, "Benutzer"), Me.sRABenutzer), "32eakte.ini").ToLower()
+                m_sIniName_32EAkte = IO.Path.Combine(IO.Path.Combine(IO.Path.Combine(RAMain.RARuntime.Instance.RAPlatz.sDatPath, "Benutzer"), Me.sRABenutzer), "32eakte.ini").ToLower()
             End If
             Return m_sIniName_32EAkte
         End Get
@@ -384,7 +384,7 @@ Class Settings
     Public ReadOnly Property IniName_PP_32EAkte() As String
         Get
             If m_sIniName_PP32EAkte = String.Empty Then
-                m_sIniName_PP32EAkte = IO.Path.Combine(IO.Path.Combine(IO.Path.Combine(RA.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), Me.sRABenutzer), "32eakte.ini").ToLower()
+                m_sIniName_PP32EAkte = IO.Path.Combine(IO.Path.Combine(IO.Path.Combine(RAMain.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), Me.sRABenutzer), "32eakte.ini").ToLower()
             End If
             Return m_sIniName_PP32EAkte
         End Get
@@ -400,7 +400,7 @@ Class Settings
     Public ReadOnly Property IniName_DP_Global() As String
         Get
             If m_sIniName_Global = String.Empty Then
-                m_sIniName_Global = IO.Path.Combine(IO.Path.Combine(RA.RARuntime.Instance.RAPlatz.sDatPath, "Benutzer"), "global.ini").ToLower()
+                m_sIniName_Global = IO.Path.Combine(IO.Path.Combine(RAMain.RARuntime.Instance.RAPlatz.sDatPath, "Benutzer"), "global.ini").ToLower()
             End If
             Return m_sIniName_Global
         End Get
@@ -409,7 +409,7 @@ Class Settings
     Public ReadOnly Property IniName_PP_Global() As String
         Get
             If m_sIniName_PP_Global = String.Empty Then
-                m_sIniName_PP_Global = IO.Path.Combine(IO.Path.Combine(RA.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), "global.ini").ToLower()
+                m_sIniName_PP_Global = IO.Path.Combine(IO.Path.Combine(RAMain.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), "global.ini").ToLower()
             End If
             Return m_sIniName_PP_Global
         End Get
@@ -418,7 +418,7 @@ Class Settings
     Public ReadOnly Property IniPath_PP_GBK() As String
         Get
             If m_sIniPath_GBK = String.Empty Then
-                m_sIniPath_GBK = IO.Path.Combine(RA.RARuntime.Instance.RAPlatz.sPoolPath, "gbk_ini").ToLower()
+                m_sIniPath_GBK = IO.Path.Combine(RAMain.RARuntime.Instance.RAPlatz.sPoolPath, "gbk_ini").ToLower()
                 ' The trailing separator lets callers append file names directly.
                 If Not m_sIniPath_GBK.EndsWith(IO.Path.DirectorySeparatorChar) Then
                     m_sIniPath_GBK &= IO.Path.DirectorySeparatorChar
@@ -439,7 +439,7 @@ Class Settings
     Public ReadOnly Property IniName_PP_RAWord() As String
         Get
             If m_sIniName_RAWord = String.Empty Then
-                m_sIniName_RAWord = IO.Path.Combine(IO.Path.Combine(RA.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), RA.RARuntime.Instance.RABenutzer.lNummer)
+                m_sIniName_RAWord = IO.Path.Combine(IO.Path.Combine(RAMain.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), RAMain.RARuntime.Instance.RABenutzer.lNummer)
                 m_sIniName_RAWord = IO.Path.Combine(m_sIniName_RAWord, "RAWORD.INI").ToLower()
             End If
             Return m_sIniName_RAWord
@@ -449,7 +449,7 @@ Class Settings
     Public ReadOnly Property IniName_PP_DMSJunkMail() As String
         Get
             If m_sIniName_DMSJunkMail = String.Empty Then
-                m_sIniName_DMSJunkMail = IO.Path.Combine(IO.Path.Combine(RA.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), RA.RARuntime.Instance.RABenutzer.lNummer)
+                m_sIniName_DMSJunkMail = IO.Path.Combine(IO.Path.Combine(RAMain.RARuntime.Instance.RAPlatz.sPoolPath, "Benutzer"), RAMain.RARuntime.Instance.RABenutzer.lNummer)
                 m_sIniName_DMSJunkMail = IO.Path.Combine(m_sIniName_DMSJunkMail, "DMSJunkMailAdress.ini").ToLower()
             End If
             Return m_sIniName_DMSJunkMail
@@ -465,13 +465,13 @@ Class Settings
     Public ReadOnly Property IniName_GlobalINI_Hauptpool() As String
         Get
             ' Not lowercased and not cached, unlike IniName_DP_Global.
-            Return RA.RARuntime.Instance.RAPlatz.sDatPath.CombinePath("benutzer\Global.ini")
+            Return RAMain.RARuntime.Instance.RAPlatz.sDatPath.CombinePath("benutzer\Global.ini")
         End Get
     End Property
 
     Public ReadOnly Property sRABenutzer() As String
         Get
-            Return RA.RARuntime.Instance.RABenutzer.lNummer.ToString()
+            Return RAMain.RARuntime.Instance.RABenutzer.lNummer.ToString()
         End Get
     End Property
 
@@ -525,14 +525,14 @@ Class Settings
             Dim Idx As Integer = 0
             ' The label index is read from the global ini on every call. Anything RABetween
             ' rejects for 140 to 143, including non-numeric text, falls back to 140.
-            Idx = RA.StringExtensions.RAToInteger(Main.Settings.RAGetProfile(DMSEntry.DMSSection, DMSEntry.PENameIdx, CInt(140), IniName_DP_Global), Nothing)
-            If Not RA.RARuntime.Instance.RABetween(Idx, 140, 143) Then
+            Idx = RAMain.StringExtensions.RAToInteger(Main.Settings.RAGetProfile(DMSEntry.DMSSection, DMSEntry.PENameIdx, CInt(140), IniName_DP_Global), Nothing)
+            If Not RAMain.RARuntime.Instance.RABetween(Idx, 140, 143) Then
                 Idx = 140
             End If
 
             ' The getter overwrites m_sEPostfach each time, so a value set through the setter
             ' lasts only until the next read.
-            m_sEPostfach = RA.RARuntime.Instance.RAGetText(Idx)
+            m_sEPostfach = RAMain.RARuntime.Instance.RAGetText(Idx)
             Return m_sEPostfach
         End Get
         Set(ByVal value As String)
@@ -618,7 +618,7 @@ Class Settings
         If m_arBenutzer.Count = 0 Then
             Dim arBnr As New galvolin.common.ramain.RABenutzerListe(False, False)
             With arBnr
-                For Each A As RA.IRABenutzer In arBnr
+                For Each A As RAMain.IRABenutzer In arBnr
                     Dim iU As Short = A.Benutzernummer
                     Dim sB As New System.Text.StringBuilder(A.Nachname)
                     If Not String.IsNullOrEmpty(A.Vorname) Then
@@ -670,7 +670,7 @@ Class Settings
                 m_BevorzugteTV = Textverarbeitung.KTV
                 ' The default is KTV; it switches to MSWord only when RADat(173) contains "B".
                 ' Cached after the first read.
-                If RA.RARuntime.Instance.RADat(173).Contains("B") Then
+                If RAMain.RARuntime.Instance.RADat(173).Contains("B") Then
                     m_BevorzugteTV = Textverarbeitung.MSWord
                 End If
             End If
@@ -734,7 +734,7 @@ Class Settings
                     Result = My.Resources.DMSImages.ResourceManager.GetObject(ID, My.Application.Culture)
                 End If
                 If Result Is Nothing Then
-                    Dim iID = RA.StringExtensions.RAToInteger(CStr(ID))
+                    Dim iID = RAMain.StringExtensions.RAToInteger(CStr(ID))
                     If iID > 0 Then
                         Return Image(iID)
                     End If
@@ -770,7 +770,7 @@ Class Settings
                     Result = My.Resources.DMSImages.ResourceManager.GetObject(ID, My.Application.Culture)
                 End If
                 If Result Is Nothing Then
-                    Dim iID = RA.StringExtensions.RAToInteger(CStr(ID))
+                    Dim iID = RAMain.StringExtensions.RAToInteger(CStr(ID))
                     If iID > 0 Then
                         Return Icon(iID)
                     End If
@@ -795,7 +795,7 @@ Class Settings
     Public ReadOnly Property ZentraleDDSpeicherung() As Boolean
         Get
             ' True for every RADat(108) value except "100" and "101".
-            Return RA.RARuntime.Instance.RADat(108) <> "100" And RA.RARuntime.Instance.RADat(108) <> "101"
+            Return RAMain.RARuntime.Instance.RADat(108) <> "100" And RAMain.RARuntime.Instance.RADat(108) <> "101"
         End Get
     End Property
 
@@ -804,13 +804,13 @@ Class Settings
     ''' </summary>
     Friend ReadOnly Property IsRM8() As Boolean
         Get
-            Return RA.RARuntime.Instance.RARMXStatus.Contains(Ra.RARMXStatus.eL8)
+            Return RAMain.RARuntime.Instance.RARMXStatus.Contains(RAMain.RARMXStatus.eL8)
         End Get
     End Property
 
     Friend ReadOnly Property IsRMJunior() As Boolean
         Get
-            Return RA.RARuntime.Instance.RARMXStatus.Contains(Ra.RARMXStatus.eLJunior)
+            Return RAMain.RARuntime.Instance.RARMXStatus.Contains(RAMain.RARMXStatus.eLJunior)
         End Get
     End Property
 
@@ -818,7 +818,7 @@ Class Settings
     Friend ReadOnly Property isCurrentPoolExtern() As Boolean
         Get
             If _isCurrentPoolExtern Is Nothing Then
-                _isCurrentPoolExtern = Tools.IsExternalPool(RA.RARuntime.Instance.RAPlatz.sPoolPath)
+                _isCurrentPoolExtern = Tools.IsExternalPool(RAMain.RARuntime.Instance.RAPlatz.sPoolPath)
             End If
             Return _isCurrentPoolExtern
         End Get
@@ -872,9 +872,9 @@ Class Settings
             ' The "xxCBxx" marker decides on its own. Otherwise "pb" in RADat(664) or a "cloudbox"
             ' file in "<dat>\benutzer\<nr>" counts. Nothing is cached, so the file is checked on
             ' every call.
-            If RA.RARuntime.Instance.RADat(283).Contains("xxCBxx") Then Return True
-            Return RA.RARuntime.Instance.RADat(664).Contains("pb") _
-        OrElse System.IO.File.Exists(RA.StringExtensions.CombinePath(RA.StringExtensions.CombinePath(RA.StringExtensions.CombinePath(RA.RARuntime.Instance.RAPlatz.sDatPath, "benutzer"), RA.RARuntime.Instance.RABenutzer.lNummer.ToString), "cloudbox"))
+            If RAMain.RARuntime.Instance.RADat(283).Contains("xxCBxx") Then Return True
+            Return RAMain.RARuntime.Instance.RADat(664).Contains("pb") _
+        OrElse System.IO.File.Exists(RAMain.StringExtensions.CombinePath(RAMain.StringExtensions.CombinePath(RAMain.StringExtensions.CombinePath(RAMain.RARuntime.Instance.RAPlatz.sDatPath, "benutzer"), RAMain.RARuntime.Instance.RABenutzer.lNummer.ToString), "cloudbox"))
         End Get
     End Property
 
@@ -891,7 +891,7 @@ Class Settings
                     Dim Kdnr As Integer = 0
                     Dim Kdjahrgang As Integer = 0
 
-                    With RA.RARuntime.Instance
+                    With RAMain.RARuntime.Instance
                         If .RAErzeuge_KdNr(.RADat(199), sKdNr, sNameKurz, Kdnr, Kdjahrgang) Then
                             If sKdNr = "1/80" Or sKdNr = "117/80" Or sKdNr = "101/80" Then
                                 m_IsCloudboxInhouse = True
@@ -921,14 +921,14 @@ Class Settings
                 ' the "readonly" file is not checked. Otherwise a non-main user is read-only.
                 ' Outside a mobile box that holds only when not in mobile view. A "readonly" file
                 ' in "<dat>\benutzer\<nr>" makes any user read-only.
-                If RA.RARuntime.Instance.RADat(283).Contains("xxCBxx") Then
-                    bRet = RA.RARuntime.Instance.RADat(283).Contains("xxCBxxRxx") ' Nur ReadOnly bei cloubox
+                If RAMain.RARuntime.Instance.RADat(283).Contains("xxCBxx") Then
+                    bRet = RAMain.RARuntime.Instance.RADat(283).Contains("xxCBxxRxx") ' Nur ReadOnly bei cloubox
                 Else
-                    bRet = Not RA.RARuntime.Instance.RABenutzer.IsHauptbenutzer
-                    If bRet And Not RA.RARuntime.Instance.RAPlatz.IsMobileBox Then
-                        bRet = Not RA.RARuntime.Instance.RAPlatz.IsMobileView
+                    bRet = Not RAMain.RARuntime.Instance.RABenutzer.IsHauptbenutzer
+                    If bRet And Not RAMain.RARuntime.Instance.RAPlatz.IsMobileBox Then
+                        bRet = Not RAMain.RARuntime.Instance.RAPlatz.IsMobileView
                     End If
-                    If Not bRet Then bRet = System.IO.File.Exists(RA.StringExtensions.CombinePath(RA.StringExtensions.CombinePath(RA.StringExtensions.CombinePath(RA.RARuntime.Instance.RAPlatz.sDatPath, "benutzer"), RA.RARuntime.Instance.RABenutzer.lNummer.ToString), "readonly"))
+                    If Not bRet Then bRet = System.IO.File.Exists(RAMain.StringExtensions.CombinePath(RAMain.StringExtensions.CombinePath(RAMain.StringExtensions.CombinePath(RAMain.RARuntime.Instance.RAPlatz.sDatPath, "benutzer"), RAMain.RARuntime.Instance.RABenutzer.lNummer.ToString), "readonly"))
                 End If
                 If bRet Then
                     iRet = 1
@@ -947,8 +947,8 @@ Class Settings
             If Not _IsMobileBox_.HasValue Then
                 ' Cached once per instance. Either the platform flag or "MBox" in RADat(272) is
                 ' enough.
-                _IsMobileBox_ = RA.RARuntime.Instance.RAPlatz.IsMobileBox _
-            Or RA.RARuntime.Instance.RADat(272).Contains("MBox")
+                _IsMobileBox_ = RAMain.RARuntime.Instance.RAPlatz.IsMobileBox _
+            Or RAMain.RARuntime.Instance.RADat(272).Contains("MBox")
             End If
             Return _IsMobileBox_.Value
         End Get
