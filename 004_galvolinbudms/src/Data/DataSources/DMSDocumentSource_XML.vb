@@ -603,6 +603,19 @@ Namespace Data.DataSources
             Return 0
         End Function
 
+        ' The XML file holds no print files (DD) and no folder table.
+        Friend Overrides Function QueryDocumentsDD(ByVal cAkte As Aktennummer, ByVal userNumber As Integer?, ByVal RetList As DMSDocumentListBase) As Integer
+            Return 0
+        End Function
+
+        Friend Overrides Function DeleteFolder(ByVal folderID As String) As Boolean
+            Return False
+        End Function
+
+        Friend Overrides Function ChangeFolder(ByVal folder As DMSDocumentFolder) As Boolean
+            Return False
+        End Function
+
 
         Friend Overrides Function QueryDocumentsEPostkorb(ByVal benutzerNummer As Short, ByVal akte As Aktennummer, ByVal SBFilter() As String, ByVal dateFrom As Date?, ByVal dateTo As Date?, ByVal RetList As DMSDocumentListBase) As Integer
             Return 0
