@@ -17,7 +17,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
             Select Case AktNummer.AktenFehlerNummer
                 ' These two states are valid inputs (existing file, empty number), so no message
                 ' is shown for them.
-                Case stm.ui.AktenFehlerNummerEnum.AkteVorhanden, stm.ui.AktenFehlerNummerEnum.AktenNummerLeer
+                Case Global.galvolin.stm.ui.AktenFehlerNummerEnum.AkteVorhanden, Global.galvolin.stm.ui.AktenFehlerNummerEnum.AktenNummerLeer
                 Case Else
                     Dim sFehler As String = AktNummer.AktenFehlerText
                     RARuntime.Instance.RAMsgBoxEx(sFehler, vbOKOnly, Settings.DMSCaption, "", 0)
@@ -73,7 +73,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
 
 
     Private Sub AktNummer_Enter(sender As Object, e As System.EventArgs) Handles AktNummer.Enter
-        AktNummer.ToolTipformat = stm.ui.TooltipFormatEnum.TooltipFormatAktennummer
+        AktNummer.ToolTipformat = Global.galvolin.stm.ui.TooltipFormatEnum.TooltipFormatAktennummer
     End Sub
 
     Private Sub AktNummer_Leave(sender As Object, e As System.EventArgs) Handles AktNummer.Leave
@@ -115,7 +115,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
                     bAkteIsValid = AkteIsValid()
                     lblInfo.Visible = False
                 Else
-                    If AktNummer.AktenFehlerNummer <> stm.ui.AktenFehlerNummerEnum.NoError AndAlso cmbBenutzer.SelectedIndex <= 1 Then
+                    If AktNummer.AktenFehlerNummer <> Global.galvolin.stm.ui.AktenFehlerNummerEnum.NoError AndAlso cmbBenutzer.SelectedIndex <= 1 Then
                         lblAktenKurzBez.Text = String.Empty
                         bAkteIsValid = AkteIsValid()
                         ToolTip1.SetToolTip(lblAktenKurzBez, lblAktenKurzBez.Text)
@@ -126,12 +126,12 @@ Partial Friend Class DMSDocumentSaveDialogArchive
                 End If
 
                 Select Case AktNummer.AktenFehlerNummer
-                    Case stm.ui.AktenFehlerNummerEnum.NoError
-                    Case stm.ui.AktenFehlerNummerEnum.AkteNichtAngelegt
+                    Case Global.galvolin.stm.ui.AktenFehlerNummerEnum.NoError
+                    Case Global.galvolin.stm.ui.AktenFehlerNummerEnum.AkteNichtAngelegt
                         Tools.EA_DeBug("AktennummerGeaendert", "DMSDocumentSaveDialogArchive", "AKTE NICHT ANGELEGT")
                         SetAkte(String.Empty)
 
-                    Case stm.ui.AktenFehlerNummerEnum.AktenNummerLeer, stm.ui.AktenFehlerNummerEnum.AkteVorhanden
+                    Case Global.galvolin.stm.ui.AktenFehlerNummerEnum.AktenNummerLeer, Global.galvolin.stm.ui.AktenFehlerNummerEnum.AkteVorhanden
                         m_DMSDocumentFields_Intern.Akte.Akte = AktNummer.Aktennummer
                         m_DMSDocumentFields_Intern.Sachbearbeiter = m_DMSDocumentFields_Intern.Akte.AktenSachbearbeiter
 
@@ -139,7 +139,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
 
                     Case Else
                         ' Die Akte ist OK, nur eine ungültige Benutzeraktennummer >>> nicht löschen!
-                        If AktNummer.AktenFehlerNummer <> stm.ui.AktenFehlerNummerEnum.TreeRechercheFehler OrElse Not DMSData.Aktennummer.IstBenutzerAkte(AktNummer.Aktennummer) Then
+                        If AktNummer.AktenFehlerNummer <> Global.galvolin.stm.ui.AktenFehlerNummerEnum.TreeRechercheFehler OrElse Not DMSData.Aktennummer.IstBenutzerAkte(AktNummer.Aktennummer) Then
                             SetAkte(String.Empty)
                         End If
 
@@ -166,7 +166,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
 
                 lblAktenKurzBez.Text = m_DMSDocumentFields_Intern.Akte.AktenKurzInfo
                 ToolTip1.SetToolTip(lblAktenKurzBez, lblAktenKurzBez.Text)
-                AktNummer.ToolTipformat = stm.ui.TooltipFormatEnum.TooltipFormatText
+                AktNummer.ToolTipformat = Global.galvolin.stm.ui.TooltipFormatEnum.TooltipFormatText
 
                 SetAkte(AktNummer.Aktennummer)
                 lblUnterordner.Enabled = EaTreeCombo1.Enabled
@@ -176,7 +176,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
                 End If
 
                 Select Case AktNummer.AktenFehlerNummer
-                    Case stm.ui.AktenFehlerNummerEnum.AktenNummerLeer, stm.ui.AktenFehlerNummerEnum.AkteVorhanden
+                    Case Global.galvolin.stm.ui.AktenFehlerNummerEnum.AktenNummerLeer, Global.galvolin.stm.ui.AktenFehlerNummerEnum.AkteVorhanden
                     Case Else
                         lblInfo.Visible = False
                 End Select
@@ -264,7 +264,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
             bReturn = True
         Else
             Select Case AktNummer.AktenFehlerNummer
-                Case stm.ui.AktenFehlerNummerEnum.NoError, stm.ui.AktenFehlerNummerEnum.AkteVorhanden
+                Case Global.galvolin.stm.ui.AktenFehlerNummerEnum.NoError, Global.galvolin.stm.ui.AktenFehlerNummerEnum.AkteVorhanden
                     bReturn = True
             End Select
         End If

@@ -53,10 +53,12 @@ Friend Module Extensions
 
     End Function
 
+    <Extension>
     Public Function IsEmpty(s As String) As Boolean
         Return String.IsNullOrEmpty(s)
     End Function
 
+    <Extension>
     Public Function IsNotEmpty(s As String) As Boolean
         Return Not String.IsNullOrEmpty(s)
     End Function

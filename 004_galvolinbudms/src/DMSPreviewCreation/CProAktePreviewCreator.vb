@@ -487,7 +487,7 @@ Public Class CProAktePreviewCreator
             Dim tmpFiles = New LinkedList(Of String)
 
             ' Im Datenquellen-Ordner existiert keine PDF-Datei und muss neu erstellt werden
-            Dim tmpPdfFile = General.FileSystem.GetTempFile(".pdf", "CAP4_")
+            Dim tmpPdfFile = Global.galvolin.common.out.General.FileSystem.GetTempFile(".pdf", "CAP4_")
             tmpFiles.AddLast(tmpPdfFile)
             Dim errorMessage = "Das Dokument existiert nicht."
             Try
@@ -504,7 +504,7 @@ Public Class CProAktePreviewCreator
                 End If
             Finally
                 For Each item In tmpFiles
-                    General.FileSystem.KillFile(item, False)
+                    Global.galvolin.common.out.General.FileSystem.KillFile(item, False)
                 Next
             End Try
 
@@ -676,7 +676,7 @@ Public Class CProAktePreviewCreator
                                     ' threw.
                                     If Not String.IsNullOrEmpty(tmpPdfFilePath) Then
                                         ' Kopie der PDF-Datei löschen. 14.05.2014
-                                        General.FileSystem.KillFile(tmpPdfFilePath, False)
+                                        Global.galvolin.common.out.General.FileSystem.KillFile(tmpPdfFilePath, False)
                                     End If
                                 End Try
 
@@ -737,7 +737,7 @@ Public Class CProAktePreviewCreator
                 Finally
                     ' Sofort nach Konvertierung löschen. 14.03.2014
                     If Not String.IsNullOrEmpty(dmsFilePath) Then
-                        General.FileSystem.KillFile(dmsFilePath, False)
+                        Global.galvolin.common.out.General.FileSystem.KillFile(dmsFilePath, False)
                     End If
                 End Try
             Finally

@@ -317,7 +317,7 @@ Partial Public Class DMSDocument
                 _tracer.logErr(ex)
             Finally
                 If tmpFile IsNot Nothing Then
-                    General.FileSystem.KillFile(tmpFile, False)
+                    Global.galvolin.common.out.General.FileSystem.KillFile(tmpFile, False)
                 End If
             End Try
         End If
@@ -361,7 +361,7 @@ Partial Public Class DMSDocument
         Finally
             ' Only archive copies are listed, so a preview outside the archive is never deleted.
             For Each sf As String In lstTmpFiles2Kill
-                General.FileSystem.KillFile(sf, False)
+                Global.galvolin.common.out.General.FileSystem.KillFile(sf, False)
             Next
         End Try
     End Sub
@@ -613,12 +613,12 @@ Partial Public Class DMSDocument
                             End Try
                             ' The target is removed first because File.Move does not overwrite an
                             ' existing file.
-                            General.FileSystem.KillFile(fileToEmbedInto, True)
+                            Global.galvolin.common.out.General.FileSystem.KillFile(fileToEmbedInto, True)
                             File.Move(tmpResult, fileToEmbedInto)
                         Finally
                             ' After a successful move the temp file is already gone; this only
                             ' cleans up after a failure.
-                            General.FileSystem.KillFile(tmpResult, False)
+                            Global.galvolin.common.out.General.FileSystem.KillFile(tmpResult, False)
                         End Try
                     End If
                 End If

@@ -529,7 +529,7 @@ Namespace Data
                 Dim shouldSetReceiptStampOnPdf As Boolean = Me.Eingangsdatum.HasValue AndAlso Me.Eingangsstempel
 
                 If shouldSetConfidentialStampOnPdf OrElse shouldSetReceiptStampOnPdf Then
-                    Dim randomTempFile As String = General.FileSystem.GetTempFile(".pdf", "EEB")
+                    Dim randomTempFile As String = Global.galvolin.common.out.General.FileSystem.GetTempFile(".pdf", "EEB")
 
                     Try
                         Using stamped As IExistingPDFFileDocument = GeneralPDFLib.CreateExistingPDFFileDocumentInstance()
@@ -558,7 +558,7 @@ Namespace Data
                         If File.Exists(randomTempFile) Then
                             ' The target is deleted first because File.Move fails when the
                             ' destination already exists.
-                            General.FileSystem.KillFile(sTmpPDFFileToSubtitute, False)
+                            Global.galvolin.common.out.General.FileSystem.KillFile(sTmpPDFFileToSubtitute, False)
                             File.Move(randomTempFile, sTmpPDFFileToSubtitute)
 
                         End If

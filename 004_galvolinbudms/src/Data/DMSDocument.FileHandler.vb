@@ -299,7 +299,7 @@ Partial Public Class DMSDocument
                                 ' The original is copied under its own file name into a separate
                                 ' temp folder so the attachment carries the document's name. If
                                 ' the folder cannot be deleted now, it is removed at process end.
-                                Dim pathIsolate = General.FileSystem.GetTempDir(".GetPDFwND", "")
+                                Dim pathIsolate = Global.galvolin.common.out.General.FileSystem.GetTempDir(".GetPDFwND", "")
 
                                 Try
                                     Dim fl As String = StringExtensions.CombinePath(pathIsolate, Path.GetFileName(Dateiname))
@@ -310,7 +310,7 @@ Partial Public Class DMSDocument
                                     Try
                                         Directory.Delete(pathIsolate, True)
                                     Catch ex As Exception
-                                        General.FileSystem.KillDirectoryOnProcessEnd(pathIsolate)
+                                        Global.galvolin.common.out.General.FileSystem.KillDirectoryOnProcessEnd(pathIsolate)
                                     End Try
                                 End Try
                             End If

@@ -536,11 +536,11 @@ Partial Public Class DMSDocument
 
     Public Shared Function mergeXFDFAttrFilesTo(ByVal sOrgPDFFile As String, ByVal lstAttrFiles As IEnumerable(Of String), ByVal sDestXFDFFile As String) As String
         Dim sResult As String = Nothing
-        Dim sTempFile As String = General.FileSystem.GetTempFile(".pdf", "annot")
+        Dim sTempFile As String = Global.galvolin.common.out.General.FileSystem.GetTempFile(".pdf", "annot")
         ' The temp file is deleted first, so its existence afterwards means at least one merge was
         ' saved. If every attribute file fails, Nothing is returned and the destination stays
         ' untouched.
-        General.FileSystem.KillFile(sTempFile, False)
+        Global.galvolin.common.out.General.FileSystem.KillFile(sTempFile, False)
         ' Each pass reopens the result of the previous one, so annotations accumulate: the first
         ' pass reads the original PDF, later passes read the temp file.
         Dim sSourceFile As String = sOrgPDFFile
@@ -562,7 +562,7 @@ Partial Public Class DMSDocument
         End Using
         If File.Exists(sTempFile) Then
             ' File.Move throws when the target exists, so the old destination is removed first.
-            General.FileSystem.KillFile(sDestXFDFFile, False)
+            Global.galvolin.common.out.General.FileSystem.KillFile(sDestXFDFFile, False)
             File.Move(sTempFile, sDestXFDFFile)
             sResult = sDestXFDFFile
         End If
@@ -601,7 +601,7 @@ Partial Public Class DMSDocument
             lstXFDFFiles.Clear()
             lstXFDFFiles = Nothing
             For Each sTempFile As String In lstTempFiles
-                General.FileSystem.KillFile(sTempFile, False)
+                Global.galvolin.common.out.General.FileSystem.KillFile(sTempFile, False)
             Next
         End Try
         _tracer.logInfo("Result: {0}", sResult.RANoNothing())

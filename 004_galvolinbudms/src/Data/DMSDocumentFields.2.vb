@@ -172,7 +172,7 @@ Namespace Data
       If _dicAttributeFileTmp.ContainsKey(eType) Then
         sOldFile = _dicAttributeFileTmp(eType)
         If sOldFile.ToLower <> sAttrFile.RANoNothing.ToLower AndAlso _hashAttrFileAutoDelete.Contains(eType) Then
-          General.FileSystem.KillFile(_dicAttributeFileTmp(eType), False)
+          Global.galvolin.common.out.General.FileSystem.KillFile(_dicAttributeFileTmp(eType), False)
           _hashAttrFileAutoDelete.Remove(eType)
         End If
         _dicAttributeFileTmp(eType) = sAttrFile
@@ -210,7 +210,7 @@ Namespace Data
           ' If deleting the file throws, the error is only logged and the entry stays registered.
           Dim bAutoDelete As Boolean = _hashAttrFileAutoDelete.Contains(eType)
           If bAutoDelete Then
-            General.FileSystem.KillFile(_dicAttributeFileTmp(eType), False)
+            Global.galvolin.common.out.General.FileSystem.KillFile(_dicAttributeFileTmp(eType), False)
             _hashAttrFileAutoDelete.Remove(eType)
           End If
           _theTrace.logInfo("eType: {0}, AttrFile: {1}, AutoDelete: {2}", eType, _dicAttributeFileTmp(eType).RANoNothing, bAutoDelete)
@@ -244,7 +244,7 @@ Namespace Data
       If _dicAttributeFileTmp IsNot Nothing Then
         For Each eType As DMSDocument.TAttributeFileType In _dicAttributeFileTmp.Keys
           If _hashAttrFileAutoDelete.Contains(eType) Then
-            General.FileSystem.KillFile(_dicAttributeFileTmp(eType), False)
+            Global.galvolin.common.out.General.FileSystem.KillFile(_dicAttributeFileTmp(eType), False)
           End If
         Next
         _dicAttributeFileTmp.Clear()

@@ -137,7 +137,7 @@ Public Class DMSForms
     ''' Starten des ePostfach
     ''' </summary>
     Public Shared Function ShowEPostfach() As Boolean
-        General.FileSystem.StartExecutableInSpoonEnvironment(Path.Combine(RARuntime.Instance.RAPlatz.sExePath, "32eawin.exe"), "", False)
+        Global.galvolin.common.out.General.FileSystem.StartExecutableInSpoonEnvironment(Path.Combine(RARuntime.Instance.RAPlatz.sExePath, "32eawin.exe"), "", False)
         Return True
     End Function
 
@@ -146,7 +146,7 @@ Public Class DMSForms
     '''  Parameter: /S: 'Suchstring - /A: 'Aktennummer
     ''' </summary>
     Private Shared Function StartDMS(ByVal sParameter As String) As Boolean
-        General.FileSystem.StartExecutableInSpoonEnvironment(Path.Combine(RARuntime.Instance.RAPlatz.sExePath, "32eloakt.exe"), sParameter, False)
+        Global.galvolin.common.out.General.FileSystem.StartExecutableInSpoonEnvironment(Path.Combine(RARuntime.Instance.RAPlatz.sExePath, "32eloakt.exe"), sParameter, False)
         Return True
     End Function
 

@@ -1456,7 +1456,7 @@ Namespace Data.DataSources
 
         Friend Overridable Function ReplaceARFileEx1(doc As DMSDocumentFields, sFilename As String, sDestARFile As String, bWithVersioning As Boolean) As String
             'ar-File ersetzen
-            Dim tmpFile As String = General.FileSystem.GetTempFile(Path.GetExtension(sFilename), "CTA")
+            Dim tmpFile As String = Global.galvolin.common.out.General.FileSystem.GetTempFile(Path.GetExtension(sFilename), "CTA")
             Try
                 ' Only a temp copy of the source is encrypted, so the caller's file stays as it
                 ' was. The Finally always deletes the temp copy.
@@ -1471,7 +1471,7 @@ Namespace Data.DataSources
                 End If
 
             Finally
-                General.FileSystem.KillFile(tmpFile, False)
+                Global.galvolin.common.out.General.FileSystem.KillFile(tmpFile, False)
             End Try
         End Function
 
@@ -1529,7 +1529,7 @@ Namespace Data.DataSources
             ' _ReplaceARFile_WithVersioning.
             If Not String.IsNullOrEmpty(ltvDestinationSourceFile) Then absoluteARDestSourceFilePath = GetNextVersionFileOf(ltvDestinationSourceFile)
             Dim tmpFileInAR As String = absoluteARDestSourceFilePath & _AR_TEMP_COPY_SUFFIX
-            General.FileSystem.KillFileOnProcessEnd(tmpFileInAR)
+            Global.galvolin.common.out.General.FileSystem.KillFileOnProcessEnd(tmpFileInAR)
             IoFile.Copy(AbsoluteARSourceFilePath, tmpFileInAR, True)
 
             While True
@@ -1569,7 +1569,7 @@ Namespace Data.DataSources
             ' is therefore written under a new name.
             If Not String.IsNullOrEmpty(ltv) Then sDestinationFile = GetNextVersionFileOf(ltv)
             Dim tmpFileInAR As String = sDestinationFile & _AR_TEMP_COPY_SUFFIX
-            General.FileSystem.KillFileOnProcessEnd(tmpFileInAR)
+            Global.galvolin.common.out.General.FileSystem.KillFileOnProcessEnd(tmpFileInAR)
             ' The data goes to a temp file beside the target and is then moved, so no reader sees
             ' a half-written version. KillFileOnProcessEnd removes the temp file if the move never
             ' happens.

@@ -45,7 +45,7 @@ Namespace Data.DataSources
 
                         If bIgnorePool = False Then
                             sql.Append(" And (Pool=@Pool)")
-                            AddNewParameter(nCommand.Parameters, "@Pool", Data.DbType.String, , , , , sPool)
+                            AddNewParameter(nCommand.Parameters, "@Pool", DbType.String, , , , , sPool)
                         End If
 
                         ' Date.MinValue means no lower bound. The time part is dropped so the
@@ -56,7 +56,7 @@ Namespace Data.DataSources
                             ' becomes "yyyy-MM-ddT00:00:00.000".
                             sql.Append(" And (Version>=@Von)")
                             '[D7-1084] Add parameter in custom format fix
-                            AddNewParameter(nCommand.Parameters, "@Von", Data.DbType.String, , , , , DateToSqlDBStringDate(documentDateFrom))
+                            AddNewParameter(nCommand.Parameters, "@Von", DbType.String, , , , , DateToSqlDBStringDate(documentDateFrom))
                         End If
                         ' Both Date.MinValue and Date.MaxValue mean no upper bound.
                         If documentDateTo > Date.MinValue AndAlso documentDateTo < Date.MaxValue Then
@@ -65,7 +65,7 @@ Namespace Data.DataSources
                             documentDateTo = documentDateTo.Date + TimeSpan.FromHours(23.9)
                             sql.Append(" And (Version<@Bis)")
                             '[D7-1084] Add parameter in custom format fix
-                            AddNewParameter(nCommand.Parameters, "@Bis", Data.DbType.String, , , , , DateToSqlDBStringDate(documentDateTo))
+                            AddNewParameter(nCommand.Parameters, "@Bis", DbType.String, , , , , DateToSqlDBStringDate(documentDateTo))
                         End If
                         ' A non-empty source list replaces the negative-Quelle filter. Only the
                         ' mapped codes match, written into the SQL text as Int16 numbers, whatever
@@ -85,7 +85,7 @@ Namespace Data.DataSources
                             Dim sbNames As New List(Of String)(SBFilter.Length)
                             For i As Integer = 0 To SBFilter.Length - 1
                                 sbNames.Add($"@SB{i}")
-                                AddNewParameter(nCommand.Parameters, $"@SB{i}", Data.DbType.String, , , , , SBFilter(i))
+                                AddNewParameter(nCommand.Parameters, $"@SB{i}", DbType.String, , , , , SBFilter(i))
                             Next
                             sql.Append(String.Format(" And (Sachbearb in ({0}))", String.Join(",", sbNames)))
                         End If
@@ -125,7 +125,7 @@ Namespace Data.DataSources
                             End If
                             sql += ";"
                             .CommandText = sql
-                            AddNewParameter(nCommand.Parameters, "@Pool", Data.DbType.String, , , , , sPool)
+                            AddNewParameter(nCommand.Parameters, "@Pool", DbType.String, , , , , sPool)
                             .CommandType = CommandType.Text
                         End With
                         Dim ret As New List(Of String)(250)
@@ -163,7 +163,7 @@ Namespace Data.DataSources
                             Dim sql As String = GetPostkorbSQL(SBFilter IsNot Nothing AndAlso SBFilter.Length > 0,
                                                                dateFrom.HasValue AndAlso dateFrom.HasValue AndAlso dateTo.HasValue AndAlso dateTo.HasValue,
                                                                Not UserIds.IsNullOrEmpty(), akte IsNot Nothing)
-                            AddNewParameter(nCommand.Parameters, "@Pool", Data.DbType.String, 50, , "Pool", DataRowVersion.Original, sPool)
+                            AddNewParameter(nCommand.Parameters, "@Pool", DbType.String, 50, , "Pool", DataRowVersion.Original, sPool)
 
                             If Not UserIds.IsNullOrEmpty Then
                                 ' GetPostkorbSQL emits "ART=@PKBen" with a single placeholder.
@@ -176,7 +176,7 @@ Namespace Data.DataSources
                                 sql = sql.Replace("=@PKBen", $" IN ({String.Join(",", Enumerable.Range(0, UserIds.Count).Select(Function(item) $"@PKBen{item}"))})")
                                 Dim i As Long = 0
                                 For Each item In UserIds
-                                    AddNewParameter(nCommand.Parameters, $"@PKBen{i}", Data.DbType.Int32, , , , , item)
+                                    AddNewParameter(nCommand.Parameters, $"@PKBen{i}", DbType.Int32, , , , , item)
                                     i += 1
                                 Next
                             End If
@@ -186,9 +186,9 @@ Namespace Data.DataSources
                             ' values; a single bound is ignored.
                             If dateFrom.HasValue AndAlso dateFrom.HasValue AndAlso dateTo.HasValue AndAlso dateTo.HasValue Then
                                 dateFrom = dateFrom.Value.Date
-                                AddNewParameter(nCommand.Parameters, "@Von", Data.DbType.Date, , , , , dateFrom.Value.Date)
+                                AddNewParameter(nCommand.Parameters, "@Von", DbType.Date, , , , , dateFrom.Value.Date)
                                 dateTo = dateTo.Value.Date + TimeSpan.FromHours(23.9)
-                                AddNewParameter(nCommand.Parameters, "@Bis", Data.DbType.Date, , , , , dateTo.Value.Date)
+                                AddNewParameter(nCommand.Parameters, "@Bis", DbType.Date, , , , , dateTo.Value.Date)
                             End If
 
                             ' Replaces {SBFILTER} with "@SB0,@SB1,..." and binds each name. The
@@ -201,15 +201,15 @@ Namespace Data.DataSources
                                     If i < SBFilter.Length - 1 Then
                                         sbparas.Append(",")
                                     End If
-                                    AddNewParameter(nCommand.Parameters, psname, Data.DbType.String, , , , , SBFilter(i))
+                                    AddNewParameter(nCommand.Parameters, psname, DbType.String, , , , , SBFilter(i))
                                 Next
                                 sql = sql.Replace("{SBFILTER}", sbparas.ToString())
                             End If
 
                             If akte IsNot Nothing Then
-                                AddNewParameter(nCommand.Parameters, "@AktenNr", Data.DbType.Int32, 0, , "AktenNr", DataRowVersion.Original, akte.Nummer)
-                                AddNewParameter(nCommand.Parameters, "@Jahrgang", Data.DbType.Int16, 0, , "Jahrgang", DataRowVersion.Original, akte.Jahrgang2)
-                                AddNewParameter(nCommand.Parameters, "@UAkte", Data.DbType.Int32, 0, , "UAkte", DataRowVersion.Original, akte.UnterAkte)
+                                AddNewParameter(nCommand.Parameters, "@AktenNr", DbType.Int32, 0, , "AktenNr", DataRowVersion.Original, akte.Nummer)
+                                AddNewParameter(nCommand.Parameters, "@Jahrgang", DbType.Int16, 0, , "Jahrgang", DataRowVersion.Original, akte.Jahrgang2)
+                                AddNewParameter(nCommand.Parameters, "@UAkte", DbType.Int32, 0, , "UAkte", DataRowVersion.Original, akte.UnterAkte)
                             End If
 
 
@@ -326,14 +326,14 @@ Namespace Data.DataSources
                                                                dateFrom.HasValue AndAlso dateFrom.HasValue AndAlso dateTo.HasValue AndAlso dateTo.HasValue,
                                                                False,
                                                                akte IsNot Nothing, bBenutzerFilter)
-                            If bBenutzerFilter Then AddNewParameter(nCommand.Parameters, "@PKBen", Data.DbType.Int32, , , , , benutzerNummer)
-                            AddNewParameter(nCommand.Parameters, "@Pool", Data.DbType.String, 50, , "Pool", DataRowVersion.Original, sPool)
+                            If bBenutzerFilter Then AddNewParameter(nCommand.Parameters, "@PKBen", DbType.Int32, , , , , benutzerNummer)
+                            AddNewParameter(nCommand.Parameters, "@Pool", DbType.String, 50, , "Pool", DataRowVersion.Original, sPool)
 
                             If dateFrom.HasValue AndAlso dateFrom.HasValue AndAlso dateTo.HasValue AndAlso dateTo.HasValue Then
                                 dateFrom = dateFrom.Value.Date
                                 dateTo = dateTo.Value.Date + TimeSpan.FromHours(23.9)
-                                AddNewParameter(nCommand.Parameters, "@Von", Data.DbType.Date, , , , , dateFrom.Value.Date)
-                                AddNewParameter(nCommand.Parameters, "@Bis", Data.DbType.Date, , , , , dateTo.Value.Date)
+                                AddNewParameter(nCommand.Parameters, "@Von", DbType.Date, , , , , dateFrom.Value.Date)
+                                AddNewParameter(nCommand.Parameters, "@Bis", DbType.Date, , , , , dateTo.Value.Date)
                             End If
 
                             If SBFilter IsNot Nothing AndAlso SBFilter.Length > 0 Then
@@ -344,15 +344,15 @@ Namespace Data.DataSources
                                     If i < SBFilter.Length - 1 Then
                                         sbparas.Append(",")
                                     End If
-                                    AddNewParameter(nCommand.Parameters, psname, Data.DbType.String, , , , , SBFilter(i))
+                                    AddNewParameter(nCommand.Parameters, psname, DbType.String, , , , , SBFilter(i))
                                 Next
                                 sql = sql.Replace("{SBFILTER}", sbparas.ToString())
                             End If
 
                             If akte IsNot Nothing Then
-                                AddNewParameter(nCommand.Parameters, "@AktenNr", Data.DbType.Int32, 0, , "AktenNr", DataRowVersion.Original, akte.Nummer)
-                                AddNewParameter(nCommand.Parameters, "@Jahrgang", Data.DbType.Int16, 0, , "Jahrgang", DataRowVersion.Original, akte.Jahrgang2)
-                                AddNewParameter(nCommand.Parameters, "@UAkte", Data.DbType.Int32, 0, , "UAkte", DataRowVersion.Original, akte.UnterAkte)
+                                AddNewParameter(nCommand.Parameters, "@AktenNr", DbType.Int32, 0, , "AktenNr", DataRowVersion.Original, akte.Nummer)
+                                AddNewParameter(nCommand.Parameters, "@Jahrgang", DbType.Int16, 0, , "Jahrgang", DataRowVersion.Original, akte.Jahrgang2)
+                                AddNewParameter(nCommand.Parameters, "@UAkte", DbType.Int32, 0, , "UAkte", DataRowVersion.Original, akte.UnterAkte)
                             End If
 
                             .CommandText = sql

@@ -479,7 +479,7 @@ Namespace Data.DataSources
             Dim sPath As String = IO.Path.Combine(DMSArchivPath, DataArchivRelativeSubDir)
             Dim sDelFiles() = {"ftidxstart", "ftdefectindicator.restart", "ftdefectindicator", "ftdefectindicator.pause", "vtmaxrecord.txt", "currentrecord.txt", "lastrecord.txt"}
             For Each sDelFile In sDelFiles
-                General.FileSystem.KillFile(IO.Path.Combine(sPath, sDelFile), False)
+                Global.galvolin.common.out.General.FileSystem.KillFile(IO.Path.Combine(sPath, sDelFile), False)
             Next
             'now create a textfile to siplay, that fulltext was resetet
             Try
