@@ -8,6 +8,8 @@ Namespace Data.Fulltext
   Public Enum FullTextResult
     Success
     NotReady
+    Succeeded = Success
+    None = NotReady
   End Enum
 
   Public Interface IFullTextEngine
