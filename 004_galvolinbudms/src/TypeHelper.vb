@@ -1,5 +1,5 @@
 Imports System.Reflection
-Imports Selvolio.EAkte.WebAkte.HelperServiceInterfaces
+Imports Selvolio.EAkte.WebAkte.HelperServiceInterfaces.DataContracts
 
 ''' <summary>
 ''' Copies values between the WebAkte data contracts and the DMS's own classes of the same shape:
