@@ -2383,7 +2383,7 @@ Namespace Data
 
                 ds.Rollback()
 
-                Throw New Exceptions.RADMSException("Fehler beim Speichern der E-Akte Dokumentenliste.", ex)
+                Throw New Global.galvolin.common.contracts.Exceptions.RADMSException("Fehler beim Speichern der E-Akte Dokumentenliste.", ex)
 
             End Try
 

@@ -639,9 +639,9 @@ Namespace Data
                     ' The archive record is marked as outgoing through WebAkte, whatever the
                     ' direction of the zipped documents.
                     doc.DKSVonAnObject = New CDKSVonAnValue(
-                        New Business.Generic.Output.CDKSWeg(TEnumDKSWeg.WebAkte),
-                        New Business.Generic.Output.CDKSRichtung(EingangAusgangModi.Ausgang),
-                        New Business.Generic.Output.CDKSKuerzel())
+                        New CDKSWeg(TEnumDKSWeg.WebAkte),
+                        New CDKSRichtung(EingangAusgangModi.Ausgang),
+                        New CDKSKuerzel())
                     doc.Save()
                     newDoc = New DMSDocumentFields(doc)
                 End Using
@@ -1746,9 +1746,9 @@ Namespace Data
 
                     ' User cases have no rubrum and give an empty string.
                     If Data.Aktennummer.IstBenutzerAkte(Akte) = False Then
-                        Dim sAKTR As New stm.clsAktenroutinen
+                        Dim sAKTR As New Global.galvolin.stm.clsAktenroutinen
                         Dim stmAkte As Global.galvolin.stm.clsAkte
-                        stmAkte = sAKTR.getakte_net(Akte, CType(64, stm.clsAktenroutinen.raEnumlleseart), False)
+                        stmAkte = sAKTR.getakte_net(Akte, CType(64, Global.galvolin.stm.clsAktenroutinen.raEnumlleseart), False)
 
                         Return GetSendRubrum(stmAkte)
 

@@ -767,7 +767,7 @@ Namespace ui
             Dim strAuswahlKuerzel        As String
             Dim strKuerzel               As String
             Dim nextBet                  As Global.galvolin.stm.clsAktenbeteiligter
-            Dim nextAnsP                 As stm.clsAnsprechpartner
+            Dim nextAnsP                 As Global.galvolin.stm.clsAnsprechpartner
             Dim oAdresse                 As Global.galvolin.stm.Adresse = Nothing
             Dim strAdress                As String
             Dim lAktenTyp                As Global.galvolin.stm.clsAkte.EnumAktentyp
@@ -871,8 +871,8 @@ Namespace ui
                                         End If
                                     End If
 
-                                    If CType(oAdresse.colAnsprechpartner, List(Of stm.clsAnsprechpartner)).Count > 0 Then
-                                        For Each nextAnsP In CType(oAdresse.colAnsprechpartner, List(Of stm.clsAnsprechpartner))
+                                    If CType(oAdresse.colAnsprechpartner, List(Of Global.galvolin.stm.clsAnsprechpartner)).Count > 0 Then
+                                        For Each nextAnsP In CType(oAdresse.colAnsprechpartner, List(Of Global.galvolin.stm.clsAnsprechpartner))
                                             If nextAnsP.E_Mail.IsNotEmpty AndAlso Not arrEmail.Contains(nextAnsP.E_Mail) Then
                                                 lMandantenAnz += 1
                                                 ' Slot 1 already exists, and each further e-mail

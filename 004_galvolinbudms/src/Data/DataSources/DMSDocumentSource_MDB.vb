@@ -265,7 +265,7 @@ Namespace Data.DataSources
                         oTrace.Trace(XPtraceSysDebug.Debug, "GetMDBCopy", ioEx.Message)
                         If x.Equals(.iConnectionTimeout) OrElse
                             ExternCalls.ShouldStopCurrentOperation(1000) Then
-                            Throw New Exceptions.RADMSException("Fehler beim Versuch eine Datenbankkopie zu erstellen", ioEx)
+                            Throw New Global.galvolin.common.contracts.Exceptions.RADMSException("Fehler beim Versuch eine Datenbankkopie zu erstellen", ioEx)
                         End If
                     End Try
                 Next
@@ -299,7 +299,7 @@ Namespace Data.DataSources
             ' sError is set only when a job reports it cannot execute. An empty reason throws
             ' nothing.
             If Not String.IsNullOrEmpty(sError) Then
-                Throw New Exceptions.RADMSException(String.Concat("Beim Versuch eine Kopie der Datenbank zu erstellen ist ein Fehler aufgetreten: ", sError))
+                Throw New Global.galvolin.common.contracts.Exceptions.RADMSException(String.Concat("Beim Versuch eine Kopie der Datenbank zu erstellen ist ein Fehler aufgetreten: ", sError))
             End If
 
         End Sub

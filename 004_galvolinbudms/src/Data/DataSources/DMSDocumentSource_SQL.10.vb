@@ -212,7 +212,7 @@ Partial Friend Class DMSDocumentSource_SQL
         Trace(oTrace, XPtraceSysDebug.FunctionIn, "QueryDocuments", "by DocumentsSearchOptions")
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand()
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
 
                     Dim mainCMD As String = "SELECT * FROM tblElo_Aktenarchiv WHERE "
 
@@ -349,7 +349,7 @@ Partial Friend Class DMSDocumentSource_SQL
         Trace(oTrace, XPtraceSysDebug.FunctionIn, "QueryDocumentRecordIDs", "by DMSModes,Akte")
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand()
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
 
                     Dim bIncludeDeletedDocs As Boolean = (Me.Modeflags And ModeFlagsEnum.IncludeDeletedDocs) = ModeFlagsEnum.IncludeDeletedDocs
                     Dim bIgnorePool As Boolean = (Me.Modeflags And ModeFlagsEnum.IgnorePool) = ModeFlagsEnum.IgnorePool
@@ -461,7 +461,7 @@ Partial Friend Class DMSDocumentSource_SQL
 
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand()
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
 
                     Dim bIncludeDeletedDocs As Boolean = (Me.Modeflags And ModeFlagsEnum.IncludeDeletedDocs) = ModeFlagsEnum.IncludeDeletedDocs
                     Dim bIgnorePool As Boolean = (Me.Modeflags And ModeFlagsEnum.IgnorePool) = ModeFlagsEnum.IgnorePool
@@ -542,7 +542,7 @@ Partial Friend Class DMSDocumentSource_SQL
 
             Dim akten = New List(Of Aktennummer)
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand
                     With cmd
                         .Parameters.Clear()
 
@@ -589,7 +589,7 @@ Partial Friend Class DMSDocumentSource_SQL
         Tracer.funcIn("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.get_Akte(False))
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand()
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
 
                     Dim sSQL As String
 

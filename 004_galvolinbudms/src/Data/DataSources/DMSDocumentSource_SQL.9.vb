@@ -337,7 +337,7 @@ Namespace Data.DataSources
                 Return iCntFields
             Catch ex As Exception
                 ErrorMessage(ex, True)
-                Throw New Exceptions.RADMSException(ex.Message, ex)
+                Throw New Global.galvolin.common.contracts.Exceptions.RADMSException(ex.Message, ex)
             Finally
                 Trace(oTrace, XPtraceSysDebug.scope_funcOut, "tblElo_Aktenarchiv_GetData")
             End Try

@@ -342,7 +342,7 @@ Namespace Data.HelperServiceClient
             ' sFilenames must not be Nothing. It is turned into an array before the call.
             Dim res = CreateWebAkteFunctionsClient().GetAllowedDocumentFormats(webakteAttr, sXML, sFilenames.ToArray())
             If res IsNot Nothing Then
-                Return TypeHelper.CreateWebAkteResults3(Of WebAkteAttributes, [Integer], WebAkteAttributes)(res.Attributes, res.[Data])
+                Return TypeHelper.CreateWebAkteResults3(Of WebAkteAttributes, Integer, WebAkteAttributes)(res.Attributes, res.[Data])
             End If
             Return Nothing
         End Function

@@ -64,7 +64,7 @@ Namespace Data.Maintainance.General
             ' ----------------------------------------------------------------------------------------
             ' Dieser Dienst kann nicht parallel zur Migration laufen
             ' ----------------------------------------------------------------------------------------
-            Using objMutex As New Locks.FileLock(GetLockFile)
+            Using objMutex As New Global.galvolin.common.out.Locks.FileLock(GetLockFile)
                If objMutex.Lock Then
                   objMutex.Unlock()
                Else
@@ -134,7 +134,7 @@ Namespace Data.Maintainance.General
 
          ' This is the same lock file CanExecute probes. Without the lock the job does nothing,
          ' records REASON and returns False.
-         Using objMutex As New Locks.FileLock(GetLockFile)
+         Using objMutex As New Global.galvolin.common.out.Locks.FileLock(GetLockFile)
             If objMutex.Lock Then
                Try
                   Return workerProc()

@@ -675,7 +675,7 @@ repairDuplicates:
                 ' below never sees a repeated key.
                 Dim query = "SELECT Nr, COUNT(Nr) as Anzahl FROM tblelo_aktenarchiv GROUP BY Nr HAVING (COUNT(Nr) > 1)"
 
-                Using cmdCreator As SQL.IConnectionCreator = _dataSource.CreatConnectionCreator
+                Using cmdCreator As Global.galvolin.bu.dms.Data.DataSources.SQL.IConnectionCreator = _dataSource.CreatConnectionCreator
                     Using dbCmd As DbCommand = cmdCreator.CreateCommand
                         dbCmd.CommandText = query
                         dbCmd.CommandType = CommandType.Text
@@ -1415,7 +1415,7 @@ repairDuplicates:
                     resavedDoc.Akte.Nummer, resavedDoc.Akte.Jahrgang2, resavedDoc.Akte.UnterAkte, resavedDoc.OrdnerID.RAToInteger, dupinfo.RecordID)
                 Dim lKidListRecIDs As New List(Of Integer)
 
-                Using cmdCreator As SQL.IConnectionCreator = _dataSource.CreatConnectionCreator
+                Using cmdCreator As Global.galvolin.bu.dms.Data.DataSources.SQL.IConnectionCreator = _dataSource.CreatConnectionCreator
                     Using dbCmd As DbCommand = cmdCreator.CreateCommand
                         dbCmd.CommandType = CommandType.Text
                         dbCmd.CommandTimeout = Main.Settings.iCommandTimeout
@@ -1553,7 +1553,7 @@ repairDuplicates:
 
             '-------------- Anfang Tracing
             _tracer.funcIn("Ursprung: {0}, Neu: {1}", dupinfo.RecordID, resavedDoc.RecordID)
-            Dim cmdReader As SQL.IConnectionCreator = Nothing
+            Dim cmdReader As Global.galvolin.bu.dms.Data.DataSources.SQL.IConnectionCreator = Nothing
             Try
                 Dim bHasWebAkte = False
                 bHasWebAkte = resavedDoc.WebAkte <> DMSDocumentFields.StatusWebAkte.Keine
