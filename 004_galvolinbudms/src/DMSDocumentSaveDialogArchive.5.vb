@@ -20,7 +20,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
                 Case Global.galvolin.stm.ui.AktenFehlerNummerEnum.AkteVorhanden, Global.galvolin.stm.ui.AktenFehlerNummerEnum.AktenNummerLeer
                 Case Else
                     Dim sFehler As String = AktNummer.AktenFehlerText
-                    RARuntime.Instance.RAMsgBoxEx(sFehler, vbOKOnly, Settings.DMSCaption, "", 0)
+                    RARuntime.Instance.RAMsgBoxEx(sFehler, vbOKOnly, Main.Settings.DMSCaption, "", 0)
                     AktNummer.Focus()
             End Select
         Else
@@ -230,7 +230,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
                                 ' The web file option needs an existing web file ID and stored
                                 ' access data, and it is not offered for a web file message.
                                 ' Without a web file, the checkbox is also cleared.
-                                pnlWebAkte.Enabled = Not IsWebAkteNachricht AndAlso _webAkteExists AndAlso Settings.WebAkteZugangdaten.Zugangsdaten_vorhanden
+                                pnlWebAkte.Enabled = Not IsWebAkteNachricht AndAlso _webAkteExists AndAlso Main.Settings.WebAkteZugangdaten.Zugangsdaten_vorhanden
                                 If Not _webAkteExists AndAlso Not IsWebAkteNachricht Then chkWebAkte.Checked = False
                             End If
                         Else
@@ -403,7 +403,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
             ' With document identification active and incomplete, nothing is stored and the dialog
             ' stays open.
             If IsDKSActive AndAlso Not CtrlDKSVonAn1.TheDKSValueObject.isFullSet Then
-                RARuntime.Instance.RAMsgBoxEx("Bitte vergeben Sie eine Dokumentenkennung!", Settings.DMSCaption, MessageBoxButtons.OK)
+                RARuntime.Instance.RAMsgBoxEx("Bitte vergeben Sie eine Dokumentenkennung!", Main.Settings.DMSCaption, MessageBoxButtons.OK)
                 bSaveRABox = False
             Else
                 SaveEAkte()
@@ -411,7 +411,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
         End If
 
         If pnlOCR.Visible Then
-            Settings.RAPutProfile(Settings.sRABenutzer, "ScanAs", cmbScanSaveFormat.Text, Settings.IniName_DP_Benutzer)
+            Main.Settings.RAPutProfile(Main.Settings.sRABenutzer, "ScanAs", cmbScanSaveFormat.Text, Main.Settings.IniName_DP_Benutzer)
         End If
 
         If bSaveRABox Then
@@ -454,10 +454,10 @@ Partial Friend Class DMSDocumentSaveDialogArchive
 
             If m_EAkteAlsText Then
                 ' Textview in Orginalgröße anzeigen.
-                Settings.RAPutProfile(Settings.sRABenutzer, "TV", "ORG", Settings(_poolpath))
+                Settings.RAPutProfile(Main.Settings.sRABenutzer, "TV", "ORG", Settings(_poolpath))
                 m_SaveFormat = EAkteDocumentType.RODTextGesamt
             Else
-                Settings.RAPutProfile(Settings.sRABenutzer, "TV", "PDF", Settings(_poolpath))
+                Settings.RAPutProfile(Main.Settings.sRABenutzer, "TV", "PDF", Settings(_poolpath))
                 m_SaveFormat = EAkteDocumentType.RODPDF
             End If
             ' When both text and PDF are requested, this format overrides the one chosen above.
@@ -472,7 +472,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
                 If cmbBenutzer.Text.RANoNothing.RALeft(3).RAToInteger(0) = 0 Then
                     If cmbBenutzer.Text.RANoNothing.ToLower.Contains("zentral") Then
                         m_DMSDocumentFields_Intern.BenPostfach = 0
-                        Settings.RAPutProfile(Settings.sRABenutzer, "VerschiebenNach", "ZPE", Settings(_poolpath))
+                        Settings.RAPutProfile(Main.Settings.sRABenutzer, "VerschiebenNach", "ZPE", Settings(_poolpath))
                         EA_DeBug("ButtonOkClick", "Postkorb: zentral")
                     Else
                         m_DMSDocumentFields_Intern.BenPostfach = -1
@@ -557,7 +557,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
             If EnumExtensions.Contains(m_DialogFlags, DMSDocumentSaveDialog.DMSDocumentSaveDialogFlags.ShowPrintControls) Then
                 ' DMSS-2511
                 If chkEMailDelete.Visible AndAlso chkEMailDelete.Checked Then
-                    Settings.RAPutProfile(Settings.sRABenutzer, "MailLoeschen", "1", Settings(_poolpath))
+                    Settings.RAPutProfile(Main.Settings.sRABenutzer, "MailLoeschen", "1", Settings(_poolpath))
                 End If
             End If
 

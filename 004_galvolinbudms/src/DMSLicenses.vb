@@ -90,7 +90,7 @@ Public Class DMSLicenses
             ' In development builds with OhneNetz set, lLizenz stays 0. The other branch ignores
             ' OhneNetz.
             If IstInEntwicklung("") Then ' Nur für alpha-Kanalversionen..
-                If (Not Settings.OhneNetz) Then
+                If (Not Main.Settings.OhneNetz) Then
                     If (EPostfach And RARuntime.Instance.RAIsRechtII((RARechteII.EPostfach))) Then
                         Dim lRCheck = RARuntime.Instance.RAReadRechteModulIni2(RARechteII.EPostfach, RARuntime.Instance.RAPlatz.sPoolPath, RARuntime.Instance.RABenutzer.lNummer)
                         lLizenz = lRCheck

@@ -45,7 +45,7 @@ Public Class DMSRights
             ' Development builds read the EPostfach rights only when running with the network and
             ' with the EPostfach license. Other builds need only the EPostfach right.
             If IstInEntwicklung("") Then ' Nur für alpha-Kanalversionen..
-                If Not Settings.OhneNetz Then
+                If Not Main.Settings.OhneNetz Then
                     If DMSLicenses.EPostfach And RARuntime.Instance.RAIsRechtII(RARechteII.EPostfach) Then
                         Dim lCheck = RARuntime.Instance.RAReadRechteModulIni2(RARechteII.EPostfach, RARuntime.Instance.RAPlatz.sPoolPath, RARuntime.Instance.RABenutzer.lNummer)
                         lLizenz = lCheck
@@ -67,13 +67,13 @@ Public Class DMSRights
             ' Both conditions are required: bit 2 of the RAEPost rights value and a non-empty
             ' Chiffre in the global DP ini.
             m_bRechtSendenAnRAEPost = ((RARuntime.Instance.RAReadRechteModulIni2(RARechteII.RAEPost, RARuntime.Instance.RAPlatz.sPoolPath, RARuntime.Instance.RABenutzer.lNummer) And 2) <> 0) _
-              And Settings.RAGetProfile("RAEPost", "Chiffre", "", Settings.IniName_DP_Global).Length > 0
+              And Main.Settings.RAGetProfile("RAEPost", "Chiffre", "", Main.Settings.IniName_DP_Global).Length > 0
 
             m_bRechtVerwalter = RARuntime.Instance.RAIsRecht(Rechtvariable.VerwalterRecht)
             m_bTresor = RARuntime.Instance.RAIsRecht(Rechtvariable.Tresor)
             m_bRechtEMail = (lRecht And 2) = 2
             ' Comparison binds tighter than Or, so Loeschen is always True when OhneNetz is set.
-            m_bRechtLöschen = (lRecht And 1) = 1 Or Settings.OhneNetz
+            m_bRechtLöschen = (lRecht And 1) = 1 Or Main.Settings.OhneNetz
         Finally
             If (clsDebug().RADebugFlag(XPtraceSysDebug.RADebugSubViewAusgaben)) Then EA_DeBug("CheckDMSLicenses")
         End Try

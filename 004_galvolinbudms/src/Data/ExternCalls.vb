@@ -397,7 +397,7 @@ Public Class ExternCalls
                             ' The entry is added before FinalDelete, so on an exception the last
                             ' entry describes the document that failed.
                             dataExportForLogging.Add(
-                                $"Computer={Environment.MachineName}, User={Settings.sRABenutzer}, " &
+                                $"Computer={Environment.MachineName}, User={Main.Settings.sRABenutzer}, " &
                                 $"ID={doc.RecordID}, " &
                                 $"Dateiname={doc.Dateiname}, Bemerkung={doc.Bemerkung}, Dateidatum={doc.Dokumentdatum}")
 
@@ -469,12 +469,12 @@ Public Class ExternCalls
     Public Shared Function canStartDMS(Optional ByVal sParam As String = "") As Integer
         Dim ret As Integer = 0
 
-        If Settings.bSQLServer Then
+        If Main.Settings.bSQLServer Then
             ret = 0 ' OK
         Else
             ' Die Programme haben Konzeptionsbedingt bei Fehlern des DMS keinen Start-/Stopp Mechanismus 
 
-            Dim sDMSArchivDir As String = Settings.sDMSArchivPath.CombinePath("ar")
+            Dim sDMSArchivDir As String = Main.Settings.sDMSArchivPath.CombinePath("ar")
             Dim sDMSArchivFile As String = sDMSArchivDir.CombinePath("aarchiv.mdb")
 
             If IO.Directory.Exists(sDMSArchivDir) Then
@@ -1107,7 +1107,7 @@ Public Class ExternCalls
     Public Shared ReadOnly Property isReadOnlyUser() As Boolean
 
         Get
-            Return Settings.IsReadOnlyUser
+            Return Main.Settings.IsReadOnlyUser
         End Get
 
     End Property
@@ -1225,7 +1225,7 @@ Public Class ExternCalls
             Using ds As DMSDocumentDataSourceBase = DMSDocumentDataSourceBase.CreateNewDefaultDataSource()
                 Using list = New DMSDocumentList(ds)
                     Dim cAkte As New Aktennummer()
-                    Dim aBenutzer = Settings.arBenutzer()
+                    Dim aBenutzer = Main.Settings.arBenutzer()
                     sGuid = sGuid.ToLower()
                     For Each b In aBenutzer
                         If Not b.Value.IsActive Then

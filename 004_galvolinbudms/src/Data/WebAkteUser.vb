@@ -45,7 +45,7 @@ Namespace Data
         Friend Property UserID As Integer = 0
         Friend Property Adresse As Integer = 0
         Friend Property Login As String = String.Empty
-        Friend Property Pool As String = Settings.sWebPool
+        Friend Property Pool As String = Main.Settings.sWebPool
         Friend Property Name As String = String.Empty
         Friend Property EMail As String = String.Empty
         Friend Property Type As WebAkteUserType = WebAkteUserType.Mandant

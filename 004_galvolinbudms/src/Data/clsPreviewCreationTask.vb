@@ -254,7 +254,7 @@ Namespace Data
                     ' The explanation text is written next to TaskRootDir each time the root is
                     ' resolved.
                     RARuntime.Instance.RAPutProfile(C_PCT_INI_SECTION, C_PCT_ROOT_DIR_INFO_INI_KEY,
-                       C_PCT_ROOT_DIR_INFO_INI_VALUE, Settings.g_sEloAktIni)
+                       C_PCT_ROOT_DIR_INFO_INI_VALUE, Main.Settings.g_sEloAktIni)
 
                     ' A local EAkte uses the temp path, so its tasks are not shared with other
                     ' workstations.
@@ -265,7 +265,7 @@ Namespace Data
                     Else
                         '-- not local <ra>\<eloakt>   Ar\PreviewCreation
                         sRootDir = RARuntime.Instance.RAGetProfile(C_PCT_INI_SECTION, C_PCT_ROOT_DIR_INI_KEY,
-                           sDefTaskRootDir, Settings.g_sEloAktIni)
+                           sDefTaskRootDir, Main.Settings.g_sEloAktIni)
 
                         ' An empty ini value falls back to the default under this workstation's
                         ' DatPath.
@@ -649,7 +649,7 @@ Namespace Data
                 RARuntime.Instance.RAPutProfileInteger(
                     C_PCT_INI_SECTION,
                     C_PCT_INI_TRIGGER_COMPLETE_KEY, 0,
-                    Settings.g_sEloAktIni)
+                    Main.Settings.g_sEloAktIni)
 
                 '- remove the trigger akte list
                 IO.File.Delete(ThePCTAktenListFile)
@@ -676,13 +676,13 @@ Namespace Data
                     C_PCT_INI_SECTION,
                     C_PCT_INI_TRIGGER_COMPLETE_KEY,
                     C_PCT_INI_TRIGGER_COMPLETE_VALUE,
-                    Settings.g_sEloAktIni)
+                    Main.Settings.g_sEloAktIni)
 
                 RARuntime.Instance.RAPutProfile(
                     C_PCT_INI_SECTION,
                     C_PCT_INI_LAST_TRIGGER_TIME_KEY,
                     Now.ToString(),
-                    Settings.g_sEloAktIni)
+                    Main.Settings.g_sEloAktIni)
 
 
             Catch ex As Exception
@@ -706,7 +706,7 @@ Namespace Data
                     C_PCT_INI_SECTION,
                     C_PCT_INI_TRIGGER_COMPLETE_KEY,
                     0,
-                    Settings.g_sEloAktIni) =
+                    Main.Settings.g_sEloAktIni) =
                     C_PCT_INI_TRIGGER_COMPLETE_VALUE
 
 
@@ -717,7 +717,7 @@ Namespace Data
                         C_PCT_INI_SECTION,
                         C_PCT_INI_LAST_TRIGGER_TIME_KEY,
                         Now.ToString(),
-                        Settings.g_sEloAktIni)
+                        Main.Settings.g_sEloAktIni)
 
                     ' A missing time key defaults to Now, which gives an age of zero and so counts
                     ' as complete. An unparseable value leaves the result as complete.

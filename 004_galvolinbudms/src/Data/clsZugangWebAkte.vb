@@ -472,9 +472,9 @@ Public Class WebAkteZugang
 
             If Me.m_WebAkte Then
                 Me.m_HatWebAkte = True
-                Settings.RAPutProfile("Allgemein", "WebAkte", "1", Settings.IniName_PP_32EloAkt)
+                Main.Settings.RAPutProfile("Allgemein", "WebAkte", "1", Main.Settings.IniName_PP_32EloAkt)
             Else
-                Me.m_HatWebAkte = RAToInteger(Settings.RAGetProfile("Allgemein", "WebAkte", "0", Settings.IniName_PP_32EloAkt), 0).Equals(1)
+                Me.m_HatWebAkte = RAToInteger(Main.Settings.RAGetProfile("Allgemein", "WebAkte", "0", Main.Settings.IniName_PP_32EloAkt), 0).Equals(1)
             End If
 
             Return bError = False

@@ -154,8 +154,8 @@ Partial Friend Class DMSSearchControl
                 Dim sIni As String
 
                 If _Trace.RADebugFlag Then _Trace.Monitor("OnLoad", "reading INI-File")
-                sIni = Settings.IniName_PP_32EAkte
-                Dim sRAbem As String = Settings.RAGetProfile("Suche", "Bem", "", sIni)
+                sIni = Main.Settings.IniName_PP_32EAkte
+                Dim sRAbem As String = Main.Settings.RAGetProfile("Suche", "Bem", "", sIni)
                 ' An empty stored remark leaves the combo unchanged.
                 If Not String.IsNullOrEmpty(sRAbem) Then Me.cmbBemerkung.Text = sRAbem
                 Me.chkDateiname.Visible = True
@@ -163,7 +163,7 @@ Partial Friend Class DMSSearchControl
                 Dim sRaS As String
                 Dim bRaS As Boolean
 
-                sRaS = Settings.RAGetProfile("Suche", "Abs", "0", sIni)
+                sRaS = Main.Settings.RAGetProfile("Suche", "Abs", "0", sIni)
                 ' Any stored value above 0 counts as checked. A missing value falls back to "0".
                 bRaS = sRaS.RAToInteger > 0
                 ' The flags are restored in the order Abs, Datei, SB, DZ, each only if its box is
@@ -171,19 +171,19 @@ Partial Friend Class DMSSearchControl
                 ' first saved flag wins and conflicting saved flags are dropped.
                 If bRaS AndAlso Me.chkAbsenderEmpfaenger.Enabled Then Me.chkAbsenderEmpfaenger.Checked = bRaS
 
-                sRaS = Settings.RAGetProfile("Suche", "Datei", "0", sIni)
+                sRaS = Main.Settings.RAGetProfile("Suche", "Datei", "0", sIni)
                 bRaS = sRaS.RAToInteger > 0
                 If bRaS AndAlso Me.chkDateiname.Enabled Then Me.chkDateiname.Checked = bRaS
 
-                sRaS = Settings.RAGetProfile("Suche", "SB", "0", sIni)
+                sRaS = Main.Settings.RAGetProfile("Suche", "SB", "0", sIni)
                 bRaS = sRaS.RAToInteger > 0
                 If bRaS AndAlso Me.chkSB.Enabled Then Me.chkSB.Checked = bRaS
 
-                sRaS = Settings.RAGetProfile("Suche", "DZ", "0", sIni)
+                sRaS = Main.Settings.RAGetProfile("Suche", "DZ", "0", sIni)
                 bRaS = sRaS.RAToInteger > 0
                 If bRaS AndAlso Me.chkDZ.Enabled Then Me.chkDZ.Checked = bRaS
 
-                Me.txtSuch.Text = Settings.RAGetProfile(Settings.sRABenutzer, "lSuche", "", Settings.IniName_PP_32EloAkt)
+                Me.txtSuch.Text = Main.Settings.RAGetProfile(Main.Settings.sRABenutzer, "lSuche", "", Main.Settings.IniName_PP_32EloAkt)
 
                 If _Trace.RADebugFlag Then _Trace.Monitor("OnLoad", "Modes")
 
@@ -195,7 +195,7 @@ Partial Friend Class DMSSearchControl
 
                 If _Trace.RADebugFlag Then _Trace.Monitor("OnLoad", "Help")
 
-                Me.btnHelpSearch.Image = CType(Settings.IconConverter.ConvertTo(My.Resources.Question, _
+                Me.btnHelpSearch.Image = CType(Main.Settings.IconConverter.ConvertTo(My.Resources.Question, _
                                                                                GetType(Image)), Image)
 
 
@@ -205,7 +205,7 @@ Partial Friend Class DMSSearchControl
 
                 If _Trace.RADebugFlag Then _Trace.Monitor("OnLoad", "RefreshButton")
                 RefreshFilterButton()
-                _FilterOpen = Settings.RAGetProfile("Suche", "FO", "1", sIni).RAToInteger > 0
+                _FilterOpen = Main.Settings.RAGetProfile("Suche", "FO", "1", sIni).RAToInteger > 0
                 RefreshFilterButton()
 
 
@@ -293,17 +293,17 @@ Partial Friend Class DMSSearchControl
 
         Using New MyWaitCursor(Me)
 
-            Dim sIni As String = Settings.IniName_PP_32EAkte
+            Dim sIni As String = Main.Settings.IniName_PP_32EAkte
             ' The choices are saved before the query runs, so they persist even if the query
             ' throws.
-            Settings.RAPutProfile("Suche", "Abs", If(Me.chkAbsenderEmpfaenger.Checked, 1, 0).ToString, sIni)
-            Settings.RAPutProfile("Suche", "Bem", RANoNothing(Me.cmbBemerkung.Text).Trim, sIni)
-            Settings.RAPutProfile("Suche", "Datei", If(Me.chkDateiname.Checked, 1, 0).ToString, sIni)
-            Settings.RAPutProfile("Suche", "SB", If(Me.chkSB.Checked, 1, 0).ToString, sIni)
-            Settings.RAPutProfile("Suche", "DZ", If(Me.chkDZ.Checked, 1, 0).ToString, sIni)
+            Main.Settings.RAPutProfile("Suche", "Abs", If(Me.chkAbsenderEmpfaenger.Checked, 1, 0).ToString, sIni)
+            Main.Settings.RAPutProfile("Suche", "Bem", RANoNothing(Me.cmbBemerkung.Text).Trim, sIni)
+            Main.Settings.RAPutProfile("Suche", "Datei", If(Me.chkDateiname.Checked, 1, 0).ToString, sIni)
+            Main.Settings.RAPutProfile("Suche", "SB", If(Me.chkSB.Checked, 1, 0).ToString, sIni)
+            Main.Settings.RAPutProfile("Suche", "DZ", If(Me.chkDZ.Checked, 1, 0).ToString, sIni)
 
             ' The search text is stored untrimmed, per user, in a separate INI file.
-            Settings.RAPutProfile(Settings.sRABenutzer, "lSuche", RANoNothing(Me.txtSuch.Text), Settings.IniName_PP_32EloAkt)
+            Main.Settings.RAPutProfile(Main.Settings.sRABenutzer, "lSuche", RANoNothing(Me.txtSuch.Text), Main.Settings.IniName_PP_32EloAkt)
 
             With _DocumentsSearchOptions
                 .SearchText = RANoNothing(Me.txtSuch.Text).Trim
@@ -521,7 +521,7 @@ Partial Friend Class DMSSearchControl
         _FilterOpen = Not _FilterOpen
         RefreshFilterButton()
         ' The open/closed state is saved as soon as it is toggled.
-        Settings.RAPutProfile("Suche", "FO", If(_FilterOpen, 1, 0).ToString, Settings.IniName_PP_32EAkte)
+        Main.Settings.RAPutProfile("Suche", "FO", If(_FilterOpen, 1, 0).ToString, Main.Settings.IniName_PP_32EAkte)
     End Sub
 
     Private Sub RefreshFilterButton()

@@ -73,7 +73,7 @@ Namespace Data.DataSources
         Friend Shared Function GetCount(conreadOnly As System.Data.Common.DbConnection, sql As String) As Integer
             Using cmd As System.Data.Common.DbCommand = conreadOnly.CreateCommand()
                 cmd.CommandType = CommandType.Text
-                cmd.CommandTimeout = Settings.iCommandTimeout
+                cmd.CommandTimeout = Main.Settings.iCommandTimeout
                 Dim s = sql.ToString
                 ' The trailing semicolon is removed because the query becomes a derived table. For
                 ' example, "SELECT Nr FROM t;" becomes "SELECT COUNT(*) FROM (SELECT Nr FROM t)
@@ -95,7 +95,7 @@ Namespace Data.DataSources
         Friend Function GetCount(cmd As System.Data.Common.DbCommand) As Integer
             Using aCMD As System.Data.Common.DbCommand = cmd.Connection.CreateCommand
                 aCMD.CommandType = CommandType.Text
-                aCMD.CommandTimeout = Settings.iCommandTimeout
+                aCMD.CommandTimeout = Main.Settings.iCommandTimeout
                 ' The transaction is copied so the count sees uncommitted changes of the same
                 ' transaction and is accepted on a connection with a pending transaction.
                 If cmd.Transaction IsNot Nothing Then
@@ -126,7 +126,7 @@ Namespace Data.DataSources
         Friend Shared Function GetCount(conreadOnly As IConnectionCreator, sql As String) As Integer
             Using cmd As System.Data.Common.DbCommand = conreadOnly.CreateCommand
                 cmd.CommandType = CommandType.Text
-                cmd.CommandTimeout = Settings.iCommandTimeout
+                cmd.CommandTimeout = Main.Settings.iCommandTimeout
                 Dim s = sql.ToString
                 If s.EndsWith(";") Then s = s.RALeft(s.Length - 1)
                 cmd.CommandText = String.Format("SELECT COUNT(*) FROM ({0}) A;", s)
@@ -154,7 +154,7 @@ Namespace Data.DataSources
             Using conreadOnly As IConnectionCreator = CreatConnectionCreator()
                 Using cmd As System.Data.Common.DbCommand = conreadOnly.CreateCommand()
                     cmd.CommandType = CommandType.Text
-                    cmd.CommandTimeout = Settings.iCommandTimeout
+                    cmd.CommandTimeout = Main.Settings.iCommandTimeout
                     cmd.CommandText = "SELECT COUNT(Nr) AS Anzahl FROM tblElo_AktenArchiv;"
                     iCount = cmd.ExecuteScalar()
                 End Using
@@ -206,7 +206,7 @@ Namespace Data.DataSources
                 If Not _MyConnection AndAlso m_DataSource.m_Transaction IsNot Nothing Then
                     cmd.Transaction = m_DataSource.m_Transaction
                 End If
-                cmd.CommandTimeout = Settings.iCommandTimeout
+                cmd.CommandTimeout = Main.Settings.iCommandTimeout
                 Return cmd
             End Function
 

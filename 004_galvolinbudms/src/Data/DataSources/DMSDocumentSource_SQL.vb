@@ -597,8 +597,8 @@ Namespace Data.DataSources
                 ' defaults to Settings.iCommandTimeout; if the ini holds 0, it is read again on
                 ' every call.
                 If _iCacheLifeTimeSec = 0 Then
-                    _iCacheLifeTimeSec = Settings.RAGetProfileInteger("DB", "AktenInfoDocCacheLTSec",
-                                                                      Settings.iCommandTimeout, Settings.IniName_PP_32EloAkt)
+                    _iCacheLifeTimeSec = Main.Settings.RAGetProfileInteger("DB", "AktenInfoDocCacheLTSec",
+                                                                      Main.Settings.iCommandTimeout, Main.Settings.IniName_PP_32EloAkt)
                 End If
                 Return _iCacheLifeTimeSec
             End Get

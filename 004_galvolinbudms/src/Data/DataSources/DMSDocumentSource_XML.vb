@@ -172,7 +172,7 @@ Namespace Data.DataSources
                 ' button. Cancel throws RADMSException with the lock message.
                 Do
                     Dim Msg As String = ""
-                    locked = m_FileLock.Lock(Settings.iConnectionTimeout)
+                    locked = m_FileLock.Lock(Main.Settings.iConnectionTimeout)
                     If Not locked Then
                         Msg = "Timeout beim Sperren der Datenbank " + System.IO.Path.Combine(DMSArchivPath, m_csDataFile) + " ist erreicht, da die Datenbank durch " + m_FileLock.LockInfo.ToString + " bereits gesperrt ist."
                         If Not MessageBox.Show(Msg, "Datenbanksperre", MessageBoxButtons.RetryCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = DialogResult.Cancel Then

@@ -566,7 +566,7 @@ lExit:
                     Using cmd As DbCommand = conn.CreateCommand()
                         cmd.CommandText = sSelect
                         cmd.CommandType = CommandType.Text
-                        cmd.CommandTimeout = Settings.iCommandTimeout
+                        cmd.CommandTimeout = Main.Settings.iCommandTimeout
 
                         iProgress += iProgressStep
                         args.ProgressCurrent = iProgress
@@ -648,7 +648,7 @@ lExit:
                     Using cmd As DbCommand = conn.CreateCommand()
                         cmd.CommandText = sSelect
                         cmd.CommandType = CommandType.Text
-                        cmd.CommandTimeout = Settings.iCommandTimeout
+                        cmd.CommandTimeout = Main.Settings.iCommandTimeout
 
                         iProgress += iProgressStep
                         args.ProgressCurrent = iProgress
@@ -759,7 +759,7 @@ lExit:
                                 End If
 
                                 cmd.CommandType = CommandType.Text
-                                cmd.CommandTimeout = Settings.iCommandTimeout
+                                cmd.CommandTimeout = Main.Settings.iCommandTimeout
                                 ' Binds the command to the transaction opened by BeginTransaction
                                 ' above.
                                 cmd.Transaction = _dataSource.m_Transaction
@@ -858,7 +858,7 @@ lExit:
                                 End If
 
                                 cmd.CommandType = CommandType.Text
-                                cmd.CommandTimeout = Settings.iCommandTimeout
+                                cmd.CommandTimeout = Main.Settings.iCommandTimeout
                                 cmd.Transaction = _dataSource.m_Transaction
 
                                 cmd.CommandText = sDelete
