@@ -1,5 +1,12 @@
 Imports System.Windows.Forms
 
+''' <summary>What RA_Keys returns: 1 for the OK key (Alt+Enter), 2 for the cancel key (Escape, Alt+F4), else 0.</summary>
+Public Enum enumRAKeysReturn As Short
+    None = 0
+    YES = 1
+    NO = 2
+End Enum
+
 ''' <summary>
 ''' Wrapper over the shared key module. Each call copies this instance's settings into module-wide
 ''' fields first, so several instances can use the one module in turn.
