@@ -43,6 +43,11 @@ Public Class PDFPrintDocument
         eRenderParameter_AllFontsAsCurves = 52
         eRenderParameter_EmbeddedFontAsCurves = 20
         eRenderParameter_UseDIBExport = 65536
+        ' Image rendering options the preview (004's RAPreview) sets; bits above the others, so they leave the rotation alone.
+        Render_GenerateEmptyImage = &H20000
+        Render_IgnoreBinaryPdfImagesOnly = &H40000
+        Render_IgnoreReturnedImageSize = &H80000
+        Render_ScaleImagesToSize = &H100000
     End Enum
 
 #Region "Events"
