@@ -26,7 +26,7 @@ Namespace Data.Maintainance.General
         Private _reason As String
         Private _Cancel As New SyncValue(Of Boolean)
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
         Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 
         Public Sub New(ds As DMSDocumentDataSourceBase, aktenNr As Aktennummer)
@@ -82,7 +82,7 @@ Namespace Data.Maintainance.General
         Public Sub SetProperty(ByVal propertyName As String, ByVal value As Object) Implements IMaintainanceJob.SetProperty
         End Sub
 
-        Public Property Cancel As Boolean Implements IProgress.Cancel
+        Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
             Get
                 Return _Cancel.Value
             End Get
