@@ -59,6 +59,8 @@ Public Class clsAkte
         Notarakte = 2
         Insolvensakte = 3
         Schlichtungsakte = 4
+        taUVFallAkte = 2
+        taInsolvenzverfahren = Insolvensakte
     End Enum
 
 

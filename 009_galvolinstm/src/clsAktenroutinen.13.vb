@@ -40,6 +40,10 @@ Partial Public Class clsAktenroutinen
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
         getakte_ohne_einbehalt = RaLesePB
+        standartlesen = RaLeseBasisDetailPB
+        eLeseGesamt_F = RaAlleDatenLesen
+        EnumOnlyBeteiligte = RaLesePB
+        EnumReadOnly = keine
     End Enum
 
 #Region "IstUnterAkte"

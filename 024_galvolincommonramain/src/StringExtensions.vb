@@ -12,6 +12,14 @@ Public Module StringExtensions
 		OneOrMore
 		''' <summary>Contains() gives True when the text starts with one of the terms.</summary>
 		StartsWith
+		''' <summary>Contains() gives True when the text equals one of the terms.</summary>
+		EqualsToAnyPattern
+		''' <summary>Contains() gives True when the text matches one of the terms, read as patterns with * and ?.</summary>
+		WildcardMatch
+		''' <summary>Same as All.</summary>
+		None = All
+		''' <summary>Same as OneOrMore.</summary>
+		Any = OneOrMore
 	End Enum
 
 	<System.Runtime.CompilerServices.Extension> _
@@ -80,6 +88,8 @@ Public Module StringExtensions
 				Return (itemsfound.Count = search.Length)
 			Case SearchCriterion.StartsWith
 				Return search.Any(Function(s) text.StartsWith(s, StringComparison.Ordinal))
+			Case SearchCriterion.EqualsToAnyPattern, SearchCriterion.WildcardMatch
+				Return Contains(text, search, criterion, StringComparison.Ordinal)
 			Case Else
 				Return (itemsfound.Count > 0)
 		End Select
@@ -108,6 +118,12 @@ Public Module StringExtensions
 				Return (itemsfound.Count = search.Length)
 			Case SearchCriterion.StartsWith
 				Return search.Any(Function(s) text.StartsWith(s, comparison))
+			Case SearchCriterion.EqualsToAnyPattern
+				Return search.Any(Function(s) String.Equals(text, s, comparison))
+			Case SearchCriterion.WildcardMatch
+				Dim options = If(comparison = StringComparison.CurrentCultureIgnoreCase OrElse comparison = StringComparison.InvariantCultureIgnoreCase OrElse comparison = StringComparison.OrdinalIgnoreCase,
+								 RegexOptions.IgnoreCase, RegexOptions.None)
+				Return search.Any(Function(s) Regex.IsMatch(text, "^" & Regex.Escape(s).Replace("\*", ".*").Replace("\?", ".") & "$", options))
 			Case Else
 				Return (itemsfound.Count > 0)
 		End Select

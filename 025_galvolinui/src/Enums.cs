@@ -36,7 +36,8 @@ namespace galvolin.ui
 		Normal = Rechteckig,
 		Background = Transparent,
 		XPAbschlussPanel = TaskpanePanel,
-		XppLainPanel = XPFameFlat
+		XppLainPanel = XPFameFlat,
+		XpFrame = XP
 	}
 
 	public enum XPCaptionAlignment

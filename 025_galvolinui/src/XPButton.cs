@@ -117,7 +117,12 @@ namespace galvolin.ui
             HMNACHRICHTEN,
             HMBERECHNUNGEN,
             HMZV,
-            Standard
+            Standard,
+            // Names the DMS (004) sets the type under: no standard picture, start, search.
+            Keiner = User,
+            btnGeneric = User,
+            Start = Go,
+            STM_SEARCH = Suchen
         }
         public enum BtnStyle
         {

@@ -49,7 +49,13 @@ namespace galvolin.ui
 			Dropdown_Listen_Kombinationsfeld= 1,
 			Dropdown_Liste					= 2,
 			Dropdown_Menue					= 3,
-			Liste							= Dropdown_Liste
+			Liste							= Dropdown_Liste,
+			// Names the DMS (004) sets the style under.
+			Auto = Dropdown_Kombinationsfeld,
+			DropdownCombo = Dropdown_Kombinationsfeld,
+			cmbStyleCombo = Dropdown_Kombinationsfeld,
+			DropdownList = Dropdown_Liste,
+			xpDropDownList = Dropdown_Liste
 		}
 		public enum enumBorderStyle
 		{

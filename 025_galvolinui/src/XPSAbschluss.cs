@@ -1113,7 +1113,7 @@ namespace galvolin.ui
 		public enum btnIds {
 			idAbbruch, idOK, idMaximize, idMinimize, idUEbernehmen, idDrucker, idClipboard, idEBrief, idEMail, idExcelExport, idSMS,
 			idPfeilRechts, idPfeilLinks, idChkDrucken, idChkEAkte, idTouch, idEVersand,
-			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch
+			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch, btnSpeich = idOK
 		}
 		public enum BtnStdOKType {
 			Okay = 1, 
@@ -1122,7 +1122,8 @@ namespace galvolin.ui
 			DisketteGruen = 26, 
 			PfeilGruen_rechts = 29, 
 			EmailGruen = 56, 
-			EBrief = 70
+			EBrief = 70,
+			Start = Go
 		}
 
 		public XPButton Button(btnIds btnId) { return _buttons[getInternalBtnId((int)btnId)]; }
