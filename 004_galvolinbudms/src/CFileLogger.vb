@@ -23,7 +23,7 @@ Public Class CFileLogger
                 logFlush()
 
                 _LogFilename = value
-                _logger = galvolin.common.Logger.CreateLogger(value, "SimpleFileAppender", log4net.Core.Level.Info)
+                _logger = Global.galvolin.bu.dms.Logger.CreateLogger(value, "SimpleFileAppender", log4net.Core.Level.Info)
             End SyncLock
 
         End Set

@@ -512,15 +512,15 @@ Partial Friend Class DMSDocumentSaveDialogArchive
                 With m_DMSDocumentFields_Intern
                     '******************************************** Aktennummer **********************************************************
 
-                    If .Akte.get_Akte(False).IsNotEmpty() Then
+                    If .Akte.Akte(False).IsNotEmpty() Then
 
                         ' The slash must not be the first character: "123/19" passes, "/19" does
                         ' not. Otherwise the case is cleared and the folder tree disabled.
-                        If .Akte.get_Akte(False).IndexOf("/") > 0 Then
+                        If .Akte.Akte(False).IndexOf("/") > 0 Then
 
                             ' ok, Akte aufbauen
                             If (.Akte.Nummer > 0) Then
-                                SetAkte(.Akte.get_Akte(False))
+                                SetAkte(.Akte.Akte(False))
                             End If
 
                             ' A folder is only preselected when an ID was actually given.

@@ -322,6 +322,13 @@ Class Settings
     ''' <summary>
     ''' Die Ini mit den Scannereinstellungen.
     ''' </summary>
+    ''' <summary>The DMS INI file of a pool (IniName_PP_32EloAkt of that pool).</summary>
+    Default Public ReadOnly Property Item(ByVal pool As String) As String
+        Get
+            Return IniName_PP_32EloAkt(pool)
+        End Get
+    End Property
+
     Public ReadOnly Property IniName_ScannerSettings() As String
         Get
             Static _ScannerIni As String

@@ -59,6 +59,7 @@ Namespace Global.galvolin.bu
         End Function
 
         ''' <summary>Traces the exception; with bShowMessage it is shown to the user as well.</summary>
+        <System.Runtime.CompilerServices.Extension>
         Public Sub ErrorMessage(ex As Exception, Optional bShowMessage As Boolean = False)
             If ex Is Nothing Then Return
             clsDebug.Trace(XPtraceSysDebug.C_EXCEPTION_DEBUG, If(ex.TargetSite Is Nothing, "ErrorMessage", ex.TargetSite.Name), ex.ToString)
@@ -142,6 +143,13 @@ Namespace Global.galvolin.bu
             End Get
         End Property
 
+        ''' <summary>RA107-RAW: documents get a PDF beside them where one may be made.</summary>
+        Public ReadOnly Property IsGgfPDFErstellen107RAW As Boolean
+            Get
+                Return EloAktOption("GgfPDFErstellen107RAW", False)
+            End Get
+        End Property
+
         Public ReadOnly Property IsGgfPDFErstellen107RAW_ByTask As Boolean
             Get
                 Return EloAktOption("GgfPDFErstellen107RAW_ByTask", True)
@@ -156,6 +164,10 @@ Namespace Global.galvolin.bu
 #End Region
 
 #Region "Files"
+        Public Function IsExternalPool(poolPath As String) As Boolean
+            Return RAM.CDatenPool.IsExternalPool(poolPath)
+        End Function
+
         Public Function GetTempPath() As String
             Dim p = Path.Combine(Path.GetTempPath(), "SELVOLIO_DMS")
             If Not Directory.Exists(p) Then Directory.CreateDirectory(p)

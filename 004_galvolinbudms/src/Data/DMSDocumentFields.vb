@@ -315,7 +315,7 @@ Namespace Data
         Public Overridable Sub Serialize(ByVal file As String) Implements ICallback.Serialize
             ' Serialized as DataSourceCallBack, so the XML root is the base type, not the concrete
             ' job type.
-            Data.XMLFileSerialization.SerializeType(Of DataSourceCallBack)(Me, file)
+            XMLFileSerialization.SerializeType(Of DataSourceCallBack)(Me, file)
         End Sub
 #End Region
 
@@ -423,7 +423,7 @@ Namespace Data
             Dim ContainAt As Boolean = filename.Contains("@")
 
             ' The file is deserialized before branching, so a malformed file throws on both paths.
-            Dim fields As DMSDocumentFields = Data.XMLFileSerialization.DeserializeType(Of DMSDocumentFields)(filename)
+            Dim fields As DMSDocumentFields = XMLFileSerialization.DeserializeType(Of DMSDocumentFields)(filename)
             If ContainAt Then
                 Dim parentDoc As DMSDocumentFields = GetParentRecordID(fields)
                 If parentDoc IsNot Nothing Then
@@ -554,7 +554,7 @@ Namespace Data
         End Function
 
         Public Overridable Sub Serialize(file As String) Implements ICallback.Serialize
-            Data.XMLFileSerialization.SerializeType(Of AktenZipCallback)(Me, file)
+            XMLFileSerialization.SerializeType(Of AktenZipCallback)(Me, file)
         End Sub
         Public Shared Sub Serialize(ByVal Aktennummer As Aktennummer)
             ' ShouldSerialize always returns False, so this Sub writes nothing as things stand.

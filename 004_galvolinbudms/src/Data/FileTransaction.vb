@@ -87,7 +87,7 @@ Class FileTransaction
         _streamPath.Seek(0, System.IO.SeekOrigin.Begin)
       End If
     Catch ex As Exception
-      Call galvolin.common.out.Tools.ErrorMessage(ex, True)
+      Call galvolin.bu.Tools.ErrorMessage(ex, True)
       Throw
     End Try
   End Sub

@@ -162,7 +162,7 @@ Namespace Data
             _fs.Close()
           End If
         Catch ex As Exception
-          Call galvolin.common.out.Tools.ErrorMessage(ex, True)
+          Call galvolin.bu.Tools.ErrorMessage(ex, True)
           ' Both read errors and a HashMaximum mismatch reach the caller as this exception.
           Throw New RADMSException("Fehler beim Lesen der XML-Datei.", ex)
         Finally
@@ -269,7 +269,7 @@ Namespace Data
             _Index = XMLFileSerialization.DeserializeType(Of ListDictionary(Of TKey, TValue))(_fs)
           End If
         Catch ex As Exception
-          Call galvolin.common.out.Tools.ErrorMessage(ex, True)
+          Call galvolin.bu.Tools.ErrorMessage(ex, True)
           Throw New RADMSException("Fehler beim Lesen der XML-Datei.", ex)
         Finally
           If _fs IsNot Nothing Then

@@ -586,7 +586,7 @@ Partial Friend Class DMSDocumentSource_SQL
     ''' case file's PoolPath.
     ''' </summary>
     Public Overrides Function QueryDocuments(ByVal cAkte As Aktennummer, ByVal datefrom As Date, ByVal dateto As Date, ByVal RetList As DMSDocumentListBase) As Integer
-        Tracer.funcIn("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.get_Akte(False))
+        Tracer.funcIn("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.Akte(False))
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
                 Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
@@ -623,7 +623,7 @@ Partial Friend Class DMSDocumentSource_SQL
 
 
         Finally
-            Tracer.funcOut("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.get_Akte(False))
+            Tracer.funcOut("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.Akte(False))
         End Try
     End Function
 

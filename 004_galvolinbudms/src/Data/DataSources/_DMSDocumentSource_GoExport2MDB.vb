@@ -196,7 +196,7 @@ Namespace Data.DataSources
                     _DataChangedListener = New DMSDocumentChanged.DataChangedListener
                     ' With "NOVT" present no UpdateFulltext handler is added, so this listener
                     ' gives saved documents no full-text update.
-                    If Not (galvolin.common.ramain.RARuntime.Instance.get_RADat(255).Contains("NOVT")) Then
+                    If Not (galvolin.common.ramain.RARuntime.Instance.RADat(255).Contains("NOVT")) Then
                         _DataChangedListener.AddLast(New DMSDocumentChanged.UpdateFulltext())
                     End If
                 End If
@@ -480,7 +480,7 @@ Namespace Data.DataSources
             Get
                 If _DataChangedListener Is Nothing Then
                     _DataChangedListener = New DMSDocumentChanged.DataChangedListener
-                    If Not (galvolin.common.ramain.RARuntime.Instance.get_RADat(255).Contains("NOVT")) Then
+                    If Not (galvolin.common.ramain.RARuntime.Instance.RADat(255).Contains("NOVT")) Then
                         _DataChangedListener.AddLast(New DMSDocumentChanged.UpdateFulltext())
                     End If
                 End If

@@ -72,7 +72,7 @@ Friend Class _FristenClass
           End Try
         End If
       Catch ex As Exception
-        Call galvolin.common.out.Tools.ErrorMessage(ex)
+        Call galvolin.bu.Tools.ErrorMessage(ex)
       End Try
     End If
     Return Date.MaxValue

@@ -285,7 +285,7 @@ Namespace My.Resources
             End Get
         End Property
 
-        ''' <summary>The log4net configuration the loggers of the DMS copy their appender from.</summary>
+        ''' <summary>The log4net configuration the loggers of the DMS copy their appender from (RollingLogAppender, SimpleFileAppender for CFileLogger).</summary>
         Friend ReadOnly Property Log4NetDebug() As String
             Get
                 Return "<log4net>" &
@@ -294,7 +294,11 @@ Namespace My.Resources
                        "<maxSizeRollBackups value=""5"" /><maximumFileSize value=""10MB"" /><staticLogFileName value=""true"" />" &
                        "<layout type=""log4net.Layout.PatternLayout""><conversionPattern value=""%date [%thread] %-5level %property{WindowsUser} - %message%newline"" /></layout>" &
                        "</appender>" &
-                       "<root><level value=""ALL"" /><appender-ref ref=""RollingLogAppender"" /></root>" &
+                       "<appender name=""SimpleFileAppender"" type=""log4net.Appender.FileAppender"">" &
+                       "<file value=""dms.log"" /><appendToFile value=""true"" />" &
+                       "<layout type=""log4net.Layout.PatternLayout""><conversionPattern value=""%date %-5level - %message%newline"" /></layout>" &
+                       "</appender>" &
+                       "<root><level value=""ALL"" /><appender-ref ref=""RollingLogAppender"" /><appender-ref ref=""SimpleFileAppender"" /></root>" &
                        "</log4net>"
             End Get
         End Property
