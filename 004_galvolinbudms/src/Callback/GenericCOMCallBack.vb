@@ -32,7 +32,7 @@ Namespace Callback
                         instance = Nothing
                     Else
                         Dim e As New ArgumentNullException(Me.COMClassProgID + " ist nicht registriert")
-                        galvolin.bu.dms.Tools.ErrorMessage(e, True)
+                        galvolin.bu.Tools.ErrorMessage(e, True)
                         Throw e
                     End If
 

@@ -438,7 +438,7 @@ Namespace Data
                                              ' Each criterion that is Nothing or empty is skipped.
                                              ' File names are compared case-insensitively with the
                                              ' local version's Dateiname.
-                                             Dim DMSModesKeeper As Boolean = If(DMSModes.HasValue, IsOfDMSModes(DMSModes, doc).Equals(DMSData.DMSModes.NothingOrAllModes), True)
+                                             Dim DMSModesKeeper As Boolean = If(DMSModes.HasValue, IsOfDMSModes(DMSModes, doc).Equals(DMSModes.NothingOrAllModes), True)
                                              If DMSModesKeeper Then
                                                  If cAkte IsNot Nothing Then
                                                      DMSModesKeeper = doc.Akte.Equals(cAkte)

@@ -1269,7 +1269,7 @@ Public Class ExternCalls
     End Function
 
     Public Shared Function GetDMSDocFileLockPath() As String
-        Return DataSources.Factories.GetDMSDocFileLockPath()
+        Return Factories.GetDMSDocFileLockPath()
     End Function
 
 #Region "DMSDokumentBearbeiten"

@@ -98,7 +98,7 @@ Namespace Data
                 End If
             End Set
         End Property
-        Private m_SourceModule As SourceModule = Data.SourceModule.DOKUMANZ_Allgemein
+        Private m_SourceModule As SourceModule = SourceModule.DOKUMANZ_Allgemein
 
         ''' <summary>
         ''' Without an associated document the recipient lives on the data source's WebAkte object.

@@ -132,7 +132,7 @@ Namespace ui
         CDKSVonAnValue1.TheValue = "#;$;@"
         CDKSWeg1.TheDisplayBackColor = System.Drawing.Color.White
         CDKSWeg1.TheDisplayForeColor = System.Drawing.Color.Black
-        CDKSWeg1.TheValue = galvolin.bu.dms.Data.TEnumDKSWeg.Keine
+        CDKSWeg1.TheValue = galvolin.bu.dms.TEnumDKSWeg.Keine
         CDKSVonAnValue1.TheWeg = CDKSWeg1
         Me.CtrlDKSVonAn1.TheDKSValueObject = CDKSVonAnValue1
         '

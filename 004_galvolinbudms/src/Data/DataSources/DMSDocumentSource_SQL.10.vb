@@ -406,7 +406,7 @@ Partial Friend Class DMSDocumentSource_SQL
 
                         If DMSModes.HasValue Then
                             ' DMSModes None adds no Quelle condition, the same as passing no mode.
-                            If DMSModes.HasValue AndAlso Not DMSModes.Value.Equals(galvolin.bu.dms.Data.DataSources.DMSModes.None) Then
+                            If DMSModes.HasValue AndAlso Not DMSModes.Value.Equals(galvolin.bu.dms.DMSModes.None) Then
                                 If bAnd Then
                                     If bAnd Then
                                         sSQL &= " AND"

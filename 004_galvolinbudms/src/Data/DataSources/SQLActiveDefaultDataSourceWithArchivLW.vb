@@ -13,7 +13,7 @@ Namespace Data.DataSources
         Public Sub New()
             MyBase.New()
 
-            Me._sDMSArchivPath = galvolin.bu.dms.Data.DMSSettings.ArchivRootPath
+            Me._sDMSArchivPath = galvolin.bu.dms.DMSSettings.ArchivRootPath
         End Sub
 
         Protected Overrides Function CreateNewInstance() As DMSDocumentDataSourceBase
