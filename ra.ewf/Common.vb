@@ -16,4 +16,15 @@ Public Module Common
         Return String.Empty
     End Function
 
+    ''' <summary>
+    ''' Asks the service to run the module for the users (";n;m;"). The stand-in registers no one, so
+    ''' GetModuleUsers stays empty.
+    ''' </summary>
+    Public Sub StartModule(ByVal serviceModule As ServiceModules, ByVal sUsers As String)
+    End Sub
+
+    ''' <summary>Asks the service to stop the module for the users; nothing runs here to stop.</summary>
+    Public Sub StopModule(ByVal serviceModule As ServiceModules, ByVal sUsers As String)
+    End Sub
+
 End Module

@@ -27,6 +27,9 @@ Public Class CbeAConformance
         HasText = 512
         HasDigitalSignature = 1024
         RAM_PDF_A_Conformed = 2048
+        ' Names the DMS (004) reads the result under.
+        isPDFA = PDF_A
+        checkError = Failed
     End Enum
 
 

@@ -9,4 +9,9 @@ End Class
 Partial Public NotInheritable Class RARuntime
     ''' <summary>Names of the RADat parameter numbers for case files.</summary>
     Public ReadOnly Property RADatCaseFiles As New RADatCaseFilesNumbers()
+
+    ''' <summary>RADat parameter numbers by the switch they hold (Cl11701: "#11701#", the Go encryption of DMS files).</summary>
+    Public Enum RADATConstant
+        Cl11701 = 283
+    End Enum
 End Class

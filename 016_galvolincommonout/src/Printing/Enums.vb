@@ -31,6 +31,8 @@ Namespace Printing
         ''' <summary>The names 034 uses: the printable area, and the whole sheet from the page corner.</summary>
         PrintableArea = PrintableBounds
         CutsAtPageMargin = PageBounds
+        ''' <summary>The name 004's preview uses for the printable area within the margins.</summary>
+        Margins = PrintableBounds
 
     End Enum
 

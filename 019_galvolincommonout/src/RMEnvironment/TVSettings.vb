@@ -6,6 +6,10 @@ Namespace RMEnvironment
         Public Enum Textverarbeitung
             KTV
             MSWord
+            OpenOffice
+            ' Names the DMS (004) reads the preferred word processor under.
+            MS_Word = MSWord
+            SELVOLIOTextverarbeitung = KTV
         End Enum
 
         ''' <summary>

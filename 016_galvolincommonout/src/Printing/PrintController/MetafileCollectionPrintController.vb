@@ -141,6 +141,9 @@ Namespace Printing.PrintController
 
             ''' <remarks>Bildausgabe als Handle-Kollektion</remarks>
             MetafileHandleCollection
+
+            ''' <remarks>Name the DMS (004) uses for the image collection of the pages</remarks>
+            OnlyBitmapImages = MetafileCollection
         End Enum
 
         Private _OutputOption As MetafileOutputOption

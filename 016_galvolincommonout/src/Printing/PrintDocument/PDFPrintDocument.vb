@@ -20,6 +20,8 @@ Public Class PDFPrintDocument
         eRenderTarget_Viewing = 0
         eRenderTarget_Printing = 1
         eRenderTarget_Exporting = 2
+        ' The preview (004's RAPreview) renders for viewing through GDI.
+        GDI = eRenderTarget_Viewing
     End Enum
 
     <Flags()> _

@@ -33,6 +33,8 @@ Public Enum RARMXStatus
     Rmx_1
     Server
     [Shared]
+    eL8 = RARMXSELVOLIO_8_KM
+    eLJunior = RM1Junior
 End Enum
 
 End Namespace
