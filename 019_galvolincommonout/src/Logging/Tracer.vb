@@ -126,6 +126,12 @@ Public Class Tracer
         ProcessLogger.LogError(ex, shortCallerName() & " " & message)
     End Sub
 
+    ''' <summary>LogError(ex) under the name the DMS (004) calls.</summary>
+    Public Sub LogErr(ByVal ex As Exception)
+        If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, ex.ToString)
+        ProcessLogger.LogError(ex)
+    End Sub
+
     Public Sub LogErr(ByVal sErr As String) Implements ILogger.LogError
         If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, sErr)
         ProcessLogger.LogError(shortCallerName() & " " & sErr)
