@@ -121,7 +121,7 @@ Public MustInherit Class MyReflectionBase
     ''' With no object held it returns Nothing without calling anything. A Nothing args array
     ''' means no arguments.
     ''' </summary>
-    Public Function ExecuteMethod(ByVal methodName As String, ByVal args() As Object) As Object
+    Public Function ExecuteMethod(ByVal methodName As String, ByVal ParamArray args() As Object) As Object
         If _Class IsNot Nothing Then
             Try
                 Return _Classtype.InvokeMember(methodName, Reflection.BindingFlags.InvokeMethod _

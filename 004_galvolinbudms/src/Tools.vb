@@ -353,7 +353,7 @@ Namespace Global.galvolin.bu
             Return If(i < 0, text, text.Substring(0, i))
         End Function
 
-        Public Function Maximum(values As Double()) As Double
+        Public Function Maximum(ParamArray values As Double()) As Double
             Return values.Max
         End Function
 

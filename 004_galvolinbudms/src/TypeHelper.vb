@@ -3,22 +3,24 @@ Imports Selvolio.EAkte.WebAkte.HelperServiceInterfaces.DataContracts
 
 ''' <summary>
 ''' Copies values between the WebAkte data contracts and the DMS's own classes of the same shape:
-''' every readable public property of the source is written to the writable property of the same
-''' name and type of the target.
+''' the properties of a contract type T are read from the source and written to the same-named
+''' properties of the target.
 ''' </summary>
 Public NotInheritable Class TypeHelper
 
     Private Sub New()
     End Sub
 
-    Public Shared Sub CopyTo(Of T)(source As Object, target As T)
+    ''' <summary>Copies the values of T's public properties from source to the properties of the same name of target.</summary>
+    Public Shared Sub CopyTo(Of T)(source As Object, target As Object)
         If source Is Nothing OrElse target Is Nothing Then Return
-        Dim targetType = target.GetType
-        For Each sp In source.GetType.GetProperties(BindingFlags.Public Or BindingFlags.Instance)
-            If Not sp.CanRead OrElse sp.GetIndexParameters.Length > 0 Then Continue For
-            Dim tp = targetType.GetProperty(sp.Name, BindingFlags.Public Or BindingFlags.Instance)
-            If tp Is Nothing OrElse Not tp.CanWrite OrElse tp.GetIndexParameters.Length > 0 Then Continue For
-            If Not tp.PropertyType.IsAssignableFrom(sp.PropertyType) Then Continue For
+        Dim flags = BindingFlags.Public Or BindingFlags.Instance
+        For Each p In GetType(T).GetProperties(flags)
+            If p.GetIndexParameters.Length > 0 Then Continue For
+            Dim sp = source.GetType.GetProperty(p.Name, flags)
+            Dim tp = target.GetType.GetProperty(p.Name, flags)
+            If sp Is Nothing OrElse tp Is Nothing OrElse Not sp.CanRead OrElse Not tp.CanWrite Then Continue For
+            If tp.GetIndexParameters.Length > 0 OrElse Not tp.PropertyType.IsAssignableFrom(sp.PropertyType) Then Continue For
             tp.SetValue(target, sp.GetValue(source, Nothing), Nothing)
         Next
     End Sub
