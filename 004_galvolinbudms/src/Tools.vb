@@ -441,6 +441,29 @@ Namespace Global.galvolin.bu
             t.Start()
         End Sub
 
+        ''' <summary>Sets a form to the bounds SaveWindowBounds stored under name (the form's name when none is given).</summary>
+        Public Sub RestoreWindowBounds(frm As Form, Optional name As String = Nothing)
+            If frm Is Nothing Then Return
+            If String.IsNullOrEmpty(name) Then name = frm.Name
+            Dim parts = Main.Settings.RAGetProfile(Main.Settings.sRABenutzer, name & "_Bounds", "", Main.Settings.IniName_DP_Benutzer).Split(";"c)
+            Dim v(3) As Integer
+            If parts.Length <> 4 OrElse Not Enumerable.Range(0, 4).All(Function(i) Integer.TryParse(parts(i), v(i))) Then Return
+            Dim b As New Rectangle(v(0), v(1), v(2), v(3))
+            If Not Screen.AllScreens.Any(Function(s) s.WorkingArea.IntersectsWith(b)) Then Return
+            frm.StartPosition = FormStartPosition.Manual
+            frm.Bounds = b
+        End Sub
+
+        Public Sub ShowInfoMessage(text As String, caption As String)
+            MessageBox.Show(text, caption, MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End Sub
+
+        ''' <summary>Lets the UI handle its messages while a caller waits, then sleeps iSleepMillisek.</summary>
+        Public Sub MyDoEvents(sModuleProcName As String, Optional iSleepMillisek As Integer = 0)
+            Application.DoEvents()
+            If iSleepMillisek > 0 Then Threading.Thread.Sleep(iSleepMillisek)
+        End Sub
+
         ''' <summary>Stores position and size of a form in the user's settings of the DMS.</summary>
         Public Sub SaveWindowBounds(frm As Form, name As String)
             If frm Is Nothing OrElse frm.WindowState <> FormWindowState.Normal Then Return
