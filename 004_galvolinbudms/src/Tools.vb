@@ -66,6 +66,13 @@ Namespace Global.galvolin.bu
             If bShowMessage Then ShowErrorMessage(ex)
         End Sub
 
+        ''' <summary>Traces the exception with a text saying what failed.</summary>
+        <System.Runtime.CompilerServices.Extension>
+        Public Sub ErrorMessage(ex As Exception, text As String)
+            If ex Is Nothing Then Return
+            clsDebug.Trace(XPtraceSysDebug.C_EXCEPTION_DEBUG, If(ex.TargetSite Is Nothing, "ErrorMessage", ex.TargetSite.Name), text & vbCrLf & ex.ToString)
+        End Sub
+
         Public Sub ErrorMessage(text As String, Optional bShowMessage As Boolean = False)
             clsDebug.Trace(XPtraceSysDebug.C_EXCEPTION_DEBUG, shortCallerName(), text)
             If bShowMessage Then MessageBox.Show(text, GetMainWindowCaption(), MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -47,12 +47,12 @@ Namespace Data
             ' Receivers must register the same string to recognise the broadcast.
             __BROADCAST_MESSAGE_PREVIEWUPDATED__Id = RegisterWindowMessage(_BROADCAST_MESSAGE_PREVIEWUPDATED_)
             Dim saveLogConfigFile As String = Tools.LogfilePath.CombinePath("DMSDocumentSaveLog.Config")
-            If File.Exists(saveLogConfigFile) Then
+            If IO.File.Exists(saveLogConfigFile) Then
                 Try
                     ' Save logging is enabled only when one line of the file equals the executable
                     ' name without extension, compared case-sensitively. A read error leaves
                     ' _SaveLogger unset.
-                    If File.ReadAllLines(saveLogConfigFile).Any(Function(item) String.Equals(item, Path.GetFileNameWithoutExtension(System.Windows.Forms.Application.ExecutablePath))) Then
+                    If IO.File.ReadAllLines(saveLogConfigFile).Any(Function(item) String.Equals(item, Path.GetFileNameWithoutExtension(System.Windows.Forms.Application.ExecutablePath))) Then
                         ' One log file per executable and month, so each new month starts a new
                         ' file.
                         _SaveLogger = New Logger(Tools.LogfilePath.CombinePath(String.Format("{0}_SaveDoc_{1:MM-yy}.log", Path.GetFileNameWithoutExtension(System.Windows.Forms.Application.ExecutablePath), DateTime.Now)))

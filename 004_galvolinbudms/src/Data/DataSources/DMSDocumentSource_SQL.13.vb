@@ -21,7 +21,7 @@ Namespace Data.DataSources
 			' Stores one Verfügung as a short row in tblElo_Verfuegt plus its full text in a file
 			' under TheVerfFileDir. It returns the row's NR, or 0 when nothing was stored. Any
 			' failure is shown to the user and rethrown as RADMSException.
-			Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource, "SimpleSaveVerfuegung", verfuegung.RecordID.ToString() & " " & verfuegung.Text)
+			Trace(oTrace, XPtraceSysDebug.DMSDocSource, "SimpleSaveVerfuegung", verfuegung.RecordID.ToString() & " " & verfuegung.Text)
 			Dim retValue As Integer
 			Dim RetVal As Integer = 0
 			Try
@@ -119,7 +119,7 @@ Namespace Data.DataSources
 				Tools.ErrorMessage(ex, True)
 				Throw New RADMSException("Fehler beim Speichern einer Verfügung", ex)
 			Finally
-				Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource_legacy, "SimpleSaveVerfuegung", RetVal.ToString())
+				Trace(oTrace, XPtraceSysDebug.DMSDocSource_legacy, "SimpleSaveVerfuegung", RetVal.ToString())
 			End Try
 			Return retValue
 		End Function
@@ -133,7 +133,7 @@ Namespace Data.DataSources
 		''' <param name="notiz"></param>
 		''' <returns></returns>
 		Friend Overrides Function SaveNotiz(ByVal notiz As DMSDocumentNotiz) As Integer
-			Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource, "SaveNotiz", notiz.RecordID.ToString() & " " & notiz.Text)
+			Trace(oTrace, XPtraceSysDebug.DMSDocSource, "SaveNotiz", notiz.RecordID.ToString() & " " & notiz.Text)
 			Dim retValue As Integer
 			Dim RetVal As Integer = 0
 			Dim TheVerfFileDirLocal As String = TheVerfFileDir
@@ -190,7 +190,7 @@ Namespace Data.DataSources
 				Tools.ErrorMessage(ex, True)
 				Throw ex
 			Finally
-				Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource_legacy, "SaveNotiz", RetVal.ToString())
+				Trace(oTrace, XPtraceSysDebug.DMSDocSource_legacy, "SaveNotiz", RetVal.ToString())
 			End Try
 			Return retValue
 		End Function
@@ -203,7 +203,7 @@ Namespace Data.DataSources
 		''' <param name="notiz"></param>
 		''' <param name="doc"></param>
 		Friend Overrides Sub DeleteNotiz(ByVal notiz As DMSDocumentNotiz, ByVal doc As DMSDocument)
-			Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource, "DeleteNotiz", notiz.RecordID.ToString() & " " & notiz.Text)
+			Trace(oTrace, XPtraceSysDebug.DMSDocSource, "DeleteNotiz", notiz.RecordID.ToString() & " " & notiz.Text)
 			' Entries that were never stored have RecordID 0 and have nothing to delete.
 			If notiz.RecordID = 0 Then Exit Sub
 			Try
@@ -226,7 +226,7 @@ Namespace Data.DataSources
 				Tools.ErrorMessage(ex, True)
 				Throw ex
 			Finally
-				Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource_legacy, "DeleteNotiz")
+				Trace(oTrace, XPtraceSysDebug.DMSDocSource_legacy, "DeleteNotiz")
 			End Try
 		End Sub
 
@@ -236,7 +236,7 @@ Namespace Data.DataSources
 		''' <param name="verfuegung"></param>
 		''' <param name="doc"></param>
 		Friend Overrides Sub DeleteVerfuegung(ByVal verfuegung As DMSDocumentVerfuegung, ByVal doc As DMSDocument)
-			Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource, "DeleteVerfuegung", verfuegung.RecordID.ToString() & " " & verfuegung.Text)
+			Trace(oTrace, XPtraceSysDebug.DMSDocSource, "DeleteVerfuegung", verfuegung.RecordID.ToString() & " " & verfuegung.Text)
 			If verfuegung.RecordID = 0 Then Exit Sub
 			Try
 
@@ -255,7 +255,7 @@ Namespace Data.DataSources
 				Tools.ErrorMessage(ex, True)
 				Throw ex
 			Finally
-				Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource_legacy, "DeleteVerfuegung")
+				Trace(oTrace, XPtraceSysDebug.DMSDocSource_legacy, "DeleteVerfuegung")
 			End Try
 		End Sub
 
@@ -682,7 +682,7 @@ Namespace Data.DataSources
 		''' </summary>
 		''' <returns></returns>
 		Friend Overrides Function QueryDocumentsByCreationDate(dateFrom As DateTime, dateTo As DateTime, RetList As DMSDocumentListBase) As Integer
-			Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource, "QueryDocumentsByCreationDate", $"Von: {dateFrom.Date} bis: {dateTo.Date}")
+			Trace(oTrace, XPtraceSysDebug.DMSDocSource, "QueryDocumentsByCreationDate", $"Von: {dateFrom.Date} bis: {dateTo.Date}")
 			Try
 				Using scrcn As dmsSql.IConnectionCreator = CreatConnectionCreator()
 					Using cmd As System.Data.Common.DbCommand = scrcn.CreateCommand()
@@ -711,7 +711,7 @@ Namespace Data.DataSources
 					End Using
 				End Using
 			Finally
-				Trace(DMSDocumentDataSourceBase.oTrace, XPtraceSysDebug.DMSDocSource_legacy, "QueryDocumentsByCreationDate")
+				Trace(oTrace, XPtraceSysDebug.DMSDocSource_legacy, "QueryDocumentsByCreationDate")
 			End Try
 		End Function
 

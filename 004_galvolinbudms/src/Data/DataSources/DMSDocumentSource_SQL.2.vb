@@ -274,7 +274,7 @@ Namespace Data.DataSources
         End Sub
 
 
-        Friend Function CopyDataTableTo(dsTarget As DMSDocumentSource_SQL, tablename As String, whereparameters() As CommandBuilder.CommandParameter) As Integer
+        Friend Function CopyDataTableTo(dsTarget As DMSDocumentSource_SQL, tablename As String, ParamArray whereparameters() As CommandBuilder.CommandParameter) As Integer
             Tracer.funcIn("{0} WHERE {1}", New Object() {tablename, String.Join(" AND ", whereparameters.Select(Function(item) item.ToString()).ToArray)})
 
             Dim Count As Integer = 0

@@ -300,7 +300,7 @@ Namespace Data.DataSources
                 Dim extractName As String = Path.Combine(DestinationPath, filenameToExtract)
 
                 ' A file already present at extractName is used as is, and the zip is not opened.
-                If Not File.Exists(extractName) Then
+                If Not IO.File.Exists(extractName) Then
                     Dim oZip As New razip.RAZip
                     ' An empty return signals that extraction failed. EnsureFileCanBeAccessed
                     ' relies on this.
@@ -311,7 +311,7 @@ Namespace Data.DataSources
 
                 If Not String.IsNullOrEmpty(extractName) AndAlso Not sDestinationFile.ToLower.Equals(extractName.ToLower) Then
                     ' In Zip nicht direkt vorgefunden
-                    If File.Exists(extractName) Then
+                    If IO.File.Exists(extractName) Then
                         oTrace.Trace("copying file ", extractName)
 
                         ' Loop up to 100 times, if file is not accessible currently
@@ -665,8 +665,8 @@ Namespace Data.DataSources
 
             ' The target folder is created in advance so that callers can write the returned file
             ' without creating directories themselves.
-            If Not Directory.Exists(tmpPath) Then
-                Directory.CreateDirectory(tmpPath)
+            If Not IO.Directory.Exists(tmpPath) Then
+                IO.Directory.CreateDirectory(tmpPath)
             End If
 
             ' The prefix ends with a dot, so the result looks like

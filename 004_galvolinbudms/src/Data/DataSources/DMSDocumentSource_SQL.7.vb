@@ -761,7 +761,7 @@ RetryConnection:
     End Sub
     ''' <param name="tableName"></param>
     ''' <param name="parameters">The upddateables with Name=SourceColumn and Value=value</param>
-    Protected Friend Function CreateInsertCommand(tableName As String, parameters() As CommandBuilder.CommandParameter) As DbCommand
+    Protected Friend Function CreateInsertCommand(tableName As String, ParamArray parameters() As CommandBuilder.CommandParameter) As DbCommand
         Return CommandBuilder.CreateInsertCommand(Me.Connection, Me.m_Transaction, tableName, parameters)
     End Function
     ''' <param name="tableName"></param>

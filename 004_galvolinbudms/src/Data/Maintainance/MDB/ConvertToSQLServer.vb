@@ -12,7 +12,7 @@ Namespace Data.Maintainance.MDB
 
             If Not galvolin.common.ramain.RARuntime.Instance.RAbWelcherKonvertierungsStand(galvolin.common.contracts.Konvertierungsstand.NACH_SQL_VERSETZT) Then
                 Try
-                    CreateObject("EAkte.ClassEloAkt").AArchiv_auf_SQL()
+                    ComObjects.CreateObject("EAkte.ClassEloAkt").AArchiv_auf_SQL()
 
                     Return True
 
