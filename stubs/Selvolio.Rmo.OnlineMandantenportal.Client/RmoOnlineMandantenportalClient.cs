@@ -33,3 +33,16 @@ namespace Selvolio.Rmo.OnlineMandantenportal.Client
         }
     }
 }
+
+namespace Selvolio.Rmo.OnlineMandantenportal.Interface.Data.Enum
+{
+    /// <summary>
+    /// How a participant takes deliveries; "elektronisch" is the address's delivery flag for the
+    /// electronic client file (galvolin.stm AdressenClass.RAADRZUSTELLUNG_E_MANDATENAKTE).
+    /// </summary>
+    public enum enZustellungsart
+    {
+        keine = 0,
+        elektronisch = 16384
+    }
+}
