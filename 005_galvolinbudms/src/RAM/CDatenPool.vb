@@ -66,7 +66,8 @@ Namespace RAM
                 If Not String.IsNullOrEmpty(poolPath) Then poolPath = RARuntime.Instance.RAGetLastPathElement(poolPath)
             Else
                 ' Replace removes the data path wherever it occurs, not only as a prefix.
-                If Not String.IsNullOrEmpty(poolPath) Then poolPath = poolPath.Replace(datPath.ToLower, "")
+                ' The short form keeps "\" as its separator on every system.
+                If Not String.IsNullOrEmpty(poolPath) Then poolPath = poolPath.Replace(Path.DirectorySeparatorChar, "\"c).Replace(datPath.ToLower.Replace(Path.DirectorySeparatorChar, "\"c), "")
             End If
 
             If String.IsNullOrEmpty(poolPath) Or poolPath = "\" Then
@@ -104,7 +105,7 @@ Namespace RAM
                 Return shortpool
             End If
 
-            If shortpool.StartsWith(Path.DirectorySeparatorChar) Then
+            If shortpool.StartsWith(Path.DirectorySeparatorChar) OrElse shortpool.StartsWith("\") Then
                 shortpool = shortpool.RASubString(1)
             End If
 
@@ -140,9 +141,9 @@ Namespace RAM
 
             If poolpath.Equals(datpath, StringComparison.CurrentCultureIgnoreCase) Then Return False
 
-            ' The backslash added to the data path keeps "c:\dat2" from counting as inside
+            ' The separator added to the data path keeps "c:\dat2" from counting as inside
             ' "c:\dat".
-            If Not poolpath.ToLower.StartsWith(RARuntime.Instance.RAAddBackSlash(datpath).ToLower()) Then Return True
+            If Not poolpath.ToLower.StartsWith((datpath & Path.DirectorySeparatorChar).ToLower()) Then Return True
 
             Return False
 

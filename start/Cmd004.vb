@@ -1,0 +1,48 @@
+Imports galvolin.bu.dms.DMSData
+Imports galvolin.bu.dms.RAM
+
+''' <summary>Commands of the DMS (004/005 galvolin.bu.dms): case numbers (Aktennummer), pools (CDatenPool), E-Akte rights (CRechteEWF, RECHTE.INI).</summary>
+Public Module Cmd004
+
+    <Command("dms-aktennr", "<nummer/jj[-u]> [<nummer/jj[-u]>]  parses a case number of the E-Akte (Aktennummer): parts, forms, sort key; with two numbers their order")>
+    Public Function AktenNr(args As String()) As Integer
+        Need(args, 1, "dms-aktennr 123/23-2 [7/24]")
+        Dim a As New Aktennummer(args(0))
+        Console.WriteLine("Nummer: " & a.Nummer & "  Jahrgang: " & a.Jahrgang4 & "  Unterakte: " & a.UnterAkte &
+                          "  Akte: " & a.Akte & "  Voll: " & a.ToString & "  Schlüssel: " & a.SortKey)
+        If args.Length > 1 Then
+            Dim b As New Aktennummer(args(1))
+            Console.WriteLine(a.ToString & If(a < b, " < ", If(a > b, " > ", " = ")) & b.ToString)
+        End If
+        Return If(a.Nummer > 0, 0, 1)
+    End Function
+
+    <Command("dms-pool", "[<kurzpool|pfad>]  the current data pool and its short name (CDatenPool); with an argument the other form of that pool")>
+    Public Function Pool(args As String()) As Integer
+        Console.WriteLine("Pool: " & CDatenPool.sCurrPoolPath & "  Kurz: " & CDatenPool.sCurrShortPool & "  Name: " & CDatenPool.sCurrPoolName &
+                          "  Extern: " & CDatenPool.IsCurrentPoolExtern)
+        For Each p In CDatenPool.getDatenPools()
+            Console.WriteLine("  " & p.Key & " = " & p.Value)
+        Next
+        If args.Length > 0 Then
+            If CDatenPool.IsPathAbsolute(args(0)) Then
+                Console.WriteLine(args(0) & " -> " & CDatenPool.GetShortPool(args(0)))
+            Else
+                Console.WriteLine(args(0) & " -> " & CDatenPool.GetPoolPathFromShort(args(0)))
+            End If
+        End If
+        Return 0
+    End Function
+
+    <Command("dms-rechte", "<benutzer> <referat> <sb> <postkorb-benutzer>  E-Akte rights of a user from the pool's RECHTE.INI (CRechteEWF)")>
+    Public Function Rechte(args As String()) As Integer
+        Need(args, 4, "dms-rechte 2 01 AB 3")
+        Dim ben = CInt(args(0))
+        Console.WriteLine("Referat " & args(1) & ": " & CRechteEWF.hasReferatRightX(ben, args(1)))
+        Console.WriteLine("Sachbearbeiter " & args(2) & ": " & CRechteEWF.hasSBRightX(ben, args(2)))
+        Console.WriteLine("Postkorb " & args(3) & ": " & CRechteEWF.hasPostkorbRightX(ben, args(3)))
+        Console.WriteLine("In Postkorb senden " & args(3) & ": " & CRechteEWF.HasRightToSendToPostBasket(ben, CInt(args(3))))
+        Return 0
+    End Function
+
+End Module
