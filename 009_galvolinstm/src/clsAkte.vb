@@ -61,6 +61,7 @@ Public Class clsAkte
         Schlichtungsakte = 4
         taUVFallAkte = 2
         taInsolvenzverfahren = Insolvensakte
+        Akte = Rechtsanwaltsakte
     End Enum
 
 

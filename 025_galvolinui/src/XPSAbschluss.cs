@@ -1113,7 +1113,7 @@ namespace galvolin.ui
 		public enum btnIds {
 			idAbbruch, idOK, idMaximize, idMinimize, idUEbernehmen, idDrucker, idClipboard, idEBrief, idEMail, idExcelExport, idSMS,
 			idPfeilRechts, idPfeilLinks, idChkDrucken, idChkEAkte, idTouch, idEVersand,
-			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch, btnSpeich = idOK
+			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch, btnSpeich = idOK, Abbruch = idAbbruch
 		}
 		public enum BtnStdOKType {
 			Okay = 1, 
