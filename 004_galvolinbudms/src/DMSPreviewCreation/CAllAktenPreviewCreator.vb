@@ -50,6 +50,7 @@ Namespace DMSPreviewCreation
             ''' 1 Or 2 Or 4 Or 8 = 15. The status options combine as bit flags.
             ''' </summary>
             Alle = Aktiv Or Abgelegt Or Benutzer Or NichtInRegister
+            ohne_geloeschte_und_abgelegte = Aktiv Or Benutzer Or NichtInRegister
         End Enum
 
         Public Delegate Sub TEventRaiser(ByVal args As EventArgs)

@@ -68,6 +68,8 @@ Namespace View
             Text = 1
             RTF = 2
             PDF = 3
+            PdfOcr = 4
+            PdfAOcr = 5
         End Enum
 
         Public Delegate Sub OnCenterDialog(sender As Object, e As CenterEvntArgs)

@@ -678,7 +678,7 @@ Friend Class UpdateAkteDocTimeStamp
     Private Sub AkteDocHasChanged(ds As DMSDocumentDataSourceBase, doc As DMSDocumentFields)
         Dim akteDTS As DataSources.IAkteChangeInfo = TryCast(ds, DataSources.IAkteChangeInfo)
         If akteDTS IsNot Nothing AndAlso ds.GetProperty("LXBCreator") Is Nothing Then
-            akteDTS.Doc4AkteHasChanged(doc.Akte)
+            akteDTS.DocHasChanged(doc.Akte)
         End If
     End Sub
 

@@ -474,7 +474,7 @@ Namespace Data.DataSources
             Return _GetEncryption(Me.GetAktenDummyDoc(casefile))
         End Function
 
-        Public Overridable Function shouldUseNewFS2022(AktenNr As Aktennummer) As Boolean
+        Public Overridable Function shouldUseNewFS2022(AktenNr As Aktennummer) As Boolean Implements IAkteChangeInfo.shouldUseNewFS2022
             Dim cai As TCacheableAktenInfo = getCacheableAktenInfo(AktenNr)
             ' From year 2023 on, with the 2022 file structure switched on, the flag is set and
             ' saved once. It is never switched back off here; e.g. a 2022 case file keeps its

@@ -55,6 +55,7 @@ Namespace Data.DataSources
         Function GetEncryption(casefile As Aktennummer) As CaseFileEncryptionStatus
         Function SetEncryption(casefile As Aktennummer, status As CaseFileEncryptionStatus) As Boolean
         Function shouldBeOutsourced(aktenNr As Aktennummer) As Boolean
+        Function shouldUseNewFS2022(AktenNr As Aktennummer) As Boolean
         Sub setOutsource(aktenNr As Aktennummer, bSet As Boolean)
         Property OutSourcedFileChecked(aktenNr As Aktennummer) As Boolean
     End Interface
