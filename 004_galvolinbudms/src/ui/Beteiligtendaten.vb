@@ -12,3 +12,13 @@ Namespace ui
     End Enum
 
 End Namespace
+
+Namespace ui
+
+    ''' <summary>The Yes/No flags clsAktenBeteiligte passes as Boolean arguments.</summary>
+    Friend Module YesNo
+        Friend Const YES As Boolean = True
+        Friend Const NO As Boolean = False
+    End Module
+
+End Namespace
