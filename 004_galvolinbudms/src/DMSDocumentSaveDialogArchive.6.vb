@@ -232,6 +232,9 @@ Partial Friend Class DMSDocumentSaveDialogArchive
 
 #Region "WebAkte"
 
+    ''' <summary>True while SendenAnWebAkteChecked runs (re-entry guard).</summary>
+    Private lv As Boolean
+
     Private Function SendenAnWebAkteChecked() As Boolean
         Dim isWebAkteLicense As Boolean = True
         Dim showWerbeSpot As Boolean = False
