@@ -63,6 +63,11 @@ Partial Public Class clsAktenroutinen
         RAL_READ_ONLY = 0
         raMitBeteiligten = 0
         loadWithAbrevationOnly = RALeseKeineBeteiligte
+        getakte_ohne_einbehalt = RaLesePB
+        standartlesen = RaLeseBasisDetailPB
+        eLeseGesamt_F = RaAlleDatenLesen
+        EnumOnlyBeteiligte = RaLesePB
+        EnumReadOnly = keine
     End Enum
 
 #Region "IstUnterAkte"

@@ -994,6 +994,7 @@ Namespace RAVersionControl
             ShouldUpdateToTargetVersion = &H800
             ShouldMigrateCummulativeVersion = &H1000
             MustMigrateToTargetVersion = &H2000
+            None = NOP
         End Enum
 
         ''' <summary>
@@ -1021,6 +1022,11 @@ Namespace RAVersionControl
             VersionSucceeds = NeedToMigrate
             VersionIgnored = TimeToMigrateIsDue
             TargetVersionIgnored = Obsolete
+            NewVersionAvailable = NeedToMigrate
+            NewVersionAvailableWithFallback = MigrationPending
+            MigrationOverdue = TimeToMigrateIsDue
+            Ongoing = MigrationOnGoing
+            ObsoleteButNotUpdated = Obsolete
 
         End Enum
 
@@ -1038,6 +1044,8 @@ Namespace RAVersionControl
 
             TimeDueMigrationCouldProceed = MigrationTimeDue Or MigrationCouldProceed
             RequestGranted = MigrationCouldProceed
+            CanStartMigration = MigrationCouldProceed
+            WaitingForOtherVersions = AtLeastOneOlderVersionIsStillRunning
 
         End Enum
 #End Region

@@ -151,7 +151,7 @@ Public Class AktenAblageCallbackBase
 		Return False
 	End Function
 
-	Sub Serialize(ByVal file As String)
+	Sub Serialize(ByVal file As String) Implements ICallback.Serialize
 		XMLFileSerialization.SerializeType(Of AktenAblageCallbackBase)(Me, file)
 	End Sub
 
@@ -678,7 +678,7 @@ Friend Class UpdateAkteDocTimeStamp
     Private Sub AkteDocHasChanged(ds As DMSDocumentDataSourceBase, doc As DMSDocumentFields)
         Dim akteDTS As DataSources.IAkteChangeInfo = TryCast(ds, DataSources.IAkteChangeInfo)
         If akteDTS IsNot Nothing AndAlso ds.GetProperty("LXBCreator") Is Nothing Then
-            akteDTS.Doc4AkteHasChanged(doc.Akte)
+            akteDTS.DocHasChanged(doc.Akte)
         End If
     End Sub
 

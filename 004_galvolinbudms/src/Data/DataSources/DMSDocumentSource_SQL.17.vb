@@ -73,7 +73,7 @@ Namespace Data.DataSources
         Friend Shared Function GetCount(conreadOnly As System.Data.Common.DbConnection, sql As String) As Integer
             Using cmd As System.Data.Common.DbCommand = conreadOnly.CreateCommand()
                 cmd.CommandType = CommandType.Text
-                cmd.CommandTimeout = Settings.iCommandTimeout
+                cmd.CommandTimeout = Main.Settings.iCommandTimeout
                 Dim s = sql.ToString
                 ' The trailing semicolon is removed because the query becomes a derived table. For
                 ' example, "SELECT Nr FROM t;" becomes "SELECT COUNT(*) FROM (SELECT Nr FROM t)
@@ -95,7 +95,7 @@ Namespace Data.DataSources
         Friend Function GetCount(cmd As System.Data.Common.DbCommand) As Integer
             Using aCMD As System.Data.Common.DbCommand = cmd.Connection.CreateCommand
                 aCMD.CommandType = CommandType.Text
-                aCMD.CommandTimeout = Settings.iCommandTimeout
+                aCMD.CommandTimeout = Main.Settings.iCommandTimeout
                 ' The transaction is copied so the count sees uncommitted changes of the same
                 ' transaction and is accepted on a connection with a pending transaction.
                 If cmd.Transaction IsNot Nothing Then
@@ -126,7 +126,7 @@ Namespace Data.DataSources
         Friend Shared Function GetCount(conreadOnly As IConnectionCreator, sql As String) As Integer
             Using cmd As System.Data.Common.DbCommand = conreadOnly.CreateCommand
                 cmd.CommandType = CommandType.Text
-                cmd.CommandTimeout = Settings.iCommandTimeout
+                cmd.CommandTimeout = Main.Settings.iCommandTimeout
                 Dim s = sql.ToString
                 If s.EndsWith(";") Then s = s.RALeft(s.Length - 1)
                 cmd.CommandText = String.Format("SELECT COUNT(*) FROM ({0}) A;", s)
@@ -134,8 +134,6 @@ Namespace Data.DataSources
                 Return iCount
             End Using
         End Function
-
-        Public Event WriteProtocol As EventHandler(Of ProtocolEventArgs) Implements IProtocolEvents.WriteProtocol
 
         Private Sub OnProtocol(e As ProtocolEventArgs, info As String, state As String)
             e.InfoText = info
@@ -156,7 +154,7 @@ Namespace Data.DataSources
             Using conreadOnly As IConnectionCreator = CreatConnectionCreator()
                 Using cmd As System.Data.Common.DbCommand = conreadOnly.CreateCommand()
                     cmd.CommandType = CommandType.Text
-                    cmd.CommandTimeout = Settings.iCommandTimeout
+                    cmd.CommandTimeout = Main.Settings.iCommandTimeout
                     cmd.CommandText = "SELECT COUNT(Nr) AS Anzahl FROM tblElo_AktenArchiv;"
                     iCount = cmd.ExecuteScalar()
                 End Using
@@ -208,7 +206,7 @@ Namespace Data.DataSources
                 If Not _MyConnection AndAlso m_DataSource.m_Transaction IsNot Nothing Then
                     cmd.Transaction = m_DataSource.m_Transaction
                 End If
-                cmd.CommandTimeout = Settings.iCommandTimeout
+                cmd.CommandTimeout = Main.Settings.iCommandTimeout
                 Return cmd
             End Function
 
@@ -481,7 +479,7 @@ Namespace Data.DataSources
             Dim sPath As String = IO.Path.Combine(DMSArchivPath, DataArchivRelativeSubDir)
             Dim sDelFiles() = {"ftidxstart", "ftdefectindicator.restart", "ftdefectindicator", "ftdefectindicator.pause", "vtmaxrecord.txt", "currentrecord.txt", "lastrecord.txt"}
             For Each sDelFile In sDelFiles
-                General.FileSystem.KillFile(IO.Path.Combine(sPath, sDelFile), False)
+                Global.galvolin.common.out.General.FileSystem.KillFile(IO.Path.Combine(sPath, sDelFile), False)
             Next
             'now create a textfile to siplay, that fulltext was resetet
             Try

@@ -14,7 +14,7 @@ Namespace Data.Maintainance.SQL
   ''' status in tblElo_AktenArchiv. Notes with DATEINAME '?' are placeholders, and only Art strictly
   ''' between -1000 and 1000 is touched.
   ''' </summary>
-  <JobName(_NAME)>
+  <JobName(CheckPostkorb._NAME)>
   Friend Class CheckPostkorb
     Implements IMaintainanceJob, IProgress
 #Region "Fields"
@@ -61,14 +61,14 @@ Namespace Data.Maintainance.SQL
       End Get
     End Property
 
-    Public Function GetProperty(propertyName As String) As Object
+    Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
       Return Nothing
     End Function
 
-    Public Sub SetProperty(propertyName As String, value As Object)
+    Public Sub SetProperty(propertyName As String, value As Object) Implements IMaintainanceJob.SetProperty
     End Sub
 
-    Public Event WaitingForLock(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Implements buisnessLogic.IMaintainanceProgressbase.WaitingForLock
+    Public Event WaitingForLock(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
 
 
     ''' <summary>
@@ -89,7 +89,7 @@ Namespace Data.Maintainance.SQL
       End Get
     End Property
 
-    Public Event Progress(ByVal sender As Object, ByVal e As ProgressEventArgs) Implements buisnessLogic.IMaintainanceProgressbase.Progress
+    Public Event Progress(ByVal sender As Object, ByVal e As ProgressEventArgs) Implements IProgress.Progress
 
 #End Region
 
