@@ -37,6 +37,7 @@ Public Class AdrInAkte
     ''' </summary>
     Public Enum Beteiligtenposition
         eNichtdefiniert = 0
+        eBeteiligungEgal = 0
         eMandant = 1
         eRechtschutz = 2
         eGegner_Vertreter = 3
@@ -86,6 +87,7 @@ Public Class AdrInAkte
         eLaufendeAkten = 0
         eAbgelegteAkten = -1
         eAlleAkten = 2
+        aktenstatus_alle = 2
     End Enum
     ''' <summary>
     ''' When True, Insert_Relation_AkteAdr writes without taking the "adrrel" lock.
