@@ -26,7 +26,7 @@ Partial Public Class Forderungskonto
     ''' 26-01-2018 Überarbeitung Kostenzinsen aus ZV-919 / ZV-920
     ''' </history>
 
-    Private Sub VerbucheZahlungAufKostenzinsen(ByVal fokoView As UI.ViewModel.FokoVm, ByRef betrag As Double, ByRef zahlungsverteilung As Zahlungsverteilung, ByRef verrechnungsschuldner As Integer, ByRef merkschuldner As Integer)
+    Private Sub VerbucheZahlungAufKostenzinsen(ByVal fokoView As Selvolio.ZV.UI.ViewModel.FokoVm, ByRef betrag As Double, ByRef zahlungsverteilung As Zahlungsverteilung, ByRef verrechnungsschuldner As Integer, ByRef merkschuldner As Integer)
         Dim lp As Integer
         Dim bfKoerper As Double = 0
         Dim bfKoerperAndere As Double = 0
@@ -449,7 +449,7 @@ Partial Public Class Forderungskonto
     ''' <param name="betrag"></param>
     ''' <param name="zahlungsverteilung"></param>
     ''' <param name="verrechnungsSchuldner"></param>
-    Private Sub VerbucheZahlungAufUnverzinslicheKosten(ByVal fokoView As UI.ViewModel.FokoVm, ByRef zahlungsdatum As Date, ByRef betrag As Double, ByRef zahlungsverteilung As Zahlungsverteilung, ByRef verrechnungsSchuldner As Integer)
+    Private Sub VerbucheZahlungAufUnverzinslicheKosten(ByVal fokoView As Selvolio.ZV.UI.ViewModel.FokoVm, ByRef zahlungsdatum As Date, ByRef betrag As Double, ByRef zahlungsverteilung As Zahlungsverteilung, ByRef verrechnungsSchuldner As Integer)
         Dim altKosten As Double
         Dim andereKosten As Double = 0
         Dim festverzinslich As Double = 0

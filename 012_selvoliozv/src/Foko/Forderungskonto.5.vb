@@ -46,7 +46,7 @@ Namespace Foko
         ''' <param name="buchung"></param>
         ''' <param name="fokoView"></param>
         ''' <remarks></remarks>
-        Private Sub RecalcBuchung(ByVal buchung As ClsFokoBuchung, ByVal fokoView As UI.ViewModel.FokoVm)
+        Private Sub RecalcBuchung(ByVal buchung As ClsFokoBuchung, ByVal fokoView As Selvolio.ZV.UI.ViewModel.FokoVm)
             Dim hfZinsen As Double
             Dim kostenZinsen As Double
             Dim archiveZinsen As Double = 0

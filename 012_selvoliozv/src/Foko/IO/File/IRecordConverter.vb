@@ -19,3 +19,12 @@ Friend Interface IRecordConverterWrite
 End Interface
 
 End Namespace
+
+Namespace Foko.IO.File
+''' <summary>
+''' Both sides of a record converter.
+''' </summary>
+Friend Interface IRecordConverter
+    Inherits IRecordConverterRead, IRecordConverterWrite
+End Interface
+End Namespace
