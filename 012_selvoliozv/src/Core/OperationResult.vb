@@ -33,6 +33,15 @@ Namespace Core
             Me.Message = If(message, "")
         End Sub
 
+        ''' <summary>
+        ''' Success, also with warnings or information.
+        ''' </summary>
+        Public ReadOnly Property Good As Boolean
+            Get
+                Return State = ResultState.Ok OrElse State = ResultState.WithWarnings OrElse State = ResultState.WithInformation
+            End Get
+        End Property
+
         Public Overrides Function ToString() As String
             Return If(Message = "", State.ToString(), $"{State}: {Message}")
         End Function

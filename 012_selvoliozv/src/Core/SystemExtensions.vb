@@ -478,6 +478,7 @@ Wortumbruch:
         ''' <param name="toTest"></param>
         ''' <param name="name"></param>
         <DebuggerStepThrough()>
+        <Extension()>
         Public Sub ThrowIfNullWorWhiteSpace(ByVal toTest As String, ByVal name As String)
 
             ' White space alone is rejected, as well as Nothing and empty.
@@ -493,6 +494,7 @@ Wortumbruch:
         ''' <param name="name"></param>
         ''' <typeparam name="T"></typeparam>
         <DebuggerStepThrough()>
+        <Extension()>
         Public Sub ThrowIfNull(Of T As Class)(toTest As T, name As String)
 
             If toTest Is Nothing Then

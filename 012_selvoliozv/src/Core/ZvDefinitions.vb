@@ -8,6 +8,7 @@ Namespace Core
         Unverzinslich = 0
         Unverzinst = 0
         Zinsfrei = 0
+        Keine = 0
         Z0 = 0
         Verzinst = 1
         FestzinssatzPa = 1
@@ -51,14 +52,18 @@ Namespace Core
         NACHBGB = 0
         Keine = 0
         Automatik = 0
+        Standard = 0
         kuerzerste = 1
         zvUnverzinslich = 2
+        UnverzinslicheKosten = 2
         verrechnungweg = 2
         zvAutomatisch = 3
+        VerzinslicheKosten = 3
         zvFolgeForderung = 3
         GebuchteZinsforderungen = 4
         AngegebeneHauptforderung = 5
         EinzelneHauptforderung = 5
+        Hauptforderung = 5
         PrioHfZinsKv = 6
         GanzeHauptforderung = 7
         PrioHfHfZinsKv = 8

@@ -49,19 +49,19 @@ Namespace UI
     ''' One cell: text, alignment, span and width (percent where AutoWidth is off).
     ''' </summary>
     Public Class UiColumn
-        Public Property Text As String
+        Public Property Value As String
         Public Property Alignment As HorizontalAlignment
         Public Property ColumnSpan As UShort = 1
         Public Property AutoWidth As Boolean = True
         Public Property Width As Integer
 
         Public Sub New(text As String, Optional alignment As HorizontalAlignment = HorizontalAlignment.Left)
-            Me.Text = If(text, "")
+            Me.Value = If(text, "")
             Me.Alignment = alignment
         End Sub
 
         Public Overrides Function ToString() As String
-            Return Text
+            Return Value
         End Function
     End Class
 
@@ -74,6 +74,9 @@ Namespace UI
         Public Property RowType As RowType
         Public ReadOnly Property Columns As IList(Of UiColumn)
         Public Property Tag As Object
+        ''' <summary>Marked (e.g. the last row of a case in a balance list).</summary>
+        Public Property Tagged As Boolean
+        Public Property Visible As Boolean = True
 
         Public Shared ReadOnly Property Leerzeile As UiRow
             Get
@@ -104,7 +107,7 @@ Namespace UI
         End Sub
 
         Public Overrides Function ToString() As String
-            Return String.Join(" | ", Columns.Select(Function(c) c.Text))
+            Return String.Join(" | ", Columns.Select(Function(c) c.Value))
         End Function
     End Class
 
