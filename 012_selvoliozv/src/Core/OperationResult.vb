@@ -19,6 +19,8 @@ Namespace Core
         Warning = 9
         GoodWithWarn = 9
         WithInformation = 10
+        ISError = 11
+        LÄuft = 12
     End Enum
 
     ''' <summary>
@@ -42,6 +44,18 @@ Namespace Core
             End Get
         End Property
 
+        Public Shared Function Success() As OperationResult
+            Return New OperationResult(ResultState.Ok, "")
+        End Function
+
+        Public Shared Function Info(message As String) As OperationResult
+            Return New OperationResult(ResultState.WithInformation, message)
+        End Function
+
+        Public Shared Function Failure(message As String) As OperationResult
+            Return New OperationResult(ResultState.Failed, message)
+        End Function
+
         Public Overrides Function ToString() As String
             Return If(Message = "", State.ToString(), $"{State}: {Message}")
         End Function
@@ -54,6 +68,7 @@ Namespace Core
         Abbruch
         AllRead
         NotAllRead
+        EmptyCancel
     End Enum
 
     ''' <summary>
@@ -77,21 +92,27 @@ Namespace Core
         End Sub
     End Class
 
-    Public Module LoadResult
-        Public Function Success(Of T)(loaded As T) As ILoadResult(Of T)
+    Public NotInheritable Class LoadResult
+        Public Shared Function Success(Of T)(loaded As T) As ILoadResult(Of T)
             Return New LoadResult(Of T)(True, loaded, "")
         End Function
-        Public Function Failure(Of T)(message As String) As ILoadResult(Of T)
+        ''' <summary>
+        ''' Loaded, with a message to show.
+        ''' </summary>
+        Public Shared Function Info(Of T)(loaded As T, message As String) As ILoadResult(Of T)
+            Return New LoadResult(Of T)(True, loaded, message)
+        End Function
+        Public Shared Function Failure(Of T)(message As String) As ILoadResult(Of T)
             Return New LoadResult(Of T)(False, Nothing, message)
         End Function
-    End Module
+    End Class
 
     Public Interface IPair(Of Out TKey, Out TValue)
         ReadOnly Property Key As TKey
         ReadOnly Property Value As TValue
     End Interface
 
-    Public Module Pair
+    Public NotInheritable Class Pair
         Private Class PairImpl(Of TKey, TValue)
             Implements IPair(Of TKey, TValue)
             Public ReadOnly Property Key As TKey Implements IPair(Of TKey, TValue).Key
@@ -101,10 +122,10 @@ Namespace Core
                 Me.Value = value
             End Sub
         End Class
-        Public Function [Get](Of TKey, TValue)(key As TKey, value As TValue) As IPair(Of TKey, TValue)
+        Public Shared Function [Get](Of TKey, TValue)(key As TKey, value As TValue) As IPair(Of TKey, TValue)
             Return New PairImpl(Of TKey, TValue)(key, value)
         End Function
-    End Module
+    End Class
 
     ''' <summary>
     ''' Result of a bulk load: one load result per key, or the message why the whole failed.
@@ -127,14 +148,14 @@ Namespace Core
         End Sub
     End Class
 
-    Public Module BulkLoadResult
-        Public Function Success(Of TKey, TValue)(loaded As IEnumerable(Of IPair(Of TKey, ILoadResult(Of TValue)))) As IBulkLoadResult(Of TKey, TValue)
+    Public NotInheritable Class BulkLoadResult
+        Public Shared Function Success(Of TKey, TValue)(loaded As IEnumerable(Of IPair(Of TKey, ILoadResult(Of TValue)))) As IBulkLoadResult(Of TKey, TValue)
             Return New BulkLoadResult(Of TKey, TValue)(True, loaded, "")
         End Function
-        Public Function Failure(Of TKey, TValue)(message As String) As IBulkLoadResult(Of TKey, TValue)
+        Public Shared Function Failure(Of TKey, TValue)(message As String) As IBulkLoadResult(Of TKey, TValue)
             Return New BulkLoadResult(Of TKey, TValue)(False, Nothing, message)
         End Function
-    End Module
+    End Class
 End Namespace
 
 Namespace Global.System.Threading

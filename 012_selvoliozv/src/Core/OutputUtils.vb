@@ -6,6 +6,7 @@ Public Module OutputUtils
     ''' current culture. Example: 1234.5, 2, "EUR" gives "1.234,50 EUR" under German with a
     ''' non-breaking space. A null or empty unit returns the number alone.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Function InUnit(ByVal value As Double, ByVal decimals As Integer, ByVal unit As String) As String
 
         Dim lFormat As String = "#,0"
@@ -22,6 +23,7 @@ Public Module OutputUtils
 
     End Function
 
+    <Runtime.CompilerServices.Extension()>
     Public Function InEuro(ByVal value As Double, Optional ByVal decimals As Integer = 2) As String
 
         ' A Nothing currency sign yields the bare number.
@@ -32,6 +34,7 @@ Public Module OutputUtils
     ''' <summary>
     ''' Same format rules as the Double overload.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Function InUnit(ByVal value As Decimal, ByVal decimals As Integer, ByVal unit As String) As String
 
         Dim lFormat As String = "#,0"
@@ -48,6 +51,7 @@ Public Module OutputUtils
 
     End Function
 
+    <Runtime.CompilerServices.Extension()>
     Public Function InEuro(ByVal value As Decimal, Optional ByVal decimals As Integer = 2) As String
 
         Return InUnit(value, decimals, galvolin.common.ramain.RARuntime.Instance.RABenutzer.sEuroZeichen?.Trim)

@@ -8,22 +8,28 @@ Namespace Core
         Unverzinslich = 0
         Unverzinst = 0
         Zinsfrei = 0
-        Keine = 0
         Z0 = 0
         Verzinst = 1
         FestzinssatzPa = 1
         FestzinsPA1 = 1
+        Keine = 1
         Diskont = 2
         Basiszins = 2
         Sonderzins = 2
         BaZn = 2
+        DiskontZinsen = 2
+        InterpolierterBasissatzPlus5 = 2
         Korrent = 3
         Korrentzins = 3
         Zinssatzkorrent = 3
+        KorrentZinsen = 3
+        InterpoliererBasissatz = 3
         Misch = 4
+        DauerauftragZinsen = 4
         TZS = 5
         Tageszins = 5
         PromilleTagesszins = 5
+        TaeglicheZinsen = 5
         FestzinsPm = 6
         FestzinsPM12 = 6
         Monatszins = 6
@@ -37,8 +43,26 @@ Namespace Core
         Normalform = 15
         Monatsform = 16
         p_Tagesform = 17
+        UnverzinslichePeriode = 18
+        fest_nur_ungerade_Monate = 19
+        InterpolierterBasissatzInProzent = 20
+        ZinssatzZPO = 21
+        UsZJ = 22
+        UsERGV = 23
+        HingeUes = 24
+        ZinssatzNT = 25
+        Verzugszins = 26
+        SchriftsatzRA = 27
+        SchriftsatzMedia = 28
+        Satzzins = 29
+        ProMyriade = 30
+        ProMille = 31
+        Pauschal = 32
+        Kostenzins = 33
+        Jahreszins = 34
         Unknown = -1
         NichtDefiniert = -1
+        Undefiniert = -1
         Stufenzins = -1
     End Enum
 
@@ -86,7 +110,10 @@ Namespace Core
     ''' </summary>
     Public Enum Zinsbeginn
         Keiner = 0
+        zinsfrei = 0
+        Nicht = 0
         AbDatum = 1
+        Tag_Datum = 1
         Datum = 1
         VomZinsdatum = 1
         AbZustellung = 2
@@ -97,6 +124,7 @@ Namespace Core
         ab_MB_Antrag = 3
         AbAntragMB = 3
         Folgetag = 4
+        Folgetag_Datum = 4
         Letztes_Sollbuchungsdatum = 5
         AbDatumLetzterSollzinsberechnungszeitraum = 5
         SalvatorischeKlausel = 6
@@ -106,6 +134,7 @@ Namespace Core
         ZeitraumBenutzerdefiniertVoll = 10
         ZinsenbeginnBesonderesDatum = 11
         AbMnBeginn = 12
+        Buchungsdatum = 13
     End Enum
 
     Public Enum Forderungsart
@@ -281,17 +310,17 @@ Namespace Core
     End Enum
 
     ''' <summary>
-    ''' A span of days from Start to End (both included; End Nothing is open).
+    ''' A span of days from InclusiveStart to End (both included; End Nothing is open).
     ''' </summary>
     Public Class DateRange
-        Public ReadOnly Property Start As Date
+        Public ReadOnly Property InclusiveStart As Date
         Public ReadOnly Property [End] As Date?
         Public Sub New(start As Date, [end] As Date?)
-            Me.Start = start
+            Me.InclusiveStart = start
             Me.End = [end]
         End Sub
         Public Function Contains(d As Date) As Boolean
-            Return d >= Start AndAlso (Not [End].HasValue OrElse d <= [End].Value)
+            Return d >= InclusiveStart AndAlso (Not [End].HasValue OrElse d <= [End].Value)
         End Function
         ''' <summary>
         ''' The ranges between the given start dates: each ends the day before the next starts,
@@ -303,13 +332,13 @@ Namespace Core
         End Function
         Public Overrides Function Equals(obj As Object) As Boolean
             Dim o = TryCast(obj, DateRange)
-            Return o IsNot Nothing AndAlso o.Start = Start AndAlso Nullable.Equals(o.End, [End])
+            Return o IsNot Nothing AndAlso o.InclusiveStart = InclusiveStart AndAlso Nullable.Equals(o.End, [End])
         End Function
         Public Overrides Function GetHashCode() As Integer
-            Return Start.GetHashCode() Xor [End].GetHashCode()
+            Return InclusiveStart.GetHashCode() Xor [End].GetHashCode()
         End Function
         Public Overrides Function ToString() As String
-            Return $"{Start:d} - {If([End].HasValue, [End].Value.ToString("d"), "")}"
+            Return $"{InclusiveStart:d} - {If([End].HasValue, [End].Value.ToString("d"), "")}"
         End Function
     End Class
 End Namespace

@@ -71,7 +71,7 @@ Namespace UI
     ''' </summary>
     Public Class UiRow
         Public Property Kind As [Enum]
-        Public Property RowType As RowType
+        Public Property Format As RowType
         Public ReadOnly Property Columns As IList(Of UiColumn)
         Public Property Tag As Object
         ''' <summary>Marked (e.g. the last row of a case in a balance list).</summary>
@@ -102,7 +102,7 @@ Namespace UI
 
         Public Sub New(kind As [Enum], rowType As RowType, columns As IEnumerable(Of UiColumn))
             Me.Kind = kind
-            Me.RowType = rowType
+            Me.Format = rowType
             Me.Columns = If(columns, Enumerable.Empty(Of UiColumn)).ToList()
         End Sub
 
