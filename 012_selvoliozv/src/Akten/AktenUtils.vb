@@ -440,7 +440,7 @@ Public Class AktenUtils
     <Obsolete("Überladung mit Aktennummer oder ZvAktennummer verwenden")>
     Public Shared Function ExistsAkte(zvAktennummer As String) As Boolean
         Dim zvAkte As ZvAktennummer = Nothing
-        If Not Selvolio.ZV.ZvAktennummer.TryParse(zvAktennummer, zvAkte) Then
+        If Not Selvolio.ZV.Akten.ZvAktennummer.TryParse(zvAktennummer, zvAkte) Then
             ' An unparsable string throws AktennummerFormatException rather than returning False.
             Throw New AktennummerFormatException($"Cannot parse {zvAktennummer}")
         End If
@@ -465,7 +465,7 @@ Public Class AktenUtils
     <Obsolete("Use overload without aktenroutinen", True)>
     Public Shared Function ExistsAkte(aktenUtils As galvolin.stm.clsAktenroutinen, zvAktennummer As String) As Boolean
         Dim zvAkte As ZvAktennummer = Nothing
-        If Not Selvolio.ZV.ZvAktennummer.TryParse(zvAktennummer, zvAkte) Then
+        If Not Selvolio.ZV.Akten.ZvAktennummer.TryParse(zvAktennummer, zvAkte) Then
             Throw New AktennummerFormatException($"Cannot parse {zvAktennummer}")
         End If
 

@@ -19,7 +19,7 @@ Namespace Akten
             Next
             filter.Sachbearbeiter.Clear()
             If quelle.Aktensachbearbeiter.Any() Then
-                For Each sachbearbeiter In quelle.Aktensachbearbeiter
+                For Each sachbearbeiter As String In quelle.Aktensachbearbeiter
                     filter.Sachbearbeiter.Add(sachbearbeiter)
                 Next
             End If

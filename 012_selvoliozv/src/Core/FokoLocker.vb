@@ -54,7 +54,7 @@ Public Class FokoLocker
 	''' <param name="info">Eine Info zu Prgrammteil, von der aus der Lock gesetzt wird</param>
 	''' <returns>Ein OperationResult</returns>
 	Public Function TryLock(zvNummer As Akten.ZvAktennummer, Optional info As String = "") As OperationResult
-		ThrowIfNull(zvNummer, "zvNummer")
+		zvNummer.ThrowIfNull("zvNummer")
 
 		Dim internalLockResult = _internalLocker.TryLock(GetLockString(zvNummer), info)
 
@@ -99,7 +99,7 @@ Public Class FokoLocker
 	''' <param name="zvNummer"></param>
 	''' <returns>Ein OperationResult</returns>
 	Public Function RemoveLock(zvNummer As Akten.ZvAktennummer) As OperationResult
-		ThrowIfNull(zvNummer, "zvNummer")
+		zvNummer.ThrowIfNull("zvNummer")
 		Return _internalLocker.RemoveLock(GetLockString(zvNummer))
 	End Function
 
@@ -109,7 +109,7 @@ Public Class FokoLocker
 	''' <param name="zvNummer"></param>
 	''' <returns></returns>
 	Public Function GetLockStatus(zvNummer As Akten.ZvAktennummer) As LockStatus
-		ThrowIfNull(zvNummer, "zvNummer")
+		zvNummer.ThrowIfNull("zvNummer")
 		Return _internalLocker.GetLockStatus(GetLockString(zvNummer))
 	End Function
 

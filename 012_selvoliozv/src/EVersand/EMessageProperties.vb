@@ -239,7 +239,7 @@ Public Class EMessageProperties
 		End Get
 		Set(value As IList(Of EMessageAddress))
 			_To.Clear()
-			For Each ra In value
+			For Each ra As EMessageAddress In value
 				AddRecipient(0, ra.Adressnummer, ra.DisplayName, ra.FullName, ra.AddressString, ra.Kommunikationsweg, EMessageAddress.EMessageAddressTypeEnum.Recipient)
 			Next
 		End Set

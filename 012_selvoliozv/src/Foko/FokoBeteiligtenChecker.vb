@@ -69,7 +69,7 @@ Namespace Foko
 
                 ' Nun die Beteiligten aller Fokos einsammeln....
 
-                For Each foko In result.FokoIOResults.Where(Function(result1) result1.Result.Good).Select(Function(result1) result1.Foko)
+                For Each foko As Forderungskonto In result.FokoIOResults.Where(Function(result1) result1.Result.Good).Select(Function(result1) result1.Foko)
                     For Each number In GetAllBeteiligte(foko)
                         addressnumbersInFokoFk.Add(number)
                     Next

@@ -325,7 +325,7 @@ Namespace Foko
             End If
 
             Dim fokos As IList(Of Forderungskonto) = _ioManager.LoadFokosFromList({zvAktennummer}, inklusiveUnterkonten, galvolin.stm.clsAktenroutinen.raEnumlleseart.lng_LeseAlleAktenBeteiligten)
-            For Each foko In fokos
+            For Each foko As Forderungskonto In fokos
                 ' Accounts whose Recalc fails are left out of the sum. errorText then holds the
                 ' message of the last failure only.
                 If foko.Recalc(ZvTypes.FokoStatusEnum.FokoAnzeigen, Date.Today, errorText) Then
@@ -537,7 +537,7 @@ Namespace Foko
 
             ' Anm: verwende zahlungstypen als whitelist, damit instabile eingaben auf der foko (datum eingabe, aber leerer buchungstext) nicht beachtet werden müssen
 
-            For Each foko In fokos
+            For Each foko As Forderungskonto In fokos
                 If cancelToken.IsCancellationRequested Then Exit For
 
                 'Bedingung, ob überhaupt eine sichtbare Buchung vorliegt.

@@ -130,7 +130,7 @@ Partial Public Class Forderungskonto
 
         Dim result As Double = 0
 
-        For Each foko In _dynamischeZinsforderungen
+        For Each foko As ClsFokoHfSatz In _dynamischeZinsforderungen
             result += foko.MbZinsbetrag
         Next
         Return result

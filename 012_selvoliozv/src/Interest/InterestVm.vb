@@ -362,7 +362,7 @@ Namespace Interest
 
         ' Only entries without a result are recalculated. The first failure stops construction
         ' with the calculation's own message.
-        For Each interest In zinsberechnungen.Where(Function(x) x.ZinsErgebnis Is Nothing)
+        For Each interest As InterestValue In zinsberechnungen.Where(Function(x) x.ZinsErgebnis Is Nothing)
           Dim result = interest.ReCalc
           If result.Good = False Then
             Throw New ArgumentException($"Ein Zinsergebnis konnte nicht berechnet werden ({result.Message})")

@@ -73,7 +73,7 @@ Namespace Salden
             ' Counts every loaded account, including skipped ones, so progress reaches
             ' fokos.Count. LaufendeNummer in the entries can therefore have gaps.
             Dim laufendeNummer As Integer = 0
-            For Each foko In fokos
+            For Each foko As Forderungskonto In fokos
                 laufendeNummer += 1
                 RaiseEvent Progress(Me, New OnProgressEventArgs(laufendeNummer, fokos.Count, "Berechne Forderungskonten..."))
                 ' All is True on an empty collection, so accounts without any bookings are skipped

@@ -265,7 +265,7 @@ Namespace Foko.IO.Db
             ' before anything is applied.
             Dim nonExistingFile As String = scriptPaths.
                                             FirstOrDefault(Function(s As String) As Boolean
-                                                               Return Not File.Exists(s)
+                                                               Return Not System.IO.File.Exists(s)
                                                            End Function)
 
             If (nonExistingFile IsNot Nothing) Then

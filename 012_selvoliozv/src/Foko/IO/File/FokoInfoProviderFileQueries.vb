@@ -32,7 +32,7 @@ Namespace Foko.IO.File
             Dim files = GetAllZFiles()
             If Not files.Good Then Return LoadResult.Failure(Of IEnumerable(Of ZvAktennummer))(files.Message)
             Dim result As New List(Of ZvAktennummer)
-            For Each file In files.Loaded
+            For Each file As String In files.Loaded
                 Dim uknr As String = _fileNameRegex.Match(System.IO.Path.GetFileName(file)).Groups("uknr").ToString()
                 Dim current As ZvAktennummer = Nothing
                 For Each line In System.IO.File.ReadLines(file)
