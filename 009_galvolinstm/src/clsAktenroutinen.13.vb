@@ -39,6 +39,12 @@ Partial Public Class clsAktenroutinen
         ADRESSEN = 0
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
+        lng_LeseAlles = RaAlleDatenLesen
+        lsalle = RaAlleDatenLesen
+        nur_lesen = 0
+        lng_LeseAlleAktenBeteiligten = RaLesePB
+        raEnumAkteInfos_lesen = RaLeseInfo
+        lng_LeseAkteneinsatz = RaLeseInfo
     End Enum
 
 #Region "IstUnterAkte"
