@@ -382,4 +382,26 @@ Public Class ClsFokoHfSatz
   End Function
 #End Region
 
+  ''' <summary>Fixed rate.</summary>
+  Public Function IsFestVerzinst() As Boolean
+    Return Zinskennung = Selvolio.ZV.Core.Zinsart.Verzinst
+  End Function
+
+  ''' <summary>Rate fixed to the base rate (Diskont/Basiszins).</summary>
+  Public Function IsFestgesetzt() As Boolean
+    Return Zinskennung = Selvolio.ZV.Core.Zinsart.Diskont
+  End Function
+
+  Public Function IsVerzinst() As Boolean
+    Return IsFestVerzinst() OrElse IsFestgesetzt()
+  End Function
+
+  Public Function IsUnverzinst() As Boolean
+    Return Zinskennung = Selvolio.ZV.Core.Zinsart.Unverzinst
+  End Function
+
+  Public Function IsMisch() As Boolean
+    Return Zinskennung = Selvolio.ZV.Core.Zinsart.Misch
+  End Function
+
 End Class

@@ -154,6 +154,13 @@ Public Class LibFactory
     ''' <summary>
     ''' Gibt ein Objekt zur Ermittlung von Lizenzinformationen zurück
     ''' </summary>
+    ''' <summary>
+    ''' The ZV settings of the current user (Settings.Factory.LibFactory).
+    ''' </summary>
+    Public Shared Function GetZvSettings() As Settings.ZvSettings
+        Return Settings.Factory.LibFactory.GetZvSettings()
+    End Function
+
     Public Shared Function GetLicenceManager() As LicenceManager
         ' This returns the shared instance, so all callers see the same state.
         Return LicenceManager.Instance

@@ -18,6 +18,7 @@ Public Module AdressTypes
     ''' </summary>
     Public Enum AnredeSchlüssel
         IndividuelleBriefanrede = 0
+        Eigene_Anrede = 0
         Herr = 1
         Frau = 2
         Notar = 3

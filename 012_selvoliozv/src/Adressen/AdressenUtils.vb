@@ -414,11 +414,11 @@ Public Module AdressenUtils
             Return rechtsformen
         End If
 
-        If Not IO.File.Exists(filename) Then
+        If Not System.IO.File.Exists(filename) Then
             Return rechtsformen
         End If
 
-        Dim rechtsformenLines = IO.File.ReadAllLines(filename, Encoding.GetEncoding(1252))
+        Dim rechtsformenLines = System.IO.File.ReadAllLines(filename, Encoding.GetEncoding(1252))
 
         For index = 1 To rechtsformenLines.Length - 1
             Dim tokens = rechtsformenLines(index).Split(vbTab)

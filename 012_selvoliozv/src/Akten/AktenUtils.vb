@@ -573,7 +573,7 @@ Public Class AktenUtils
     End Sub
 
     Public Shared Function GetZvAktennummernFromAdrAkt(fokoliste As Collections.Generic.IList(Of galvolin.stm.adrAkte)) As Collections.Generic.IList(Of ZvAktennummer)
-        Dim clskoliste As Collections.Generic.IList(Of ZvAktennummer) = New Collections.Generic.List(Of Selvolio.ZV.ZvAktennummer)()
+        Dim clskoliste As Collections.Generic.IList(Of ZvAktennummer) = New Collections.Generic.List(Of Selvolio.ZV.Akten.ZvAktennummer)()
         For Each akt In fokoliste
             Dim zvakt As ZvAktennummer = ZvAktennummer.GetFromAktennummer(akt.Akte)
             clskoliste.Add(zvakt)

@@ -26,12 +26,22 @@ Namespace Akten
         ''' <summary>
         ''' Two-digit years below the separator are 20xx, the others 19xx.
         ''' </summary>
-        Public Shared Function AsFourDigitYear(jahr As Integer, twoDigitYearSeparator As Integer) As Integer
+        Public Shared Function AsFourDigitYear(jahr As Integer, Optional twoDigitYearSeparator As Integer = 70) As Integer
             If jahr >= 100 Then Return jahr
             Return If(jahr < twoDigitYearSeparator, 2000 + jahr, 1900 + jahr)
         End Function
 
+        Public ReadOnly Property IsUnterakte As Boolean
+            Get
+                Return Unteraktennummer > 0
+            End Get
+        End Property
+
         Public Shared Function TryParse(text As String, ByRef aktennummer As Aktennummer) As Boolean
+            Return TryParse(text, 70, aktennummer)
+        End Function
+
+        Public Shared Function TryParse(text As String, twoDigitYearSeparator As Integer, ByRef aktennummer As Aktennummer) As Boolean
             aktennummer = Nothing
             If text Is Nothing Then Return False
             Dim m = System.Text.RegularExpressions.Regex.Match(text.Trim(), "^(\d+)\s*/\s*(\d{2}|\d{4})(?:\s*[-+]\s*(\d+))?$")
@@ -39,10 +49,19 @@ Namespace Akten
             Dim lfd, jahr, unter As Integer
             If Not Integer.TryParse(m.Groups(1).Value, lfd) OrElse lfd < 1 Then Return False
             If Not Integer.TryParse(m.Groups(2).Value, jahr) Then Return False
-            jahr = AsFourDigitYear(jahr, 70)
+            jahr = AsFourDigitYear(jahr, twoDigitYearSeparator)
             If m.Groups(3).Success AndAlso Not Integer.TryParse(m.Groups(3).Value, unter) Then Return False
             aktennummer = New Aktennummer(lfd, jahr, unter)
             Return True
+        End Function
+
+        ''' <summary>
+        ''' Throws AktennummerFormatException where the text is no case number.
+        ''' </summary>
+        Public Shared Function Parse(text As String) As Aktennummer
+            Dim result As Aktennummer = Nothing
+            If Not TryParse(text, result) Then Throw New AktennummerFormatException(text)
+            Return result
         End Function
 
         ''' <summary>
@@ -86,5 +105,16 @@ Namespace Akten
         Public Shared Operator <>(a As Aktennummer, b As Aktennummer) As Boolean
             Return Not a = b
         End Operator
+    End Class
+End Namespace
+
+Namespace Akten
+    <Serializable()>
+    Public Class AktennummerFormatException
+        Inherits FormatException
+
+        Public Sub New(aktennummer As String)
+            MyBase.New(String.Format("Die Aktennummer {0} hat ein falsches Format.", aktennummer))
+        End Sub
     End Class
 End Namespace

@@ -39,7 +39,7 @@ Namespace Akten
             If quelle.Akteninfos.Any() Then
                 ' Only adds the bit for reading file infos; bits already set in lLeseArt are kept.
                 filter.lLeseArt = filter.lLeseArt Or clsAktenroutinen.raEnumlleseart.raEnumAkteInfos_lesen
-                For Each info In quelle.Akteninfos
+                For Each info As Integer In quelle.Akteninfos
                     filter.Infos.Add(info)
                 Next
             End If

@@ -94,6 +94,22 @@ Namespace Core
         End Property
 
         ''' <summary>
+        ''' Waives all that is still open: the open amounts move to the waived sums.
+        ''' </summary>
+        Public Sub DoErlass()
+            SummeErlassenerHf += SummeHauptforderungen
+            SummeErlassenerHfZinsen += SummeHauptforderungszinsen
+            SummeErlassenerKostenzinsen += SummeKostenzinsen
+            SummeErlassenerVerzinslicherKosten += SummeVerzinslicheKosten
+            SummeErlassenerUnverzinslicherKosten += SummeUnverzinslicheKosten
+            SummeHauptforderungen = 0
+            SummeHauptforderungszinsen = 0
+            SummeKostenzinsen = 0
+            SummeVerzinslicheKosten = 0
+            SummeUnverzinslicheKosten = 0
+        End Sub
+
+        ''' <summary>
         ''' Back to the state of a new account, before a recalculation.
         ''' </summary>
         Public Sub Clear()

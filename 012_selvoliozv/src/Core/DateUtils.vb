@@ -10,6 +10,7 @@ Public Module DateUtils
         Vormonat
         AktuellerMonat
         Folgemonat
+        incrementLfdHfSollstellung = AktuellerMonat
     End Enum
 
     ''' <summary>

@@ -5,6 +5,7 @@ Namespace Core
 Public Enum FokoBeteiligtenart
     Unbekannt = 0
     Glaeubiger = 1
+    Gläubiger = Glaeubiger
     Schuldner = 2
 End Enum
 End Namespace

@@ -1126,7 +1126,7 @@ Public Module Utils
                                       startSecond As Double, endSecond As Double) As String
         ' 1 gives "1 Forderungskonto (…)". Any other count, including 0, gives "…Forderungskonten
         ' (…)".
-        Dim result As New Text.StringBuilder(String.Format("{0} Forderungskont", anzahlKonten))
+        Dim result As New System.Text.StringBuilder(String.Format("{0} Forderungskont", anzahlKonten))
         result.Append(If(anzahlKonten = 1, "o ", "en "))
         result.Append("(" & GetTimeDiffAsString(startSecond, endSecond) & ")")
         Return result.ToString()

@@ -160,17 +160,18 @@ Namespace Core
     End Enum
 
     ''' <summary>
-    ''' Extra fields of the balance export.
+    ''' Extra fields of the balance export (combined as flags).
     ''' </summary>
+    <Flags()>
     Public Enum Exportzusatzfelder
-        Keine
-        Sachstand
-        Aktenlangbezeichnung
-        Kontozusatzbezeichnung
+        Keine = 0
+        Sachstand = 1
+        Aktenlangbezeichnung = 2
+        Kontozusatzbezeichnung = 4
         FokoKontozusatzbezeichung = Kontozusatzbezeichnung
-        BetreffMandant
+        BetreffMandant = 8
         Mandantenbetreff = BetreffMandant
-        BetreffGegner
+        BetreffGegner = 16
         Gegnerbetreff = BetreffGegner
     End Enum
 

@@ -41,4 +41,24 @@ Namespace Core
         BetreffMandant
         BetreffGegner
     End Enum
+
+    Public Enum Zahlungsdarstellung
+        Einzeln
+        Kumuliert
+    End Enum
+
+    ''' <summary>
+    ''' Switches asked through Parameter.IsSet that have no entry of their own there, so they are off.
+    ''' </summary>
+    Public Enum ZvParameter
+        Verbose = 1001
+    End Enum
+
+    Public Enum ParameterTypes
+        FOKO_DontRewriteTxt = 1002
+    End Enum
+
+    Public Enum ZvEinstellungenKonstante
+        ZVT_Neu = 1003
+    End Enum
 End Namespace

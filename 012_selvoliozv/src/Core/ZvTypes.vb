@@ -15,6 +15,8 @@ Public Module ZvTypes
     ''' </summary>
     Public Enum HfZyklusType
         statisch
+        keiner = statisch
+        einmalig = statisch
         täglich
         wöchentlich
         monatlich
@@ -58,6 +60,7 @@ Public Module ZvTypes
 
     Public Enum ZvDatenSpeicherOrtEnum
         Standard
+        [Default] = Standard
         ZVT
         ZVTneu
         DB
@@ -143,6 +146,7 @@ Public Module ZvTypes
         VerzinslicheGebühr = 42
         VirtuelleZinsberechnung = 45
         ZahlungNachBgb = 50
+        ZahlungSchuldner = 50
         ZahlungAufKostenzinsen = 51
         ZahlungAufUnverzinslicheKosten = 52
         ZahlungAufVerzinslicheKosten = 53
@@ -157,11 +161,18 @@ Public Module ZvTypes
         ErlassHfZinsenPauschal = 64     'Erlass der Zinsen auf eine Hauptforderung (Pauschal)
         ErlassHfZinsenTeilbetrag = 65   'Erlass der Zinsen auf eine Hauptforderung (Teilbetrag)
         ErlassHfZinsenKomplett = 66     'Erlass der Zinsen auf eine Hauptforderung (komplett)
+        MerkpostenMehrvertrag = 71
         MerkpostenGebühr = 72
         MerkpostenAuslagen = 73
         MerkpostenVerzinslicheGebühr = 74
         MerkpostenNebenforderung = 75
+        MerkpostenVertrag = 76
+        MerkpostenGeschäftsgebühr = 77
+        MerkpostenKfUmlage = 78
         MerkpostenSonstigeKosten = 79
+        EvGebührBegehren = 96
+        EvGebührLoeschung = 97
+        EvGebührReduzierung = 98
         MerkpostenEvGebühr = 99
     End Enum
 
@@ -289,6 +300,8 @@ Public Module ZvTypes
     ''' </summary>
     Public Enum BerechnungsartEnum
         Unbekannt = 0
+        Keine = 0
+        Unknown = 0
         MahngebührRvg2021 = 229
         MbGebührRvg2021 = 230
         VbGebührRvg2021 = 231

@@ -14,6 +14,9 @@ Public Class AkteFilter
 	Public Enum FilterartType
         Bereich
         Liste
+        ''' <summary>One case number (the one in the header), as a list of one.</summary>
+        Eindeutig = Liste
+        ImKopf = Liste
 	End Enum
 #End Region
 

@@ -128,7 +128,7 @@ Namespace Foko
 
             ' Sub-accounts, marked by a non-empty Unterkonto, are excluded only when the case file
             ' filter is ImKopf and MitUnterkonten is off; in every other mode they pass.
-            If (Aktenfilter.Filterart = FilterArt.ImKopf) AndAlso Not MitUnterkonten AndAlso
+            If (Aktenfilter.Filterart = AkteFilter.FilterartType.ImKopf) AndAlso Not MitUnterkonten AndAlso
                 Not String.IsNullOrEmpty(foko.ZvAktennummer.Unterkonto) Then
 
                 Return False

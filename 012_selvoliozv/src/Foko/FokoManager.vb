@@ -1411,7 +1411,7 @@ Namespace Foko
             If retval Then
                 res.Result = FunctionResultType.AllRead
                 res.FokoCount = fokos.Count()
-                For Each val In values
+                For Each val As KeyValuePair(Of String, Double()) In values
                     ' Column 3 is a percentage of paid over initial: 400 paid of 1000 gives 40.
                     ' Unlike GetZahlungsquote, it does not use the open amount, so forgiven
                     ' amounts do not raise it.
@@ -1468,7 +1468,7 @@ Namespace Foko
                     New ZvUi.UiColumn(value.Key, HorizontalAlignment.Left)
                 }
 
-                For Each val In value.Value
+                For Each val As Double In value.Value
                     Dim str As String = String.Format("{0:0.00}", val)
                     wertecolumns.Add(New ZvUi.UiColumn(str, HorizontalAlignment.Right))
                 Next

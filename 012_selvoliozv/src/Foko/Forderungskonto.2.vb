@@ -263,7 +263,7 @@ Partial Public Class Forderungskonto
         ' i is reused here to hold an address number. The represented estate is checked only when
         ' a PKA type is set and a positive number is given.
         i = Stammdaten.PkaGläubiger.VertrittAdressnummer
-        If Not Stammdaten.PkaGläubiger.PkaTyp = ZvTypes.PkaTyp.Keine AndAlso i > 0 AndAlso Not IsNumeric(selvolio.zv.Adressen.AdressenUtils.LoadAdresse(i).Nr) Then
+        If Not Stammdaten.PkaGläubiger.PkaTyp = ZvTypes.PkaEnum.OhnePKA AndAlso i > 0 AndAlso Not IsNumeric(selvolio.zv.Adressen.AdressenUtils.LoadAdresse(i).Nr) Then
             sb.AppendLine($"PKA-Gläubiger: Vertretenes Vermögen mit Adressnummer {i} konnte nicht geladen werden")
         End If
 
@@ -277,7 +277,7 @@ Partial Public Class Forderungskonto
         Next
 
         i = Stammdaten.PkaSchuldner.VertrittAdressnummer
-        If Not Stammdaten.PkaSchuldner.PkaTyp = ZvTypes.PkaTyp.Keine AndAlso i > 0 AndAlso Not IsNumeric(selvolio.zv.Adressen.AdressenUtils.LoadAdresse(i).Nr) Then
+        If Not Stammdaten.PkaSchuldner.PkaTyp = ZvTypes.PkaEnum.OhnePKA AndAlso i > 0 AndAlso Not IsNumeric(selvolio.zv.Adressen.AdressenUtils.LoadAdresse(i).Nr) Then
             sb.AppendLine($"PKA-Schuldner: Vertretenes Vermögen mit Adressnummer {i} konnte nicht geladen werden")
         End If
 

@@ -55,7 +55,7 @@ Namespace Protokoll
             Dim foko = item.Foko
             ' For a unique case number without subaccounts, any entry that has a subaccount is
             ' rejected before the case filter is checked.
-            If Aktenfilter.Filterart = AktenFilterart.Eindeutig AndAlso
+            If Aktenfilter.Filterart = AkteFilter.FilterartType.Eindeutig AndAlso
             Not MitUnterkonten AndAlso
             Not String.IsNullOrEmpty(foko.Unterkonto) Then
                 Return False

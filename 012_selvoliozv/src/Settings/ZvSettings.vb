@@ -88,7 +88,7 @@ Namespace Settings
         Public Property FokoAusweisZinsberechnungZeilenweise As Boolean
         Public Property FokoProtokollieren As Boolean
         Public Property FokoRubrumDarstellungHf As Anordnung?
-        Public Property FokoRubrumDarstellungZahlung As Anordnung?
+        Public Property FokoRubrumDarstellungZahlung As Zahlungsdarstellung?
         Public Property FokoRubrumEintraege As IList(Of RubrumEintraege) = New List(Of RubrumEintraege)
         Public Property FokoZinsenBankenmethode As Boolean
         Public Property FokoZinsenFebruar30Tage As Boolean

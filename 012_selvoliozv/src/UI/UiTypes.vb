@@ -193,6 +193,26 @@ Namespace UI.ViewModel
         Public ReadOnly Property Zahlungspuffer As IList(Of UiRow) = New List(Of UiRow)
         Public ReadOnly Property Zinspuffer As IList(Of UiRow) = New List(Of UiRow)
 
+        ''' <summary>
+        ''' The buffered interest rows go below the bookings.
+        ''' </summary>
+        Public Sub AddZinszeilen()
+            For Each row In Zinspuffer
+                Buchungen.Add(row)
+            Next
+            Zinspuffer.Clear()
+        End Sub
+
+        ''' <summary>
+        ''' The buffered rows of the line-by-line payment allocation go below the bookings.
+        ''' </summary>
+        Public Sub AddZeilenweiseZahlungsverrechnung()
+            For Each row In Zahlungspuffer
+                Buchungen.Add(row)
+            Next
+            Zahlungspuffer.Clear()
+        End Sub
+
         Public Sub Clear()
             Title = Nothing
             Rubrum.Clear()

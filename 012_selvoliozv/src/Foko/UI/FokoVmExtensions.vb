@@ -4,7 +4,7 @@ Imports Selvolio.ZV.Adressen
 Imports selvolio.zv.Core
 Imports selvolio.zv.Core.Utils
 Imports selvolio.zv.Foko.Core
-Imports selvolio.zv.Foko.Core.ClsFokoStammdaten
+Imports selvolio.zv.ClsFokoStammdaten
 Imports selvolio.math.Financial
 Imports Selvolio.ZV.UI
 Imports Selvolio.ZV.UI.ViewModel
@@ -331,7 +331,7 @@ Namespace Foko.UI
 			' With a PKA, the first address is shown as the parent organisation. The next row
 			' reads "als <type> für <Bezeichnung> <holder address>", followed by the holder's
 			' representatives.
-			If pka IsNot Nothing AndAlso pka.PkaTyp <> ParteiKraftAmt.ParteiKraftAmtEnum.PkaKeine Then
+			If pka IsNot Nothing AndAlso pka.PkaTyp <> ZvTypes.PkaEnum.OhnePKA Then
 				Dim adresseParentOrganisation = AdressenUtils.LoadAdresse(adressen(0).Adressnummer)
 				Dim sbParentOrganisation = New StringBuilder
 				AdressenUtils.AppendAddressToStringBuilder(

@@ -12,6 +12,10 @@ Namespace Foko.IO.Db
 ''' </summary>
 Module AssignMethods
 
+    ''' <summary>Kinds of party in a case (client, opponent).</summary>
+    Private Const _lMandant As Integer = galvolin.stm.RABeteiligtenArt.RAMandant
+    Private Const _lGegner As Integer = galvolin.stm.RABeteiligtenArt.RAGegner
+
     Public Sub Assign(ByVal dest As ZvFokoBeteiligte, ByVal source As ClsFokoBeteiligter)
         source.ThrowIfNull(NameOf(source))
         dest.ThrowIfNull(NameOf(dest))

@@ -131,7 +131,7 @@ Namespace Foko.IO.Db
                         Throw New InitIoManagerException($"Die {pair.Value}({pair.Key}) konnte nicht in der Datenbank gefunden werden.")
                     End If
                 Next
-            Catch ex As IO.FileNotFoundException
+            Catch ex As System.IO.FileNotFoundException
                 Throw New InitIoManagerException($"Das SQL-Skript {ex.FileName} konnte nicht gefunden werden.")
             Catch ex As SqlClient.SqlException
                 Throw New InitIoManagerException("Fehler beim Ausführen eines SQL-Skripts.", ex)
@@ -513,8 +513,7 @@ Namespace Foko.IO.Db
             Return DateUtils.GetFullYear(jahrgang) * LfdFaktor + lfdNummer
         End Function
 
-        <Obsolete("Überladung mit Aktennummer oder ZvAktennummer verwenden", True)>
-        Public Function Delete(zvAktennummer As String, ByRef errorText As String) As Boolean Implements IFokoManagerIO.Delete
+        Private Function DeleteByFileControlFormat(zvAktennummer As String, ByRef errorText As String) As Boolean
             _logger.Debug($"FokoManagerDb.Delete({If(zvAktennummer, "<leer>")})..")
             Dim success As Boolean = True
             Dim fokonummer = Akten.ZvAktennummer.GetFromFileControlFormat(zvAktennummer)
@@ -629,8 +628,7 @@ Namespace Foko.IO.Db
             End If
         End Sub
 
-        <Obsolete("Überladung mit Aktennummer oder ZvAktennummer verwenden", True)>
-        Public Function Exists(zvAktennummer As String) As Boolean Implements IFokoManagerIO.Exists
+        Private Function ExistsByFileControlFormat(zvAktennummer As String) As Boolean
             _logger.Debug($"FokoManagerDb.Exists({If(zvAktennummer, "<leer>")})..")
             Dim result As Boolean = True
             Dim fokonummer = Akten.ZvAktennummer.GetFromFileControlFormat(zvAktennummer)

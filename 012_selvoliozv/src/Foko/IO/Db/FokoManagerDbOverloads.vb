@@ -7,12 +7,6 @@ Namespace Foko.IO.Db
     ''' </summary>
     Partial Friend Class FokoManagerDb
 
-        Private ReadOnly Property IO As IFokoManagerIO
-            Get
-                Return Me
-            End Get
-        End Property
-
         Public Function Load(zvAktennummer As ZvAktennummer, ByRef foko As Forderungskonto, aktenleseart As clsAktenroutinen.raEnumlleseart, ByRef errorText As String) As Boolean Implements IFokoManagerIO.Load
             If zvAktennummer Is Nothing Then Throw New ArgumentNullException(NameOf(zvAktennummer))
             Dim result = LoadInternal(zvAktennummer, foko, errorText)
@@ -24,16 +18,26 @@ Namespace Foko.IO.Db
             Return Load(New ZvAktennummer(aktennummer), foko, aktenleseart, errorText)
         End Function
 
+        <Obsolete("Überladung mit Aktennummer oder ZvAktennummer verwenden", True)>
+        Public Function Exists(zvAktennummer As String) As Boolean Implements IFokoManagerIO.Exists
+            Return ExistsByFileControlFormat(zvAktennummer)
+        End Function
+
         Public Function Exists(zvAktennummer As ZvAktennummer) As Boolean Implements IFokoManagerIO.Exists
-            Return IO.Exists(zvAktennummer.AsFileControlFormat)
+            Return ExistsByFileControlFormat(zvAktennummer.AsFileControlFormat)
         End Function
 
         Public Function Exists(aktennummer As Aktennummer) As Boolean Implements IFokoManagerIO.Exists
             Return Exists(New ZvAktennummer(aktennummer))
         End Function
 
+        <Obsolete("Überladung mit Aktennummer oder ZvAktennummer verwenden", True)>
+        Public Function Delete(zvAktennummer As String, ByRef errorText As String) As Boolean Implements IFokoManagerIO.Delete
+            Return DeleteByFileControlFormat(zvAktennummer, errorText)
+        End Function
+
         Public Function Delete(zvAktennummer As ZvAktennummer, ByRef errorText As String) As Boolean Implements IFokoManagerIO.Delete
-            Return IO.Delete(zvAktennummer.AsFileControlFormat, errorText)
+            Return DeleteByFileControlFormat(zvAktennummer.AsFileControlFormat, errorText)
         End Function
 
         Public Function Delete(aktennummer As Aktennummer, ByRef errorText As String) As Boolean Implements IFokoManagerIO.Delete

@@ -59,7 +59,7 @@ Namespace Foko.IO.Db
 				' participants are stored together or not at all. The 12-hour timeout allows for
 				' very large exports; Complete is called only after both saves succeed.
 				Using tx As New TransactionScope(TransactionScopeOption.Required, New TimeSpan(12, 0, 0))
-					Using ctx As New SelvoLioContext(LibFactory.GetSelvolioConnectionString(Nothing, False))
+					Using ctx As New SelvoLioContext(Selvolio.Data.Entity.Legacy.LibFactory.GetSelvolioConnectionString(Nothing, False))
 						' Turning off automatic change detection keeps adding thousands of
 						' entities fast.
 						ctx.Configuration.AutoDetectChangesEnabled = False
@@ -147,7 +147,7 @@ Namespace Foko.IO.Db
 			Dim dt = Date.Today.AddDays(-daysBefore)
 
 			Try
-				Using ctx As New SelvoLioContext(LibFactory.GetSelvolioConnectionString(Nothing, False)),
+				Using ctx As New SelvoLioContext(Selvolio.Data.Entity.Legacy.LibFactory.GetSelvolioConnectionString(Nothing, False)),
 						tx As DbContextTransaction = ctx.Database.BeginTransaction()
 					' Participants are deleted first, inside the same transaction, so no
 					' participant row is left pointing at a removed snapshot.

@@ -1149,7 +1149,7 @@ Friend Class FokoManagerFileDI
 		Directory.CreateDirectory(ZvDataPath)
 
 		Dim infos As FileInfo() = New DirectoryInfo(ZvDataPath).GetFiles("*z*")
-		For Each info In infos
+		For Each info As FileInfo In infos
 			' In the ZVT layout, every file in the data path whose name contains "z" and no dot is
 			' deleted.
 			If Not info.Name.Contains(".") Then
@@ -1164,7 +1164,7 @@ Friend Class FokoManagerFileDI
 
 		Dim numParsed As Integer
 		Dim infos As DirectoryInfo() = New DirectoryInfo(ZvDataPath).GetDirectories()
-		For Each info In infos
+		For Each info As DirectoryInfo In infos
 			' In the new layout, only subdirectories with numeric names are deleted, together with
 			' their contents.
 			If Integer.TryParse(info.Name, numParsed) Then
