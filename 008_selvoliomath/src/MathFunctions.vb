@@ -48,4 +48,16 @@ Public Module MathFunctions
     Public Function Abs(a As Integer) As Integer
         Return System.Math.Abs(a)
     End Function
+    Public Function Truncate(a As Double) As Double
+        Return System.Math.Truncate(a)
+    End Function
+    Public Function Ceiling(a As Double) As Double
+        Return System.Math.Ceiling(a)
+    End Function
+    Public Function Sin(a As Double) As Double
+        Return System.Math.Sin(a)
+    End Function
+    Public Function Cos(a As Double) As Double
+        Return System.Math.Cos(a)
+    End Function
 End Module
