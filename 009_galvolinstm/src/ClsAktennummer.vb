@@ -109,7 +109,7 @@ Public Class clsAktennummer
     ''' </summary>
     Public Sub New(ByVal strAktennummer As String,
                        ByVal MitUnterakten As Boolean,
-                       ByVal MitKorrespondenzBuchstabe As Boolean)
+                       Optional ByVal MitKorrespondenzBuchstabe As Boolean = False)
         _mitUnterakten = MitUnterakten
         _mitKorrespondenzBuchstabe = MitKorrespondenzBuchstabe
 

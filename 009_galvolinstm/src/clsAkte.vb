@@ -59,6 +59,10 @@ Public Class clsAkte
         Notarakte = 2
         Insolvensakte = 3
         Schlichtungsakte = 4
+        ' Kinds of ZV files (fee advice, PZU, to be paid).
+        enumAktentypBeratungskosten = 5
+        enumAktentypPZU = 6
+        enumAktentypZuZahlen = 7
     End Enum
 
 
