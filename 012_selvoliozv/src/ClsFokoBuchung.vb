@@ -338,6 +338,15 @@ Public Class ClsFokoBuchung
     ''' </summary>
     ''' <param name="buchungstext"></param>
     ''' <returns></returns>
+    ''' <summary>
+    ''' The kind of cost, read from the booking text.
+    ''' </summary>
+    Public ReadOnly Property Kostenart As KostenartEnum
+        Get
+            Return GetKostenart(Buchungstext)
+        End Get
+    End Property
+
     Public Shared Function GetKostenart(buchungstext As String) As KostenartEnum
         Return ZvUtils.GetKostenartFromBuchungstext(buchungstext)
     End Function

@@ -2494,7 +2494,7 @@ Public Module AdressenUtils
         ra.AdressDLL_KeinAustausch = True
 
         'In der GetAdresse selbst werden Vertreter und Ansprechpartner nicht mitgeladen
-        ra.GetAdresse(adrNr.ToString, adr, sGeladeneAdressnummer:=String.Empty, sDatentraeger:=String.Empty, bGetAdresszusatz:=True, bGetVermerkzeileAndAlle_aPPs:=True)
+        ra.GetAdresse(adrNr.ToString, adr)
 
         If adr Is Nothing OrElse adr.colAnsprechpartner Is Nothing Then
         Else

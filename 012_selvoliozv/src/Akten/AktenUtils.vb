@@ -305,7 +305,7 @@ Public Class AktenUtils
         Return aktenroutinen.getakte_net(aktenNr, leseart, False)
     End Function
 
-    Public Shared Function LoadAkte(aktenNr As Aktennummer, leseart As galvolin.stm.clsAktenroutinen.raEnumlleseart) _
+    Public Shared Function LoadAkte(aktenNr As Aktennummer, Optional leseart As galvolin.stm.clsAktenroutinen.raEnumlleseart = galvolin.stm.clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen) _
         As galvolin.stm.clsAkte
         Dim aktenroutinen As New galvolin.stm.clsAktenroutinen
         Return aktenroutinen.getakte_net(aktenNr.ToString, leseart, False)
@@ -485,7 +485,7 @@ Public Class AktenUtils
             Return postkorb
         End If
 
-        Dim sb = sachbearbeiter.Item(clsAkte.sAktensachbearbeiter, galvolin.stm.Sachbearbeiter.colSachbearbeiter.enumSachbearbeiterArt.RaBenutzer)
+        Dim sb = sachbearbeiter.Item(clsAkte.sAktensachbearbeiter)
         If (sb Is Nothing) Then Return postkorb
         Return CShort(sb.iBenutzerNr)
     End Function

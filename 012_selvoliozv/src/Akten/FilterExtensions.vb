@@ -7,6 +7,7 @@ Namespace Akten
         ''' AkteVon and AkteBis must be set, because both are read without a check. The list fields
         ''' of filter are cleared first, so nothing from a previous filter remains.
         ''' </summary>
+        <Runtime.CompilerServices.Extension()>
         Public Sub Assign(filter As clsFilter, quelle As FokoFilter)
             filter.sVonAktennummer = quelle.AkteVon.AsAktennummer
             filter.sBisAktennummer = quelle.AkteBis.AsAktennummer

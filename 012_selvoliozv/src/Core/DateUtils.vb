@@ -455,6 +455,7 @@ Public Module DateUtils
     ''' </summary>
     ''' <param name="datum">zweistellige Jahresangabe</param>
     ''' <returns>vierstelliges Datum</returns>
+    <Runtime.CompilerServices.Extension()>
     Public Function GetFullYear(ByVal datum As Date) As Date
         ' Years 0 to 39 become 2000 to 2039 and 40 to 99 become 1940 to 1999. Years 100 to 1939
         ' are moved forward by 100, so 1925 becomes 2025. Years above the year of

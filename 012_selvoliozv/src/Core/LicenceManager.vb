@@ -49,7 +49,7 @@ Public Class LicenceManager
         _Lizenz_gekündigt = _raMain.RAIsBitSet(0, nStatus)
         _Lizenz_in_Abwicklung = _raMain.RAIsBitSet(1, nStatus)
         _FibuLizenziert = IsFibuLizenziert()
-        _BilanzbuchhaltungAktiv = _raMain.RAFibu_Zwei_aktiv()
+        _BilanzbuchhaltungAktiv = _raMain.RAFibu_Zwei_aktiv(False)
         _AktenkontoLizenziert = IsAktenkontoLizenziert(_BilanzbuchhaltungAktiv)
         _AktenkontoBuchungErlaubt = IsAktenkontoBuchungErlaubt(_BilanzbuchhaltungAktiv)
         _EdaErweitertLizenziert = IsEdaErweitertLizenziert()

@@ -164,12 +164,22 @@ Namespace Global.System.Threading
     ''' </summary>
     Public Class CancellationToken35
         Private _cancel As Boolean
+        Private ReadOnly _token As CancellationToken
         Public Sub New(canceled As Boolean)
             _cancel = canceled
         End Sub
+        ''' <summary>
+        ''' A token of the framework's cancellation stands in where the callee takes this one.
+        ''' </summary>
+        Public Shared Widening Operator CType(token As CancellationToken) As CancellationToken35
+            Return New CancellationToken35(token)
+        End Operator
+        Private Sub New(token As CancellationToken)
+            _token = token
+        End Sub
         Public ReadOnly Property IsCancellationRequested As Boolean
             Get
-                Return _cancel
+                Return _cancel OrElse _token.IsCancellationRequested
             End Get
         End Property
         Public Sub Cancel()

@@ -10,6 +10,13 @@ Namespace Core
 	''' </summary>
 	Public Class Parameter
 
+		''' <summary>
+		''' Fee switches asked through IsSetEx that have no entry in GetParameter, so they are off.
+		''' </summary>
+		Public Enum GebuehrenParameter
+			DezimalZahlFuerQuoteAusgeben = 1004
+		End Enum
+
 #Region "Konstanten"
 		' ACHTUNG: wenn die Parameter wie 100 oder 104 sind, bedeutet dass die RI Parameter 100 oder 104.
 		'          Wenn die Zahlen in Anführungszeichen stehen, bedeutet das RE Parameter
@@ -145,7 +152,7 @@ Namespace Core
 		''' Its value 100 is also the modulus in CheckLizenznummer, so changing it changes which
 		''' licence sub numbers match.
 		''' </summary>
-		<Obsolete("Ausbauen", True)>
+		<Obsolete("Ausbauen")>
 		Public Const KOSTRÄG_2021 As Integer = 100
 
 		Public Const ZV_FORMULARDRUCK_MB As Integer = 101

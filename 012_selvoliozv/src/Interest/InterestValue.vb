@@ -9,6 +9,7 @@ Public Class InterestValue
 
 	Enum GrenzwertIndex_Enum
 		Ohne = 0
+		NoLimit = Ohne
 		Mindestens = 1
 		Höchstens = 2
 	End Enum

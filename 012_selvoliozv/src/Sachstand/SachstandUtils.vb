@@ -109,7 +109,7 @@ Public Class SachstandUtils
         Const KEYWORD_667 As Integer = 667
 
         ' The setting is read from the runtime on every call and is not cached.
-        Dim keySetting667 As String = _raMain.get_RADat(KEYWORD_667)
+        Dim keySetting667 As String = _raMain.RADat(KEYWORD_667)
 
         ' A missing or empty setting allows entries for sub-cases and sub-accounts.
         If String.IsNullOrEmpty(keySetting667) Then
@@ -398,7 +398,7 @@ Public Class SachstandUtils
     Private Shared Function SachstandNurFürHauptakte() As Boolean
 
         ' Same setting 667 and the same "I" test as KeinSachstandFürUnterakteOderUnterkonto.
-        Dim bf2 As String = _raMain.get_RADat(667)
+        Dim bf2 As String = _raMain.RADat(667)
 
         Return bf2.IndexOf("I") >= 0
     End Function

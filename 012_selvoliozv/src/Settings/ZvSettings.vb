@@ -110,7 +110,7 @@ Namespace Settings
     ''' </summary>
     Friend Module SettingsReader
         Friend Function UserIni() As String
-            Return IO.Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "benutzer", RARuntime.Instance.RABenutzer.lNummer.ToString, "razv.ini")
+            Return System.IO.Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, "benutzer", RARuntime.Instance.RABenutzer.lNummer.ToString, "razv.ini")
         End Function
 
         Friend Function Read(Of T As New)(section As String) As T

@@ -575,7 +575,7 @@ Namespace Foko.UI
 				' Numbering starts at 1 only when there are several representatives, so a single
 				' one gets 0.
 				Dim lfd = If(vertreterIds.Count > 1, 1, 0)
-				For Each id In vertreterIds
+				For Each id As Integer In vertreterIds
 					AddAddressToRubrumRecursive(fokoView, foko, id, lfd, vertreterlevel + 1, zeilentyp, fokoZeilentyp, bevollmächtigtenAdressnummer, verwendeteNummern)
 					lfd += 1
 				Next

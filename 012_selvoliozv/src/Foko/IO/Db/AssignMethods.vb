@@ -220,6 +220,21 @@ Module AssignMethods
         dest.Zehntelsatz = CDbl(source.Zehntelsatz.GetValueOrDefault())
     End Sub
 
+    Public Sub Assign(ByVal dest As ZvZinsdetails, ByVal source As ClsFokoBuchung)
+        source.ThrowIfNull(NameOf(source))
+        dest.ThrowIfNull(NameOf(dest))
+
+        Dim info = source.GetZinsinfo()
+        dest.Zinssatz = CDec(source.Zinssatz)
+        dest.Minimalzins = CDec(source.Mindestzins)
+        dest.Maximalzins = CDec(source.Maximalzins)
+        dest.Zinsbeginntyp = CByte(source.Zinsbeginn)
+        dest.Zinsbeginndatum = source.Zinsdatum
+        dest.Zinsenddatum = source.Enddatum
+        dest.Zinszyklus = CByte(info.Zinszyklus)
+        dest.Zinsart = CByte(info.Zinsart)
+    End Sub
+
     Public Sub Assign(ByVal dest As ClsFokoBuchung, ByVal source As ZvZinsdetails)
         source.ThrowIfNull(NameOf(source))
         dest.ThrowIfNull(NameOf(dest))

@@ -304,11 +304,11 @@ Namespace Foko.IO.Db
             ' An unparsable bound throws AktennummerFormatException instead of returning
             ' errorText.
             If Not ZvAktennummer.TryParse(vonFoko, akteVon) Then
-                Throw New AktennummerFormatException(vonFoko)
+                Throw New Akten.AktennummerFormatException(vonFoko)
             End If
             Dim akteBis As ZvAktennummer = Nothing
             If Not ZvAktennummer.TryParse(bisFoko, akteBis) Then
-                Throw New AktennummerFormatException(bisFoko)
+                Throw New Akten.AktennummerFormatException(bisFoko)
             End If
             filter.AkteVon = akteVon
             filter.AkteBis = akteBis

@@ -48,6 +48,17 @@ Namespace Global.Selvolio.Data
             End Using
         End Sub
     End Class
+
+    Public Module DbContextExtensions
+        ''' <summary>
+        ''' Adds the entity; every commitCount entities (count counts from 0) the changes are saved.
+        ''' </summary>
+        <Runtime.CompilerServices.Extension()>
+        Public Sub BulkInsert(Of T As Class)(context As System.Data.Entity.DbContext, entity As T, count As Integer, commitCount As Integer)
+            context.Set(Of T)().Add(entity)
+            If commitCount > 0 AndAlso (count + 1) Mod commitCount = 0 Then context.SaveChanges()
+        End Sub
+    End Module
 End Namespace
 
 Namespace Foko.IO.Db

@@ -1015,7 +1015,7 @@ Namespace Foko.IO.File
 
             Dim revids = New List(Of Integer)
             ' Duplicates are dropped and first-seen order is kept: "12,7,12" gives {12, 7}.
-            For Each id In ids
+            For Each id As Integer In ids
                 If Not revids.Contains(id) Then
                     revids.Add(id)
                 End If

@@ -161,7 +161,7 @@ Class ZFileLocker
         Dim lfpath = rt.RAAddBackSlash(rt.RAPlatz.LockFilePath)
         ' With sub-account 3 and running number 123 the name is "23z-3.lvm", or "01_23z-3.lvm"
         ' when this prefix applies.
-        If selvolio.zv.Core.Parameter.IsSet(ZvEinstellungenKonstante.ZVT_Neu, CompareMethod.Text) AndAlso InStr(1, rt.RADatDollar(rt.ZvSystemPoolDir), "zvt") > 0 Then
+        If selvolio.zv.Core.Parameter.IsSet(ZvEinstellungenKonstante.ZVT_Neu, CompareMethod.Text) AndAlso InStr(1, Utils.GetDataPath(ZvTypes.ZvDatenSpeicherOrtEnum.Default), "zvt") > 0 Then
             lfpath = lfpath & Mid(znummer, 1, 2) & "_"
         End If
 
