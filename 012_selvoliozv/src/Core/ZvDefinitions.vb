@@ -12,6 +12,7 @@ Namespace Core
         Verzinst = 1
         FestzinssatzPa = 1
         FestzinsPA1 = 1
+        UsZJ = 1
         Keine = 1
         Diskont = 2
         Basiszins = 2
@@ -30,9 +31,11 @@ Namespace Core
         Tageszins = 5
         PromilleTagesszins = 5
         TaeglicheZinsen = 5
+        ZinssatzZPO = 5
         FestzinsPm = 6
         FestzinsPM12 = 6
         Monatszins = 6
+        UsERGV = 6
         Inkassozinsen = 7
         Verzugsschaden = 8
         Netto = 10
@@ -46,9 +49,6 @@ Namespace Core
         UnverzinslichePeriode = 18
         fest_nur_ungerade_Monate = 19
         InterpolierterBasissatzInProzent = 20
-        ZinssatzZPO = 21
-        UsZJ = 22
-        UsERGV = 23
         HingeUes = 24
         ZinssatzNT = 25
         Verzugszins = 26

@@ -68,8 +68,8 @@ Namespace Foko
 		Private Shared _ProzentPunkte As String = (NonBreakingWS & "%" & NonBreakingHyphen & "Punkte")
 
 		Private _zahlung As Double
-		Private _forderungsStringsFuerRubrum As List(Of String)
-		Private _zahlungsStringsFuerRubrum As List(Of String)
+		Private _forderungsStringsFuerRubrum As New List(Of String)
+		Private _zahlungsStringsFuerRubrum As New List(Of String)
 		Friend ReadOnly Property ForderungsStringsFuerRubrum As IEnumerable(Of String)
 			Get
 				Return _forderungsStringsFuerRubrum.Where(Function(s As String) Not s.IsNullOrWhiteSpace())

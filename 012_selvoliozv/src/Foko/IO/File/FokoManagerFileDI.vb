@@ -901,7 +901,8 @@ Friend Class FokoManagerFileDI
 				End If
 			Else
 				Directory.CreateDirectory(Path.GetDirectoryName(filePath))
-				System.IO.File.WriteAllLines(filePath, foko2write, _defaultEncoding)
+				' The lines end in CR LF, as the size estimate and the readers expect, on every platform.
+				System.IO.File.WriteAllText(filePath, String.Join(vbCrLf, foko2write) & vbCrLf, _defaultEncoding)
 				Dim writtenFile As New FileInfo(filePath)
 				' The written file must have exactly the estimated byte count. Any difference is
 				' reported as a write error.
