@@ -1,7 +1,8 @@
 Namespace Core
     ''' <summary>
     ''' Interest kind (Zinskennung) of a claim or cost item. Letters in the files: D Diskont
-    ''' (Basiszins), K Korrent, M Misch, T Tageszinssatz; no letter is a fixed rate (Verzinst).
+    ''' (Basiszins), K Korrent, M monthly (Misch), T daily; a booking without a letter is read as
+    ''' Unverzinslich, which bears interest at a positive rate (UnverzinslichePeriode).
     ''' Names that mean the same kind share its value.
     ''' </summary>
     Public Enum Zinsart
@@ -9,11 +10,12 @@ Namespace Core
         Unverzinst = 0
         Zinsfrei = 0
         Z0 = 0
+        UnverzinslichePeriode = 0
+        Keine = 0
         Verzinst = 1
         FestzinssatzPa = 1
         FestzinsPA1 = 1
         UsZJ = 1
-        Keine = 1
         Diskont = 2
         Basiszins = 2
         Sonderzins = 2
@@ -27,15 +29,15 @@ Namespace Core
         InterpoliererBasissatz = 3
         Misch = 4
         DauerauftragZinsen = 4
+        FestzinsPm = 4
+        FestzinsPM12 = 4
+        Monatszins = 4
+        UsERGV = 4
         TZS = 5
         Tageszins = 5
         PromilleTagesszins = 5
         TaeglicheZinsen = 5
         ZinssatzZPO = 5
-        FestzinsPm = 6
-        FestzinsPM12 = 6
-        Monatszins = 6
-        UsERGV = 6
         Inkassozinsen = 7
         Verzugsschaden = 8
         Netto = 10
@@ -46,7 +48,6 @@ Namespace Core
         Normalform = 15
         Monatsform = 16
         p_Tagesform = 17
-        UnverzinslichePeriode = 18
         fest_nur_ungerade_Monate = 19
         InterpolierterBasissatzInProzent = 20
         HingeUes = 24
