@@ -45,6 +45,11 @@ Partial Public Class clsAktenroutinen
         lng_LeseAlleAktenBeteiligten = RaLesePB
         raEnumAkteInfos_lesen = RaLeseInfo
         lng_LeseAkteneinsatz = RaLeseInfo
+        alles = RaAlleDatenLesen
+        LESEN_NR = 0
+        RAL_READ_ONLY = 0
+        raMitBeteiligten = 0
+        loadWithAbrevationOnly = RALeseKeineBeteiligte
     End Enum
 
 #Region "IstUnterAkte"
