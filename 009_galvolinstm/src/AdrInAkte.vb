@@ -84,6 +84,7 @@ Public Class AdrInAkte
     ''' eAbgelegteAkten = -1 equals the numeric value of True.
     ''' </summary>
     Public Enum eAktenstatus
+        aktiv = eLaufendeAkten
         eLaufendeAkten = 0
         eAbgelegteAkten = -1
         eAlleAkten = 2

@@ -28,6 +28,25 @@ Partial Public Class clsAktenroutinen
         RaLeseBetreff = 2 ^ 5
         RaLeseInfo = 2 ^ 6
         RaAlleDatenLesen = 2 ^ 7 - 1
+        alles_lesen = RaAlleDatenLesen
+        ' Names 007 (accounting) reads files with.
+        richtiggestellt = RaAlleDatenLesen
+        LeseSuchbegriff = RaLeseBetreff
+        Komplett = RaAlleDatenLesen
+        KompletteAkte = RaAlleDatenLesen
+        db_modusLesen = RaAlleDatenLesen
+        Netzwerk = RaAlleDatenLesen
+        nureinmal = keine
+        EinzelneAktennummerausVollsichtTabelle = keine
+        laEinträgeAktentabelle = keine
+        Beteiligte = RaLesePB
+        laBeteiligte = RaLesePB
+        raInfoDatei = RaLeseInfo
+        Sozietätsanteile = RaLeseInfo
+        lMitSoziengrafik = RaLeseInfo
+        Nur_Anzahl = 2 ^ 12
+        MitAktennummern = 2 ^ 13
+        OhneLoeschMarkiertePfadCheck = 2 ^ 14
         RALeseKeineBeteiligte = 2 ^ 8
         RALeseKeinenAktenstand = 2 ^ 9
         RALeseOnlineAufschlag = 2 ^ 10

@@ -451,7 +451,7 @@ Namespace Kosten
             End Function
         End Class
 
-        Public Property bReadOnly As Boolean Implements galvolin.fib.Definitions.IKostenDaten.bReadOnly
+        Public Property bReadOnly As Boolean Implements IKostenDaten.bReadOnly
             Set(ByVal value As Boolean)
                 m_CDaten.bReadOnly = value
             End Set
@@ -460,19 +460,19 @@ Namespace Kosten
             End Get
         End Property
 
-        Public WriteOnly Property archiviert As Boolean Implements galvolin.fib.Definitions.IKostenDaten.archiviert
+        Public WriteOnly Property archiviert As Boolean Implements IKostenDaten.archiviert
             Set(ByVal value As Boolean)
                 m_CDaten.archiviert = value
             End Set
         End Property
 
-        Public WriteOnly Property konvertierung As Boolean Implements galvolin.fib.Definitions.IKostenDaten.konvertierung
+        Public WriteOnly Property konvertierung As Boolean Implements IKostenDaten.konvertierung
             Set(ByVal value As Boolean)
                 m_CDaten.konvertierung = value
             End Set
         End Property
 
-        Private Function Fill(ByRef CFilter As clsKostenFilter) As Integer Implements galvolin.fib.Definitions.IKostenDaten.Fill
+        Private Function Fill(ByRef CFilter As clsKostenFilter) As Integer Implements IKostenDaten.Fill
             ' Clearing the list also invalidates any earlier numeric sort.
             Me.Clear()
             m_iSorted = -1
@@ -496,7 +496,7 @@ Namespace Kosten
                         Zh.Betrag = System.Convert.ToDecimal(dr.Item(7))
                         ' Gross is net plus VAT at the rate valid on the entry date, rounded
                         ' commercially; for example net 100 at a rate of 19 gives 100 + 19 = 119.
-                        Zh.BruttoBetrag = Zh.Betrag + System.Convert.ToDecimal(ramain.RARuntime.Instance.RARundeKaufm(System.Convert.ToSingle(Zh.Betrag) * MwST_fuer_Datum(Zh.Datum) / 100))
+                        Zh.BruttoBetrag = Zh.Betrag + System.Convert.ToDecimal(RAMain.RARundeKaufm(System.Convert.ToSingle(Zh.Betrag) * MwST_fuer_Datum(Zh.Datum) / 100))
                         ' Prefixing "0" lets an empty invoice number parse as 0, which means not
                         ' billed; any positive number means billed.
                         Zh.abgerechnet = (System.Convert.ToInt32("0" & dr.Item(8).ToString) > 0)
@@ -509,7 +509,7 @@ Namespace Kosten
                 Return m_CDaten.Fill(CFilter)
             End If
         End Function
-        Public Function Save() As Integer Implements galvolin.fib.Definitions.IKostenDaten.Save
+        Public Function Save() As Integer Implements IKostenDaten.Save
             Return m_CDaten.Save
         End Function
 
@@ -549,7 +549,7 @@ Namespace Kosten
             Dim CH As New clsCloud(Nothing)
             CH.ArchiviereKosten(sKID)
         End Function
-        Public Function ListOfStundensaetze() As System.Collections.Generic.List(Of strucStundensatz) Implements galvolin.fib.Definitions.IKostenDaten.ListOfStundensaetze
+        Public Function ListOfStundensaetze() As System.Collections.Generic.List(Of strucStundensatz) Implements IKostenDaten.ListOfStundensaetze
             Return m_CDaten.ListOfStundensaetze()
         End Function
 
@@ -645,7 +645,7 @@ Namespace Kosten
             Return m_CDaten.FastReader(Of T)(searchproperty, returnproperty)
         End Function
 
-        Private Function ListOfKostenarten() As List(Of clsKostenArt) Implements galvolin.fib.Definitions.IKostenDaten.ListOfKostenarten
+        Private Function ListOfKostenarten() As List(Of clsKostenArt) Implements IKostenDaten.ListOfKostenarten
             Return m_CDaten.ListOfKostenarten
         End Function
     End Class

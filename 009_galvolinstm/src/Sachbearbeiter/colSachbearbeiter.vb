@@ -8,6 +8,7 @@ Namespace Sachbearbeiter
   Public NotInheritable Class colSachbearbeiter
     Inherits CollectionBase
     Public Enum enumSachbearbeiterArt
+      RechtspflegerUndSachbearbeiter = AktenSachbearbeiter
       AktenSachbearbeiter = 1
       WiedervorlagenSB = 2
       KalenderSachbearbeiter = 3
