@@ -71,13 +71,15 @@ Namespace Core
     ''' Distribution of a payment. 0 to 9 are the keys of the payment kinds 50 to 59 in the files
     ''' (50 + key): 0 nach BGB (§ 367), 1 Kostenzinsen, 2 unverzinsliche Kosten, 3 verzinsliche
     ''' Kosten, 4 Hauptforderungszinsen, 5 Hauptforderungen, 6 Zinsen und Hauptforderungen,
-    ''' 9 Erlass. Kinds that are no payment get Keine.
+    ''' 9 Erlass. Kinds that are no payment get Keine. The standard order (interest, then the
+    ''' main claim, then costs) is 0.
     ''' </summary>
     Public Enum Zahlungsverteilung
         NACHBGB = 0
         Keine = 0
         Automatik = 0
         Standard = 0
+        PrioHfZinsKv = 0
         kuerzerste = 1
         zvUnverzinslich = 2
         UnverzinslicheKosten = 2
@@ -89,7 +91,6 @@ Namespace Core
         AngegebeneHauptforderung = 5
         EinzelneHauptforderung = 5
         Hauptforderung = 5
-        PrioHfZinsKv = 6
         GanzeHauptforderung = 7
         PrioHfHfZinsKv = 8
         AufEvGebühr = 9
