@@ -305,7 +305,7 @@ Public Class AktenUtils
         Return aktenroutinen.getakte_net(aktenNr, leseart, False)
     End Function
 
-    Public Shared Function LoadAkte(aktenNr As Aktennummer, leseart As galvolin.stm.clsAktenroutinen.raEnumlleseart) _
+    Public Shared Function LoadAkte(aktenNr As Aktennummer, Optional leseart As galvolin.stm.clsAktenroutinen.raEnumlleseart = galvolin.stm.clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen) _
         As galvolin.stm.clsAkte
         Dim aktenroutinen As New galvolin.stm.clsAktenroutinen
         Return aktenroutinen.getakte_net(aktenNr.ToString, leseart, False)
@@ -440,7 +440,7 @@ Public Class AktenUtils
     <Obsolete("Überladung mit Aktennummer oder ZvAktennummer verwenden")>
     Public Shared Function ExistsAkte(zvAktennummer As String) As Boolean
         Dim zvAkte As ZvAktennummer = Nothing
-        If Not Selvolio.ZV.ZvAktennummer.TryParse(zvAktennummer, zvAkte) Then
+        If Not Selvolio.ZV.Akten.ZvAktennummer.TryParse(zvAktennummer, zvAkte) Then
             ' An unparsable string throws AktennummerFormatException rather than returning False.
             Throw New AktennummerFormatException($"Cannot parse {zvAktennummer}")
         End If
@@ -465,7 +465,7 @@ Public Class AktenUtils
     <Obsolete("Use overload without aktenroutinen", True)>
     Public Shared Function ExistsAkte(aktenUtils As galvolin.stm.clsAktenroutinen, zvAktennummer As String) As Boolean
         Dim zvAkte As ZvAktennummer = Nothing
-        If Not Selvolio.ZV.ZvAktennummer.TryParse(zvAktennummer, zvAkte) Then
+        If Not Selvolio.ZV.Akten.ZvAktennummer.TryParse(zvAktennummer, zvAkte) Then
             Throw New AktennummerFormatException($"Cannot parse {zvAktennummer}")
         End If
 
@@ -485,7 +485,7 @@ Public Class AktenUtils
             Return postkorb
         End If
 
-        Dim sb = sachbearbeiter.Item(clsAkte.sAktensachbearbeiter, galvolin.stm.Sachbearbeiter.colSachbearbeiter.enumSachbearbeiterArt.RaBenutzer)
+        Dim sb = sachbearbeiter.Item(clsAkte.sAktensachbearbeiter)
         If (sb Is Nothing) Then Return postkorb
         Return CShort(sb.iBenutzerNr)
     End Function
@@ -573,7 +573,7 @@ Public Class AktenUtils
     End Sub
 
     Public Shared Function GetZvAktennummernFromAdrAkt(fokoliste As Collections.Generic.IList(Of galvolin.stm.adrAkte)) As Collections.Generic.IList(Of ZvAktennummer)
-        Dim clskoliste As Collections.Generic.IList(Of ZvAktennummer) = New Collections.Generic.List(Of Selvolio.ZV.ZvAktennummer)()
+        Dim clskoliste As Collections.Generic.IList(Of ZvAktennummer) = New Collections.Generic.List(Of Selvolio.ZV.Akten.ZvAktennummer)()
         For Each akt In fokoliste
             Dim zvakt As ZvAktennummer = ZvAktennummer.GetFromAktennummer(akt.Akte)
             clskoliste.Add(zvakt)
