@@ -21,5 +21,19 @@ namespace Selvolio.Central.Help
                 System.Windows.Forms.Help.ShowHelp(null, file, HelpNavigator.KeywordIndex, keyword);
             }
         }
+
+        /// <summary>Opens the help (file or URL) id for the parent window, at the keyword when one is given.</summary>
+        public static void ShowHelp(Control parent, string id, string keyword)
+        {
+            Trace.WriteLine($"RAHelp: {parent?.Name} {id} {keyword}");
+            if (string.IsNullOrEmpty(keyword))
+            {
+                System.Windows.Forms.Help.ShowHelp(parent, id);
+            }
+            else
+            {
+                System.Windows.Forms.Help.ShowHelp(parent, id, HelpNavigator.KeywordIndex, keyword);
+            }
+        }
     }
 }
