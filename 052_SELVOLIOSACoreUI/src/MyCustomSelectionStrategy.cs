@@ -12,12 +12,21 @@ namespace SELVOLIO.SA.Core.UI
     /// Grid selection strategy: Ctrl toggles one row, Shift selects a contiguous range across all
     /// bands; other clicks use the default behavior.
     /// </summary>
-    class MyCustomSelectionStrategy : SelectionStrategyExtended, ISelectionStrategyFilter
+    public class MyCustomSelectionStrategy : SelectionStrategyExtended, ISelectionStrategyFilter
     {
         #region Methods
         internal MyCustomSelectionStrategy(ISelectionManager manager)
             : base(manager)
         {
+        }
+
+        private readonly bool _allowMultiselect = true;
+
+        /// <summary>Without multiselect the grid's own single selection applies.</summary>
+        public MyCustomSelectionStrategy(ISelectionManager manager, bool allowMultiselect)
+            : base(manager)
+        {
+            _allowMultiselect = allowMultiselect;
         }
 
         public override bool OnMouseDown(ISelectableItem item, ref MouseMessageInfo msginfo)
@@ -138,7 +147,7 @@ namespace SELVOLIO.SA.Core.UI
         {
             // Cells are routed here too, but OnMouseDown only acts when the item is a row; a cell
             // click returns false.
-            return item is UltraGridCell || item is UltraGridRow ? this : null;
+            return _allowMultiselect && (item is UltraGridCell || item is UltraGridRow) ? this : null;
         }
 
         private List<UltraGridRow> GetAllRowsHelper(UltraGrid grid)
