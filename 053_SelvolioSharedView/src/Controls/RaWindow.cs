@@ -47,6 +47,13 @@ namespace Selvolio.Shared.View.Controls
             get { return HwndSource.FromHwnd(new WindowInteropHelper(this).EnsureHandle()); }
         }
 
+        /// <summary>Shows the window modally over the given owner.</summary>
+        public bool? ShowDialog(Window owner)
+        {
+            Owner = owner;
+            return ShowDialog();
+        }
+
         public event EventHandler<SelvolioDialogKeyEventArgs> DialogKeyPressed;
 
         public event EventHandler<RaWindowStateChangedArs> RaWindowStateChanged;
