@@ -29,6 +29,7 @@ namespace Infragistics.Windows.DataPresenter
         private Field _sortField;
         private bool _sortDescending;
         private bool _rebuilding;
+        private RecordManager _recordManager;
 
         public DataPresenterBase()
         {
@@ -85,11 +86,25 @@ namespace Infragistics.Windows.DataPresenter
             }
         }
 
+        public static readonly DependencyProperty ActiveDataItemProperty = DependencyProperty.Register(
+            nameof(ActiveDataItem), typeof(object), typeof(DataPresenterBase),
+            new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) =>
+            {
+                var grid = (DataPresenterBase)d;
+                if (!Equals((grid.ActiveRecord as DataRecord)?.DataItem, e.NewValue))
+                    grid.ActiveRecord = grid.Records.OfType<DataRecord>().FirstOrDefault(r => Equals(r.DataItem, e.NewValue));
+            }));
+
         public object ActiveDataItem
         {
-            get { return (ActiveRecord as DataRecord)?.DataItem; }
-            set { ActiveRecord = Records.OfType<DataRecord>().FirstOrDefault(r => Equals(r.DataItem, value)); }
+            get { return GetValue(ActiveDataItemProperty); }
+            set { SetValue(ActiveDataItemProperty, value); }
         }
+
+        /// <summary>The data items behind the records.</summary>
+        public IList DataItems => Records.OfType<DataRecord>().Select(r => r.DataItem).ToList();
+
+        public RecordManager RecordManager => _recordManager ?? (_recordManager = new RecordManager(this));
 
         /// <summary>The data items of the selected records.</summary>
         public object[] SelectedDataItems
@@ -143,7 +158,7 @@ namespace Infragistics.Windows.DataPresenter
             {
                 var cell = ActiveCell;
                 if (cell == null) return false;
-                var args = new EditModeStartingEventArgs(cell);
+                var args = new EditModeStartingEventArgs(cell) { Source = this };
                 EditModeStarting?.Invoke(this, args);
                 if (args.Cancel) return false;
                 return CellValuePresenter.FromCell(cell)?.Editor?.StartEditMode() ?? false;
@@ -183,6 +198,7 @@ namespace Infragistics.Windows.DataPresenter
         protected override void OnSelectionChanged(SelectionChangedEventArgs e)
         {
             base.OnSelectionChanged(e);
+            ActiveDataItem = (ActiveRecord as DataRecord)?.DataItem;
             if (_syncing) return;
             _syncing = true;
             try

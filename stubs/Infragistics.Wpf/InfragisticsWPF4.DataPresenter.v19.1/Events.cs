@@ -43,5 +43,6 @@ namespace Infragistics.Windows.DataPresenter.Events
 
         public Cell Cell { get; }
         public bool Cancel { get; set; }
+        public object Source { get; set; }
     }
 }

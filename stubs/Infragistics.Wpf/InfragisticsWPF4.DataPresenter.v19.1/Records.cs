@@ -71,6 +71,17 @@ namespace Infragistics.Windows.DataPresenter
 
     public class RecordCollection : ObservableCollection<Record> { }
 
+    /// <summary>The records of a grid; the stand-in's add record is a record over no data item, outside Records.</summary>
+    public class RecordManager
+    {
+        internal RecordManager(DataPresenterBase owner)
+        {
+            CurrentAddRecord = new DataRecord(owner, null, -1, null);
+        }
+
+        public DataRecord CurrentAddRecord { get; }
+    }
+
     /// <summary>The value of one field of one record.</summary>
     public class Cell : INotifyPropertyChanged, ISelectableItem
     {
