@@ -26,7 +26,18 @@ namespace Infragistics.Controls.Editors
         public static readonly DependencyProperty SpinButtonDisplayModeProperty = DependencyProperty.Register(
             nameof(SpinButtonDisplayMode), typeof(SpinButtonDisplayMode), typeof(XamMaskedInput), new PropertyMetadata(SpinButtonDisplayMode.Never));
 
+        /// <summary>The text box's frame and text, beside a collapsed "ErrorPanel" part with a tooltip (as the editors' template has).</summary>
+        private static readonly ControlTemplate DefaultTemplate = (ControlTemplate)System.Windows.Markup.XamlReader.Parse(
+            "<ControlTemplate TargetType='TextBox' xmlns='http://schemas.microsoft.com/winfx/2006/xaml/presentation' xmlns:x='http://schemas.microsoft.com/winfx/2006/xaml'><Grid>" +
+            "<Border Background='{TemplateBinding Background}' BorderBrush='{TemplateBinding BorderBrush}' BorderThickness='{TemplateBinding BorderThickness}'><ScrollViewer x:Name='PART_ContentHost' /></Border>" +
+            "<Border x:Name='ErrorPanel' Visibility='Collapsed'><Border.ToolTip><ToolTip /></Border.ToolTip></Border></Grid></ControlTemplate>");
+
         private bool _showing;
+
+        protected XamMaskedInput()
+        {
+            Template = DefaultTemplate;
+        }
 
         public string Mask
         {

@@ -24,9 +24,9 @@ namespace Infragistics.Windows
         }
 
         /// <summary>The first element below the parent with the name.</summary>
-        public static DependencyObject GetDescendantFromName(DependencyObject parent, string name)
+        public static FrameworkElement GetDescendantFromName(DependencyObject parent, string name)
         {
-            return FindDescendant(parent, d => d is FrameworkElement fe && fe.Name == name);
+            return (FrameworkElement)FindDescendant(parent, d => d is FrameworkElement fe && fe.Name == name);
         }
 
         /// <summary>The nearest element above the element of the type (or a derived one, with allowSubclass).</summary>
