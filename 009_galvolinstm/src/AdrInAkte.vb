@@ -69,6 +69,7 @@ Public Class AdrInAkte
         eInstanz_Behoerde = 30
         eVertreter = 31
         eSonstigerUnterbeteiligterWeitererBeteiligter = 35 ' seit 2022-01-01
+        Mandant = eMandant
     End Enum
     ''' <summary>
     ''' Chooses the position group that Delete_OldData removes.
@@ -84,6 +85,9 @@ Public Class AdrInAkte
     ''' </summary>
     Public Enum eAktenstatus
         eLaufendeAkten = 0
+        ' The names SELVOLIO.Central (030) reads case files by.
+        Opened = eLaufendeAkten
+        Both = eAlleAkten
         eAbgelegteAkten = -1
         eAlleAkten = 2
     End Enum

@@ -19,4 +19,9 @@ Public Enum AdressTyp
     ''' </summary>
     Gerichtsort = 2
 
+    ''' <summary>
+    ''' Adresstyp - Offizielle Adressen (Gerichtsorte), as SELVOLIO.Central's GetAddresses_Officials reads them
+    ''' </summary>
+    [OF] = Gerichtsort
+
 End Enum

@@ -44,6 +44,15 @@ Partial Public Class clsAktenroutinen
         RAL_READ_ONLY = 0
         raMitBeteiligten = 0
         loadWithAbrevationOnly = RALeseKeineBeteiligte
+        ' The names SELVOLIO.Central (030) reads with: parties, the creator's dictation mark, or no parties.
+        lese_beteso = RaLesePB
+        lese_personencodes = RALeseDiktatzeichenErsteller
+        lese_fuellverfolgte = RALeseKeineBeteiligte
+        ' The modules the EAkte file browser (032) names for its case file box: the base data serve them.
+        TDV = 0
+        ELO = 0
+        AMR = 0
+        AF = 0
     End Enum
 
 #Region "IstUnterAkte"
