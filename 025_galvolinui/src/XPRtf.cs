@@ -72,6 +72,9 @@ namespace galvolin.ui
 
 		public string ToHTML() { return ToHTML(false); }
 
+		/// <summary>As ToHTML(bSelectionOnly); the HTML holds the text only, so nothing is written to the image folder.</summary>
+		public string ToHTML(bool bSelectionOnly, string imageDirectory) { return ToHTML(bSelectionOnly); }
+
 		public string ToHTML(bool bSelectionOnly)
 		{
 			StringBuilder sb = new StringBuilder();
