@@ -1860,7 +1860,7 @@ namespace SELVOLIO.Central
     private static bool GetRMUserAppAkteActive(galvolin.stm.Adresse rmUserAddress)
     {
       // Bit 0x8000 of the delivery field marks the app file as active.
-      return rmUserAddress != null ? (rmUserAddress.Zustellung & 0x8000) == 0x8000 : false;
+      return rmUserAddress != null ? ((int)rmUserAddress.Zustellung & 0x8000) == 0x8000 : false;
     }
   }
 }
