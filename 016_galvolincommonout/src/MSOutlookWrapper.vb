@@ -1066,6 +1066,7 @@ Public Class MSOutlookWrapper
         olImportanceLow = 0
         olImportanceNormal = 1
         olImportanceHigh = 2
+        ImportanceHigh = olImportanceHigh
     End Enum
 
     Public Class DocumentItem
@@ -1445,6 +1446,14 @@ Public Class MSOutlookWrapper
 
         Friend Sub New()
         End Sub
+
+        ''' <summary>Adds to the Outlook collection (an item of the message class, or a file as attachment) and its wrapper to the list.</summary>
+        Public Overloads Function Add(value As String) As TClass
+            Dim itm As New TClass
+            itm.Obj = _olItems.Add(value)
+            MyBase.Add(itm)
+            Return itm
+        End Function
 
     End Class
 
