@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 
-using galvolin.common.@out.Interfaces;
 using galvolin.common.@out.General;
 
 
