@@ -53,6 +53,8 @@ Partial Public Class clsAktenroutinen
         ELO = 0
         AMR = 0
         AF = 0
+        ' The EAkte save dialog (038) reads the case file to show it only.
+        AnzeigeReadOnly = RAL_READ_ONLY
     End Enum
 
 #Region "IstUnterAkte"
