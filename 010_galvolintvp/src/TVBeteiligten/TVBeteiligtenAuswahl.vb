@@ -496,7 +496,7 @@ Namespace TVBeteiligten
                         Dim oAkten As stm.clsAktenroutinen
                         oAkten = New stm.clsAktenroutinen()
                         oAkten.AktenDLL_KeinenDatensatzLock = True
-                        myZentralakte = oAkten.getakte_net(vsAktennr, stm.clsAktenroutinen.raEnumlleseart.lleseartvorhanden, False)
+                        myZentralakte = oAkten.getakte_net(vsAktennr, stm.clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, False)
                         oAkten = Nothing
                         errText = "Akte nicht angelegt!"
                     End If
@@ -2554,7 +2554,7 @@ Namespace TVBeteiligten
             ' In instance files the insurer subject line comes from the first instance marked "GB"
             ' or "HR". In other files only a client gets one, from the insurer whose sub-party
             ' number equals the client's rank.
-            If myZentralakte.lAktenTyp = galvolin.stm.clsAkte.EnumAktentyp.Instanz Then
+            If myZentralakte.lAktenTyp = galvolin.stm.clsAkte.EnumAktentyp.Notarakte Then
                 Dim iB As Integer
                 Dim icB As Integer
                 icB = myZentralakte.colAktenbeteiligte.CountBeteiligte(galvolin.stm.RABeteiligtenArt.Korrespondenzanwälte)
@@ -2589,7 +2589,7 @@ Namespace TVBeteiligten
 
             oTVBeteiligter.sZusatzkuerzel = Trim(oBeteiligter.sKennzeichen)
 
-            If myZentralakte.lAktenTyp = galvolin.stm.clsAkte.EnumAktentyp.Insolvenz Then
+            If myZentralakte.lAktenTyp = galvolin.stm.clsAkte.EnumAktentyp.Insolvensakte Then
                 sAkStaText = myZentralakte.sInsolvensverfahrensstatus
             End If
 

@@ -132,7 +132,7 @@ Public Class clsBeteiligtenListe
 
         Select Case vsKuerzel
             Case "I1"
-                If vlAktentyp = clsAkte.EnumAktentyp.Insolvenz Then
+                If vlAktentyp = clsAkte.EnumAktentyp.Insolvensakte Then
                     GibBezZumAktenbet = "Insolvenzgericht"
                 Else
                     GibBezZumAktenbet = "1.Instanz"
@@ -143,9 +143,9 @@ Public Class clsBeteiligtenListe
                 Exit Function
             Case "", "M"
                 Select Case vlAktentyp
-                    Case clsAkte.EnumAktentyp.EigeneAngelegenheit
+                    Case clsAkte.EnumAktentyp.Notarakte
                         GibBezZumAktenbet = "1.Beteiligter"
-                    Case clsAkte.EnumAktentyp.Insolvenz
+                    Case clsAkte.EnumAktentyp.Insolvensakte
                         Select Case vsIStatus
                             Case "S", "T"
                                 GibBezZumAktenbet = "Schuldner"
@@ -159,24 +159,24 @@ Public Class clsBeteiligtenListe
                 End Select
             Case "G"
                 Select Case vlAktentyp
-                    Case clsAkte.EnumAktentyp.EigeneAngelegenheit
+                    Case clsAkte.EnumAktentyp.Notarakte
                         GibBezZumAktenbet = "2.Beteiligter"
-                    Case clsAkte.EnumAktentyp.Insolvenz
+                    Case clsAkte.EnumAktentyp.Insolvensakte
                         GibBezZumAktenbet = "Schuldner"
                     Case Else
                         GibBezZumAktenbet = "Gegner"
                 End Select
             Case "g"
                 Select Case vlAktentyp
-                    Case clsAkte.EnumAktentyp.EigeneAngelegenheit
+                    Case clsAkte.EnumAktentyp.Notarakte
                         GibBezZumAktenbet = "3.Beteiligter"
-                    Case clsAkte.EnumAktentyp.Insolvenz
+                    Case clsAkte.EnumAktentyp.Insolvensakte
                         GibBezZumAktenbet = "Schuldner 2"
                     Case Else
                         GibBezZumAktenbet = "Gegner 2"
                 End Select
             Case "R"
-                If vlAktentyp = clsAkte.EnumAktentyp.EigeneAngelegenheit Then
+                If vlAktentyp = clsAkte.EnumAktentyp.Notarakte Then
                     GibBezZumAktenbet = "Grundbuch/HR"
                 Else
                     GibBezZumAktenbet = "Rechtsschutz"
@@ -232,7 +232,7 @@ Public Class clsBeteiligtenListe
 
         Try
             lKennz = myAkte.lAktenTyp
-            If lKennz = clsAkte.EnumAktentyp.Insolvenz Then
+            If lKennz = clsAkte.EnumAktentyp.Insolvensakte Then
                 sInsolvenzStatus = myAkte.sInsolvensverfahrensstatus
             End If
             lAnzMitTel = myAkte.colAktenbeteiligte.CountBeteiligte(RABeteiligtenArt.Auftraggeber)
@@ -613,7 +613,7 @@ Public Class clsBeteiligtenListe
                         sBez = Mid(vsKennz, 2)
                         If IsNumeric(sBez) _
                            AndAlso Left(vsKennz, 1) = "I" Then
-                            If sBez = "1" And vlAktentyp = clsAkte.EnumAktentyp.Insolvenz Then
+                            If sBez = "1" And vlAktentyp = clsAkte.EnumAktentyp.Insolvensakte Then
                                 NBGibBezeichnung = "Insolvenzgericht"
                             Else
                                 NBGibBezeichnung = sBez & ".Instanz"
@@ -638,9 +638,9 @@ Public Class clsBeteiligtenListe
                         vlAktentyp, vsIStatus, vlAnzG, vlIndex)
                 Else
                     Select Case vlAktentyp
-                        Case clsAkte.EnumAktentyp.EigeneAngelegenheit
+                        Case clsAkte.EnumAktentyp.Notarakte
                             sBez = "Beteiligter"
-                        Case clsAkte.EnumAktentyp.Insolvenz
+                        Case clsAkte.EnumAktentyp.Insolvensakte
                             Select Case vsIStatus
                                 Case "S", "T"
                                     sBez = "Gläubigerbevollmächtigter"
@@ -660,7 +660,7 @@ Public Class clsBeteiligtenListe
                     sIndex = " " & GibAuftraggeberBezeichnung(vlAktentyp, vsIStatus, vlAnzM, vlIndex)
                 End If
 
-                If vlAktentyp = clsAkte.EnumAktentyp.EigeneAngelegenheit Then
+                If vlAktentyp = clsAkte.EnumAktentyp.Notarakte Then
                     NBGibBezeichnung = "Grundbuch/HR" & sIndex
                 Else
                     NBGibBezeichnung = "Rechtsschutz" & sIndex
@@ -734,9 +734,9 @@ Public Class clsBeteiligtenListe
         Dim bez As String
 
         Select Case vlAktentyp
-            Case clsAkte.EnumAktentyp.EigeneAngelegenheit
+            Case clsAkte.EnumAktentyp.Notarakte
                 bez = "Beteiligter"
-            Case clsAkte.EnumAktentyp.Insolvenz
+            Case clsAkte.EnumAktentyp.Insolvensakte
                 Select Case vsIStatus
                     Case "S", "T"
                         bez = "Schuldner"
@@ -760,9 +760,9 @@ Public Class clsBeteiligtenListe
                                           ByVal vlAnzG As Long, ByVal vlIndex As Long) As String
         Dim bez As String
         Select Case vlAktentyp
-            Case clsAkte.EnumAktentyp.EigeneAngelegenheit
+            Case clsAkte.EnumAktentyp.Notarakte
                 bez = "Beteiligter"
-            Case clsAkte.EnumAktentyp.Insolvenz
+            Case clsAkte.EnumAktentyp.Insolvensakte
                 ' In insolvency files, every status other than "G" gives "Gläubiger".
                 If vsIStatus <> "G" Then
                     bez = "Gläubiger"

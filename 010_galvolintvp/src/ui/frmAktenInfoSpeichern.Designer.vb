@@ -290,7 +290,7 @@ Partial Class frmAktenInfoSpeichern
         Me.cboAbsenderEmpfaenger.NODKSSupport = True
         Me.cboAbsenderEmpfaenger.SelectedEmpfaengerArt = galvolin.bu.dms.EmpfaengerArt.Keine
         Me.cboAbsenderEmpfaenger.Size = New System.Drawing.Size(381, 21)
-        Me.cboAbsenderEmpfaenger.Style = galvolin.ui.XPCombo.enumComboStyle.Einzeiler
+        Me.cboAbsenderEmpfaenger.Style = galvolin.ui.XPCombo.enumComboStyle.Dropdown_Kombinationsfeld
         Me.cboAbsenderEmpfaenger.TabIndex = 8
         Me.cboAbsenderEmpfaenger.TheDKSKeyEx = "#;$;@"
         '

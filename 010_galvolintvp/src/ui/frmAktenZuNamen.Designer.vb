@@ -55,7 +55,7 @@ Partial Class frmAktenZuNamen
         Me.List1.DrawCellDividerH = True
         Me.List1.DrawCellDividerV = True
         Me.List1.EditMode = System.Windows.Forms.DataGridViewEditMode.EditProgrammatically
-        Me.List1.EnterBehavior = galvolin.ui.XPGrid.EnterBehaviorEnum.DownSelectColumn1
+        Me.List1.EnterBehavior = galvolin.ui.XPGrid.EnterBehaviorEnum.MoveCursorDown
         Me.List1.FooterFont = New System.Drawing.Font("Arial", 13.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Pixel)
         Me.List1.FormatString = ""
         Me.List1.Location = New System.Drawing.Point(4, 30)

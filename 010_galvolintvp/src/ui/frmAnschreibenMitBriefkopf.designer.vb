@@ -52,7 +52,7 @@ Partial Class frmAnschreibenMitBriefkopf
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(350, 119)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.None
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Transparent
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         '
@@ -72,7 +72,7 @@ Partial Class frmAnschreibenMitBriefkopf
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.ShowCaption = False
         Me.XpFrame2.Size = New System.Drawing.Size(338, 106)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Gradient
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.XPFameFlat
         Me.XpFrame2.TabIndex = 0
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "XpFrame2"

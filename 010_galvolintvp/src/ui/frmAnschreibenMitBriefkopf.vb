@@ -188,7 +188,7 @@ Partial Public Class frmAnschreibenMitBriefkopf
         Dim iFrameTop As Integer = Me.XpFrame2.Top + XpFrame1.Top
         Me.XpFrame2.Parent = Me
         Me.XpFrame2.Top = iFrameTop
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Flat
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.XPFameFlat
         Me.XpFrame2.BackColor = Color.White
         Me.XpFrame1.Visible = False
         SetzeRahmenGrau(Me.TextBox1, Me.Panel1, Me.Panel2)
@@ -407,7 +407,7 @@ Partial Public Class frmAnschreibenMitBriefkopf
                 Dim aktClass As New AktenLesenMitVertrauensstellung
                 akt = aktClass.GetAkte(sAktNr)
             Else
-                akt = (New clsAktenroutinen With {.AktenDLL_KeinenDatensatzLock = True}).getakte_net(sAktNr, clsAktenroutinen.raEnumlleseart.raalleDaten_lesen, True)
+                akt = (New clsAktenroutinen With {.AktenDLL_KeinenDatensatzLock = True}).getakte_net(sAktNr, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, True)
             End If
             If akt IsNot Nothing Then
                 If akt.colAktenbeteiligte IsNot Nothing Then

@@ -85,7 +85,7 @@ Partial Class frmAutorentexte
     Me.fraTexte.Location = New System.Drawing.Point(0, 29)
     Me.fraTexte.Name = "fraTexte"
     Me.fraTexte.Size = New System.Drawing.Size(629, 159)
-    Me.fraTexte.Style = galvolin.ui.XPFameStyle.XPFrameStyleOffice
+    Me.fraTexte.Style = galvolin.ui.XPFameStyle.XP
     Me.fraTexte.TabIndex = 2
     Me.fraTexte.TabStop = False
     Me.fraTexte.Text = "Auswahlmaske.msk"
@@ -171,7 +171,7 @@ Partial Class frmAutorentexte
     Me.fraVorschau.Location = New System.Drawing.Point(0, 194)
     Me.fraVorschau.Name = "fraVorschau"
     Me.fraVorschau.Size = New System.Drawing.Size(629, 180)
-    Me.fraVorschau.Style = galvolin.ui.XPFameStyle.XPFrameStyleOffice
+    Me.fraVorschau.Style = galvolin.ui.XPFameStyle.XP
     Me.fraVorschau.TabIndex = 9
     Me.fraVorschau.TabStop = False
     Me.fraVorschau.Text = "Vorschau"

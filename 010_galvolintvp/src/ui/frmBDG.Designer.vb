@@ -110,7 +110,7 @@ Partial Class frmBDG
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(703, 131)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Office2007
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.XP
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"

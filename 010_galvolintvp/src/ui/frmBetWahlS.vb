@@ -113,7 +113,7 @@ Public Class frmBetWahlS
         End If
 
         If IsRMMobilBox() Then
-            Me.XpToolBar1.Button(galvolin.ui.BtnIds.btnHelp).Visible = False
+            Me.XpToolBar1.Button(galvolin.ui.BtnIds.idHilfe).Visible = False
         End If
 
         ' 144 DPI is 150 % scaling. Only with parameter 60023 are the fonts raised by 3 points,
@@ -450,7 +450,7 @@ Public Class frmBetWahlS
         If Me.HTMLModus Then
             Me.AktenBeteiligtenBaum1.Multipleselection = False
 
-            Me.XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.btnOK).Enabled = False
+            Me.XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idOK).Enabled = False
 
         End If
         '--------------------------------------------------------------------------
@@ -543,7 +543,7 @@ Public Class frmBetWahlS
 
                     For Each oITM In Me.AktenBeteiligtenBaum1.GetAusgewaehlteABTreeItems
                         iAware = 0
-                        If oITM.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter Then
+                        If oITM.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter Then
 
                             iZaehler += 1
                             If oXPTrace.RADebugFlag Then oXPTrace.Monitor("Abschl1_BtnOKClk", iZaehler.ToString & ".TYPE: " & oITM.ItemType.ToString)
@@ -559,7 +559,7 @@ Public Class frmBetWahlS
 
                                         If oItemAP.Checked Then colAPs &= ";" & oItemAP.ToAnsprechpartner.lAnsprechpartnerNr.ToString
 
-                                    ElseIf oItemAP.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter Then
+                                    ElseIf oItemAP.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter Then
 
                                         If oItemAP.ToAktenbeteiligter.lBeteiligtenArt = RABeteiligtenArt.VERTRETER Then
                                             colAPs = "V"
@@ -714,7 +714,7 @@ Public Class frmBetWahlS
                     Else
                         With New stm.clsAktenroutinen
                             .AktenDLL_KeinenDatensatzLock = True
-                            oAkte = .getakte_net(Me.txtAdresse.Text, stm.clsAktenroutinen.raEnumlleseart.raELLkeinBez_L_Btlg_Links_Rechts_PAR, True)
+                            oAkte = .getakte_net(Me.txtAdresse.Text, stm.clsAktenroutinen.raEnumlleseart.RaLesePB, True)
                         End With
 
                     End If
@@ -1294,7 +1294,7 @@ Public Class frmBetWahlS
                 Else
                     Dim clsealero = New galvolin.stm.clsAktenroutinen()
                     clsealero.AktenDLL_KeinenDatensatzLock = True
-                    oAkte = clsealero.getakte_net(sAkte, stm.clsAktenroutinen.raEnumlleseart.raELLkeinBez_L_Btlg_Links_Rechts_PAR, False)
+                    oAkte = clsealero.getakte_net(sAkte, stm.clsAktenroutinen.raEnumlleseart.RaLesePB, False)
 
                     If String.IsNullOrEmpty(oAkte.sAktennummer) Then
                         sErrortext = "Akte nicht angelegt"
@@ -1317,7 +1317,7 @@ Public Class frmBetWahlS
                     sAktuellAkte = sAkte
                     Me.lblAktenkurzbez.Text = oAkte.sAktenkurzinfo
                     ' zeigt alle Typen des Enum außer "Ansprechpartner"
-                    Me.AktenBeteiligtenBaum1.BeteiligteAnzeigen(oAkte, stm.ui.XPABTree.eBeteiligtenArten.Alle)
+                    Me.AktenBeteiligtenBaum1.BeteiligteAnzeigen(oAkte, stm.ui.XPABTree.eBeteiligtenArten.AlleBeteiligten)
                     Me.XpsAbschluss1.StatusText = String.Empty
                     ' Set while bInit is True, so TextChanged does not start the barcode timer.
                     Me.txtAdresse.Text = sAkte
@@ -1386,7 +1386,7 @@ Public Class frmBetWahlS
                 ' zunächst nur die Basisdaten der Mutterakte lesen
                 Dim clsealero = New galvolin.stm.clsAktenroutinen()
                 clsealero.AktenDLL_KeinenDatensatzLock = True
-                oAkte = clsealero.getakte_net(sH, stm.clsAktenroutinen.raEnumlleseart.raELLkeinBez_L_Btlg_Links_Rechts_PAR, False)
+                oAkte = clsealero.getakte_net(sH, stm.clsAktenroutinen.raEnumlleseart.RaLesePB, False)
 
                 If String.IsNullOrEmpty(oAkte.sAktennummer) Then
                     If oXPTrace.RADebugFlag Then oXPTrace.Monitor("LiesAktendaten2", "Akte nicht angelegt")
@@ -1482,7 +1482,7 @@ Public Class frmBetWahlS
                     sAktuellAkte = sH
                     If oXPTrace.RADebugFlag Then oXPTrace.Monitor("LiesAktendaten2", "sAktuellAkte= " & sAktuellAkte)
                     Me.lblAktenkurzbez.Text = oAkte.sAktenkurzinfo
-                    Me.AktenBeteiligtenBaum1.BeteiligteAnzeigen(oAkte, stm.ui.XPABTree.eBeteiligtenArten.Alle) ' zeigt alle Typen des Enum außer "Ansprechpartner"
+                    Me.AktenBeteiligtenBaum1.BeteiligteAnzeigen(oAkte, stm.ui.XPABTree.eBeteiligtenArten.AlleBeteiligten) ' zeigt alle Typen des Enum außer "Ansprechpartner"
                 End If
 
                 If i > 0 Then
@@ -1559,7 +1559,7 @@ Public Class frmBetWahlS
                 clsealero1 = New galvolin.stm.clsAktenroutinen()
                 clsealero1.AktenDLL_KeinenDatensatzLock = True
 
-                oAkte = clsealero1.getakte_net(sAkte, stm.clsAktenroutinen.raEnumlleseart.raELLkeinBez_L_Btlg_Links_Rechts_PAR, False)
+                oAkte = clsealero1.getakte_net(sAkte, stm.clsAktenroutinen.raEnumlleseart.RaLesePB, False)
 
                 If String.IsNullOrEmpty(oAkte.sAktennummer) Then
                     sErrortext = "Akte nicht angelegt"
@@ -1593,7 +1593,7 @@ Public Class frmBetWahlS
 
                         sAkte = oAkte.sAktennummer.Substring(0, oAkte.sAktennummer.IndexOf("-"))
                         If reader Is Nothing Then
-                            oAkte = clsealero1.getakte_net(sAkte, stm.clsAktenroutinen.raEnumlleseart.raELLkeinBez_L_Btlg_Links_Rechts_PAR, False)
+                            oAkte = clsealero1.getakte_net(sAkte, stm.clsAktenroutinen.raEnumlleseart.RaLesePB, False)
                         Else
                             oAkte = reader.GetAkte(sAkte)
                         End If
@@ -1654,7 +1654,7 @@ Public Class frmBetWahlS
                         sAkte_Haupt = sAkte.Substring(0, idx - 1)
 
                         If reader Is Nothing Then
-                            oH = clsealero1.getakte_net(sAkte_Haupt, stm.clsAktenroutinen.raEnumlleseart.raELLkeinBez_L_Btlg_Links_Rechts_PAR, False)
+                            oH = clsealero1.getakte_net(sAkte_Haupt, stm.clsAktenroutinen.raEnumlleseart.RaLesePB, False)
                         Else
 
                             oH = reader.GetAkte(sAkte_Haupt)
@@ -1702,7 +1702,7 @@ Public Class frmBetWahlS
             If oXPTrace.RADebugFlag Then oXPTrace.Monitor("LiesAktendaten", "sAktuellAkte: " & sAktuellAkte)
 
             Me.lblAktenkurzbez.Text = oAkte.sAktenkurzinfo
-            Me.AktenBeteiligtenBaum1.BeteiligteAnzeigen(oAkte, stm.ui.XPABTree.eBeteiligtenArten.Alle) ' zeigt alle Typen des Enum außer "Ansprechpartner"
+            Me.AktenBeteiligtenBaum1.BeteiligteAnzeigen(oAkte, stm.ui.XPABTree.eBeteiligtenArten.AlleBeteiligten) ' zeigt alle Typen des Enum außer "Ansprechpartner"
 
             If Me.XpComfo1.Items.Count > 0 Then
                 Me.XpComfo1.Text = Me.txtAdresse.Text
@@ -2022,7 +2022,7 @@ Public Class frmBetWahlS
                     Me.sAktuellAkte = tmp
                     ' When nothing is checked, ButtonOKClick falls back to
                     ' oBetAusgewähltDoppelClick, which was set above.
-                    Me.XpsAbschluss1_ButtonOKClick(Me.XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.btnOK), System.EventArgs.Empty)
+                    Me.XpsAbschluss1_ButtonOKClick(Me.XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idOK), System.EventArgs.Empty)
 
                 End If
             End If
@@ -2125,7 +2125,7 @@ Public Class frmBetWahlS
         If oXPTrace.RADebugFlag Then oXPTrace.Monitor("SchlageBeteiligtenVor", sAufrufer, Me.txtZusatzAdresse.AdressNummer.ToString)
         ' Suggests the party with this address in the tree; OK follows whether anything is checked
         ' afterwards.
-        Me.AktenBeteiligtenBaum1.BeteiligterVorschlagenAdresse(CLng(Val(Me.txtZusatzAdresse.AdressNummer)), stm.ui.XPABTree.eBeteiligtenArten.Alle, True)
+        Me.AktenBeteiligtenBaum1.BeteiligterVorschlagenAdresse(CLng(Val(Me.txtZusatzAdresse.AdressNummer)), stm.ui.XPABTree.eBeteiligtenArten.AlleBeteiligten, True)
         Me.XpsAbschluss1.ButtonOKEnabled = (Me.AktenBeteiligtenBaum1.GetAusgewaehlteABTreeItems.Count > 0)
     End Sub
 
@@ -2348,7 +2348,7 @@ Public Class frmBetWahlS
 
             For Each itm In Me.AktenBeteiligtenBaum1.ABTreeItems
 
-                If itm.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter Then
+                If itm.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter Then
                     If oXPTrace.RADebugFlag Then oXPTrace.Monitor("MarkEinträgeNEU", "next Beteiligter")
                     If itm.ToAktenbeteiligter.lAdressnummer = iAdressNr Then
                         If oXPTrace.RADebugFlag Then oXPTrace.Monitor("MarkEinträgeNEU", "Adresse found")
@@ -2408,7 +2408,7 @@ Public Class frmBetWahlS
             If item.Parent IsNot Nothing Then
                 item.Parent.Checked = True
             End If
-        ElseIf item.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter Then
+        ElseIf item.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter Then
             Me.EntsetzeAlleHaken()
             ' A double-clicked VERTRETER is checked together with its parent, which must exist.
             If item.ToAktenbeteiligter.lBeteiligtenArt = RABeteiligtenArt.VERTRETER Then
@@ -2484,7 +2484,7 @@ Public Class frmBetWahlS
         Dim bResult As Boolean = False
         Try
             ' Only party items can count as VERTRETER; contact persons always return False.
-            If Item.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter Then
+            If Item.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter Then
                 bResult = Item.ToAktenbeteiligter.lBeteiligtenArt = RABeteiligtenArt.VERTRETER
             End If
         Catch ex As Exception
@@ -2498,7 +2498,7 @@ Public Class frmBetWahlS
     Private Sub CheckChildren(ByVal ABTItem As stm.ui.XPABTree.ABTreeItem, ByVal bCheck As Boolean)
         'Alle Kinder checken..
         Try
-            If ABTItem.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter Then
+            If ABTItem.ItemType = stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter Then
                 If ABTItem.ChildItemCount > 0 Then
                     For Each Kind As stm.ui.XPABTree.ABTreeItem In ABTItem.ChildItems
                         ' Contact persons are only ever unchecked here. VERTRETER children follow

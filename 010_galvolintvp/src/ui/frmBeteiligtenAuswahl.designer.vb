@@ -75,7 +75,7 @@ Partial Class frmBeteiligtenAuswahl
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(336, 34)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Header
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"
@@ -99,7 +99,7 @@ Partial Class frmBeteiligtenAuswahl
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.ShowCaption = False
         Me.XpFrame2.Size = New System.Drawing.Size(336, 153)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Header
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame2.TabIndex = 3
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "XpFrame2"

@@ -97,7 +97,7 @@ Partial Class frmBeteiligtenRundschreiben
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(419, 160)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Outside
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Rechteckig
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"

@@ -73,7 +73,7 @@ Partial Class frmChkMsgBox
         Me.XpFrame1.Location = New System.Drawing.Point(0, 188)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(435, 32)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.fsBlackText
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         '
@@ -97,7 +97,7 @@ Partial Class frmChkMsgBox
         Me.XpFrame2.Location = New System.Drawing.Point(0, 30)
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.Size = New System.Drawing.Size(435, 152)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.fsBlackText
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame2.TabIndex = 3
         Me.XpFrame2.TabStop = False
         '

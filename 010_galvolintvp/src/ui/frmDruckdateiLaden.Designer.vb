@@ -49,7 +49,7 @@ Partial Class frmDruckdateiLaden
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(350, 102)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Iso
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Rechteckig
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         '
@@ -68,7 +68,7 @@ Partial Class frmDruckdateiLaden
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.ShowCaption = False
         Me.XpFrame2.Size = New System.Drawing.Size(338, 86)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Normal
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame2.TabIndex = 0
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "XpFrame2"

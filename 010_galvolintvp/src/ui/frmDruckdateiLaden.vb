@@ -91,7 +91,7 @@ Public Class frmDruckdateiLaden
         ' to keep the frame in place.
         XpFrame2.Parent = Me
         XpFrame2.Top = iTop
-        XpFrame2.Style = galvolin.ui.XPFameStyle.NoFrame
+        XpFrame2.Style = galvolin.ui.XPFameStyle.Transparent
         XpFrame2.BackColor = Color.White
         ' XpFrame1 is hidden only after XpFrame2 has been moved out, otherwise XpFrame2 would
         ' vanish with its parent.
@@ -100,7 +100,7 @@ Public Class frmDruckdateiLaden
         TextBox2.BackColor = Color.White
         Me.XpCheckButton1.BackColor = Color.White
         'Button Info ausblenden, wenn es sich um die Mobilbox handelt <Fall: 7874>
-        If Helper.IsRMMobilBox Then XpToolBar1.Button(galvolin.ui.BtnIds.rabiMHilfe).Visible = False
+        If Helper.IsRMMobilBox Then XpToolBar1.Button(galvolin.ui.BtnIds.idHilfe).Visible = False
         'Fall: 7287 Checkbutton < in Dokument einfügen > etwas aufpumpen
         If Aufpumpen(XpCheckButton1, TextBox1.Width) Then XpCheckButton1.Top = XpCheckButton1.Top - 7
 

@@ -174,7 +174,7 @@ Partial Class frmDrucken
 
         If Helper.AufParameterAktiv(60024, 0) Then
             Me.BackColor = System.Drawing.Color.White
-            If Helper.IsRMMobilBox() Then XpToolBar1.Button(galvolin.ui.BtnIds.Help).Visible = False
+            If Helper.IsRMMobilBox() Then XpToolBar1.Button(galvolin.ui.BtnIds.idHilfe).Visible = False
         End If
 
         sAdressnummer = clsTVFunktionen.wrGetDokumentVariable("Adressnummer")

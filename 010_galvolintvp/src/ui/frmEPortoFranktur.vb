@@ -66,7 +66,7 @@ Public Class frmEPortoFranktur
         ' On scaled layouts the hard break is swapped for a space so the multiline box wraps the
         ' note itself.
         If Groesse > 0 Then txtHinweis.Text = txtHinweis.Text.Replace(vbNewLine, " ")
-        CancelButton = XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.Abbruch)
+        CancelButton = XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idAbbruch)
         ' The designer starts the OK button disabled, and only chkAGB enables it, so Enter
         ' confirms only after the terms are accepted.
         AcceptButton = XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.OK)

@@ -98,7 +98,7 @@ Partial Class frmEmail
         Me.XpFrame1.Location = New System.Drawing.Point(2, 28)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(385, 119)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "Dokument versenden als"
@@ -209,7 +209,7 @@ Partial Class frmEmail
         Me.XpFrame2.Location = New System.Drawing.Point(2, 153)
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.Size = New System.Drawing.Size(385, 86)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame2.TabIndex = 3
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "E-Mail-Adresse"
@@ -251,7 +251,7 @@ Partial Class frmEmail
         'XpAktenNr1
         '
         Me.XpAktenNr1.AbgelegtZulaessig = True
-        Me.XpAktenNr1.AktenNotizButtonVisibility = galvolin.stm.ui.VisibilityEnum.Invisible
+        Me.XpAktenNr1.AktenNotizButtonVisibility = galvolin.stm.ui.VisibilityEnum.Hidden
         Me.XpAktenNr1.AutomatischWeiter = True
         Me.XpAktenNr1.Is50LogicEnabled = True
         Me.XpAktenNr1.Location = New System.Drawing.Point(94, 28)
@@ -280,7 +280,7 @@ Partial Class frmEmail
         Me.XpFrame3.Location = New System.Drawing.Point(2, 245)
         Me.XpFrame3.Name = "XpFrame3"
         Me.XpFrame3.Size = New System.Drawing.Size(385, 76)
-        Me.XpFrame3.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame3.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame3.TabIndex = 4
         Me.XpFrame3.TabStop = False
         Me.XpFrame3.Text = "Auswahl Anlagedateien"

@@ -138,7 +138,7 @@ Partial Public Class frmEmail
 
     Public Sub New(ByVal sIniDatei As String, ByVal sHilfedatei As String, ByVal bDocxOK As Boolean,
                    Optional ByVal sAufrufInstanz As String = Nothing,
-                   Optional ByVal iTechnik As EMail.MAIL_KOMPONENTE = EMail.MAIL_KOMPONENTE.LEGACYINTERFACE)
+                   Optional ByVal iTechnik As EMail.MAIL_KOMPONENTE = EMail.MAIL_KOMPONENTE.MAPI)
 
         Dim bOutlookRunning As Boolean = False
 
@@ -172,12 +172,12 @@ Partial Public Class frmEmail
 
         ' The EMail object is created only for OUTLOOKNET or when RMX is running. Otherwise oEmail
         ' stays Nothing and Mailkomponente reports NONE.
-        If Not iTechnik = EMail.MAIL_KOMPONENTE.OUTLOOKNET Then
+        If Not iTechnik = EMail.MAIL_KOMPONENTE.OUTLOOK Then
             If TestRMXRunning("") Then
                 bOutlookRunning = Process.GetProcessesByName("Outlook").Count > 0
                 If oXPTrace.RADebugFlag() Then oXPTrace.Monitor("New", "Outlook läuft: " & bOutlookRunning.ToString)
                 oEmail = New EMail(iTechnik)
-                If oEmail.MailModus = EMail.MAIL_KOMPONENTE.PROFDOC Then
+                If oEmail.MailModus = EMail.MAIL_KOMPONENTE.TOBIT Then
                     ' Outlook was not running before the EMail object was created, so any Outlook
                     ' process found now is ended and OUTLOOK_EXTERN is used instead. Errors from
                     ' Kill are ignored.
@@ -191,7 +191,7 @@ Partial Public Class frmEmail
                             Catch
                             End Try
                         Next
-                        oEmail = New EMail(EMail.MAIL_KOMPONENTE.OUTLOOK_EXTERN)
+                        oEmail = New EMail(EMail.MAIL_KOMPONENTE.OUTLOOK)
                     End If
 
                 End If
@@ -215,7 +215,7 @@ Partial Public Class frmEmail
 
 
         If IsRMMobilBox() Then
-            Me.XpToolBar1.Button(BtnIds.Help).Visible = False
+            Me.XpToolBar1.Button(BtnIds.idHilfe).Visible = False
         End If
 
     End Sub
@@ -679,7 +679,7 @@ Partial Public Class frmEmail
         If iVersandformat = EMAIL_VERSANDFORMAT.ATTACHMENTS Then
             Try
                 For Each oItem In oAnlage
-                    If oItem.bAutoDelete AndAlso Mailkomponente <> EMail.MAIL_KOMPONENTE.OUTLOOKNET Then
+                    If oItem.bAutoDelete AndAlso Mailkomponente <> EMail.MAIL_KOMPONENTE.OUTLOOK Then
                         If Not sDeleteFilesList.Contains(oItem.sPfad) Then
                             sDeleteFilesList.Add(oItem.sPfad)
                         End If
@@ -810,7 +810,7 @@ Partial Public Class frmEmail
                             ' Pfade an calling deligate übergeben
                             sDelFileList.Add(oArgs.File)
                         Else
-                            If oEmail.MailModus <> EMail.MAIL_KOMPONENTE.OUTLOOKNET Then
+                            If oEmail.MailModus <> EMail.MAIL_KOMPONENTE.OUTLOOK Then
                                 ' Pfade an calling deligate übergeben - nicht löschen bei Outlook
                                 sDelFileList.Add(oArgs.File)
                             End If
@@ -865,7 +865,7 @@ Partial Public Class frmEmail
         If oXPTrace.RADebugFlag() Then oXPTrace.Monitor("SendMail", Mailkomponente.ToString)
         ' This branch returns early. The mail goes out via clsEMailExtern (Outlook) or as a
         ' message to the office helper, never through the EMail component.
-        If Not Mailkomponente = EMail.MAIL_KOMPONENTE.OUTLOOKNET AndAlso Not TestRMXRunning(sAufrufer) AndAlso Not RAisRunningAsDirectVersion() Then
+        If Not Mailkomponente = EMail.MAIL_KOMPONENTE.OUTLOOK AndAlso Not TestRMXRunning(sAufrufer) AndAlso Not RAisRunningAsDirectVersion() Then
             ' nicht im DebugModus mode und RM steht (nicht) auf extern
             ' oder eben extern
             ' außer bei Outlook im REST - dann intern mit DIr Dir
@@ -986,7 +986,7 @@ Partial Public Class frmEmail
         ' Routes are tried in this order: OUTLOOKNET with a visible dialog opens an e-letter;
         ' silent mode with HTML, no RMX or a case number creates one directly; then Outlook via
         ' clsEMailExtern; and last the EMail component.
-        If Mailkomponente = EMail.MAIL_KOMPONENTE.OUTLOOKNET And Not bSilentModus Then
+        If Mailkomponente = EMail.MAIL_KOMPONENTE.OUTLOOK And Not bSilentModus Then
             'outdatet
             ' soll noch aber im Transactional dokumentiert werden
             If oXPTrace.RADebugFlag() Then oXPTrace.Monitor("SendMail", "alte Klasse RAEBriefNeu noch")
@@ -1081,7 +1081,7 @@ Partial Public Class frmEmail
             ' oEmail stays Nothing when the constructor found no RMX, so it is created here on
             ' demand.
             If oEmail Is Nothing Then
-                oEmail = New EMail(EMail.MAIL_KOMPONENTE.LEGACYINTERFACE)
+                oEmail = New EMail(EMail.MAIL_KOMPONENTE.MAPI)
             End If
 
             With oEmail
@@ -1102,7 +1102,7 @@ Partial Public Class frmEmail
                     .AddAttachment(oItem.sPfad)
                 Next
 
-                If oEmail.MailModus = EMail.MAIL_KOMPONENTE.OUTLOOKNET Then
+                If oEmail.MailModus = EMail.MAIL_KOMPONENTE.OUTLOOK Then
                     .DeleteAttachments = False
                     .Absender = _From
 
@@ -1221,7 +1221,7 @@ Partial Public Class frmEmail
         XpFrame3.BackColor = Color.White
 
         If IsRMMobilBox() Then
-            Me.XpToolBar1.Button(BtnIds.Help).Visible = False
+            Me.XpToolBar1.Button(BtnIds.idHilfe).Visible = False
         End If
 
         lblAktenkurzbez.Left = XpAktenNr1.Left + XpAktenNr1.Width + 5
@@ -1948,7 +1948,7 @@ Partial Public Class frmEmail
 
                 ' With OUTLOOKNET the renamed files leave the local delete list and
                 ' DeleteAttachments is set on the mail component instead.
-                If oEmail IsNot Nothing AndAlso oEmail.MailModus = EMail.MAIL_KOMPONENTE.OUTLOOKNET Then
+                If oEmail IsNot Nothing AndAlso oEmail.MailModus = EMail.MAIL_KOMPONENTE.OUTLOOK Then
                     ' Bei OutlookNet nicht löschen - also Dateipfad der Anlagen löschen
                     oEmail.DeleteAttachments = True
                     sFilesToDelete.Remove(sNewFile)

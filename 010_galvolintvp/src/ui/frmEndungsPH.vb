@@ -103,7 +103,7 @@ Public Class frmEndungsPH
         optGrKl0.BackColor = Color.White
 
         If Helper.IsRMMobilBox() Then
-            XpToolBar1.Button(BtnIds.btnInfo).Visible = False
+            XpToolBar1.Button(BtnIds.idInfo).Visible = False
         End If
 
         Dim fntNormal As New Font("Segoe UI", 10.0!)
@@ -503,7 +503,7 @@ Public Class frmEndungsPH
         With ctrlKombo
             .Visible = False
             .Items.Clear()
-            .Style = XPCombo.enumComboStyle.DropDownList
+            .Style = XPCombo.enumComboStyle.Dropdown_Liste
             For Each element In lstEntries
                 .AddItem(element)
             Next
@@ -766,7 +766,7 @@ Public Class frmEndungsPH
                         Helper.NewMsgTip(">" & bstr & "< kann nicht mit einem Endungsplatzhalter versehen werden!", "SELVOLIO Datenschnittstelle")
                         cmbSubstantive2.Focus()
                     Else
-                        XpsAbschluss1.Button(XPSAbschluss.btnIds.btnOK).Focus()
+                        XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Focus()
                     End If
                 Else
                     cmbSubstantive2.SelectedIndex = 0
@@ -1058,7 +1058,7 @@ Public Class frmEndungsPH
                 mlLastRow = .CurrentCell.RowIndex Then
                     ' A Nothing sender marks the Enter path: Enter on the cell already previewed
                     ' moves focus to OK.
-                    If sender Is Nothing Then XpsAbschluss1.Button(XPSAbschluss.btnIds.btnOK).Focus()
+                    If sender Is Nothing Then XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Focus()
                 Else
                     mlLastCol = .CurrentCell.ColumnIndex
                     mlLastRow = .CurrentCell.RowIndex

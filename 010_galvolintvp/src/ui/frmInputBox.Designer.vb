@@ -75,7 +75,7 @@ Partial Class frmInputBox
         Me.XpFrame1.Location = New System.Drawing.Point(0, 26)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(324, 82)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.XPv2003
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.XP
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"
@@ -100,7 +100,7 @@ Partial Class frmInputBox
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.ShowCaption = False
         Me.XpFrame2.Size = New System.Drawing.Size(312, 67)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Office2003
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.XP
         Me.XpFrame2.TabIndex = 0
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "XpFrame2"

@@ -125,7 +125,7 @@ Partial Public Class frmKolMod
     'TFS 53654
     'In der mobile Box soll der Menüpunkt Info rausgenommen werden und stattdessen der Menüpunkt AppBeenden eingehangen werden (teilweise umgesetzt).
     If IsRMMobilBox() Then
-      XpToolBar1.Button(BtnIds.Help).Visible = False
+      XpToolBar1.Button(BtnIds.idHilfe).Visible = False
     End If
 
   End Sub

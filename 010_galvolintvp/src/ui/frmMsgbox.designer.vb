@@ -79,7 +79,7 @@ Partial Class frmMsgbox
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(409, 110)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.XPFrameBottom
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Rechteckig
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"
@@ -96,7 +96,7 @@ Partial Class frmMsgbox
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.ShowCaption = False
         Me.XpFrame2.Size = New System.Drawing.Size(397, 92)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.XPFrameNormal
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame2.TabIndex = 0
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "XpFrame2"

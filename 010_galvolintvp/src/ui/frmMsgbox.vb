@@ -162,13 +162,13 @@ Partial Public Class frmMsgbox
         End With
 
         ' Abbruch Button vorgeben
-        MyBase.CancelButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.btnCancel)
+        MyBase.CancelButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch)
 
         Call ReplaceButtons(sButtons)
     End Sub
 
     Public Sub SetDefaultToOK()
-        MyBase.AcceptButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.btnOk)
+        MyBase.AcceptButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK)
     End Sub
 
     Public Sub ReplaceButtons(ByVal sBtns() As String)
@@ -250,8 +250,8 @@ Partial Public Class frmMsgbox
         ' Centering must follow the text change, because the label is AutoSize and its width
         ' depends on the text.
         CenterLabel()
-        MyBase.CancelButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.btnCancel)
-        MyBase.AcceptButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.btnOk)
+        MyBase.CancelButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch)
+        MyBase.AcceptButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK)
         'übernehmen der einheitlichen ICON-Definition von TALREVIK
         Me.Icon = GetActualIconWord(True)
 

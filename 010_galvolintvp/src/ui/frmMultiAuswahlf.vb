@@ -273,7 +273,7 @@ Public Class frmMultiAuswahlf
         End If
 
         If Helper.IsRMMobilBox() Then
-            XpToolBar1.Button(BtnIds.Button_Hilfe).Visible = False
+            XpToolBar1.Button(BtnIds.idHilfe).Visible = False
         End If
     End Sub
 
@@ -488,14 +488,14 @@ Public Class frmMultiAuswahlf
                 Me.ButtonClickOK()
             ElseIf e.KeyCode = Keys.Escape Then
                 ' Escape goes through the cancel button, so its handler sets iAuswahl to -1.
-                XpsAbschluss1.Button(XPSAbschluss.btnIds.Button_Abbruch).PerformClick()
+                XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch).PerformClick()
                 e.Handled = True
             End If
         End If
     End Sub
 
     Private Sub ButtonClickOK()
-        Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.Button_Ok).PerformClick()
+        Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).PerformClick()
     End Sub
 
     Private Sub frmMultiAuswahl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load

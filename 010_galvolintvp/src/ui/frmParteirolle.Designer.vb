@@ -80,7 +80,7 @@ Partial Class frmParteirolle
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(451, 126)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.xfsDefault
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"
@@ -95,7 +95,7 @@ Partial Class frmParteirolle
         Me.XpFrame3.Location = New System.Drawing.Point(229, 7)
         Me.XpFrame3.Name = "XpFrame3"
         Me.XpFrame3.Size = New System.Drawing.Size(217, 113)
-        Me.XpFrame3.Style = galvolin.ui.XPFameStyle.xfsStart
+        Me.XpFrame3.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame3.TabIndex = 1
         Me.XpFrame3.TabStop = False
         Me.XpFrame3.Text = "Anrede passive Parteirolle"
@@ -123,7 +123,7 @@ Partial Class frmParteirolle
         Me.XpFrame2.Location = New System.Drawing.Point(6, 7)
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.Size = New System.Drawing.Size(217, 113)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.xfsStart
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame2.TabIndex = 0
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "Anrede aktive Parteirolle"

@@ -87,7 +87,7 @@ Namespace ui
         Private Sub frmParteirolle_Load(sender As Object, e As EventArgs) Handles MyBase.Load
             ' Replaces the icon loaded from the form's resources.
             Me.Icon = Helper.GetActualIconWord(True)
-            Me.CancelButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.Abbrechen)
+            Me.CancelButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch)
         End Sub
 
         Private Sub CheckedListBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckedListBox1.SelectedIndexChanged

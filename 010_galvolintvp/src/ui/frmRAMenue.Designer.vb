@@ -41,7 +41,7 @@ Partial Class frmRAMenue
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(363, 10)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.xpStyleXP
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.XP
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"

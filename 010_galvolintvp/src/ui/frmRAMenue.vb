@@ -134,7 +134,7 @@ Partial Public Class frmRAMenue
             oTextBox.Top += 11
             BackColor = Color.White
             XpFrame1.BackColor = Color.White
-            XpFrame1.Style = galvolin.ui.XPFameStyle.xpStyleSelvoLio
+            XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
 
             oTextBox.BorderStyle = BorderStyle.FixedSingle
             oTextBox.BackColor = Color.White
@@ -612,7 +612,7 @@ Partial Public Class frmRAMenue
 
     Private Sub XpToolBar1_ButtonKurzfilmClick(sender As Object, e As EventArgs) Handles XpToolBar1.ButtonKurzfilmClick
         RaiseEvent OnShowFilm(Me, EventArgs.Empty)
-        XpToolBar1.Button(galvolin.ui.BtnIds.Kurzfilm).Enabled = False
+        XpToolBar1.Button(galvolin.ui.BtnIds.idKurzfilm).Enabled = False
         ' Polls every 3000 ms until the film has ended, and the film button stays disabled
         ' meanwhile.
         tmrFilm.Enabled = True
@@ -633,7 +633,7 @@ Partial Public Class frmRAMenue
         If common.ramain.RARuntime.Instance.RARMXStatus = 0 Then
             'beendet
             tmrFilm.Enabled = False
-            XpToolBar1.Button(galvolin.ui.BtnIds.Kurzfilm).Enabled = True
+            XpToolBar1.Button(galvolin.ui.BtnIds.idKurzfilm).Enabled = True
         Else
             Dim oEventArg As New OnAskForRunningFilmEventArgs()
             RaiseEvent OnAskForRunningFilm(Me, oEventArg)
@@ -643,7 +643,7 @@ Partial Public Class frmRAMenue
             If Not oEventArg.IsRunning Then
                 'beendet
                 tmrFilm.Enabled = False
-                XpToolBar1.Button(galvolin.ui.BtnIds.Kurzfilm).Enabled = True
+                XpToolBar1.Button(galvolin.ui.BtnIds.idKurzfilm).Enabled = True
             End If
 
         End If

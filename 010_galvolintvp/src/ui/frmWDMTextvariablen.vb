@@ -93,7 +93,7 @@ Public Class frmWDMTextvariablen
             WdmVariables1.BackColor = Color.White
 
             If Helper.IsRMMobilBox() Then
-                XpToolBar1.Button(BtnIds.Information).Visible = False
+                XpToolBar1.Button(BtnIds.idInfo).Visible = False
             End If
         End If
     End Sub
@@ -318,9 +318,9 @@ Public Class frmWDMTextvariablen
                         akro = New stm.clsAktenroutinen
                         ' This read path requests no record lock on the case-file data set.
                         akro.AktenDLL_KeinenDatensatzLock = True
-                        LeseArt = stm.clsAktenroutinen.raEnumlleseart.EAT_AlleFelder Or
-                                              stm.clsAktenroutinen.raEnumlleseart.EAT_ShortCut Or
-                                              stm.clsAktenroutinen.raEnumlleseart.EAT_Ablage
+                        LeseArt = stm.clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen Or
+                                              stm.clsAktenroutinen.raEnumlleseart.RaLeseBetreff Or
+                                              stm.clsAktenroutinen.raEnumlleseart.RaLeseInfo
                         akt = akro.getakte_net(sAkte, LeseArt, False)
                     End If
 

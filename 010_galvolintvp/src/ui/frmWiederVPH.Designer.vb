@@ -98,7 +98,7 @@ Partial Class frmWiederVPH
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(356, 177)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 0
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"

@@ -48,8 +48,8 @@ Public Class frmWiederVPH
         ' the current field's LostFocus and Validated handlers run first. Enter does nothing until
         ' OK is enabled, that is, until the reasons are loaded.
         If e.KeyCode = Keys.Return Or e.KeyCode = Keys.Enter Then
-            If XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.btn_Ok).Enabled Then
-                XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.btn_Ok).Focus()
+            If XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idOK).Enabled Then
+                XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idOK).Focus()
                 Call XpsAbschluss1_ButtonOKClick(sender, New EventArgs)
                 e.Handled = True
                 Exit Sub
@@ -247,13 +247,13 @@ Public Class frmWiederVPH
             XpFrame1.Location = New Point(0, 26)
             XpFrame1.Height -= 3
         End If
-        XpFrame1.Style = galvolin.ui.XPFameStyle.StandardLayout4
+        XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
 
         txtZeitraum.BorderStyle = Windows.Forms.BorderStyle.FixedSingle
-        XpCombo0.FilterType = galvolin.ui.ComfoBoxFilterType.Exact
-        XpCombo1.FilterType = galvolin.ui.ComfoBoxFilterType.Exact
-        XpCombo2.FilterType = galvolin.ui.ComfoBoxFilterType.Exact
-        XpCombo3.FilterType = galvolin.ui.ComfoBoxFilterType.Exact
+        XpCombo0.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumn
+        XpCombo1.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumn
+        XpCombo2.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumn
+        XpCombo3.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumn
         Call XPCombo_LostFocus(XpCombo0, System.EventArgs.Empty)
 
         Me.WVGründeEinlesen()

@@ -1029,7 +1029,7 @@ Partial Class frmWordOptions
 
                 If IsRMMobilBox() Then
                     ' The mobile box gets no OK button.
-                    XpToolBar1.Button(BtnIds.cmdOK).Visible = False
+                    XpToolBar1.Button(BtnIds.idOK).Visible = False
 
                 End If
 

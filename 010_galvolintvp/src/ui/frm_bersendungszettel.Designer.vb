@@ -83,7 +83,7 @@ Partial Class frmÜbersendungszettel
         Me.XpFrame1.Location = New System.Drawing.Point(0, 25)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(372, 141)
-        Me.XpFrame1.Style = Global.galvolin.ui.XPFameStyle.aussen_innen
+        Me.XpFrame1.Style = Global.galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = false
         Me.XpFrame1.Text = "XpFrame1"
@@ -107,7 +107,7 @@ Partial Class frmÜbersendungszettel
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.ShowCaption = false
         Me.XpFrame2.Size = New System.Drawing.Size(360, 126)
-        Me.XpFrame2.Style = Global.galvolin.ui.XPFameStyle.ohne
+        Me.XpFrame2.Style = Global.galvolin.ui.XPFameStyle.Transparent
         Me.XpFrame2.TabIndex = 0
         Me.XpFrame2.TabStop = false
         Me.XpFrame2.Text = "..."

@@ -114,7 +114,7 @@ Public Class frmÜbersendungszettel
         Dim iTop As Integer = XpFrame2.Top + XpFrame1.Top
         XpFrame2.Parent = Me
         XpFrame2.Top = iTop
-        XpFrame2.Style = XPFameStyle.aussen_hoehentoleranz_innen
+        XpFrame2.Style = XPFameStyle.Abgerundet
         XpFrame2.BackColor = Color.White
         XpFrame1.Visible = False
         Icon = GetActualIconWord(False)

@@ -77,7 +77,7 @@ Partial Class frmTextbausteine
         Me.XpFrame1.Location = New System.Drawing.Point(0, 25)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(385, 226)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Style_Professional
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"

@@ -103,7 +103,7 @@ Public Class frmTextbausteine
 
     Private Sub frmTextbausteine_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Icon = Helper.GetActualIconWord(True)
-        Me.AcceptButton = Me.XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.btnOK)
+        Me.AcceptButton = Me.XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idOK)
         ' Enter and Esc both act as the OK button, which only closes the dialog.
         Me.CancelButton = Me.AcceptButton
 

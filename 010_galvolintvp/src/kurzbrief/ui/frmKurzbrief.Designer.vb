@@ -107,7 +107,7 @@ Partial Class frmKurzbrief
         Me.XpFrame0.Location = New System.Drawing.Point(5, 34)
         Me.XpFrame0.Name = "XpFrame0"
         Me.XpFrame0.Size = New System.Drawing.Size(669, 309)
-        Me.XpFrame0.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame0.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame0.TabIndex = 2
         Me.XpFrame0.TabStop = False
         Me.XpFrame0.Text = "Kurzbrief erstellen"
@@ -361,7 +361,7 @@ Partial Class frmKurzbrief
         Me.XpFrame1.Location = New System.Drawing.Point(0, 329)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(680, 121)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 3
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "List&e"

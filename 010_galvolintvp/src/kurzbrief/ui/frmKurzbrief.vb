@@ -156,10 +156,10 @@ Public Class frmKurzbrief
                 Try
                     If Helper.AufParameterAktiv(20365, 0) Then
                         Dim oAktenLesen As New AktenLesenMitVertrauensstellung
-                        oAktenLesen.AktenLesArt = clsAktenroutinen.raEnumlleseart.Enum_llesen2
+                        oAktenLesen.AktenLesArt = clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen
                         oAkte = oAktenLesen.GetAkte(sAktenNrTeil)
                     Else
-                        oAkte = oAktRt.getakte_net(sAktenNrTeil, clsAktenroutinen.raEnumlleseart.Enum_llesen2, False)
+                        oAkte = oAktRt.getakte_net(sAktenNrTeil, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, False)
                     End If
 
                     If Not oAkte Is Nothing Then
@@ -2024,7 +2024,7 @@ goon:
 
         BackColor = Color.White
         XpFrame0.BackColor = Color.Transparent
-        XpFrame1.Style = XPFameStyle.BlueBorder
+        XpFrame1.Style = XPFameStyle.Rechteckig
 
         If IsRMMobilBox() Then
             XpToolBar1.Button(galvolin.ui.BtnIds.btnAendern).Visible = False

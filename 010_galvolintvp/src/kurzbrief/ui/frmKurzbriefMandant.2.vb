@@ -25,9 +25,9 @@ Partial Public Class frmKurzbriefMandant
             ' The flags tested above do not gate this, so OK is enabled on every call that gets
             ' this far.
             XpsAbschluss1.ButtonOKEnabled = True
-            XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.xpsOK).SetImage(My.Resources.EMP_gomaem)
+            XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idOK).SetImage(My.Resources.EMP_gomaem)
 
-            XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.xpsCancel).Enabled = True
+            XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idAbbruch).Enabled = True
         Catch exp As Exception
             ' Err.Description holds the message of the caught exception. It is shown in a box and
             ' not rethrown, so callers never see the failure, and OK or Cancel may stay as they

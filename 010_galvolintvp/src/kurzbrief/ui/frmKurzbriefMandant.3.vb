@@ -334,7 +334,7 @@ Namespace kurzbrief.ui
 NextBriefExit:
 
             AktenCtrl.Validate()
-            XpsAbschluss1.Button(XPSAbschluss.btnIds.btnFertig).Enabled = True
+            XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Enabled = True
 
         End Sub
 
@@ -397,7 +397,7 @@ NextBriefExit:
                     ' The file is read without a record lock.
                     AktroutinenMitDLL.AktenDLL_KeinenDatensatzLock = True
 
-                    loAkte = AktroutinenMitDLL.getakte_net(sAkte, clsAktenroutinen.raEnumlleseart.raLeseAlles, True)
+                    loAkte = AktroutinenMitDLL.getakte_net(sAkte, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, True)
 
                 End If
 

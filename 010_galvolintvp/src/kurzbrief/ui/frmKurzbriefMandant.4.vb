@@ -138,7 +138,7 @@ Partial Public Class frmKurzbriefMandant
                     If Len(TmpAdresse.Nr) <> 0 Then
                         Akte.Text = TmpAdresse.Nach_Vorname
                         Akte.Tag = TmpAdresse.Nr
-                        XpsAbschluss1.Button(XPSAbschluss.btnIds.cmdLos).Enabled = True
+                        XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Enabled = True
                         iAdressStufe = 2
                         PruefeAdresseUndTrageEin = True
                     Else
@@ -609,7 +609,7 @@ Partial Public Class frmKurzbriefMandant
     Private Sub cmbAdr_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbAdr.TextChanged
         ' Entering text enables the start button. Clearing the text does not disable it again.
         If Len(cmbAdr.Text) > 0 Then
-            XpsAbschluss1.Button(XPSAbschluss.btnIds.cmdLos).Enabled = True
+            XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Enabled = True
         End If
     End Sub
 

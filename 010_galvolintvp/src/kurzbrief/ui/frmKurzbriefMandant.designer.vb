@@ -100,7 +100,7 @@ Partial Class frmKurzbriefMandant
         Me.XpFrame0.Location = New System.Drawing.Point(0, 32)
         Me.XpFrame0.Name = "XpFrame0"
         Me.XpFrame0.Size = New System.Drawing.Size(674, 316)
-        Me.XpFrame0.Style = galvolin.ui.XPFameStyle.Normal
+        Me.XpFrame0.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame0.TabIndex = 2
         Me.XpFrame0.TabStop = False
         '
@@ -406,7 +406,7 @@ Partial Class frmKurzbriefMandant
         Me.XpFrame1.Location = New System.Drawing.Point(0, 458)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(680, 2)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Normal
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 3
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Visible = False

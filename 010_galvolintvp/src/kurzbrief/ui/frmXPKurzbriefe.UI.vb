@@ -205,7 +205,7 @@ Partial Public Class frmKurzbriefMandant
                     If AufParameterAktiv(20365, 0) Then
                         oger5 = New AktenLesenMitVertrauensstellung()
 
-                        oger5.AktenLesArt = clsAktenroutinen.raEnumlleseart.Lesen_ohne_Netz
+                        oger5.AktenLesArt = clsAktenroutinen.raEnumlleseart.keine
                         oger5.MitMeldung = True
                         oger5.NurAktendatenLesen = True
                     Else
@@ -230,7 +230,7 @@ Partial Public Class frmKurzbriefMandant
                         If Not oger5 Is Nothing Then
                             aAkte = oger5.GetAkte(AktenNr)
                         ElseIf Not akt_rou Is Nothing Then
-                            aAkte = akt_rou.getakte_net(AktenNr, clsAktenroutinen.raEnumlleseart.Lesen_ohne_Netz, True)
+                            aAkte = akt_rou.getakte_net(AktenNr, clsAktenroutinen.raEnumlleseart.keine, True)
                         End If
 
                         If InStr(A1, "*A") > 0 Then
@@ -325,7 +325,7 @@ Partial Public Class frmKurzbriefMandant
             If AufParameterAktiv(20365, 0) Then
                 oger5 = New AktenLesenMitVertrauensstellung()
 
-                oger5.AktenLesArt = clsAktenroutinen.raEnumlleseart.Lesen_ohne_Netz
+                oger5.AktenLesArt = clsAktenroutinen.raEnumlleseart.keine
                 oger5.MitMeldung = True
                 oger5.NurAktendatenLesen = True
             Else
@@ -354,7 +354,7 @@ Partial Public Class frmKurzbriefMandant
                         aAkte = oger5.GetAkte(AktIndex)
 
                     ElseIf Not akt_rou Is Nothing Then
-                        aAkte = akt_rou.getakte_net(AktIndex, clsAktenroutinen.raEnumlleseart.Lesen_ohne_Netz, True)
+                        aAkte = akt_rou.getakte_net(AktIndex, clsAktenroutinen.raEnumlleseart.keine, True)
 
                     End If
 
@@ -444,7 +444,7 @@ Partial Public Class frmKurzbriefMandant
 
         Me.BackColor = Color.White
         Me.XpFrame0.BackColor = Color.Transparent
-        Me.XpFrame1.Style = XPFameStyle.TopBottom
+        Me.XpFrame1.Style = XPFameStyle.Rechteckig
         If IsRMMobilBox() Then
             ' The undo button is hidden on the RM mobile box.
             Me.XpToolBar1.Button(BtnIds.IdRueckg).Visible = False

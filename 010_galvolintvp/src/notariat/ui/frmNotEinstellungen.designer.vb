@@ -135,7 +135,7 @@ Partial Class frmNotEinstellungen
         Me.XpFrame5.Name = "XpFrame5"
         Me.XpFrame5.ShowCaption = False
         Me.XpFrame5.Size = New System.Drawing.Size(215, 206)
-        Me.XpFrame5.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame5.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame5.TabIndex = 4
         Me.XpFrame5.TabStop = False
         Me.XpFrame5.Text = "XpFrame5"
@@ -158,7 +158,7 @@ Partial Class frmNotEinstellungen
         Me.XpFrame4.Location = New System.Drawing.Point(385, 6)
         Me.XpFrame4.Name = "XpFrame4"
         Me.XpFrame4.Size = New System.Drawing.Size(215, 100)
-        Me.XpFrame4.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame4.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame4.TabIndex = 3
         Me.XpFrame4.TabStop = False
         Me.XpFrame4.Text = "Druckersteuerung:"
@@ -203,7 +203,7 @@ Partial Class frmNotEinstellungen
         Me.XpFrame3.Location = New System.Drawing.Point(11, 218)
         Me.XpFrame3.Name = "XpFrame3"
         Me.XpFrame3.Size = New System.Drawing.Size(368, 100)
-        Me.XpFrame3.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame3.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame3.TabIndex = 2
         Me.XpFrame3.TabStop = False
         Me.XpFrame3.Text = "Anschreiben:"
@@ -307,7 +307,7 @@ Partial Class frmNotEinstellungen
         Me.XpFrame2.Location = New System.Drawing.Point(8, 112)
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.Size = New System.Drawing.Size(371, 100)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame2.TabIndex = 1
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "Urkunden"
@@ -411,7 +411,7 @@ Partial Class frmNotEinstellungen
         Me.XpFrame1.Location = New System.Drawing.Point(8, 6)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(371, 100)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 0
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "Urkundenentwürfe"

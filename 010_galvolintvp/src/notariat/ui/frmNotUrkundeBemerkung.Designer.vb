@@ -75,7 +75,7 @@ Partial Class frmNotUrkundeBemerkung
         Me.XpFrame1.Location = New System.Drawing.Point(0, 25)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(525, 83)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Normal
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "Dokument speichern"
@@ -91,7 +91,7 @@ Partial Class frmNotUrkundeBemerkung
         Me.XpFrame2.Location = New System.Drawing.Point(6, 5)
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.Size = New System.Drawing.Size(513, 72)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Transparent2
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Transparent
         Me.XpFrame2.TabIndex = 0
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "Bemerkungstext zur Datei"

@@ -82,7 +82,7 @@ Partial Class frmNotUrkundeEntwurf
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(433, 71)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.tvpNone
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Transparent
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"

@@ -89,7 +89,7 @@ Partial Class frmEndungPlatz
         Me.XpFrame1.Location = New System.Drawing.Point(12, 34)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(129, 154)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Circle
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "Art des Platzhalters"
@@ -145,7 +145,7 @@ Partial Class frmEndungPlatz
         Me.XpFrame2.Location = New System.Drawing.Point(137, 34)
         Me.XpFrame2.Name = "XpFrame2"
         Me.XpFrame2.Size = New System.Drawing.Size(71, 154)
-        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Circle
+        Me.XpFrame2.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame2.TabIndex = 3
         Me.XpFrame2.TabStop = False
         Me.XpFrame2.Text = "Fall"
@@ -199,7 +199,7 @@ Partial Class frmEndungPlatz
         Me.XpFrame3.Location = New System.Drawing.Point(205, 34)
         Me.XpFrame3.Name = "XpFrame3"
         Me.XpFrame3.Size = New System.Drawing.Size(134, 79)
-        Me.XpFrame3.Style = galvolin.ui.XPFameStyle.Circle
+        Me.XpFrame3.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame3.TabIndex = 4
         Me.XpFrame3.TabStop = False
         Me.XpFrame3.Text = "Aktiv / Passiv"
@@ -233,7 +233,7 @@ Partial Class frmEndungPlatz
         Me.XpFrame4.Location = New System.Drawing.Point(204, 99)
         Me.XpFrame4.Name = "XpFrame4"
         Me.XpFrame4.Size = New System.Drawing.Size(134, 84)
-        Me.XpFrame4.Style = galvolin.ui.XPFameStyle.Circle
+        Me.XpFrame4.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame4.TabIndex = 5
         Me.XpFrame4.TabStop = False
         Me.XpFrame4.Text = "Groß- / Kleinschreibung"

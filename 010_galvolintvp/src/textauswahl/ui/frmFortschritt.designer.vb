@@ -40,7 +40,7 @@ Namespace textauswahl.ui
         Me.XpFrame1.Location = New System.Drawing.Point(6, 13)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(337, 131)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.NoStyle1
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Transparent
         Me.XpFrame1.TabIndex = 0
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "Konvertierung"

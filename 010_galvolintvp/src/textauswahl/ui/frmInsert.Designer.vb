@@ -89,7 +89,7 @@ Partial Class frmInsert
         Me.XpFraIconName.Location = New System.Drawing.Point(8, 32)
         Me.XpFraIconName.Name = "XpFraIconName"
         Me.XpFraIconName.Size = New System.Drawing.Size(364, 93)
-        Me.XpFraIconName.Style = galvolin.ui.XPFameStyle.XPFrameStandard
+        Me.XpFraIconName.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFraIconName.TabIndex = 2
         Me.XpFraIconName.TabStop = False
         Me.XpFraIconName.Text = "Eintragsart"
@@ -147,7 +147,7 @@ Partial Class frmInsert
         Me.XpFraEingabe.Location = New System.Drawing.Point(8, 131)
         Me.XpFraEingabe.Name = "XpFraEingabe"
         Me.XpFraEingabe.Size = New System.Drawing.Size(364, 81)
-        Me.XpFraEingabe.Style = galvolin.ui.XPFameStyle.XPFrameStandard
+        Me.XpFraEingabe.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFraEingabe.TabIndex = 3
         Me.XpFraEingabe.TabStop = False
         Me.XpFraEingabe.Text = "Eintrag festlegen"
@@ -207,7 +207,7 @@ Partial Class frmInsert
         Me.XPFraSandwich.Location = New System.Drawing.Point(8, 218)
         Me.XPFraSandwich.Name = "XPFraSandwich"
         Me.XPFraSandwich.Size = New System.Drawing.Size(364, 79)
-        Me.XPFraSandwich.Style = galvolin.ui.XPFameStyle.XPFrameStandard
+        Me.XPFraSandwich.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XPFraSandwich.TabIndex = 4
         Me.XPFraSandwich.TabStop = False
         Me.XPFraSandwich.Text = "Der neue Eintrag wird gespeichert zwischen"

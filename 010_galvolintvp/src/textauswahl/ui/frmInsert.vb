@@ -394,11 +394,11 @@ Friend Class frmInsert
                 msAuswahl = String.Empty
                 Me.mbAbbruch = False
                 '
-                XPFraSandwich.Style = galvolin.ui.XPFameStyle.XPFrameTitleChseFlat
+                XPFraSandwich.Style = galvolin.ui.XPFameStyle.XPFameFlat
                 XPFraSandwich.BackColor = Color.White
-                XpFraEingabe.Style = galvolin.ui.XPFameStyle.XPFrameTitleChseFlat
+                XpFraEingabe.Style = galvolin.ui.XPFameStyle.XPFameFlat
                 XpFraEingabe.BackColor = Color.White
-                XpFraIconName.Style = galvolin.ui.XPFameStyle.XPFrameTitleChseFlat
+                XpFraIconName.Style = galvolin.ui.XPFameStyle.XPFameFlat
                 XpFraIconName.BackColor = Color.White
                 .BackColor = Color.White
                 Dim f As New Font("Segoe UI", 10)

@@ -581,7 +581,7 @@ Partial Friend Class frmTextauswahl
                     XPFraEingabe.Top = 10
                     XPFraEingabe.Left = 4
 
-                    XPFraEingabe.Style = galvolin.ui.XPFameStyle.EinfuegenAssistent
+                    XPFraEingabe.Style = galvolin.ui.XPFameStyle.Abgerundet
                     ' This label exists only in insert mode. ChangeCaptionInsertFilePosition
                     ' writes to the frame caption when it is missing.
                     lblPositionInsertFile = New Label

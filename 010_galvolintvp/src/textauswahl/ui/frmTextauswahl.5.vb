@@ -381,7 +381,7 @@ Partial Friend Class frmTextauswahl
         If XpListBox1.Visible Then
             ' OK is enabled only with at least one entry. While the list is hidden, the button is
             ' left as it is.
-            XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.btnOK).Enabled = XpListBox1.Items.Count > 0
+            XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idOK).Enabled = XpListBox1.Items.Count > 0
         End If
     End Sub
 

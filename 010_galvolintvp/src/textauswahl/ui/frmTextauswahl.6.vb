@@ -235,7 +235,7 @@ Partial Friend Class frmTextauswahl
                     XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.OK).Focus()
                 End If
             Else
-                XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.Cancel).Focus()
+                XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idAbbruch).Focus()
             End If
 
 

@@ -197,9 +197,9 @@ Partial Friend Class frmTextauswahl
                     oStarteRaTextverarbeitung = New clsStartRaTextverarbeitung With {
                         .sParameterAllgemein = sParameter
                     }
-                    oStarteRaTextverarbeitung.StarteEineTextverarbeitung(clsStartRaTextverarbeitung.raTextverarbeitung.raTVRAW, AppWinStyle.NormalFocus)
+                    oStarteRaTextverarbeitung.StarteEineTextverarbeitung(clsStartRaTextverarbeitung.raTextverarbeitung.raTV_bevorzugt, AppWinStyle.NormalFocus)
 
-                    If oStarteRaTextverarbeitung.wdReturn = clsStartRaTextverarbeitung.wdResultwert.ufOK OrElse
+                    If oStarteRaTextverarbeitung.wdReturn = clsStartRaTextverarbeitung.wdResultwert.wdResult_Ok_Word OrElse
                                                                        oStarteRaTextverarbeitung.wdReturn =
                                                                        clsStartRaTextverarbeitung.wdResultwert.ufNurVerbindungAufgebaut Then
                         ' Messages are shown only for existing documents. A new document opens
@@ -265,8 +265,8 @@ Partial Friend Class frmTextauswahl
     Private Sub txtBezeichnung_TextChanged(sender As Object, e As EventArgs) Handles txtBezeichnung.TextChanged
         ' Whitespace-only text disables both Übernehmen and OK.
         Dim bEnabled As Boolean = Not String.IsNullOrWhiteSpace(txtBezeichnung.Text)
-        XpsAbschluss1.Button(XPSAbschluss.btnIds.btnUebernehmen).Enabled = bEnabled
-        XpsAbschluss1.Button(XPSAbschluss.btnIds.btnOK).Enabled = bEnabled
+        XpsAbschluss1.Button(XPSAbschluss.btnIds.idUEbernehmen).Enabled = bEnabled
+        XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Enabled = bEnabled
     End Sub
 
     Private Sub XpsAbschluss1_ButtonÜbernehmenClick(sender As Object, e As EventArgs) Handles XpsAbschluss1.ButtonÜbernehmenClick
@@ -279,7 +279,7 @@ Partial Friend Class frmTextauswahl
 
                 Call ShowStatus("Gespeichert")
 
-                XpsAbschluss1.Button(XPSAbschluss.btnIds.btnUebernehmen).Visible = False
+                XpsAbschluss1.Button(XPSAbschluss.btnIds.idUEbernehmen).Visible = False
                 txtBezeichnung.Enabled = False
 
                 Call ShowStatus("Gespeichert, bitte warten...")
@@ -287,7 +287,7 @@ Partial Friend Class frmTextauswahl
                 ' The value 3000 is what Timer3_Tick checks to take the post-save path, so it must
                 ' match the comparison there.
                 Timer3.Interval = 3000
-                XpsAbschluss1.Button(XPSAbschluss.btnIds.btnOK).Focus()
+                XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Focus()
                 Timer3.Start()
 
             Else

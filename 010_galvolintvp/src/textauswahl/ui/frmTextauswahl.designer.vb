@@ -267,7 +267,7 @@ Partial Class frmTextauswahl
         Me.XPFraEingabe.Location = New System.Drawing.Point(-1, 50)
         Me.XPFraEingabe.Name = "XPFraEingabe"
         Me.XPFraEingabe.Size = New System.Drawing.Size(315, 91)
-        Me.XPFraEingabe.Style = galvolin.ui.XPFameStyle.Normal
+        Me.XPFraEingabe.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XPFraEingabe.TabIndex = 4
         Me.XPFraEingabe.TabStop = False
         Me.XPFraEingabe.Text = "Neuer Eintrag hinter"
@@ -337,7 +337,7 @@ Partial Class frmTextauswahl
         '
         'XpAktenNr
         '
-        Me.XpAktenNr.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.vorschlagNone
+        Me.XpAktenNr.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.KeinVorschlag
         Me.XpAktenNr.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.XpAktenNr.Location = New System.Drawing.Point(50, 133)
         Me.XpAktenNr.MinimumSize = New System.Drawing.Size(81, 20)
