@@ -191,9 +191,9 @@ Namespace saveword
         If mbSammelmahnungsModus = True Then
           'Postkorbfunktion Sammelmahnungen aus Formular VW_Fristen ist [im Wordtemplate] DEAKTIVIERT!
           mePostkorbVerf = PostkorbVerfuegbarkeit.disabled
-        ElseIf (galvolin.tvp.saveword.Helper.IsSelvoLioOne = True And galvolin.tvp.saveword.Helper.CloudBoxAktiv() = True) Or galvolin.tvp.saveword.Helper.AufParameterAktiv(100, 0) Then
+        ElseIf (galvolin.tvp.Helper.IsSelvoLioOne = True And galvolin.tvp.Helper.CloudBoxAktiv() = True) Or galvolin.tvp.Helper.AufParameterAktiv(100, 0) Then
           mePostkorbVerf = PostkorbVerfuegbarkeit.disabled
-        ElseIf galvolin.tvp.saveword.Helper.IsRMMobilBox = True Then
+        ElseIf galvolin.tvp.Helper.IsRMMobilBox = True Then
           mePostkorbVerf = PostkorbVerfuegbarkeit.disabled_mobil
         Else
           mePostkorbVerf = PostkorbVerfuegbarkeit.enabled

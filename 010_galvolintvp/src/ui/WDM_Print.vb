@@ -57,7 +57,7 @@ Class WDM_Print
             ' Set before the dialog opens, so the dialog preselects this printer.
             printdoc1.PrinterSettings.PrinterName = common.out.Printer.Printer.GetDefaultPrinter(False)
             If PrintDalog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-                printdoc1.DocumentName = galvolin.tvp.ui.Helper.GetCurrentNameForWDM(tvp.ui.Helper.WDM_Art.eWDM_kurz) & " Variablenliste"
+                printdoc1.DocumentName = galvolin.tvp.Helper.GetCurrentNameForWDM(tvp.Helper.WDM_Art.eWDM_kurz) & " Variablenliste"
                 ' Print runs the whole job, including every page event, before returning, so the
                 ' handlers can be removed right after. Errors in this method are only traced, not
                 ' shown.
@@ -194,7 +194,7 @@ Class WDM_Print
 
             Application.DoEvents()
         Catch ex As Exception
-            tvp.ui.Helper.ZeigeRAMsgBox("Es ist ein Fehler bei der Druckausgabe aufgetreten!", False, galvolin.tvp.ui.Helper.GetCurrentNameForWDM(tvp.ui.Helper.WDM_Art.eWDM_kurz) & " Print Page")
+            tvp.Helper.ZeigeRAMsgBox("Es ist ein Fehler bei der Druckausgabe aufgetreten!", False, galvolin.tvp.Helper.GetCurrentNameForWDM(tvp.Helper.WDM_Art.eWDM_kurz) & " Print Page")
             If p_Trace.RADebugFlag(common.contracts.XPtraceSysDebug.SysPrintError) Then
                 p_Trace.Monitor("PrintPage", ex.Message)
             End If
@@ -208,7 +208,7 @@ Class WDM_Print
     ''' </summary>
     Private Sub EndPrint(sender As Object, e As PrintEventArgs)
         '****************************************************************************************
-        tvp.ui.Helper.ZeigeRAMsgBox("Der Ausdruck umfasst " & p_printedPages.ToString & " Seite(n) und wurde beendet.", False, galvolin.tvp.ui.Helper.GetCurrentNameForWDM(tvp.ui.Helper.WDM_Art.eWDM_kurz) & " Variablen drucken")
+        tvp.Helper.ZeigeRAMsgBox("Der Ausdruck umfasst " & p_printedPages.ToString & " Seite(n) und wurde beendet.", False, galvolin.tvp.Helper.GetCurrentNameForWDM(tvp.Helper.WDM_Art.eWDM_kurz) & " Variablen drucken")
     End Sub
 
     Private Function GetUsedFlag(ByVal WDMVar As WDMDatenClass) As String

@@ -185,7 +185,7 @@ Public Class frmAktenInfoSpeichern
         If Not String.IsNullOrEmpty(sEmpfänger) Then
             If oXPTrace.RADebugFlag Then oXPTrace.Monitor("frmAktenInfoSave", "Put Empfänger:", sEmpfänger)
 
-            cboAbsenderEmpfaenger.ListIndex = galvolin.tvp.ui.Helper.GetEmpfängerIndex(sEmpfänger, cboAbsenderEmpfaenger, 0)
+            cboAbsenderEmpfaenger.ListIndex = galvolin.tvp.Helper.GetEmpfängerIndex(sEmpfänger, cboAbsenderEmpfaenger, 0)
             ' A participant not found in the list (index -1) is kept as free text.
             If cboAbsenderEmpfaenger.ListIndex = -1 Then
                 If oXPTrace.RADebugFlag Then oXPTrace.Monitor("frmAktenInfoSave", "Empfänger nicht in Liste")
@@ -256,7 +256,7 @@ Public Class frmAktenInfoSpeichern
 
         End If
 
-        Me.Icon = galvolin.tvp.ui.Helper.GetActualIconWord(False)
+        Me.Icon = galvolin.tvp.Helper.GetActualIconWord(False)
         oTraceDebug = common.contracts.XPtraceSysDebug.SHOWMETHODCALLS ' &H10 _
 
         If oXPTrace.RADebugFlag(oTraceDebug) Then oXPTrace.Monitor("frmAktenInfoSave", "Load")

@@ -654,7 +654,7 @@ Namespace ui
             End If
         End Sub
 
-        Private Sub frmDrucken_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+        Private Sub frmDrucken_KeyDownHilfe(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
             Select Case e.KeyCode
                 Case Keys.F1
                     Help.ShowHelp(Me, RaHelpProvider1.HelpNamespace)

@@ -180,8 +180,6 @@ Partial Friend Class frmWordOptions
     ''' </summary>
     Private mbInLoad As Boolean
 
-    Private gbAusWord As Boolean
-    Private gbAusVB6pd8 As Boolean
 
     Private msStandardpfad As String
     Private GlobalIniFile As String
