@@ -623,7 +623,7 @@ Namespace textauswahl
             End If
         End Sub
 
-        Friend Shared Sub SchreibeXML(ByRef bSicherungErstellen As Boolean)
+        Friend Shared Sub SchreibeXML(Optional ByRef bSicherungErstellen As Boolean = False)
             Try
                 If InterneDatenbank IsNot Nothing Then
                     InitVerwendungPool()
