@@ -9,7 +9,7 @@ Namespace printword
 ''' Members take values by declaration order from zero: Name = 0 through Speichern_Endfassung = 59.
 ''' Append new keys at the end; inserting or reordering renumbers every later key.
 ''' </summary>
-Friend Enum DSchemawerte
+Public Enum DSchemawerte
     Name
     Original_Anzahl
     Original_MitAufdruck

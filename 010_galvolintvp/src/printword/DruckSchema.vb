@@ -57,7 +57,7 @@ Friend Class DruckSchema
     ''' wird bei geänderten Werten angewendet
     ''' bei ungeänderten Werten erfolgt direktes Betrachten der alten Werte
     ''' </summary>
-    Private Function GetValuePure(ByVal eProp As Selvolio.Central.GlobaleDefinitionen.DSchemawerte) As String
+    Private Function GetValuePure(ByVal eProp As DSchemawerte) As String
         If arrWertNeu Is Nothing Then
             GetValuePure = arrWertAlt(eProp)
         Else
@@ -68,7 +68,7 @@ Friend Class DruckSchema
     ''' <summary>
     ''' nur bei nicht vorhandenem SammelProperty: >Speichern_Original (kiSammelindexLast)
     ''' </summary>
-    Public Function GetValueInt(ByVal eProp As Selvolio.Central.GlobaleDefinitionen.DSchemawerte) As Integer
+    Public Function GetValueInt(ByVal eProp As DSchemawerte) As Integer
         ' Val reads the leading number, so an empty value gives 0.
         Return CType((Val(GetValuePure(eProp))), Integer)
     End Function
@@ -77,7 +77,7 @@ Friend Class DruckSchema
     ''' nur bei Booleanngeswerten
     ''' unabhängig davon, ob Wert oder >Speichervariante steht jeweils immer derselbe BooleanWert
     ''' </summary>
-    Public Function GetValueBool(ByVal eProp As Selvolio.Central.GlobaleDefinitionen.DSchemawerte) As Boolean
+    Public Function GetValueBool(ByVal eProp As DSchemawerte) As Boolean
         ' Only the exact text "1" is true. Empty, "0" and other digits are false.
         Return GetValuePure(eProp) = "1"
     End Function
@@ -85,7 +85,7 @@ Friend Class DruckSchema
     ''' <summary>
     ''' generell, Boolean wird als "0" oder "1" beschrieben zurückgegeben
     ''' </summary>
-    Public Function GetValue(ByVal eProp As Selvolio.Central.GlobaleDefinitionen.DSchemawerte, Optional ByVal bKeineNull As Boolean = False) As String
+    Public Function GetValue(ByVal eProp As DSchemawerte, Optional ByVal bKeineNull As Boolean = False) As String
         GetValue = GetValuePure(eProp)
         If bKeineNull Then
             If GetValue = "0" Then
@@ -97,7 +97,7 @@ Friend Class DruckSchema
     ''' <summary>
     ''' nur bei nicht vorhandenem SammelProperty: >Speichern_Original (kiSammelindexLast)
     ''' </summary>
-    Public Sub SetValueInit(ByVal eProp As Selvolio.Central.GlobaleDefinitionen.DSchemawerte, ByVal sValue As String)
+    Public Sub SetValueInit(ByVal eProp As DSchemawerte, ByVal sValue As String)
         ' "0" is stored as an empty string, so GetValueInt reads 0 and GetValueBool reads False
         ' either way.
         If sValue = "0" Then sValue = String.Empty
@@ -107,12 +107,12 @@ Friend Class DruckSchema
     ''' <summary>
     ''' Boolean wird als "0" oder "1" gespeichert
     ''' </summary>
-    Public Sub SetValueInit(ByVal eProp As Selvolio.Central.GlobaleDefinitionen.DSchemawerte, ByVal bValue As Boolean)
+    Public Sub SetValueInit(ByVal eProp As DSchemawerte, ByVal bValue As Boolean)
         ' Unlike the string overload, False is kept as "0" here.
         arrWertAlt(eProp) = IIf(bValue, "1", "0")
     End Sub
 
-    Public Function SetValue(ByVal eProp As Selvolio.Central.GlobaleDefinitionen.DSchemawerte, ByVal bValue As Boolean) As Boolean
+    Public Function SetValue(ByVal eProp As DSchemawerte, ByVal bValue As Boolean) As Boolean
         Dim sValue As String = IIf(bValue, "1", "0")
         Return SetValue(eProp, sValue)
     End Function
@@ -122,7 +122,7 @@ Friend Class DruckSchema
     ''' singleton-Erweiterung für geänderte Datenstruktur 2020, >Speichervarianten werden automatisch
     ''' in geänderte Werte und Variante geteilt
     ''' </summary>
-    Public Function SetValue(ByVal eProp As Selvolio.Central.GlobaleDefinitionen.DSchemawerte, ByVal sValue As String) As Boolean
+    Public Function SetValue(ByVal eProp As DSchemawerte, ByVal sValue As String) As Boolean
         Dim bInUse As Boolean = False
 
         Try

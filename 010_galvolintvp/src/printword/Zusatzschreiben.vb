@@ -373,7 +373,7 @@ Public Class Zusatzschreiben
         End Using
 
         ' Footnote-style distribution only when this setting text contains "P".
-        bWieAbschrift = RARuntime.Instance.get_RADat(601).Contains("P")
+        bWieAbschrift = RARuntime.Instance.RADat(601).Contains("P")
         'Empfangsbekenntnis?
         sValue = RARuntime.Instance.RAGetProfile("Anschreiben", "EmfBek", "", sIniFileL)
 
@@ -392,7 +392,7 @@ Public Class Zusatzschreiben
 
         ' A configured file that does not exist is dropped, so EmpfangsbekenntnisPreChecked stays
         ' false.
-        If sTextBekennerschreiben.Length > 0 AndAlso RARuntime.Instance.get_RAFileExist(sTextBekennerschreiben) = 0 Then
+        If sTextBekennerschreiben.Length > 0 AndAlso RARuntime.Instance.RAFileExist(sTextBekennerschreiben) = 0 Then
             sTextBekennerschreiben = String.Empty
         End If
 

@@ -47,7 +47,7 @@ Partial Class frmBeteiligtenRundschreiben
         'XpsAbschluss1
         '
         Me.XpsAbschluss1.BackColor = System.Drawing.Color.White
-        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.OK_ABBRUCH
+        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.Okay
         Me.XpsAbschluss1.CausesValidation = False
         Me.XpsAbschluss1.CheckBoxDruckenChecked = False
         Me.XpsAbschluss1.CheckBoxDruckenVisible = False
@@ -121,7 +121,7 @@ Partial Class frmBeteiligtenRundschreiben
         Me.XpButton1.Name = "XpButton1"
         Me.XpButton1.Size = New System.Drawing.Size(25, 25)
         Me.XpButton1.StandardButtonMitText = False
-        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Suche
+        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Suchen
         Me.XpButton1.TabIndex = 9
         Me.XpButton1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.XpButton1.UseVisualStyleBackColor = True

@@ -111,8 +111,8 @@ Partial Class frmDrucken
             ToolStripDropDownButton1.ImageScaling = ToolStripItemImageScaling.None
 
             btnDruckschemaNeu.Location = New Point(btnDruckschemaNeu.Location.X, btnDruckschemaNeu.Location.Y - 4)
-            btnDruckschemaSpeichern.Style = galvolin.ui.XPButton.BtnStyle.Superfloat
-            btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Save
+            btnDruckschemaSpeichern.Style = galvolin.ui.XPButton.BtnStyle.Flat
+            btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Diskette
             btnDruckschemaSpeichern.Image = My.Resources.speichern_32x32_Image
             btnDruckschemaSpeichern.Size = New Size(30, 30)
         End If

@@ -1107,7 +1107,7 @@ Partial Class frmDrucken
         Me.btnDruckschemaSpeichern.Name = "btnDruckschemaSpeichern"
         Me.btnDruckschemaSpeichern.Size = New System.Drawing.Size(25, 25)
         Me.btnDruckschemaSpeichern.StandardButtonMitText = False
-        Me.btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.btnSpeichernClick
+        Me.btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Diskette
         Me.btnDruckschemaSpeichern.TabIndex = 2
         Me.btnDruckschemaSpeichern.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.btnDruckschemaSpeichern.UseMnemonic = False

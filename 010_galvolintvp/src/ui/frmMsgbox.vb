@@ -180,7 +180,7 @@ Partial Public Class frmMsgbox
 
             ' neue Buttons einfügen
             For Each s As String In sBtns
-                Call Me.XpsAbschluss1.Add(XPButton.BtnStdType.Custom, True, True, s, Nothing, AddressOf Me.ButtonClick)
+                Call Me.XpsAbschluss1.Add(XPButton.BtnStdType.User, True, True, s, Nothing, AddressOf Me.ButtonClick)
             Next
         End If
     End Sub

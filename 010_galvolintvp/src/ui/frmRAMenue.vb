@@ -496,11 +496,11 @@ Partial Public Class frmRAMenue
         sIniFile = IniFile
         bWebAkte = bWAkte
         iLizArt = iLizenzart
-        XpToolBar1.AddTool(galvolin.ui.XPToolBar.TBControlTyp.Dropdown, "&Ansicht", galvolin.ui.XPButton.BtnStdType.stdNone, Nothing, "Ansicht", Nothing)
+        XpToolBar1.AddTool(galvolin.ui.XPToolBar.TBControlTyp.tbtButtonCombo, "&Ansicht", galvolin.ui.XPButton.BtnStdType.User, Nothing, "Ansicht", Nothing)
         XpToolBar1.AddSubMenuEintrag("Ansicht", "Sortierung &alphabetisch", "A2", AddressOf SortAlpha)
         XpToolBar1.AddSubMenuEintrag("Ansicht", "Sortierung nach &Nummern", "A3", AddressOf SortNumber)
 
-        XpToolBar1.AddTool(galvolin.ui.XPToolBar.TBControlTyp.Dropdown, Nothing, galvolin.ui.XPButton.BtnStdType.stdExtras, Nothing, "Extras", Nothing)
+        XpToolBar1.AddTool(galvolin.ui.XPToolBar.TBControlTyp.tbtButtonCombo, Nothing, galvolin.ui.XPButton.BtnStdType.Extras, Nothing, "Extras", Nothing)
 
         ' An empty stored preselection is shown as "keine" in the Vorauswahl input box.
         sVoraus = ramain.RARuntime.Instance.RAGetProfile("Allgemein", "BEFVOR", "", sIniFile).Trim

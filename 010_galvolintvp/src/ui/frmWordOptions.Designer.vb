@@ -1386,7 +1386,7 @@ Partial Class frmWordOptions
         Me.XPButOeffnen.Name = "XPButOeffnen"
         Me.XPButOeffnen.Size = New System.Drawing.Size(25, 25)
         Me.XPButOeffnen.StandardButtonMitText = False
-        Me.XPButOeffnen.StandardButtonType = galvolin.ui.XPButton.BtnStdType.btnSELVOLIO
+        Me.XPButOeffnen.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Hauptmenue
         Me.XPButOeffnen.TabIndex = 20
         Me.XPButOeffnen.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.XPButOeffnen.UseVisualStyleBackColor = True
@@ -1400,7 +1400,7 @@ Partial Class frmWordOptions
         Me.XPButOeff3.Name = "XPButOeff3"
         Me.XPButOeff3.Size = New System.Drawing.Size(25, 25)
         Me.XPButOeff3.StandardButtonMitText = False
-        Me.XPButOeff3.StandardButtonType = galvolin.ui.XPButton.BtnStdType.btnSELVOLIO
+        Me.XPButOeff3.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Hauptmenue
         Me.XPButOeff3.TabIndex = 19
         Me.XPButOeff3.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.XPButOeff3.UseVisualStyleBackColor = True
@@ -1414,7 +1414,7 @@ Partial Class frmWordOptions
         Me.XPButOeff2.Name = "XPButOeff2"
         Me.XPButOeff2.Size = New System.Drawing.Size(25, 25)
         Me.XPButOeff2.StandardButtonMitText = False
-        Me.XPButOeff2.StandardButtonType = galvolin.ui.XPButton.BtnStdType.btnSELVOLIO
+        Me.XPButOeff2.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Hauptmenue
         Me.XPButOeff2.TabIndex = 18
         Me.XPButOeff2.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.XPButOeff2.UseVisualStyleBackColor = True

@@ -214,8 +214,8 @@ Partial Class frmKurzbrief
         Me.xpBtnTexte.Location = New System.Drawing.Point(510, 109)
         Me.xpBtnTexte.Name = "xpBtnTexte"
         Me.xpBtnTexte.Size = New System.Drawing.Size(21, 25)
-        Me.xpBtnTexte.StandardButtonType = galvolin.ui.XPButton.BtnStdType.btnTexte
-        Me.xpBtnTexte.Style = galvolin.ui.XPButton.BtnStyle.XPTBActive_Flat
+        Me.xpBtnTexte.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Briefdatei
+        Me.xpBtnTexte.Style = galvolin.ui.XPButton.BtnStyle.Flat
         Me.xpBtnTexte.TabIndex = 14
         Me.xpBtnTexte.TabStop = False
         Me.xpBtnTexte.Text = "..."
@@ -433,7 +433,7 @@ Partial Class frmKurzbrief
         'XpsAbschluss1
         '
         Me.XpsAbschluss1.BackColor = System.Drawing.Color.White
-        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.btnOKKurzbriefe
+        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.Okay
         Me.XpsAbschluss1.CausesValidation = False
         Me.XpsAbschluss1.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.XpsAbschluss1.Location = New System.Drawing.Point(0, 450)

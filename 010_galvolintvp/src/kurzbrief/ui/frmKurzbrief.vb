@@ -1621,27 +1621,27 @@ goon:
                 Dim iBtnType As XPButton.BtnStdType
                 If StartProg = "32TV" Or (StartProg = "Extern" And Not RARuntime.Instance.RADat(173).Contains("B")) Then
                     'neues Icon anzeigen und belegen
-                    iBtnType = XPButton.BtnStdType.btnLadenMitPfeil
+                    iBtnType = XPButton.BtnStdType.EntwurfLaden
                 Else
-                    iBtnType = XPButton.BtnStdType.btnLaden
+                    iBtnType = XPButton.BtnStdType.EntwurfLaden
                 End If
                 iId = XpsAbschluss1.Add(iBtnType, True, False, Nothing, "Kurzbrief laden", AddressOf Me.cmdLadenButton_Click)
                 cmdLaden = CType(iId, XPSAbschluss.btnIds)
 
-                iId = XpsAbschluss1.Add(XPButton.BtnStdType.btnNext, True, False, Nothing, "Speichern und nächsten Kurzbrief erfassen", AddressOf Me.cmdNextButton_Click)
+                iId = XpsAbschluss1.Add(XPButton.BtnStdType.PfeilGruen_rechts, True, False, Nothing, "Speichern und nächsten Kurzbrief erfassen", AddressOf Me.cmdNextButton_Click)
                 cmdNext = CType(iId, XPSAbschluss.btnIds)
 
-                iId = XpsAbschluss1.Add(XPButton.BtnStdType.btnWV, True, True, "&WV", "Wiedervorlage eintragen", AddressOf Me.cmdWVButton_Click)
+                iId = XpsAbschluss1.Add(XPButton.BtnStdType.WVEinlesen, True, True, "&WV", "Wiedervorlage eintragen", AddressOf Me.cmdWVButton_Click)
 
                 If StartProg = "Extern" Then
-                    Löschen = CType(XpToolBar1.AddToolCtrl(XPToolBar.TBControlTyp.controlTypeXPButton, XPButton.BtnStdType.DeleteFromDisk, AddressOf Löschen_Click), ToolStripButton)
-                    XpToolBar1.AddTool(XPToolBar.TBControlTyp.controlTypeXPButton, "Löschen", XPButton.BtnStdType.DeleteFromDisk, AddressOf Löschen_Click)
+                    Löschen = CType(XpToolBar1.AddToolCtrl(XPToolBar.TBControlTyp.tbtButton, XPButton.BtnStdType.Papierkorb, AddressOf Löschen_Click), ToolStripButton)
+                    XpToolBar1.AddTool(XPToolBar.TBControlTyp.tbtButton, "Löschen", XPButton.BtnStdType.Papierkorb, AddressOf Löschen_Click)
 
                 ElseIf AufParameterAktiv(60079, 0) Then
 
-                    Löschen = CType(XpToolBar1.AddToolCtrl(XPToolBar.TBControlTyp.controlTypeXPButton, "&Löschen", XPButton.BtnStdType.DeleteFromDisk, My.Resources.papierkorb32x32_Image, AddressOf Löschen_Click), ToolStripButton)
+                    Löschen = CType(XpToolBar1.AddToolCtrl(XPToolBar.TBControlTyp.tbtButton, "&Löschen", XPButton.BtnStdType.Papierkorb, My.Resources.papierkorb32x32_Image, AddressOf Löschen_Click), ToolStripButton)
                 Else
-                    Löschen = CType(XpToolBar1.AddToolCtrl(XPToolBar.TBControlTyp.controlTypeXPButton, "&Löschen", AddressOf Löschen_Click), ToolStripButton)
+                    Löschen = CType(XpToolBar1.AddToolCtrl(XPToolBar.TBControlTyp.tbtButton, "&Löschen", AddressOf Löschen_Click), ToolStripButton)
                 End If
             End If
 
@@ -1657,7 +1657,7 @@ goon:
                 XpsAbschluss1.CheckBoxEAkteVisible = True
                 XpsAbschluss1.CheckBoxDruckenVisible = True
                 XpsAbschluss1.CheckBoxDruckenChecked = True
-                XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.btnOKPrint
+                XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.DruckerGruen
                 chkEAkte.Visible = False
                 chkEAkte.Text = "plb"
             End If
@@ -1715,14 +1715,14 @@ goon:
                 XpsAbschluss1.CheckBoxEAkteVisible = False
                 XpsAbschluss1.CheckBoxDruckenVisible = False
             Else
-                XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.btnOKCreateWV
+                XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.Okay
             End If
         Else
             If mbPapierlosesBuero Then
                 XpsAbschluss1.CheckBoxEAkteVisible = True
                 XpsAbschluss1.CheckBoxDruckenVisible = True
             Else
-                XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.btnOKKurzbriefe
+                XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.Okay
             End If
         End If
     End Sub
@@ -2052,7 +2052,7 @@ goon:
             briefe.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
             briefe.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
 
-            xpBtnTexte.Style = XPButton.BtnStyle.XPTBDesignTime_Square
+            xpBtnTexte.Style = XPButton.BtnStyle.Toolbar
 
             xpBtnTexte.Location = New Point(xpTexte.Width + 15, xpBtnTexte.Location.Y)
             XpFrame1.Width = XpFrame0.Width
@@ -2735,9 +2735,9 @@ Ende:
             Else
                 If Not mbPapierlosesBuero Then
                     If StartProg = "WV" Then
-                        XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.btnOKCreateWV
+                        XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.Okay
                     Else
-                        XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.btnOKKurzbriefe
+                        XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.Okay
                     End If
                 End If
             End If

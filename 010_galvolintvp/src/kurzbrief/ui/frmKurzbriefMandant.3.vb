@@ -48,9 +48,9 @@ Namespace kurzbrief.ui
                     ' WV and into close for AB and GT.
                     If Not Helper.AufParameterAktiv(283, 0) Then
                         If StartProg = "WV" Then
-                            XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.XPSAbbrechen
+                            XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.Okay
                         Else
-                            XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.XPSSchlieszen
+                            XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.Okay
                         End If
                     End If
                 End If

@@ -334,12 +334,12 @@ Partial Public Class frmKurzbriefMandant
     Private Sub frmXPKurzbriefe_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' 13 is Enter and 27 is Escape. They trigger OK and Cancel from anywhere on the form.
         If e.KeyCode = 13 Then
-            XpsAbschluss1.Button(btnIds.btnOK).PerformClick()
+            XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).PerformClick()
         ElseIf e.KeyCode = 27 Then
-            XpsAbschluss1.Button(btnIds.btnCancel).PerformClick()
+            XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch).PerformClick()
         End If
         ' Cancel is re-enabled after every key, whatever the key was.
-        XpsAbschluss1.Button(btnIds.btnCancel).Enabled = True
+        XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch).Enabled = True
     End Sub
     Private Sub frmXPKurzbriefe_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
         Select Case e.KeyChar
@@ -369,8 +369,8 @@ Partial Public Class frmKurzbriefMandant
                     End If
                 End If
             Case Chr(27)
-                XpsAbschluss1.Button(btnIds.btnCancel).PerformClick()
-                XpsAbschluss1.Button(btnIds.btnCancel).Enabled = True
+                XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch).PerformClick()
+                XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch).Enabled = True
         End Select
     End Sub
     Private Sub frmXPKurzbriefe_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -395,8 +395,8 @@ Partial Public Class frmKurzbriefMandant
                     'Keine Ergänzungen erforderlich
                 Case "Extern"
                     ' The delete button exists only in the Extern mode.
-                    Löschen = CType(XpToolBar1.AddToolCtrl(XPToolBar.TBControlTyp.Button, XPButton.BtnStdType.DeleteButton, AddressOf Löschen_Click), ToolStripButton)
-                    XpToolBar1.AddTool(XPToolBar.TBControlTyp.Button, "Löschen", XPButton.BtnStdType.DeleteButton, AddressOf Löschen_Click)
+                    Löschen = CType(XpToolBar1.AddToolCtrl(XPToolBar.TBControlTyp.tbtButton, XPButton.BtnStdType.Papierkorb, AddressOf Löschen_Click), ToolStripButton)
+                    XpToolBar1.AddTool(XPToolBar.TBControlTyp.tbtButton, "Löschen", XPButton.BtnStdType.Papierkorb, AddressOf Löschen_Click)
             End Select
             If IsNebenbenutzerOhneSchreibrecht() Then
                 chkEAkte.Visible = False
@@ -407,7 +407,7 @@ Partial Public Class frmKurzbriefMandant
                     XpsAbschluss1.CheckBoxEAkteVisible = True
                     XpsAbschluss1.CheckBoxDruckenVisible = True
                     XpsAbschluss1.CheckBoxDruckenChecked = True
-                    XpsAbschluss1.ButtonOKType = CType(btnStdOKType.EmailOpenFolderOpen, XPSAbschluss.BtnStdOKType)
+                    XpsAbschluss1.ButtonOKType = CType(btnStdOKType.EmailGruen, XPSAbschluss.BtnStdOKType)
                     chkEAkte.Visible = False
                 End If
             End If
@@ -465,7 +465,7 @@ Partial Public Class frmKurzbriefMandant
             xpBtnTexte.Location = New Point(xpBtnTexte.Location.X - 5, xpBtnTexte.Location.Y)
         End If
         ' Cancel is enabled even after a failed load, so the dialog can always be left.
-        XpsAbschluss1.Button(btnIds.btnCancel).Enabled = True
+        XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch).Enabled = True
     End Sub
     Private Sub optEnde_Click(sender As Object, e As EventArgs) Handles optEnde.Click
         'Hier wird in allen Programmen außer dem Einzelbrief gesetzt, ob der Brief gleich gedruckt oder die Datei erst geschrieben werden soll.
@@ -482,14 +482,14 @@ Partial Public Class frmKurzbriefMandant
                 XpsAbschluss1.CheckBoxEAkteVisible = False
                 XpsAbschluss1.CheckBoxDruckenVisible = False
             Else
-                XpsAbschluss1.ButtonOKType = CType(btnStdOKType.FolderOpen, XPSAbschluss.BtnStdOKType)
+                XpsAbschluss1.ButtonOKType = CType(btnStdOKType.DisketteGruen, XPSAbschluss.BtnStdOKType)
             End If
         Else
             If AufParameterAktiv(283, 0) Then
                 XpsAbschluss1.CheckBoxEAkteVisible = True
                 XpsAbschluss1.CheckBoxDruckenVisible = True
             Else
-                XpsAbschluss1.ButtonOKType = CType(btnStdOKType.emaildrucken, XPSAbschluss.BtnStdOKType)
+                XpsAbschluss1.ButtonOKType = CType(btnStdOKType.EmailGruen, XPSAbschluss.BtnStdOKType)
             End If
         End If
     End Sub

@@ -243,8 +243,8 @@ Partial Class frmKurzbriefMandant
         Me.xpBtnTexte.Location = New System.Drawing.Point(515, 109)
         Me.xpBtnTexte.Name = "xpBtnTexte"
         Me.xpBtnTexte.Size = New System.Drawing.Size(21, 25)
-        Me.xpBtnTexte.StandardButtonType = galvolin.ui.XPButton.BtnStdType.DOTS
-        Me.xpBtnTexte.Style = galvolin.ui.XPButton.BtnStyle.PictureBtn
+        Me.xpBtnTexte.StandardButtonType = galvolin.ui.XPButton.BtnStdType.DreiPunkte
+        Me.xpBtnTexte.Style = galvolin.ui.XPButton.BtnStyle.Flat
         Me.xpBtnTexte.TabIndex = 14
         Me.xpBtnTexte.TabStop = False
         Me.xpBtnTexte.Text = "..."
@@ -485,7 +485,7 @@ Partial Class frmKurzbriefMandant
         'XpsAbschluss1
         '
         Me.XpsAbschluss1.BackColor = System.Drawing.Color.White
-        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.STANDARD
+        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.Okay
         Me.XpsAbschluss1.CausesValidation = False
         Me.XpsAbschluss1.CheckBoxDruckenChecked = False
         Me.XpsAbschluss1.CheckBoxDruckenVisible = False

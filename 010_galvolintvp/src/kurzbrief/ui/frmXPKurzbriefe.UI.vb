@@ -469,7 +469,7 @@ Partial Public Class frmKurzbriefMandant
             briefe.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
             briefe.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
             Me.AdrControl1.Anchor = AnchorStyles.None
-            xpBtnTexte.Style = XPButton.BtnStyle.NetStyle
+            xpBtnTexte.Style = XPButton.BtnStyle.Standard
             xpBtnTexte.Location = New Point(xpTexte.Width + 15, xpBtnTexte.Location.Y)
             XpFrame1.Width = XpFrame0.Width
             XpFrame0.Location = New Point(XpFrame0.Location.X + 7, XpFrame0.Location.Y)

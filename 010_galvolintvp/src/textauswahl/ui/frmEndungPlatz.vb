@@ -189,7 +189,7 @@ Public Class frmEndungPlatz
             Else
                 sObjName = "Writer"
             End If
-            keys.RA_Keys(False, New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.F1 Or Keys.Control Or Keys.Alt), sObjName)
+            keys.RA_Keys(False, New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.F1 Or System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.Alt), sObjName)
         End If
     End Sub
 

@@ -55,7 +55,7 @@ Namespace textauswahl.ui
         Me.XpButton1.Location = New System.Drawing.Point(242, 93)
         Me.XpButton1.Name = "XpButton1"
         Me.XpButton1.Size = New System.Drawing.Size(89, 25)
-        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Abbrechen
+        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Abbruch
         Me.XpButton1.TabIndex = 2
         Me.XpButton1.Text = "Abbruch"
         Me.XpButton1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText

@@ -161,7 +161,7 @@ Partial Class frmInsert
         Me.XpButton1.Name = "XpButton1"
         Me.XpButton1.Size = New System.Drawing.Size(25, 25)
         Me.XpButton1.StandardButtonMitText = False
-        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Ordner
+        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Oeffnen
         Me.XpButton1.TabIndex = 4
         Me.XpButton1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.XpButton1.UseVisualStyleBackColor = True

@@ -408,7 +408,7 @@ Friend Class frmInsert
                 With XpButton1
                     .BackColor = Color.White
                     .FlatStyle = Windows.Forms.FlatStyle.Flat
-                    .Style = galvolin.ui.XPButton.BtnStyle.SP
+                    .Style = galvolin.ui.XPButton.BtnStyle.Standard
                     .ImageAlign = ContentAlignment.MiddleCenter
                     .Size = New Drawing.Size(txtFilename.Height, txtFilename.Height)
                     .Location = New Drawing.Point(txtFilename.Left + txtFilename.Width + 1, txtFilename.Top)
