@@ -393,7 +393,7 @@ Public Class frmAktenZuNamen
                     ' nach Aktenummer sortieren
 
                     ' sortieren nach der speziellen Sortierspalte
-                    Dim sortDirection As ComponentModel.ListSortDirection
+                    Dim sortDirection As System.ComponentModel.ListSortDirection
                     If oXPTrace.RADebugFlag() Then oXPTrace.Monitor("List1_ColHeadMouseClk", "sortier nach Akte")
 
                     ' welche Sortierung
@@ -414,9 +414,9 @@ Public Class frmAktenZuNamen
                     End If
 
                     If NewSortOrder = SortOrder.Ascending Then
-                        sortDirection = ComponentModel.ListSortDirection.Ascending
+                        sortDirection = System.ComponentModel.ListSortDirection.Ascending
                     Else
-                        sortDirection = ComponentModel.ListSortDirection.Descending
+                        sortDirection = System.ComponentModel.ListSortDirection.Descending
                     End If
 
                     If oXPTrace.RADebugFlag() Then oXPTrace.Monitor("List1_ColHeadMouseClk", "sortier neu " & sortDirection.ToString)

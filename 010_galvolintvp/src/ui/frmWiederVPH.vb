@@ -93,7 +93,7 @@ Public Class frmWiederVPH
             ' character restores it.
             If XpCombo1.List(0).ToString <> "Tag" Then
                 For i = 0 To XpCombo1.ListCount - 1
-                    XpCombo1.Items(i) = Left(XpCombo1.List(i).ToString, Len(XpCombo1.List(i)) - 1)
+                    XpCombo1.Items(i) = Strings.Left(XpCombo1.List(i).ToString, Len(XpCombo1.List(i)) - 1)
                 Next
             End If
         End If
@@ -549,9 +549,9 @@ Public Class frmWiederVPH
                 If Not chkAktensachbearbeiter.Checked Then
                     ' Keeps the tail from the last "-". That tail is the clerk part "-BR>", or
                     ' "->" while no clerk has been appended yet.
-                    sRest = sRest.Substring(0, 2) & Left(XpCombo2.Text, InStr(XpCombo2.Text, ".") - 1) & Mid(sRest, InStrRev(sRest, "-"))
+                    sRest = sRest.Substring(0, 2) & Strings.Left(XpCombo2.Text, InStr(XpCombo2.Text, ".") - 1) & Mid(sRest, InStrRev(sRest, "-"))
                 Else
-                    sRest = sRest.Substring(0, 2) & Left(XpCombo2.Text, InStr(XpCombo2.Text, ".") - 1) & ">"
+                    sRest = sRest.Substring(0, 2) & Strings.Left(XpCombo2.Text, InStr(XpCombo2.Text, ".") - 1) & ">"
 
                 End If
             ElseIf Not sRest Is Nothing AndAlso sRest.Length > 1 Then

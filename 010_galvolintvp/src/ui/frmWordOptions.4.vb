@@ -5,6 +5,8 @@ Imports galvolin.ui
 Namespace ui
 Partial Class frmWordOptions
     Inherits System.Windows.Forms.Form
+    ''' <summary>Index of a list box item that was not found (Win32 LB_ERR).</summary>
+    Private Const LB_ERR As Integer = -1
 
 
     ''' <summary>
