@@ -331,7 +331,7 @@ Public Class frmAktenZuNamen
     Private Sub List1_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles List1.RowEnter
         If Not bInit Then
             ' 28.01.09 Sortierung nach Aktennummer (Jahr, Laufende Nummer) ermöglichen
-            msAkte = List1.Get_TextMatrix(e.RowIndex, 1)
+            msAkte = CStr(List1.Rows(e.RowIndex).Cells(1).Value)
         End If
     End Sub
 

@@ -66,8 +66,8 @@ Public Class frmFristPH
 
     ' Both buttons come from XpsAbschluss1, so Enter and Escape run its click handlers, which set
     ' the DialogResult.
-    Me.AcceptButton = Me.XpsAbschluss1.Button(XPSAbschluss.XPBtnText.MyOK)
-    Me.CancelButton = Me.XpsAbschluss1.Button(XPSAbschluss.XPBtnText.MyAbbruch)
+    Me.AcceptButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK)
+    Me.CancelButton = Me.XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch)
 
   End Sub
 #End Region
@@ -436,9 +436,9 @@ Public Class frmFristPH
 
   Private Sub frmFristPH_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
     If e.KeyCode = Keys.Escape Then
-      DirectCast(XpsAbschluss1.Button(XPSAbschluss.XPBtnText.MyAbbruch), Button).PerformClick()
+      DirectCast(XpsAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch), Button).PerformClick()
     ElseIf e.KeyCode = Keys.Enter Then
-      DirectCast(XpsAbschluss1.Button(XPSAbschluss.XPBtnText.MyOK), Button).PerformClick()
+      DirectCast(XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK), Button).PerformClick()
     End If
   End Sub
 
