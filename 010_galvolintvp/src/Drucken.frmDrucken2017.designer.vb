@@ -37,10 +37,10 @@ Partial Class frmDrucken2017
     Friend WithEvents picInfodesk As System.Windows.Forms.PictureBox
     Friend WithEvents picKalender As System.Windows.Forms.PictureBox
     Friend WithEvents cmdSaveOpen As System.Windows.Forms.Button
-    Friend WithEvents XpChkZoomO4 As Selvolio.Office.Controls.NoFocusCueButtonXP
-    Friend WithEvents XpChkZoomO2 As Selvolio.Office.Controls.NoFocusCueButtonXP
-    Friend WithEvents XpChkZoomO1 As Selvolio.Office.Controls.NoFocusCueButtonXP
-    Friend WithEvents XpChkZoomA4 As Selvolio.Office.Controls.NoFocusCueButtonXP
-    Friend WithEvents XpChkZoomA2 As Selvolio.Office.Controls.NoFocusCueButtonXP
-    Friend WithEvents XpChkZoomA1 As Selvolio.Office.Controls.NoFocusCueButtonXP
+    Friend WithEvents XpChkZoomO4 As NoFocusCueButtonXP
+    Friend WithEvents XpChkZoomO2 As NoFocusCueButtonXP
+    Friend WithEvents XpChkZoomO1 As NoFocusCueButtonXP
+    Friend WithEvents XpChkZoomA4 As NoFocusCueButtonXP
+    Friend WithEvents XpChkZoomA2 As NoFocusCueButtonXP
+    Friend WithEvents XpChkZoomA1 As NoFocusCueButtonXP
 End Class

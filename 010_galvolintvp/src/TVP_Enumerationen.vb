@@ -56,3 +56,19 @@ Public Enum Vertraulichkeitssperre As Integer
     Geprueft_berechtigt = 5
     Eingerichtet_nicht_berechtigt = 6
 End Enum
+
+''' <summary>
+''' Actions of EGVP.DoAction/EGVP3.DoAction: 1 signs, 2 signs and sends, 3 writes the ZIP.
+''' </summary>
+Public Enum MessageActions As Integer
+    writeNoSend = 1
+    writeAndSend = 2
+    writeZIPNoSend = 3
+End Enum
+
+''' <summary>
+''' Frame of the EGVP controls (their FrameStyle property); fsNone draws none.
+''' </summary>
+Public Enum FrameStyleType As Integer
+    fsNone = 0
+End Enum

@@ -472,3 +472,51 @@ Public Interface _Registereintragung
     <DispId(2)>
     Property Registernummer() As String
 End Interface
+
+<InterfaceType(ComInterfaceType.InterfaceIsIDispatch)>
+Public Interface _T_Ref_Rollennummer
+    <DispId(1)>
+    Property Ref_Rollennummer() As String
+End Interface
+
+<InterfaceType(ComInterfaceType.InterfaceIsIDispatch)>
+Public Interface _WLT_String
+    <DispId(1)>
+    Property wl_version() As String
+    <DispId(2)>
+    Property wl_fassung() As String
+    <DispId(3)>
+    Property Value() As String
+End Interface
+
+<InterfaceType(ComInterfaceType.InterfaceIsIDispatch)>
+Public Interface _Anschrift
+    <DispId(1)>
+    ReadOnly Property T_Anschrift() As T_Anschrift
+    <DispId(2)>
+    Sub MakeSchemaCompliant()
+End Interface
+
+<InterfaceType(ComInterfaceType.InterfaceIsIDispatch)>
+Public Interface _WLT_Gerichte
+    <DispId(1)>
+    Property Gerichtskennzahl() As String
+End Interface
+
+<InterfaceType(ComInterfaceType.InterfaceIsIDispatch)>
+Public Interface _WLT_Rollenbezeichnung
+    <DispId(1)>
+    Property Bezeichnung() As String
+End Interface
+
+<InterfaceType(ComInterfaceType.InterfaceIsIDispatch)>
+Public Interface _WL_Rollenbezeichnung
+    <DispId(1)>
+    ReadOnly Property WLT_Rollenbezeichnung() As WLT_Rollenbezeichnung
+End Interface
+
+<InterfaceType(ComInterfaceType.InterfaceIsIDispatch)>
+Public Interface _WL_Besondere_Vertretungsregelung
+    <DispId(1)>
+    Property Value() As String
+End Interface

@@ -121,7 +121,7 @@ Friend Class frmBrowseHTML
         Me.Close()
     End Sub
 
-    Private Sub XPToolBar1_ButtonClick(ByVal eventSender As System.Object, ByVal eventArgs As ui.XPToolBar.XPToolBarClickEventArgs) Handles XPToolBar1.ButtonClick
+    Private Sub XPToolBar1_ButtonClick(ByVal eventSender As System.Object, ByVal eventArgs As galvolin.ui.XPToolBar.XPToolBarClickEventArgs) Handles XPToolBar1.ButtonClick
         ' A zero id never matches, so the toolbar click does nothing until an archive button id is
         ' set.
         If lIDEloAkte > 0 And eventArgs.iToolID = lIDEloAkte Then

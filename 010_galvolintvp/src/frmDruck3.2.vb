@@ -6,17 +6,17 @@ Imports System.Windows.Forms
 Partial Public Class frmDruck3
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents chkOperFax As ui.XPCheckButton
-    Public WithEvents chkFaxZusaetzlich As ui.XPCheckButton
+    Public WithEvents chkOperFax As galvolin.ui.XPCheckButton
+    Public WithEvents chkFaxZusaetzlich As galvolin.ui.XPCheckButton
     ''' <summary>
     ''' Original, Abschrift and LAbschrift each get the same set of controls: a printer combo, S1
     ''' and F tray combos, and duplex checks. A change to one group's controls needs the same change
     ''' in the other two.
     ''' </summary>
-    Public WithEvents chkOriginalDuplex As ui.XPCheckButton
-    Public WithEvents chkSignetOriginal As ui.XPCheckButton
-    Public WithEvents chkOriginalDuplexF As ui.XPCheckButton
-    Public WithEvents chkOriginalDuplexS1 As ui.XPCheckButton
+    Public WithEvents chkOriginalDuplex As galvolin.ui.XPCheckButton
+    Public WithEvents chkSignetOriginal As galvolin.ui.XPCheckButton
+    Public WithEvents chkOriginalDuplexF As galvolin.ui.XPCheckButton
+    Public WithEvents chkOriginalDuplexS1 As galvolin.ui.XPCheckButton
     Public WithEvents Label14 As Label
     Public WithEvents cmbSchachtFolgeOriginal As ComboBox
     Public WithEvents cmbSchachtS1Original As ComboBox
@@ -25,10 +25,10 @@ Partial Public Class frmDruck3
     Public WithEvents cmbDruckerOriginal As ComboBox
     Public WithEvents Label11 As Label
     Public WithEvents Label10 As Label
-    Public WithEvents chkAbschriftDuplex As ui.XPCheckButton
-    Public WithEvents chkSignetAbschrift As ui.XPCheckButton
-    Public WithEvents chkAbschriftDuplexF As ui.XPCheckButton
-    Public WithEvents chkAbschriftDuplexS1 As ui.XPCheckButton
+    Public WithEvents chkAbschriftDuplex As galvolin.ui.XPCheckButton
+    Public WithEvents chkSignetAbschrift As galvolin.ui.XPCheckButton
+    Public WithEvents chkAbschriftDuplexF As galvolin.ui.XPCheckButton
+    Public WithEvents chkAbschriftDuplexS1 As galvolin.ui.XPCheckButton
     Public WithEvents cmbSchachtFolgeAbschrift As ComboBox
     Public WithEvents cmbSchachtS1Abschrift As ComboBox
     Public WithEvents lblAbschriftSchachtF As Label
@@ -38,11 +38,11 @@ Partial Public Class frmDruck3
     Public WithEvents Label18 As Label
     Public WithEvents Label15 As Label
     Public WithEvents Label16 As Label
-    Public WithEvents chkLAbschriftDuplex As ui.XPCheckButton
-    Public WithEvents chkMarkLAbschrift As ui.XPCheckButton
-    Public WithEvents chkSignetLAbschrift As ui.XPCheckButton
-    Public WithEvents chkLAbschriftDuplexF As ui.XPCheckButton
-    Public WithEvents chkLAbschriftDuplexS1 As ui.XPCheckButton
+    Public WithEvents chkLAbschriftDuplex As galvolin.ui.XPCheckButton
+    Public WithEvents chkMarkLAbschrift As galvolin.ui.XPCheckButton
+    Public WithEvents chkSignetLAbschrift As galvolin.ui.XPCheckButton
+    Public WithEvents chkLAbschriftDuplexF As galvolin.ui.XPCheckButton
+    Public WithEvents chkLAbschriftDuplexS1 As galvolin.ui.XPCheckButton
     Public WithEvents cmbSchachtFolgeLAbschrift As ComboBox
     Public WithEvents cmbSchachtS1LAbschrift As ComboBox
     Public WithEvents lblLAbschriftSchachtF As Label
@@ -50,16 +50,16 @@ Partial Public Class frmDruck3
     Public WithEvents cmbDruckerLAbschrift As ComboBox
     Public WithEvents Label25 As Label
     Public WithEvents Label26 As Label
-    Public WithEvents chkZoomA4 As ui.XPCheckButton
-    Public WithEvents chkZoomA2 As ui.XPCheckButton
-    Public WithEvents chkZoomO4 As ui.XPCheckButton
-    Public WithEvents chkZoomO2 As ui.XPCheckButton
-    Public WithEvents chkSaveOrdner As ui.XPCheckButton
-    Public WithEvents chkSaveDruckdatei As ui.XPCheckButton
-    Public WithEvents chkSaveEAkte As ui.XPCheckButton
-    Public WithEvents chkDokumentSpeichern As ui.XPCheckButton
-    Public WithEvents btnDruckschemaSpeichern As ui.XPButton
-    Public WithEvents btnDruckschemaNeu As ui.XPButton
+    Public WithEvents chkZoomA4 As galvolin.ui.XPCheckButton
+    Public WithEvents chkZoomA2 As galvolin.ui.XPCheckButton
+    Public WithEvents chkZoomO4 As galvolin.ui.XPCheckButton
+    Public WithEvents chkZoomO2 As galvolin.ui.XPCheckButton
+    Public WithEvents chkSaveOrdner As galvolin.ui.XPCheckButton
+    Public WithEvents chkSaveDruckdatei As galvolin.ui.XPCheckButton
+    Public WithEvents chkSaveEAkte As galvolin.ui.XPCheckButton
+    Public WithEvents chkDokumentSpeichern As galvolin.ui.XPCheckButton
+    Public WithEvents btnDruckschemaSpeichern As galvolin.ui.XPButton
+    Public WithEvents btnDruckschemaNeu As galvolin.ui.XPButton
     Public WithEvents cmbDruckschema As ComboBox
 
 #Region "Properties"

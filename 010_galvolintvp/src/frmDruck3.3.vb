@@ -11,7 +11,7 @@ Partial Public Class frmDruck3
 
 #Region "Enumerationen"
 
-	Friend Enum SaveOptions
+	Public Enum SaveOptions
 		none = 0
 		EAkte = 1
 		Druckdatei = 2

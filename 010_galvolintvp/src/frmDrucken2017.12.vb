@@ -131,10 +131,10 @@ Partial Public Class frmDrucken2017
 
 
   Private Sub ZoomA_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles XpChkZoomA1.Click, XpChkZoomA2.Click, XpChkZoomA4.Click
-    Dim oChkButton As ui.XPCheckButton
+    Dim oChkButton As galvolin.ui.XPCheckButton
     Dim iIndex As Integer
 
-    oChkButton = CType(sender, ui.XPCheckButton)
+    oChkButton = CType(sender, galvolin.ui.XPCheckButton)
     ' The zoom factor is the last character of the control name, so the names must end in 1, 2 or
     ' 4. Any other digit reaches the Case Else message, and a non-digit makes the conversion
     ' throw.
@@ -144,10 +144,10 @@ Partial Public Class frmDrucken2017
   End Sub
 
   Private Sub ZoomO_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles XpChkZoomO1.Click, XpChkZoomO2.Click, XpChkZoomO4.Click
-    Dim oChkButton As ui.XPCheckButton
+    Dim oChkButton As galvolin.ui.XPCheckButton
     Dim iIndex As Integer
 
-    oChkButton = CType(sender, ui.XPCheckButton)
+    oChkButton = CType(sender, galvolin.ui.XPCheckButton)
     iIndex = CType(oChkButton.Name.Substring(oChkButton.Name.Length - 1), Integer)
     ZoomO_Click(iIndex)
 
@@ -155,9 +155,9 @@ Partial Public Class frmDrucken2017
 
   Private Sub ZoomO_Click(ByVal iIndex As Integer)
 
-    Dim oChkButton As ui.XPCheckButton
-    Dim oChkButtonU1 As ui.XPCheckButton
-    Dim oChkButtonU2 As ui.XPCheckButton
+    Dim oChkButton As galvolin.ui.XPCheckButton
+    Dim oChkButtonU1 As galvolin.ui.XPCheckButton
+    Dim oChkButtonU2 As galvolin.ui.XPCheckButton
     Dim oFont As Font
     Select Case iIndex
       Case 1
@@ -222,9 +222,9 @@ Partial Public Class frmDrucken2017
 
   Private Sub ZoomA_Click(ByVal iIndex As Integer)
 
-    Dim oChkButton As ui.XPCheckButton
-    Dim oChkButtonU1 As ui.XPCheckButton
-    Dim oChkButtonU2 As ui.XPCheckButton
+    Dim oChkButton As galvolin.ui.XPCheckButton
+    Dim oChkButtonU1 As galvolin.ui.XPCheckButton
+    Dim oChkButtonU2 As galvolin.ui.XPCheckButton
     Dim oFont As Font
 
 
@@ -287,7 +287,7 @@ Partial Public Class frmDrucken2017
   Private Sub ZoomO_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles XpChkZoomO1.KeyDown, XpChkZoomO2.KeyDown, XpChkZoomO4.KeyDown
 
     Dim iIndex As Integer
-    Dim XpChkButton As ui.XPCheckButton
+    Dim XpChkButton As galvolin.ui.XPCheckButton
 
 
     ' Enter without Alt acts like a click; Alt+Enter is ignored here.
@@ -295,7 +295,7 @@ Partial Public Class frmDrucken2017
       'Enter abfangen
       If e.Alt = False Then
 
-        XpChkButton = CType(sender, ui.XPCheckButton)
+        XpChkButton = CType(sender, galvolin.ui.XPCheckButton)
         iIndex = CType(XpChkButton.Name.Substring(XpChkButton.Name.Length - 1), Integer)
         ZoomO_Click(iIndex)
 
@@ -307,14 +307,14 @@ Partial Public Class frmDrucken2017
   Private Sub ZoomA_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles XpChkZoomA1.KeyDown, XpChkZoomA2.KeyDown, XpChkZoomA4.KeyDown
 
     Dim iIndex As Integer
-    Dim XpChkButton As ui.XPCheckButton
+    Dim XpChkButton As galvolin.ui.XPCheckButton
 
 
     If e.KeyCode = Keys.Enter Then
       'Enter abfangen
       If e.Alt = False Then
 
-        XpChkButton = CType(sender, ui.XPCheckButton)
+        XpChkButton = CType(sender, galvolin.ui.XPCheckButton)
         iIndex = CType(XpChkButton.Name.Substring(XpChkButton.Name.Length - 1), Integer)
         ZoomA_Click(iIndex)
 

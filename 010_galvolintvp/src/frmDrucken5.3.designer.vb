@@ -8,10 +8,10 @@ Partial Class frmDrucken5
     Public WithEvents cmbDruckerLAbschrift As ComboBox
     Public WithEvents Label25 As Label
     Public WithEvents Label26 As Label
-    Public WithEvents chkAbschriftDuplex As ui.XPCheckButton
+    Public WithEvents chkAbschriftDuplex As galvolin.ui.XPCheckButton
     Public WithEvents chkSignetAbschrift As galvolin.ui.XPCheckButton
-    Public WithEvents chkAbschriftDuplexF As ui.XPCheckButton
-    Public WithEvents chkAbschriftDuplexS1 As ui.XPCheckButton
+    Public WithEvents chkAbschriftDuplexF As galvolin.ui.XPCheckButton
+    Public WithEvents chkAbschriftDuplexS1 As galvolin.ui.XPCheckButton
     Public WithEvents cmbSchachtFolgeAbschrift As ComboBox
     Public WithEvents cmbSchachtS1Abschrift As ComboBox
     Public WithEvents lblAbschriftSchachtF As Label
@@ -21,10 +21,10 @@ Partial Class frmDrucken5
     Public WithEvents Label18 As Label
     Public WithEvents Label15 As Label
     Public WithEvents Label16 As Label
-    Public WithEvents chkOriginalDuplex As ui.XPCheckButton
+    Public WithEvents chkOriginalDuplex As galvolin.ui.XPCheckButton
     Public WithEvents chkSignetOriginal As galvolin.ui.XPCheckButton
-    Public WithEvents chkOriginalDuplexF As ui.XPCheckButton
-    Public WithEvents chkOriginalDuplexS1 As ui.XPCheckButton
+    Public WithEvents chkOriginalDuplexF As galvolin.ui.XPCheckButton
+    Public WithEvents chkOriginalDuplexS1 As galvolin.ui.XPCheckButton
     Public WithEvents Label14 As Label
     Public WithEvents cmbSchachtFolgeOriginal As ComboBox
     Public WithEvents cmbSchachtS1Original As ComboBox

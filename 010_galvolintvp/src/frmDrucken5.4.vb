@@ -73,7 +73,7 @@ Partial Public Class frmDrucken5
                         ND = New EGVPDocumentsItem()
                         ND.FilePath = EinzelDatei(0)
                         ND.Bemerkung = EinzelDatei(1)
-                        ND.Druckziel = Selvolio.Office.Druckdateien.DruckZiel.None
+                        ND.Druckziel = DruckZiel.None
                         Anlagedateien.Add(ND)
                     End If
                 Next
