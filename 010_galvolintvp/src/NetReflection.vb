@@ -58,7 +58,7 @@ Partial Public MustInherit Class NetReflection
 #End Region
 
 #Region "Methods"
-  Default Public Overrides Property PropertyValue(ByVal propertyName As String) As Object
+  Default Protected Overrides Property PropertyValue(ByVal propertyName As String) As Object
     Get
       Try
         If Me.BaseInstance IsNot Nothing Then
