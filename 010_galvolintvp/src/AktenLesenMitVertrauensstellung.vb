@@ -33,13 +33,13 @@ Public Class AktenLesenMitVertrauensstellung
         ' InitVertrauensstellung resets AktenLesArt to lesenALLES, so this override must come
         ' after that call.
         If SperreNurFuerEAktendokumente Then
-            AktenLesArt = clsAktenroutinen.raEnumlleseart.lesenZuerstOffen
+            AktenLesArt = clsAktenroutinen.raEnumlleseart.keine
         End If
     End Sub
 
     Private Sub InitVertrauensstellung()
         ' defaults bei neuer Instanz  
-        AktenLesArt = clsAktenroutinen.raEnumlleseart.lesenALLES
+        AktenLesArt = clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen
         MitMeldung = False
         NurAktendatenLesen = False
         ErrorMessageText = Nothing
@@ -252,7 +252,7 @@ Public Class AktenLesenMitVertrauensstellung
                         SBKuerzel = SBakte.sAktensachbearbeiter
                         ' Created lazily once and reused for the main-clerk lookup below.
                         If colSachbearbeiter Is Nothing Then colSachbearbeiter = New Sachbearbeiter.colSachbearbeiter
-                        SachbearbeiterGefunden = colSachbearbeiter.Exists(SBKuerzel, Sachbearbeiter.colSachbearbeiter.enumSachbearbeiterArt.BeteiligtenKuerzel)
+                        SachbearbeiterGefunden = colSachbearbeiter.Exists(SBKuerzel, Sachbearbeiter.colSachbearbeiter.enumSachbearbeiterArt.AktenSachbearbeiter)
                         If SachbearbeiterGefunden IsNot Nothing AndAlso SachbearbeiterGefunden.iBenutzerNr = common.ramain.RARuntime.Instance.RABenutzer.lNummer Then
                             Berechtigt = True
                             Exit For
@@ -261,7 +261,7 @@ Public Class AktenLesenMitVertrauensstellung
                     If Berechtigt = False Then
                         SBKuerzel = Akte.sAktensachbearbeiter
                         If colSachbearbeiter Is Nothing Then colSachbearbeiter = New Sachbearbeiter.colSachbearbeiter
-                        SachbearbeiterGefunden = colSachbearbeiter.Exists(SBKuerzel, Sachbearbeiter.colSachbearbeiter.enumSachbearbeiterArt.BeteiligtenKuerzel)
+                        SachbearbeiterGefunden = colSachbearbeiter.Exists(SBKuerzel, Sachbearbeiter.colSachbearbeiter.enumSachbearbeiterArt.AktenSachbearbeiter)
                         If SachbearbeiterGefunden IsNot Nothing AndAlso SachbearbeiterGefunden.iBenutzerNr = common.ramain.RARuntime.Instance.RABenutzer.lNummer Then
                             Berechtigt = True
                         End If

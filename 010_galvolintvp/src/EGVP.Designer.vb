@@ -124,7 +124,7 @@ Partial Class EGVP
     Me.cmdDocFile.Location = New System.Drawing.Point(112, 3)
     Me.cmdDocFile.Name = "cmdDocFile"
     Me.cmdDocFile.Size = New System.Drawing.Size(18, 36)
-    Me.cmdDocFile.Style = galvolin.ui.XPButton.BtnStyle.Menu
+    Me.cmdDocFile.Style = galvolin.ui.XPButton.BtnStyle.ButtonMitMenue
     Me.cmdDocFile.TabIndex = 21
     Me.cmdDocFile.Text = "..."
     Me.cmdDocFile.Visible = False
@@ -190,7 +190,7 @@ Partial Class EGVP
     Me.fraDokumente.Margin = New System.Windows.Forms.Padding(0)
     Me.fraDokumente.Name = "fraDokumente"
     Me.fraDokumente.Size = New System.Drawing.Size(553, 190)
-    Me.fraDokumente.Style = galvolin.ui.XPFameStyle.Rarahmen
+    Me.fraDokumente.Style = galvolin.ui.XPFameStyle.Rechteckig
     Me.fraDokumente.TabIndex = 3
     Me.fraDokumente.TabStop = False
     Me.fraDokumente.Text = "Dokumente"
@@ -329,7 +329,7 @@ Partial Class EGVP
     'AktennrControl1
     '
     Me.AktennrControl1.AbgelegtZulaessig = True
-    Me.AktennrControl1.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.Keine
+    Me.AktennrControl1.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.KeinVorschlag
     Me.AktennrControl1.BackColor = System.Drawing.SystemColors.Control
     Me.AktennrControl1.BorderColor = System.Drawing.Color.FromArgb(CType(CType(73, Byte), Integer), CType(CType(73, Byte), Integer), CType(CType(73, Byte), Integer))
     Me.AktennrControl1.LabelWidth = 100

@@ -643,7 +643,7 @@ Partial Public Class EGVP
   End Sub
 
   Private Sub Form_Load()
-    Me.AktennrControl1.lLeseart = stm.clsAktenroutinen.raEnumlleseart.AltOderNeuBtr Or stm.clsAktenroutinen.raEnumlleseart.Gesperrt
+    Me.AktennrControl1.lLeseart = stm.clsAktenroutinen.raEnumlleseart.RaLeseBetreff
 
     With cboStatus
       .Items.Clear()

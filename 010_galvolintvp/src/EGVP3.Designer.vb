@@ -125,7 +125,7 @@ Partial Class EGVP3
         Me.cmdDocFile.Location = New System.Drawing.Point(112, 3)
         Me.cmdDocFile.Name = "cmdDocFile"
         Me.cmdDocFile.Size = New System.Drawing.Size(18, 36)
-        Me.cmdDocFile.Style = galvolin.ui.XPButton.BtnStyle.btnrepeat
+        Me.cmdDocFile.Style = galvolin.ui.XPButton.BtnStyle.ButtonMitMenue
         Me.cmdDocFile.TabIndex = 21
         Me.cmdDocFile.Text = "..."
         Me.cmdDocFile.Visible = False
@@ -191,7 +191,7 @@ Partial Class EGVP3
         Me.fraDokumente.Margin = New System.Windows.Forms.Padding(0)
         Me.fraDokumente.Name = "fraDokumente"
         Me.fraDokumente.Size = New System.Drawing.Size(553, 190)
-        Me.fraDokumente.Style = galvolin.ui.XPFameStyle.lstfrShadow
+        Me.fraDokumente.Style = galvolin.ui.XPFameStyle.Rechteckig
         Me.fraDokumente.TabIndex = 3
         Me.fraDokumente.TabStop = False
         Me.fraDokumente.Text = "Dokumente"
@@ -320,7 +320,7 @@ Partial Class EGVP3
         'AktennrControl1
         '
         Me.AktennrControl1.AbgelegtZulaessig = True
-        Me.AktennrControl1.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.ljAll
+        Me.AktennrControl1.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.KeinVorschlag
         Me.AktennrControl1.BackColor = System.Drawing.SystemColors.Control
         Me.AktennrControl1.LabelWidth = 100
         Me.AktennrControl1.Location = New System.Drawing.Point(51, 13)

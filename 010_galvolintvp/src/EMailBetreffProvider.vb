@@ -199,7 +199,7 @@ Public Class EMailBetreffProvider
                     moAkte = oAkteImport.GetAkte(msAktennummer)
                 Else
                     Dim oAkt As New stm.clsAktenroutinen
-                    moAkte = oAkt.getakte_net(msAktennummer, stm.clsAktenroutinen.raEnumlleseart.loadall, False)
+                    moAkte = oAkt.getakte_net(msAktennummer, stm.clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, False)
                 End If
             Catch
                 moAkte = Nothing

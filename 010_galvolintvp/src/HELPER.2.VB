@@ -438,7 +438,7 @@ Partial Public Class Helper
     Public Shared Function GetAktensachbearbeiter(ByVal sAktenNr As String, ByVal oXPTrace As common.xptrace.XPTrace) As String
         Dim sResult As String = Nothing
         Try
-            If (oXPTrace.RADebugFlag(common.contracts.XPtraceSysDebug.param)) Then
+            If (oXPTrace.RADebugFlag(common.contracts.XPtraceSysDebug.Params)) Then
                 oXPTrace.Monitor("GetAktenSB")
             End If
             If (Not String.IsNullOrEmpty(sAktenNr)) Then
@@ -611,7 +611,7 @@ Partial Public Class Helper
     End Function
 
     Public Shared Function GibMaximaleAnzahlUnterakten() As Integer
-        If RARuntime.Instance.RAbWelcherKonvertierungsStand(common.contracts.Konvertierungsstand.UnterakteTE) _
+        If RARuntime.Instance.RAbWelcherKonvertierungsStand(common.contracts.Konvertierungsstand.AkteAuf6Stellen) _
           Or AufParameterAktiv(69, 0) Then
             GibMaximaleAnzahlUnterakten = 99
         Else
@@ -662,8 +662,8 @@ Partial Public Class Helper
     Public Shared Function LaufUnterRMX() As Boolean
         Dim bResult As Boolean
         With RARuntime.Instance
-            bResult = ((CInt(.RARMXStatus) And CInt(RARMXStatus.RMX_PREV3)) = CInt(RARMXStatus.RMX_PREV3) _
-                Or (CInt(.RARMXStatus) And CInt(RARMXStatus.RMX_STARTER)) = CInt(RARMXStatus.RMX_STARTER))
+            bResult = ((CInt(.RARMXStatus) And CInt(RARMXStatus.RARMX)) = CInt(RARMXStatus.RARMX) _
+                Or (CInt(.RARMXStatus) And CInt(RARMXStatus.RARMX)) = CInt(RARMXStatus.RARMX))
         End With
         Return bResult
     End Function

@@ -467,7 +467,7 @@ Partial Public Class Helper
         Dim oAdresse As stm.Adresse = Nothing
 
         CheckAdresseERV = False
-        If oXPTrace.RADebugFlag(M_Trace_Objekt.XPtraceSysDebug.Properties) Then oXPTrace.Monitor("CheckAdresseERV", "Adressnummer: " & sAdrNr)
+        If oXPTrace.RADebugFlag(M_Trace_Objekt.XPtraceSysDebug.Detail) Then oXPTrace.Monitor("CheckAdresseERV", "Adressnummer: " & sAdrNr)
         Try
             If (Len(sAdrNr) > 0) Then
                 'Prüfen, ob diese Adresse ein Governikus-Konto hat
@@ -481,7 +481,7 @@ Partial Public Class Helper
                 oXPTrace.Monitor("CheckAdresseERV", ex.Message)
             End If
         End Try
-        If oXPTrace.RADebugFlag(M_Trace_Objekt.XPtraceSysDebug.CHECK) Then oXPTrace.Monitor("CheckAdresseERV", "Ergebnis = " & CheckAdresseERV.ToString)
+        If oXPTrace.RADebugFlag(M_Trace_Objekt.XPtraceSysDebug.Result) Then oXPTrace.Monitor("CheckAdresseERV", "Ergebnis = " & CheckAdresseERV.ToString)
     End Function
 
     Public Shared Function GetAktenKurzbezeichnung(ByVal sAktenNr As String, Optional ByVal bKurzeKurzBez As Boolean = False) As String
@@ -494,7 +494,7 @@ Partial Public Class Helper
             If AufParameterAktiv(20365, 0) Then
                 oAkte = (New AktenLesenMitVertrauensstellung() With {.NurAktendatenLesen = True}).GetAkte(sAktenNr)
             Else
-                oAkte = (New stm.clsAktenroutinen).getakte_net(sAktenNr, clsAktenroutinen.raEnumlleseart.Akteset, False)
+                oAkte = (New stm.clsAktenroutinen).getakte_net(sAktenNr, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, False)
             End If
             If oAkte IsNot Nothing Then
                 If bKurzeKurzBez Then
@@ -532,7 +532,7 @@ Partial Public Class Helper
             If AufParameterAktiv(20365, 0) Then
                 GetAkte = (New AktenLesenMitVertrauensstellung() With {.NurAktendatenLesen = True, .MitMeldung = bMitMeldung}).GetAkte(sAktenNummer)
             Else
-                GetAkte = (New stm.clsAktenroutinen).getakte_net(sAktenNummer, clsAktenroutinen.raEnumlleseart.Akteset, bMitMeldung)
+                GetAkte = (New stm.clsAktenroutinen).getakte_net(sAktenNummer, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, bMitMeldung)
             End If
         End If
     End Function

@@ -454,7 +454,7 @@ Partial Public Class Helper
                         If oLoadAkte IsNot Nothing Then
                             oUnterAkte = oLoadAkte.GetAkte(sNextAktenNr)
                         Else
-                            oUnterAkte = oAktenroutinen.getakte_net(sNextAktenNr, clsAktenroutinen.raEnumlleseart.RALeseCompleteAkte, False)
+                            oUnterAkte = oAktenroutinen.getakte_net(sNextAktenNr, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, False)
                         End If
 
                         ' Only files that load and have a number are listed.

@@ -50,7 +50,7 @@ Partial Public Class Helper
                     oXPTrace.Monitor("LiesBeteiligte", "Anz Bet = " + BeteiligtenAuswahlt.ToString)
                 End If
                 For Each item In oXPABTree.GetAusgewaehlteABTreeItems
-                    If item.ItemType = galvolin.stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter Then
+                    If item.ItemType = galvolin.stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter Then
                         ii += 1
                         If oXPTrace.RADebugFlag Then
                             oXPTrace.Monitor("LiesBeteiligte", ii.ToString + ".TYPE: " + item.ItemType.ToString)
@@ -86,7 +86,7 @@ Partial Public Class Helper
                                         ' through the outer Catch.
                                         colAPData.Add(AP.sAnsprechpartner + Chr(13) + AP.E_Mail + Chr(13) + AP.sFax, AP.lAnsprechpartnerNr.ToString)
                                     End If
-                                ElseIf treeitem.ItemType = galvolin.stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter Then
+                                ElseIf treeitem.ItemType = galvolin.stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter Then
                                     ' Vertreter ist nur unter Beteiligten zu finden
                                     Dim VertreterKandidat As clsAktenbeteiligter = treeitem.ToAktenbeteiligter()
                                     If VertreterKandidat.lBeteiligtenArt = RABeteiligtenArt.Vertreter Then
@@ -175,7 +175,7 @@ Partial Public Class Helper
                                 ' it. Walk up to the topmost parent that is still a party,
                                 ' store its address, and use its subject lines and
                                 ' abbreviation.
-                                Do While Not itemBeteiligter.Parent Is Nothing AndAlso itemBeteiligter.Parent.ItemType = galvolin.stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter
+                                Do While Not itemBeteiligter.Parent Is Nothing AndAlso itemBeteiligter.Parent.ItemType = galvolin.stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter
                                     If oXPTrace.RADebugFlag Then
                                         oXPTrace.Monitor("LiesBeteiligte", "Vertreter = Data from next Parent!")
                                     End If
@@ -189,7 +189,7 @@ Partial Public Class Helper
                                 ' The same walk for other party types. When the item has no
                                 ' party parent, itemVertreter stays the item itself, the
                                 ' addresses match, and the field is set to 0.
-                                Do While Not itemVertreter.Parent Is Nothing AndAlso itemVertreter.Parent.ItemType = galvolin.stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Beteiligter
+                                Do While Not itemVertreter.Parent Is Nothing AndAlso itemVertreter.Parent.ItemType = galvolin.stm.ui.XPABTree.ABTreeItem.eABTreeItemType.Aktenbeteiligter
                                     ' Vertreter-Data are below Beteiligten
                                     If oXPTrace.RADebugFlag Then
                                         oXPTrace.Monitor("LiesBeteiligte", "Parent ist Beteiligter")

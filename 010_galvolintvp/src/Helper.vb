@@ -334,7 +334,7 @@ Partial Public Class Helper
         Dim i As Integer
         ' The checkbox is placed on a new OK-type button, and the index of that button is
         ' returned.
-        i = Abschlussleiste.Add(galvolin.ui.XPButton.BtnStdType.OK, True, True, String.Empty, String.Empty, Nothing)
+        i = Abschlussleiste.Add(galvolin.ui.XPButton.BtnStdType.Okay, True, True, String.Empty, String.Empty, Nothing)
         chk.Text = text
         chk.BackColor = Color.Transparent
         chk.FlatStyle = FlatStyle.Flat

@@ -331,7 +331,7 @@ Public Class RAEBriefNeu
         If Not sParamfile Is Nothing AndAlso sParamfile.Trim.Length > 0 Then
             ' The main program is called only when the RM6 bit is set in RARMXStatus. Otherwise a
             ' message box is shown and PRG_ERROR is returned.
-            If Not (RARuntime.Instance.RARMXStatus And RunMode.RM6) = RunMode.RM6 Then
+            If Not (RARuntime.Instance.RARMXStatus And RARMXStatus.RARMXPERSONAL_DESKTOP_6) = RARMXStatus.RARMXPERSONAL_DESKTOP_6 Then
                 MsgBox("E-Brief gibt es nicht mit RM6!")
                 StartEBrief = CREATE_EBRIEF.CREATE_EBRIEF_PRG_ERROR
             Else

@@ -190,7 +190,7 @@ Public Class clsPDF
             If File.Exists(Dateiname) Then
                 Using pdf As New common.out.Printing.PrintDocument.PDFPrintDocument
                     pdf.FileName = Dateiname
-                    pdf.PagesPerPage = common.out.Printing.PagesPerPage.One
+                    pdf.PagesPerPage = common.out.Printing.PagesPerPage.PageCount1
                     GetAnzahlSeitenPDF = pdf.CountPages
                 End Using
             End If

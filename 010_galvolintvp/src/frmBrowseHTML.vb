@@ -73,7 +73,7 @@ Friend Class frmBrowseHTML
         On Error GoTo 0
     End Sub
     Private Sub frmBrowseHTML_Activated(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Me.Activated
-        XPSAbschluss1.Button(XPSAbschluss1.btnIds.mbtnOK).Enabled = Len(msFileAddress) > 0
+        XPSAbschluss1.Button(XPSAbschluss1.btnIds.idOK).Enabled = Len(msFileAddress) > 0
     End Sub
 
     Private Sub frmBrowseHTML_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

@@ -93,7 +93,7 @@ Partial Class frmDocuments
         Me.EGVP1.CommandString = ""
         Me.EGVP1.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.EGVP1.FrameCaption = " "
-        Me.EGVP1.FrameStyle = galvolin.ui.XPGrid.ColumnFrameStyle.none
+        Me.EGVP1.FrameStyle = FrameStyleType.fsNone
         Me.EGVP1.GridColumns = GridColumnType.Datei Or GridColumnType.Bemerkung Or GridColumnType.Datum Or GridColumnType.Druck Or GridColumnType.Kopien
         Me.EGVP1.Location = New System.Drawing.Point(21, 27)
         Me.EGVP1.Margin = New System.Windows.Forms.Padding(0)

@@ -29,8 +29,8 @@ Friend Class frmDocuments
         With Me.XPSAbschluss1
             ' The Zip and default Send buttons are added at load, and their click handlers are
             ' passed in here.
-            btnZipIndex = .Add(XPButton.BtnStdType.std_button, False, False, "&Zip", "In Zip-Archiv speichern", My.Resources.bmp135, AddressOf XPSAbschluss1_ButtonZipClick)
-            btnSendIndex = .Add(XPButton.BtnStdType.std_defaultbutton, True, True, "&Senden", "An EGVP senden", AddressOf XPSAbschluss1_ButtonEmailClick)
+            btnZipIndex = .Add(XPButton.BtnStdType.User, False, False, "&Zip", "In Zip-Archiv speichern", My.Resources.bmp135, AddressOf XPSAbschluss1_ButtonZipClick)
+            btnSendIndex = .Add(XPButton.BtnStdType.Okay, True, True, "&Senden", "An EGVP senden", AddressOf XPSAbschluss1_ButtonEmailClick)
         End With
 
         RARuntime.Instance.RACenterForm(CType(Me, Object), True)

@@ -360,7 +360,7 @@ Partial Class frmDruck3
         Me.btnDruckschemaSpeichern.Name = "btnDruckschemaSpeichern"
         Me.btnDruckschemaSpeichern.Size = New System.Drawing.Size(25, 25)
         Me.btnDruckschemaSpeichern.StandardButtonMitText = False
-        Me.btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Save
+        Me.btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Diskette
         Me.btnDruckschemaSpeichern.TabIndex = 5
         Me.btnDruckschemaSpeichern.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.btnDruckschemaSpeichern.UseMnemonic = False
@@ -1171,7 +1171,7 @@ Partial Class frmDruck3
         '
         'XPComboAZ
         '
-        Me.XPComboAZ.Appearance = galvolin.ui.XPCombo.enumComboAppearance.XP
+        Me.XPComboAZ.Appearance = galvolin.ui.XPCombo.enumComboAppearance.Appearance_XP
         Me.XPComboAZ.AutoSize = True
         Me.XPComboAZ.BackColor = System.Drawing.Color.White
         Me.XPComboAZ.Location = New System.Drawing.Point(4, 45)
@@ -1179,7 +1179,7 @@ Partial Class frmDruck3
         Me.XPComboAZ.Name = "XPComboAZ"
         Me.XPComboAZ.SelectedIndex = -1
         Me.XPComboAZ.Size = New System.Drawing.Size(146, 22)
-        Me.XPComboAZ.Style = galvolin.ui.XPCombo.enumComboStyle.Mail
+        Me.XPComboAZ.Style = galvolin.ui.XPCombo.enumComboStyle.Dropdown_Liste
         Me.XPComboAZ.TabIndex = 62
         Me.XPComboAZ.Ziffernwahl = False
         Me.XPComboAZ.ZInit = True

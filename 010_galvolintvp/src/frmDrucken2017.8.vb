@@ -300,7 +300,7 @@ Partial Public Class frmDrucken2017
     Private Function InitFormular() As Integer
         Dim inbehaltenerVerschiebeIntervall As Integer = 0
 
-        Me.XpToolBar1.Button(galvolin.ui.BtnIds.Druck).BackColor = Color.White
+        Me.XpToolBar1.Button(galvolin.ui.BtnIds.idOK).BackColor = Color.White
         Me.ToolStripEinstellungen.BackColor = Color.White
         Me.ToolStripEinstellungen.DropDown.BackColor = Color.White
         Me.ToolStripDropDownButton1.BackColor = Color.White
@@ -459,7 +459,7 @@ Partial Public Class frmDrucken2017
         End If
 
         Me.cboSchlagwort.DropDownStyle = ComboBoxStyle.DropDown
-        Me.cboSchlagwort.FilterType = ComfoBoxFilterType.SerialSearch
+        Me.cboSchlagwort.FilterType = ComfoBoxFilterType.FirstColumn
         If MoeglicheSpeichereien.ModusAktiv(Verwaltung_SpeicherOptionenUndModi.AktiveModi.Schlagwort) Then
             oDDSpWerteVerwaltung.PutSchlagwort(Me.cboSchlagwort)
         End If

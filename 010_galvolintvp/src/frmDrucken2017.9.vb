@@ -655,7 +655,7 @@ Partial Public Class frmDrucken2017
 
     End Sub
     Private Sub cmbSchachtOriginal_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbSchachtFolgeOriginal.SelectedIndexChanged, cmbSchachtS1Original.SelectedIndexChanged
-        If iTVPrintMode = TVP_Print_Mode.TVPM_BSE Then
+        If iTVPrintMode = printword.TV_PrintMode.TV_PrintMode_Standard Then
             ' In BSE mode, first-page duplex needs the same tray for first and follow pages and a
             ' duplex printer. Unchecking it here raises DuplexSchacht_CheckedChanged.
             Me.chkOriginalDuplexS1.Enabled = (cmbSchachtS1Original.Text = cmbSchachtFolgeOriginal.Text) AndAlso _
@@ -683,7 +683,7 @@ Partial Public Class frmDrucken2017
         End If
     End Sub
     Private Sub cmbSchachtAbschrift_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbSchachtFolgeAbschrift.SelectedIndexChanged, cmbSchachtS1Abschrift.SelectedIndexChanged
-        If iTVPrintMode = TVP_Print_Mode.TVPM_BSE Then
+        If iTVPrintMode = printword.TV_PrintMode.TV_PrintMode_Standard Then
             Me.chkAbschriftDuplexS1.Enabled = (cmbSchachtS1Abschrift.Text = cmbSchachtFolgeAbschrift.Text) AndAlso _
                                               (oDruckerInfo.IsDuplex(Me.cmbDruckerAbschrift.Text))
 
@@ -710,7 +710,7 @@ Partial Public Class frmDrucken2017
 
     End Sub
     Private Sub cmbSchachtLAbschrift_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbSchachtFolgeLAbschrift.SelectedIndexChanged, cmbSchachtS1LAbschrift.SelectedIndexChanged
-        If iTVPrintMode = TVP_Print_Mode.TVPM_BSE Then
+        If iTVPrintMode = printword.TV_PrintMode.TV_PrintMode_Standard Then
             Me.chkLAbschriftDuplexS1.Enabled = cmbSchachtS1LAbschrift.Text = cmbSchachtFolgeLAbschrift.Text AndAlso _
                                                oDruckerInfo.IsDuplex(Me.cmbDruckerLAbschrift.Text)
             If Not Me.chkLAbschriftDuplexS1.Enabled Then

@@ -384,7 +384,7 @@ Partial Class frmDrucken2017
         Me.btnDruckschemaSpeichern.Size = New System.Drawing.Size(27, 25)
         Me.btnDruckschemaSpeichern.StandardButtonMitText = False
         Me.btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Drucken
-        Me.btnDruckschemaSpeichern.Style = galvolin.ui.XPButton.BtnStyle.PicF
+        Me.btnDruckschemaSpeichern.Style = galvolin.ui.XPButton.BtnStyle.Standard_klein
         Me.btnDruckschemaSpeichern.TabIndex = 5
         Me.btnDruckschemaSpeichern.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.ToolTip2.SetToolTip(Me.btnDruckschemaSpeichern, "Druckschema speichern")
@@ -401,7 +401,7 @@ Partial Class frmDrucken2017
         Me.btnDruckschemaNeu.Location = New System.Drawing.Point(210, 21)
         Me.btnDruckschemaNeu.Name = "btnDruckschemaNeu"
         Me.btnDruckschemaNeu.Size = New System.Drawing.Size(56, 25)
-        Me.btnDruckschemaNeu.Style = galvolin.ui.XPButton.BtnStyle.PicF
+        Me.btnDruckschemaNeu.Style = galvolin.ui.XPButton.BtnStyle.Standard_klein
         Me.btnDruckschemaNeu.TabIndex = 4
         Me.btnDruckschemaNeu.Text = "&Neu"
         Me.btnDruckschemaNeu.UseVisualStyleBackColor = True
@@ -1413,14 +1413,14 @@ Partial Class frmDrucken2017
         '
         'XPComboAZ
         '
-        Me.XPComboAZ.Appearance = galvolin.ui.XPCombo.enumComboAppearance.IndexListe
+        Me.XPComboAZ.Appearance = galvolin.ui.XPCombo.enumComboAppearance.Appearance_XP
         Me.XPComboAZ.BackColor = System.Drawing.Color.White
         Me.XPComboAZ.Location = New System.Drawing.Point(156, 8)
         Me.XPComboAZ.MultiSelect = True
         Me.XPComboAZ.Name = "XPComboAZ"
         Me.XPComboAZ.SelectedIndex = -1
         Me.XPComboAZ.Size = New System.Drawing.Size(140, 22)
-        Me.XPComboAZ.Style = galvolin.ui.XPCombo.enumComboStyle.OwnerDrawList
+        Me.XPComboAZ.Style = galvolin.ui.XPCombo.enumComboStyle.Dropdown_Liste
         Me.XPComboAZ.TabIndex = 35
         Me.XPComboAZ.Ziffernwahl = False
         Me.XPComboAZ.ZInit = True
@@ -2341,7 +2341,7 @@ Partial Class frmDrucken2017
         Me.cboRubrik.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboRubrik.DropDownWidth = 300
         Me.cboRubrik.ErsterEintragLeer = True
-        Me.cboRubrik.FilterType = galvolin.ui.ComfoBoxFilterType.Contains
+        Me.cboRubrik.FilterType = galvolin.ui.ComfoBoxFilterType.AnyColumnSubstring
         Me.cboRubrik.FlatStyle = System.Windows.Forms.FlatStyle.Standard
         Me.cboRubrik.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cboRubrik.IntegralHeight = False
@@ -2401,7 +2401,7 @@ Partial Class frmDrucken2017
         Me.cboBemerkung.BorderColor = System.Drawing.Color.FromArgb(CType(CType(142, Byte), Integer), CType(CType(150, Byte), Integer), CType(CType(153, Byte), Integer))
         Me.cboBemerkung.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboBemerkung.DropDownWidth = 300
-        Me.cboBemerkung.FilterType = galvolin.ui.ComfoBoxFilterType.Contains
+        Me.cboBemerkung.FilterType = galvolin.ui.ComfoBoxFilterType.AnyColumnSubstring
         Me.cboBemerkung.FlatStyle = System.Windows.Forms.FlatStyle.Standard
         Me.cboBemerkung.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cboBemerkung.IntegralHeight = False
@@ -2442,7 +2442,7 @@ Partial Class frmDrucken2017
         Me.cboAbsenderEmpfaenger.NODKSSupport = True
         Me.cboAbsenderEmpfaenger.SelectedEmpfaengerArt = (CType(-1, galvolin.bu.dms.EmpfaengerArt))
         Me.cboAbsenderEmpfaenger.Size = New System.Drawing.Size(514, 26)
-        Me.cboAbsenderEmpfaenger.Style = galvolin.ui.XPCombo.enumComboStyle.ComboBox
+        Me.cboAbsenderEmpfaenger.Style = galvolin.ui.XPCombo.enumComboStyle.Dropdown_Kombinationsfeld
         Me.cboAbsenderEmpfaenger.TabIndex = 76
         Me.cboAbsenderEmpfaenger.TheDKSKeyEx = "#;$;@"
         '
@@ -2528,7 +2528,7 @@ Partial Class frmDrucken2017
         'AktenNr
         '
         Me.AktenNr.AbgelegtZulaessig = True
-        Me.AktenNr.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.letzteAkte
+        Me.AktenNr.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.ZuletztEingegebeneAktenNummer
         Me.AktenNr.AutomatischWeiter = True
         Me.AktenNr.BorderColor = System.Drawing.Color.FromArgb(CType(CType(142, Byte), Integer), CType(CType(150, Byte), Integer), CType(CType(153, Byte), Integer))
         Me.AktenNr.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -2594,7 +2594,7 @@ Partial Class frmDrucken2017
         Me.XpComfo1.BorderColor = System.Drawing.Color.FromArgb(CType(CType(142, Byte), Integer), CType(CType(150, Byte), Integer), CType(CType(153, Byte), Integer))
         Me.XpComfo1.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.XpComfo1.DropDownWidth = 300
-        Me.XpComfo1.FilterType = galvolin.ui.ComfoBoxFilterType.Contains
+        Me.XpComfo1.FilterType = galvolin.ui.ComfoBoxFilterType.AnyColumnSubstring
         Me.XpComfo1.FlatStyle = System.Windows.Forms.FlatStyle.Standard
         Me.XpComfo1.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.XpComfo1.IntegralHeight = False

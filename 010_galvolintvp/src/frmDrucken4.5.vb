@@ -27,7 +27,7 @@ Partial Class frmDrucken4
 
     Private Sub InitFormular()
 
-        XpToolBar1.Button(BtnIds.RA_DRUCKEN).BackColor = Color.White
+        XpToolBar1.Button(BtnIds.idOK).BackColor = Color.White
 
         ToolStripEinstellungen.BackColor = Color.White
         ToolStripEinstellungen.DropDown.BackColor = Color.White
@@ -648,7 +648,7 @@ Partial Class frmDrucken4
         cmbSchachtFolgeOriginal.SelectedIndexChanged
         ' Only in normal print mode is the first-page duplex option enabled, and only when both
         ' trays match and the printer supports duplex. In other modes its state stays as it was.
-        If iTVPrintMode = TypeOfTVDruck.Normal Then
+        If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
             'Zugriff auf Schachtname in der Declare Klasse definit vom Printer übernehmen
             Me.chkOriginalDuplexS1.Enabled = Me.cmbSchachtS1Original.Text = Me.cmbSchachtFolgeOriginal.Text AndAlso oDruckerInfo.IsDuplex(cmbDruckerOriginal.Text)
         End If
@@ -670,7 +670,7 @@ Partial Class frmDrucken4
 
     Private Sub cmbSchachtAbschrift_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbSchachtS1Abschrift.SelectedIndexChanged, _
         cmbSchachtFolgeAbschrift.SelectedIndexChanged
-        If iTVPrintMode = TypeOfTVDruck.Normal Then
+        If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
             'Zugriff auf Schachtname in der Declare Klasse definit vom Printer übernehmen
             Me.chkAbschriftDuplexS1.Enabled = Me.cmbSchachtS1Abschrift.Text = Me.cmbSchachtFolgeAbschrift.Text AndAlso oDruckerInfo.IsDuplex(cmbDruckerAbschrift.Text)
         End If

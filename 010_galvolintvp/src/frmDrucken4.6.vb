@@ -27,7 +27,7 @@ Partial Public Class frmDrucken4
     ''' </summary>
     Private Sub cmbSchachtLAbschrift_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbSchachtFolgeLAbschrift.SelectedIndexChanged, cmbSchachtS1LAbschrift.SelectedIndexChanged
         'TP 958 Wenn nur ein Laden ausgewählt der 2. Schacht nur duplexfähig wenn benötigt
-        If Me.iTVPrintMode = frmDrucken4.TVPPrintMode.Lokal Then chkLAbschriftDuplexS1.Enabled = (Me.cmbSchachtS1LAbschrift.Text = Me.cmbSchachtFolgeLAbschrift.Text) AndAlso Me.oDruckerInfo.IsDuplex(cmbDruckerLAbschrift.Text)
+        If Me.iTVPrintMode = frmDrucken4.TV_PrintMode.TV_PrintMode_Standard Then chkLAbschriftDuplexS1.Enabled = (Me.cmbSchachtS1LAbschrift.Text = Me.cmbSchachtFolgeLAbschrift.Text) AndAlso Me.oDruckerInfo.IsDuplex(cmbDruckerLAbschrift.Text)
         If ChangePossible("SchachtLA_SelIndChngd") Then
             Dim cmb As ComboBox = DirectCast(sender, ComboBox)
             Dim enSW As DSchemawerte
@@ -133,7 +133,7 @@ Partial Public Class frmDrucken4
                     ' schema values. They do not recompute the overall box.
                     bSetDuplex = True
                     'TP 958 Wenn nur ein Laden ausgewählt, alle Schalter einheitlich sonst S1 setzen; Folge immer setzen
-                    If Me.iTVPrintMode = TVPPrintMode.Lokal Then
+                    If Me.iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                         ' In local mode with the same tray for first and follow pages, all
                         ' three boxes move together. With different trays only the follow-page
                         ' box follows, and the first-page box keeps its state.

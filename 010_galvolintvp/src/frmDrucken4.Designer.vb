@@ -257,7 +257,7 @@ Partial Class frmDrucken4
         Me.btnDruckschemaSpeichern.Name = "btnDruckschemaSpeichern"
         Me.btnDruckschemaSpeichern.Size = New System.Drawing.Size(25, 25)
         Me.btnDruckschemaSpeichern.StandardButtonMitText = False
-        Me.btnDruckschemaSpeichern.StandardButtonType = XPButton.BtnStdType.cmdSave
+        Me.btnDruckschemaSpeichern.StandardButtonType = XPButton.BtnStdType.Diskette
         Me.btnDruckschemaSpeichern.TabIndex = 5
         Me.btnDruckschemaSpeichern.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.ToolTip2.SetToolTip(Me.btnDruckschemaSpeichern, "Druckschema speichern")
@@ -1100,14 +1100,14 @@ Partial Class frmDrucken4
         '
         'XPComboAZ
         '
-        Me.XPComboAZ.Appearance = XPCombo.enumComboAppearance.Button
+        Me.XPComboAZ.Appearance = XPCombo.enumComboAppearance.Appearance_3D
         Me.XPComboAZ.BackColor = System.Drawing.Color.White
         Me.XPComboAZ.Location = New System.Drawing.Point(7, 51)
         Me.XPComboAZ.MultiSelect = True
         Me.XPComboAZ.Name = "XPComboAZ"
         Me.XPComboAZ.SelectedIndex = -1
         Me.XPComboAZ.Size = New System.Drawing.Size(146, 22)
-        Me.XPComboAZ.Style = XPCombo.enumComboStyle.Combobox_DropDownList
+        Me.XPComboAZ.Style = XPCombo.enumComboStyle.Dropdown_Liste
         Me.XPComboAZ.TabIndex = 35
         Me.XPComboAZ.Ziffernwahl = False
         Me.XPComboAZ.ZInit = True

@@ -390,7 +390,7 @@ Partial Public Class frmDrucken5
             End If
             ' Only save targets allowed by the MoeglicheSpeichereien flags are loaded. The others
             ' stay unchanged.
-            If MoeglicheSpeichereien <> SaveOptions.Keine Then
+            If MoeglicheSpeichereien <> SaveOptions.none Then
                 If ((MoeglicheSpeichereien And SaveOptions.EAkte) = SaveOptions.EAkte) Then
                     chkSaveEAkte.Checked = oSchema.GetValueBool(DSchemawerte.Speichern_EAkte)
                 End If

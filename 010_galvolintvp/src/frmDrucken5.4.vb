@@ -260,7 +260,7 @@ Partial Public Class frmDrucken5
         Dim sAktenzusatz As String
 
         'Farben für alle Kontextmenüs ab sofort !
-        Me.XpToolBar1.Button(BtnIds.YellowErase).BackColor = System.Drawing.Color.White
+        Me.XpToolBar1.Button(BtnIds.idOK).BackColor = System.Drawing.Color.White
 
         Me.ToolStripEinstellungen.BackColor = System.Drawing.Color.White
         Me.ToolStripEinstellungen.DropDown.BackColor = System.Drawing.Color.White

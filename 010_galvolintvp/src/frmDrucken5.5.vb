@@ -152,7 +152,7 @@ Partial Public Class frmDrucken5
 
         ' In Operator mode, first-page duplex is offered only when the first-page and follow trays
         ' match and the printer can print duplex. This runs before the ChangePossible check.
-        If iTVPrintMode = ePrintMode.Operator Then
+        If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
             chkOriginalDuplexS1.Enabled = (cmbSchachtS1Original.Text = cmbSchachtFolgeOriginal.Text) AndAlso oDruckerInfo.IsDuplex(cmbDruckerOriginal.Text)
         End If
 
@@ -177,7 +177,7 @@ Partial Public Class frmDrucken5
         Dim oCombobox As ComboBox
         Dim oSchemawert As DSchemawerte
 
-        If iTVPrintMode = ePrintMode.Operator Then
+        If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
             chkAbschriftDuplexS1.Enabled = (cmbSchachtS1Abschrift.Text = cmbSchachtFolgeAbschrift.Text) AndAlso oDruckerInfo.IsDuplex(cmbDruckerAbschrift.Text)
         End If
 
@@ -199,7 +199,7 @@ Partial Public Class frmDrucken5
         Dim oCombobox As ComboBox
         Dim oSchemawert As DSchemawerte
 
-        If iTVPrintMode = ePrintMode.Operator Then
+        If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
             chkLAbschriftDuplexS1.Enabled = (cmbSchachtS1LAbschrift.Text = cmbSchachtFolgeLAbschrift.Text) AndAlso oDruckerInfo.IsDuplex(cmbDruckerLAbschrift.Text)
         End If
 
@@ -328,7 +328,7 @@ Partial Public Class frmDrucken5
             ' therefore keeps the value the user chose.
             If Not bSetDuplex Then
                 bSetDuplex = True
-                If iTVPrintMode = ePrintMode.Operator Then
+                If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                     ' When first and follow pages come from different trays, only follow-page
                     ' duplex follows the combined box, and the first-page box keeps its state.
                     ' Outside Operator mode both boxes always follow.

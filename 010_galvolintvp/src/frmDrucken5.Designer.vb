@@ -328,7 +328,7 @@ Partial Class frmDrucken5
         Me.btnDruckschemaSpeichern.Name = "btnDruckschemaSpeichern"
         Me.btnDruckschemaSpeichern.Size = New System.Drawing.Size(25, 25)
         Me.btnDruckschemaSpeichern.StandardButtonMitText = False
-        Me.btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.btnDruckschemaSpeichern
+        Me.btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Diskette
         Me.btnDruckschemaSpeichern.TabIndex = 5
         Me.btnDruckschemaSpeichern.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.ToolTip2.SetToolTip(Me.btnDruckschemaSpeichern, "Druckschema speichern")
@@ -1131,14 +1131,14 @@ Partial Class frmDrucken5
         '
         'XPComboAZ
         '
-        Me.XPComboAZ.Appearance = galvolin.ui.XPCombo.enumComboAppearance.Flat
+        Me.XPComboAZ.Appearance = galvolin.ui.XPCombo.enumComboAppearance.Appearance_2D
         Me.XPComboAZ.BackColor = System.Drawing.Color.White
         Me.XPComboAZ.Location = New System.Drawing.Point(7, 39)
         Me.XPComboAZ.MultiSelect = True
         Me.XPComboAZ.Name = "XPComboAZ"
         Me.XPComboAZ.SelectedIndex = -1
         Me.XPComboAZ.Size = New System.Drawing.Size(134, 22)
-        Me.XPComboAZ.Style = galvolin.ui.XPCombo.enumComboStyle.DropDown
+        Me.XPComboAZ.Style = galvolin.ui.XPCombo.enumComboStyle.Dropdown_Kombinationsfeld
         Me.XPComboAZ.TabIndex = 35
         Me.XPComboAZ.Ziffernwahl = False
         Me.XPComboAZ.ZInit = True
@@ -1850,7 +1850,7 @@ Partial Class frmDrucken5
         Me.XpComfo1.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.XpComfo1.DropDownWidth = 300
         Me.XpComfo1.ErsterEintragLeer = True
-        Me.XpComfo1.FilterType = galvolin.ui.ComfoBoxFilterType.strEndsWith
+        Me.XpComfo1.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumnSubstring
         Me.XpComfo1.FlatStyle = System.Windows.Forms.FlatStyle.Standard
         Me.XpComfo1.IntegralHeight = False
         Me.XpComfo1.Location = New System.Drawing.Point(158, 281)
@@ -1922,7 +1922,7 @@ Partial Class frmDrucken5
         Me.cboRubrik.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboRubrik.DropDownWidth = 300
         Me.cboRubrik.ErsterEintragLeer = True
-        Me.cboRubrik.FilterType = galvolin.ui.ComfoBoxFilterType.strEndsWith
+        Me.cboRubrik.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumnSubstring
         Me.cboRubrik.FlatStyle = System.Windows.Forms.FlatStyle.Standard
         Me.cboRubrik.IntegralHeight = False
         Me.cboRubrik.Location = New System.Drawing.Point(158, 197)
@@ -1941,7 +1941,7 @@ Partial Class frmDrucken5
         Me.cboSchlagwort.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboSchlagwort.DropDownWidth = 300
         Me.cboSchlagwort.ErsterEintragLeer = True
-        Me.cboSchlagwort.FilterType = galvolin.ui.ComfoBoxFilterType.strEndsWith
+        Me.cboSchlagwort.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumnSubstring
         Me.cboSchlagwort.FlatStyle = System.Windows.Forms.FlatStyle.Standard
         Me.cboSchlagwort.IntegralHeight = False
         Me.cboSchlagwort.Location = New System.Drawing.Point(158, 169)
@@ -1959,7 +1959,7 @@ Partial Class frmDrucken5
         Me.cboBemerkung.BorderColor = System.Drawing.Color.FromArgb(CType(CType(142, Byte), Integer), CType(CType(150, Byte), Integer), CType(CType(153, Byte), Integer))
         Me.cboBemerkung.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboBemerkung.DropDownWidth = 300
-        Me.cboBemerkung.FilterType = galvolin.ui.ComfoBoxFilterType.strEndsWith
+        Me.cboBemerkung.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumnSubstring
         Me.cboBemerkung.FlatStyle = System.Windows.Forms.FlatStyle.Standard
         Me.cboBemerkung.IntegralHeight = False
         Me.cboBemerkung.Location = New System.Drawing.Point(158, 141)
@@ -2065,7 +2065,7 @@ Partial Class frmDrucken5
         'AktenNr
         '
         Me.AktenNr.AbgelegtZulaessig = True
-        Me.AktenNr.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.keinVorschlagGenerieren
+        Me.AktenNr.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.KeinVorschlag
         Me.AktenNr.AutomatischWeiter = True
         Me.AktenNr.BorderColor = System.Drawing.Color.FromArgb(CType(CType(142, Byte), Integer), CType(CType(150, Byte), Integer), CType(CType(153, Byte), Integer))
         Me.AktenNr.Location = New System.Drawing.Point(158, 58)
@@ -2107,7 +2107,7 @@ Partial Class frmDrucken5
         Me.XpComfo2.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.XpComfo2.DropDownWidth = 300
         Me.XpComfo2.ErsterEintragLeer = True
-        Me.XpComfo2.FilterType = galvolin.ui.ComfoBoxFilterType.strEndsWith
+        Me.XpComfo2.FilterType = galvolin.ui.ComfoBoxFilterType.FirstColumnSubstring
         Me.XpComfo2.FlatStyle = System.Windows.Forms.FlatStyle.Standard
         Me.XpComfo2.IntegralHeight = False
         Me.XpComfo2.Location = New System.Drawing.Point(418, 30)

@@ -186,8 +186,8 @@ Partial Friend Class frmEAkte
 
 
     'Schalter setzen, wenn Offen und Abgelegt Buttons AUf DialogResult = Ok gesetzt werden müssen
-    XPSAbschluss1.Button(XPSAbschluss.btnIds.btnOffen).DialogResult = System.Windows.Forms.DialogResult.OK
-    XPSAbschluss1.Button(XPSAbschluss.btnIds.Abbruch).DialogResult = System.Windows.Forms.DialogResult.Cancel
+    XPSAbschluss1.Button(XPSAbschluss.btnIds.idOK).DialogResult = System.Windows.Forms.DialogResult.OK
+    XPSAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch).DialogResult = System.Windows.Forms.DialogResult.Cancel
     '
     ' Forms zentrieren !!!
     ' 

@@ -292,7 +292,7 @@ Partial Class frmEAkte3
 		'AktennrControl1
 		'
 		Me.AktennrControl1.AbgelegtZulaessig = True
-		Me.AktennrControl1.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.Vorschlagsfrei
+		Me.AktennrControl1.AktenNrVorschlag = galvolin.stm.ui.AktenNrVorschlagEnum.KeinVorschlag
 		Me.AktennrControl1.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.AktennrControl1.LabelWidth = 100
 		Me.AktennrControl1.lLeseart = CType(127, galvolin.stm.clsAktenroutinen.raEnumlleseart)

@@ -151,7 +151,7 @@ Friend Class frmEAkte3
 
         ' With DialogResult set on the buttons, clicking them also closes a modal dialog with that
         ' result.
-        XPSAbschluss1.Button(XPSAbschluss.btnIds.btnOK).DialogResult = System.Windows.Forms.DialogResult.OK
+        XPSAbschluss1.Button(XPSAbschluss.btnIds.idOK).DialogResult = System.Windows.Forms.DialogResult.OK
         XPSAbschluss1.Button(XPSAbschluss.btnIds.btnAbbruch).DialogResult = System.Windows.Forms.DialogResult.Cancel
         panLine.Size = New System.Drawing.Size(Width - 2, 32)
         panLine.BackColor = System.Drawing.Color.DimGray

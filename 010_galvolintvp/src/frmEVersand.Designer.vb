@@ -379,7 +379,7 @@ Partial Class frmEVersand
         Me.btnDelAttachment.Name = "btnDelAttachment"
         Me.btnDelAttachment.Size = New System.Drawing.Size(25, 25)
         Me.btnDelAttachment.StandardButtonMitText = False
-        Me.btnDelAttachment.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Delete
+        Me.btnDelAttachment.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Loeschen
         Me.btnDelAttachment.TabIndex = 31
         Me.btnDelAttachment.TabStop = False
         Me.btnDelAttachment.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
@@ -394,7 +394,7 @@ Partial Class frmEVersand
         Me.btnAddAttachment.Name = "btnAddAttachment"
         Me.btnAddAttachment.Size = New System.Drawing.Size(25, 25)
         Me.btnAddAttachment.StandardButtonMitText = False
-        Me.btnAddAttachment.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Add
+        Me.btnAddAttachment.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Neu
         Me.btnAddAttachment.TabIndex = 30
         Me.btnAddAttachment.TabStop = False
         Me.btnAddAttachment.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText

@@ -190,7 +190,7 @@ Public Class yAKTE
                     AllgBemerkung = "Aktennummer existiert nicht!"
                 End If
             Else
-                oAkte = (New clsAktenroutinen() With {.AktenDLL_KeinenDatensatzLock = True}).getakte_net(vNewValue, clsAktenroutinen.raEnumlleseart.lesenALLES, True)
+                oAkte = (New clsAktenroutinen() With {.AktenDLL_KeinenDatensatzLock = True}).getakte_net(vNewValue, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, True)
             End If
 
             '12.1.06: Kein Lesen von Parametern, wenn die Akte gar nicht gefunden wird
