@@ -1512,7 +1512,7 @@ Partial Public Class EGVP
               Dim lDokumentDatum As Date
               ' The ID is the grid row index, so IDs follow grid order and can have gaps where
               ' rows are empty.
-              oDokument.Identifizierung.T_Identifizierung.ID = row.Index.ToString
+              oDokument.Identifizierung.get_T_Identifizierung.ID = row.Index.ToString
               oDokument.Beschreibung.Betreff = DirectCast(Me.grdDokumente.Rows(row.Index).Cells("Bemerkung").Value, String)
               ' An empty date or one that cannot be parsed leaves Date.MinValue.
               Date.TryParse(DirectCast(Me.grdDokumente.Rows(row.Index).Cells("Datum").Value, String), lDokumentDatum)

@@ -1006,7 +1006,7 @@ Partial Public Class EGVP3
                         If RARuntime.Instance.RAFileExist(GetFilePathFromFileNameOnCell(splitted(0))) Then
                             Dim newDocument As Dokument = .XDOMEA.XDOMEA_Daten.DokumentCollection.Add()
 
-                            With newDocument.Identifizierung.T_Identifizierung
+                            With newDocument.Identifizierung.get_T_Identifizierung
                                 ' The ID is the grid row index, so it is 0-based and has gaps
                                 ' where rows were skipped.
                                 .ID = row.Index.ToString()
@@ -1676,7 +1676,7 @@ Partial Public Class EGVP3
         If Not String.IsNullOrEmpty(CommandString) Then
             Dim docList As New List(Of clsEGVPDocument)
 
-            Dim cmdParams As Dictionary(Of String, String) = GetKeyValuePairsFromConcatenatedString(CommandString, ";"c)
+            Dim cmdParams As Dictionary(Of String, String) = GetKeyValuePairsFromConcatenatedString(CommandString, New Char() {";"c})
             Dim i As Int32
 
             If cmdParams.ContainsKey("Akte") Then

@@ -227,7 +227,7 @@ Partial Public Class Helper
                 End If
                 If sPath = "1" Then
                     ' GetPathExeRa is concatenated directly, so it must end with a path separator.
-                    Dim sProzess As String = Helper.GetPathExeRa + "Winexe\exe\" + "rmx.officestarter.exe"
+                    Dim sProzess As String = Helper.GetPathExeRa(False) + "Winexe\exe\" + "rmx.officestarter.exe"
                     If RARuntime.Instance.RAFileExist(sProzess) Then
                         Dim sArgs As String = "/outlookstart"
                         If oXPTrace.RADebugFlag Then oXPTrace.Monitor("ExecuteOutlook", "runProcess officestarter")

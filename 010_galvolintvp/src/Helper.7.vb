@@ -43,7 +43,7 @@ Partial Public Class Helper
                 ' and ii always holds the last used index.
                 ReDim BeteiligtenRS(BeteiligtenAuswahlt)
 
-                Dim Akte As AktenClass = oXPABTree.Akte
+                Dim Akte As stm.clsAkte = oXPABTree.Akte
 
                 Dim ii As Integer = 0
                 If oXPTrace.RADebugFlag Then
@@ -200,7 +200,7 @@ Partial Public Class Helper
                                 ' A topmost party with a different address but the same party
                                 ' type is treated as the represented party, and its subject
                                 ' data are used.
-                                If BeteiligtenRS(ii).iAdressNr() <> betChild.lAdressnummer() AndAlso bet.lBeteiligtenArt = betChild.lBeteiligtenArt Then
+                                If BeteiligtenRS(ii).iAdressNr <> betChild.lAdressnummer() AndAlso bet.lBeteiligtenArt = betChild.lBeteiligtenArt Then
                                     If oXPTrace.RADebugFlag Then
                                         oXPTrace.Monitor("LiesBeteiligte", "ALSO DOCH VERTRETER!!")
                                     End If

@@ -36,7 +36,7 @@ Public Class MailAcounts
 
       Dim rc As New List(Of AccountInfo)
       If akts IsNot Nothing Then
-        For Each e In akts
+        For Each e As Object In akts
           ' An exact type match is required. Plain component entries get wrapped so callers get an
           ' AccountInfo with its own Address and Active. Entries from the socket reply are already
           ' AccountInfo and are added as they are.
@@ -84,7 +84,7 @@ Public Class MailAcounts
 
     Dim rc As New List(Of AccountInfo)
     If akts IsNot Nothing Then
-			For Each e In akts
+			For Each e As Object In akts
         If e.GetType() Is GetType(EMailAccountInfo) Then
           rc.Add(New AccountInfo(e))
         Else

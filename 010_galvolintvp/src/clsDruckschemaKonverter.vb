@@ -41,8 +41,8 @@ Friend Class clsDruckschemaKonverter
             sIniFile = DruckschemaDatei()
             If File.Exists(sIniFile) = True Then
                 Dim sIniInhalt As String = File.ReadAllText(sIniFile, System.Text.Encoding.UTF8)
-                If Contains(sIniInhalt, "[druckschema word]") Then
-                    If Not Contains(sIniInhalt, "[druckschemata]") Then
+                If sIniInhalt.Contains("[druckschema word]") Then
+                    If Not sIniInhalt.Contains("[druckschemata]") Then
                         bKonvertErford = True
                     End If
                 End If

@@ -59,7 +59,7 @@ Public Class clsEmail
                     vsFile = Dir()
                 Loop
             Else
-                Dim oTrace As New XPTrace("clsEmail", DEBUG_CLASS)
+                Dim oTrace As New XPTrace("clsEmail", XPtraceAssemblyDebug.Textverarbeitung)
                 If oTrace.RADebugFlag(XPtraceSysDebug.FLAG_EXCEPTION) Then
                     oTrace.Monitor("EGVP", "GibTempUnterverz", "Fehler: " & i.ToString)
                 End If

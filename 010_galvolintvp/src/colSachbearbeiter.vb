@@ -394,7 +394,7 @@ Public Class colSachbearbeiter
         FileClose(file)
 
         'Aktuelle Zeit merken
-        mdtAktZeit = Timer
+        mdtAktZeit = DateAndTime.Timer
 
         ' mdtAktZeit was set just above, so the Exists calls below cannot start a nested reload.
         ' SBZeile is reused as a field, which is safe because Split has already been evaluated.
@@ -449,7 +449,7 @@ exit_sub:
     ''' </summary>
     Friend Function DatenAktualisieren() As Boolean
         If Len(msPath) > 0 Then
-            If Timer - mdtAktZeit > 60 Then
+            If DateAndTime.Timer - mdtAktZeit > 60 Then
                 If mdtGelesenAm <> FileDateTime(msPath) Then
                     lese_sachbearbeiter()
                 End If

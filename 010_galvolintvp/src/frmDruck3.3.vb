@@ -246,6 +246,33 @@ Partial Public Class frmDruck3
 			Call RARuntime.Instance.RAPutProfile(ksSchemaSection, ksSchemaKey_LastIndex, iAnzahl.ToString, sIniFileG)
 		End Sub
 
+		Private Function GetMaxUsedIndex() As Integer
+			Return CInt(Val(RARuntime.Instance.RAGetProfile(ksSchemaSection, ksSchemaKey_LastIndex, "0", sIniFileG)))
+		End Function
+
+		Private Function GetSchemaFromName(ByVal sBezeichnung As String) As DruckSchema
+			For Each oSchema As DruckSchema In oDruckschemata.Values
+				If oSchema.GetValue(DSchemawerte.Name, False) = sBezeichnung Then Return oSchema
+			Next
+			Return Nothing
+		End Function
+
+		''' <summary>
+		''' The individual scheme may always be changed, the shared ones only by an administrator.
+		''' </summary>
+		Private Function CanChangeValues() As Boolean
+			If oSchemaAktiv Is Nothing Then Return False
+			Return bIstVerwalter OrElse oSchemaAktiv.GetValue(DSchemawerte.Name, False) = ksSchemaIndividuell
+		End Function
+
+		''' <summary>
+		''' Only an administrator deletes or renames, and never the individual scheme.
+		''' </summary>
+		Private Function CanDeleteOrRename() As Boolean
+			If oSchemaAktiv Is Nothing Then Return False
+			Return bIstVerwalter AndAlso oSchemaAktiv.GetValue(DSchemawerte.Name, False) <> ksSchemaIndividuell
+		End Function
+
 		Private Sub PrinterProfilesMitLokalEinstellung(ByVal sPrinterTyp As String, ByVal sDruckschema As String, ByVal PrinterCombo As Control)
 			' The profile key is the printer type joined directly to the scheme name.
 			Dim sPrinter As String = RARuntime.Instance.RAGetProfile("PrinterProfiles", sPrinterTyp & sDruckschema, String.Empty, sIniFileL)

@@ -137,7 +137,7 @@ Partial Public Class frmDrucken2017
         End If
         ' The font is rebuilt because Font is immutable. The existing size is reinterpreted in
         ' pixels.
-        btnVerfuegung.Font = New Font(btnVerfuegung.Font.Name, btnVerfuegung.Font.Size, fStyle, GraphicsUnit.Pixel)
+        btnVerfuegung.Font = New System.Drawing.Font(btnVerfuegung.Font.Name, btnVerfuegung.Font.Size, fStyle, GraphicsUnit.Pixel)
     End Sub
 
 
@@ -150,7 +150,7 @@ Partial Public Class frmDrucken2017
         Else
             fStyle = FontStyle.Regular
         End If
-        btnNotiz.Font = New Font(btnNotiz.Font.Name, btnNotiz.Font.Size, fStyle, GraphicsUnit.Pixel)
+        btnNotiz.Font = New System.Drawing.Font(btnNotiz.Font.Name, btnNotiz.Font.Size, fStyle, GraphicsUnit.Pixel)
     End Sub
 
     Private Sub btnNotiz_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNotiz.Click

@@ -54,7 +54,7 @@ Partial Public Class frmDrucken2017
         miAnzahlSeiten = oDataPrint.iSeitenanzahl
         msAktennummer = oDataPrint.sAktennummer
         '1.Verwaltung für Speicheroptionen und Modis generieren
-        oDDSpWerteVerwaltung.Init(oDataDD)
+        oDDSpWerteVerwaltung.Init(oDataDD, String.Empty, False, String.Empty)
         '2.im Objekt die Postkörbe erfragen
         If oXPTrace.RADebugFlag Then oXPTrace.Monitor("ShowAndReturnData", "lies Postkorb-Liste")
         If oDataDD.iPostkorbIN > -1 Then

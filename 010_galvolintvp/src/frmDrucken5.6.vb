@@ -178,7 +178,7 @@ Partial Public Class frmDrucken5
         Dim notified As Boolean
 
         If oXPTrace.RADebugFlag AndAlso ChangePossible("RadChenged") Then
-            notified = oXPTrace.Monitor("Rad", c.Name, c.Checked.ToString, "time", Date.Now.ToLongTimeString)
+            oXPTrace.Monitor("Rad", c.Name, c.Checked.ToString, "time", Date.Now.ToLongTimeString)
         End If
     End Sub
 

@@ -214,7 +214,7 @@ Public Class yAKTE
 
                 ' Only the first opposing party is used. If there is none, the previous values
                 ' stay.
-                If .colAktenbeteiligte.get_CountBeteiligte(stm.RABeteiligtenArt.RA_GEGNER) > 0 Then
+                If .colAktenbeteiligte.CountBeteiligte(stm.RABeteiligtenArt.RA_GEGNER) > 0 Then
                     Beteiligte = .colAktenbeteiligte.LiefereBeteiligten(stm.RABeteiligtenArt.RA_GEGNER, 1)
                     If Not Beteiligte Is Nothing Then
                         GegnerAdresse = Format(Beteiligte.lAdressnummer, "")
@@ -224,7 +224,7 @@ Public Class yAKTE
                     End If
                 End If
 
-                If .colAktenbeteiligte.get_CountBeteiligte(stm.RABeteiligtenArt.RA_EIGENE_PARTEI) > 0 Then
+                If .colAktenbeteiligte.CountBeteiligte(stm.RABeteiligtenArt.RA_EIGENE_PARTEI) > 0 Then
                     Beteiligte = .colAktenbeteiligte.LiefereBeteiligten(stm.RABeteiligtenArt.RA_EIGENE_PARTEI, 1)
                     If Not Beteiligte Is Nothing Then
                         ' The own party's address number goes into GegnerAdresse2.
@@ -233,7 +233,7 @@ Public Class yAKTE
                 End If
 
 
-                If .colAktenbeteiligte.get_CountBeteiligte(stm.RABeteiligtenArt.INSTANZ) > 0 Then
+                If .colAktenbeteiligte.CountBeteiligte(stm.RABeteiligtenArt.INSTANZ) > 0 Then
                     Beteiligte = .colAktenbeteiligte.LiefereBeteiligten(stm.RABeteiligtenArt.INSTANZ, 1)
                     If Not Beteiligte Is Nothing Then
                         InstanzAdressse1 = Format(Beteiligte.lAdressnummer, "")
@@ -294,7 +294,7 @@ Public Class yAKTE
                 Dim iAnspechpartnerNr As Int32 = 0
                 '11.1.06: nur bei Mandanten mit eigenem Ansprechpartner wird auch ein Text nach MandantensbBriefanrede eingetragen
                 '              im anderen Fall bleibt es wie #1872 'nicht festgelegt")
-                If .colAktenbeteiligte.get_CountBeteiligte(stm.RABeteiligtenArt.MANDANT) > 0 Then
+                If .colAktenbeteiligte.CountBeteiligte(stm.RABeteiligtenArt.MANDANT) > 0 Then
                     Beteiligte = .colAktenbeteiligte.LiefereBeteiligten(stm.RABeteiligtenArt.MANDANT, 1)
                     If Not Beteiligte Is Nothing Then
                         MandantenAdresse = Format(Beteiligte.lAdressnummer, "")
@@ -311,7 +311,7 @@ Public Class yAKTE
                     MandantenSBStatus = 2
                 End If
                 AktenNummer = .lLaufendenummer
-                If .colAktenbeteiligte.get_CountBeteiligte(stm.RABeteiligtenArt.RECHTSSCHUTZS) > 0 Then
+                If .colAktenbeteiligte.CountBeteiligte(stm.RABeteiligtenArt.RECHTSSCHUTZS) > 0 Then
                     Beteiligte = .colAktenbeteiligte.LiefereBeteiligten(stm.RABeteiligtenArt.RECHTSSCHUTZS, 1)
                     If Not Beteiligte Is Nothing Then
                         RechtsschutzAdresse = Format(Beteiligte.lAdressnummer, "")

@@ -28,6 +28,9 @@ namespace galvolin.ui
 			set { _title = value; }
 		}
 
+		/// <summary>Sets the tool tip of the cell in row, column.</summary>
+		public void Set_CellToolTipText(int row, int column, string text) { this[column, row].ToolTipText = text; }
+
 		private bool _drawCellDividerH = true;
 		private bool _drawCellDividerV = true;
 		private string _formatString = "";
