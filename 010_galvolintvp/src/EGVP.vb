@@ -1239,6 +1239,13 @@ Partial Public Class EGVP
   ''' <summary>
   ''' Returns True at the first row with a file name, and False when the Name column is missing.
   ''' </summary>
+  ''' <summary>
+  ''' As in EGVP3, signing and writing the message is not migrated to .NET.
+  ''' </summary>
+  Private Function SignDocs() As Boolean
+    Throw New NotImplementedException("Migration unvollständig!")
+  End Function
+
   Private Function HasDocuments(ByRef grid As galvolin.ui.XPGrid) As Boolean
     Dim ret As Boolean
 

@@ -92,11 +92,11 @@ Partial Public Class frmDrucken2017
         ' This and the date handling below run whether the dialog was confirmed or cancelled, so
         ' the caller's beA fields and document date are written in both cases.
         If cmbBEAvon.SelectedItem IsNot Nothing Then
-            oDataPrint.beaAbsender = CType(cmbBEAvon.SelectedItem, Absender)
+            oDataPrint.beaAbsender = CType(cmbBEAvon.SelectedItem, Selvolio.beA.Export.Absender)
         End If
 
         If cmbBEAan.SelectedItem IsNot Nothing Then
-            oDataPrint.beaEmpfaenger = CType(cmbBEAan.SelectedItem, Empfaenger)
+            oDataPrint.beaEmpfaenger = CType(cmbBEAan.SelectedItem, Selvolio.beA.Export.Empfaenger)
             oDataPrint.beaEmpfaenger.EEB = chkEB.Checked
         End If
 
