@@ -23,3 +23,17 @@ Public Enum FileExistResult As Integer
     [False] = 0
     [True] = -1
 End Enum
+
+''' <summary>
+''' Switches of AufParameterAktiv for printing and the e-file. Their parameter numbers are not in
+''' the code that is here: they take 7, which AufParameterAktiv always answers with False, so
+''' print files may be saved, the e-file pool is used and vOffice takes the dialog way.
+''' </summary>
+Public Enum DRUCKPARAM As Integer
+    KeinDruckdateispeichern = 7
+    OfficeOnCallInternal = 7
+End Enum
+
+Public Enum EAKTEPARAM As Integer
+    EAkteDatenpoolNichtnutzen = 7
+End Enum
