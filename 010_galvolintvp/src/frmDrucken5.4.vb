@@ -73,7 +73,7 @@ Partial Public Class frmDrucken5
                         ND = New EGVPDocumentsItem()
                         ND.FilePath = EinzelDatei(0)
                         ND.Bemerkung = EinzelDatei(1)
-                        ND.Druckziel = Selvolio.Office.Druckdateien.DruckZiel.None
+                        ND.Druckziel = DruckZiel.None
                         Anlagedateien.Add(ND)
                     End If
                 Next
@@ -260,7 +260,7 @@ Partial Public Class frmDrucken5
         Dim sAktenzusatz As String
 
         'Farben für alle Kontextmenüs ab sofort !
-        Me.XpToolBar1.Button(BtnIds.YellowErase).BackColor = System.Drawing.Color.White
+        Me.XpToolBar1.Button(BtnIds.idOK).BackColor = System.Drawing.Color.White
 
         Me.ToolStripEinstellungen.BackColor = System.Drawing.Color.White
         Me.ToolStripEinstellungen.DropDown.BackColor = System.Drawing.Color.White
