@@ -430,7 +430,7 @@ Public Class clsBarcode
         Dim bar As Barcode128
         ErgaenzeGgfFuehrendeNull(Input)
         bar = New iTextSharp.text.pdf.Barcode128
-        bar.CodeType = Barcode.CODE128
+        bar.CodeType = iTextSharp.text.pdf.Barcode.CODE128
         bar.ChecksumText = True
         bar.GenerateChecksum = True
         bar.Code = Input

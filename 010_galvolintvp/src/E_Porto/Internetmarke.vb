@@ -1972,7 +1972,7 @@ Namespace E_Porto
               bErg = True
             End If
           Catch ex As Exception
-            RARuntime.Instance.RAMsgBoxEx("Protokollierung: " + ex.Message, "E-Porto - Fehler", vbOKOnly)
+            RARuntime.Instance.RAMsgBoxEx("Protokollierung: " + ex.Message, "E-Porto - Fehler", MessageBoxButtons.OK)
           Finally
             If sw IsNot Nothing Then
               sw.Close()
@@ -2225,7 +2225,7 @@ Namespace E_Porto
           sVorschauFrankierVermerk = oProxy.VorschauFrankiervermerk
         End If
       Catch ex As Exception
-        RARuntime.Instance.RAMsgBoxEx(ex.Message, "E-Porto - Fehler", vbOKOnly)
+        RARuntime.Instance.RAMsgBoxEx(ex.Message, "E-Porto - Fehler", MessageBoxButtons.OK)
       End Try
       Return sVorschauFrankierVermerk
     End Function
@@ -2249,7 +2249,7 @@ Namespace E_Porto
           sErg = oProxy.Frankiervermerk
         End If
       Catch ex As Exception
-        RARuntime.Instance.RAMsgBoxEx(ex.Message, "E-Porto - Fehler", vbOKOnly)
+        RARuntime.Instance.RAMsgBoxEx(ex.Message, "E-Porto - Fehler", MessageBoxButtons.OK)
       End Try
       Return sErg
     End Function
