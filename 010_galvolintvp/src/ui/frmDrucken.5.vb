@@ -285,7 +285,7 @@ Partial Public Class frmDrucken
                                     ' A tray that is not listed selects the first entry, and an
                                     ' empty list leaves the box as it was.
                                     If (From k In Me.PrinterCache(Me.cmbDruckerOriginal.Text).Trays
-                                        Where k.Value = wert).Count > 0 Then
+                                        Where k.Schachtname = wert).Count > 0 Then
                                         MeinControl.Text = wert
                                     ElseIf Me.cmbSchachtS1Original.Items.Count > 0 Then
                                         Me.cmbSchachtS1Original.SelectedIndex = 0
@@ -297,7 +297,7 @@ Partial Public Class frmDrucken
                                     bInit = True
                                 ElseIf MeinControl Is Me.cmbSchachtFolgeOriginal Then
                                     If (From k In Me.PrinterCache(Me.cmbDruckerOriginal.Text).Trays
-                                        Where k.Value = wert).Count > 0 Then
+                                        Where k.Schachtname = wert).Count > 0 Then
                                         MeinControl.Text = wert
                                     ElseIf Me.cmbSchachtFolgeOriginal.Items.Count > 0 Then
                                         Me.cmbSchachtFolgeOriginal.SelectedIndex = 0
@@ -309,7 +309,7 @@ Partial Public Class frmDrucken
                                     bInit = True
                                 ElseIf MeinControl Is Me.cmbSchachtS1Abschrift Then
                                     If (From k In Me.PrinterCache(Me.cmbDruckerAbschrift.Text).Trays
-                                        Where k.Value = wert).Count > 0 Then
+                                        Where k.Schachtname = wert).Count > 0 Then
                                         MeinControl.Text = wert
                                     ElseIf Me.cmbSchachtS1Abschrift.Items.Count > 0 Then
                                         Me.cmbSchachtS1Abschrift.SelectedIndex = 0
@@ -321,7 +321,7 @@ Partial Public Class frmDrucken
                                     bInit = True
                                 ElseIf MeinControl Is Me.cmbSchachtFolgeAbschrift Then
                                     If (From k In Me.PrinterCache(Me.cmbDruckerAbschrift.Text).Trays
-                                        Where k.Value = wert).Count > 0 Then
+                                        Where k.Schachtname = wert).Count > 0 Then
                                         MeinControl.Text = wert
                                     ElseIf Me.cmbSchachtFolgeAbschrift.Items.Count > 0 Then
                                         Me.cmbSchachtFolgeAbschrift.SelectedIndex = 0
@@ -333,7 +333,7 @@ Partial Public Class frmDrucken
                                     bInit = True
                                 ElseIf MeinControl Is Me.cmbSchachtS1LAbschrift Then
                                     If (From k In Me.PrinterCache(Me.cmbDruckerLAbschrift.Text).Trays
-                                        Where k.Value = wert).Count > 0 Then
+                                        Where k.Schachtname = wert).Count > 0 Then
                                         MeinControl.Text = wert
                                     ElseIf Me.cmbSchachtS1LAbschrift.Items.Count > 0 Then
                                         Me.cmbSchachtS1LAbschrift.SelectedIndex = 0
@@ -345,7 +345,7 @@ Partial Public Class frmDrucken
                                     bInit = True
                                 ElseIf MeinControl Is Me.cmbSchachtFolgeLAbschrift Then
                                     If (From k In Me.PrinterCache(Me.cmbDruckerLAbschrift.Text).Trays
-                                        Where k.Value = wert).Count > 0 Then
+                                        Where k.Schachtname = wert).Count > 0 Then
                                         MeinControl.Text = wert
                                     ElseIf Me.cmbSchachtFolgeLAbschrift.Items.Count > 0 Then
                                         Me.cmbSchachtFolgeLAbschrift.SelectedIndex = 0

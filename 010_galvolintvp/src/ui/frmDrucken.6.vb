@@ -220,7 +220,7 @@ Partial Class frmDrucken
     Private Sub chkOriginalDuplex_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkOriginalDuplex.CheckedChanged
         'Wenn iTVPrintMode 0=Original gewählt ist, haengen S1 und folge zusammen
         If Not bInit Then
-            If iTVPrintMode = enuMode.Original Then 'Original
+            If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then 'Original
                 If cmbSchachtS1Original.Text = cmbSchachtFolgeOriginal.Text Then
                     bInit = True
                     chkOriginalDuplexS1.Checked = chkOriginalDuplex.Checked
@@ -273,7 +273,7 @@ Partial Class frmDrucken
 
         'Wenn iTVPrintMode 0 = Original gewählt ist, haengen S1 und folge zusammen
         If Not bInit Then
-            If iTVPrintMode = enuMode.Original Then
+            If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                 If cmbSchachtS1Abschrift.Text = cmbSchachtFolgeAbschrift.Text Then
                     bInit = True
                     chkAbschriftDuplexS1.Checked = chkAbschriftDuplex.Checked
@@ -359,7 +359,7 @@ Partial Class frmDrucken
     Private Sub chkLAbschriftDuplex_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkLAbschriftDuplex.CheckedChanged
         'Wenn iTVPrintMode 0 = Original gewählt ist, haengen S1 und folge zusammen
         If Not bInit Then
-            If iTVPrintMode = enuMode.Original Then
+            If iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                 If cmbSchachtS1LAbschrift.Text = cmbSchachtFolgeLAbschrift.Text Then
                     bInit = True
                     chkLAbschriftDuplexS1.Checked = chkLAbschriftDuplex.Checked
@@ -566,7 +566,7 @@ Partial Class frmDrucken
             bInit = False
             ' In Original mode, first-page duplex can only be enabled when both trays match and
             ' the printer supports duplex. A change in either tray combo re-checks this.
-            If Me.iTVPrintMode = enuMode.Original Then
+            If Me.iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                 chkOriginalDuplexS1.Enabled = cmbSchachtS1Original.Text = cmbSchachtFolgeOriginal.Text And galvolin.common.out.Printer.Printer.IsDuplexPrinter(cmbDruckerOriginal.Text)
             End If
         End If
@@ -578,7 +578,7 @@ Partial Class frmDrucken
             Do While Not Helper.CboAutoVervollständigen(cmbSchachtFolgeOriginal, True)
             Loop
             bInit = False
-            If Me.iTVPrintMode = enuMode.Original Then
+            If Me.iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                 chkOriginalDuplexS1.Enabled = cmbSchachtS1Original.Text = cmbSchachtFolgeOriginal.Text And galvolin.common.out.Printer.Printer.IsDuplexPrinter(cmbDruckerOriginal.Text)
             End If
         End If
@@ -589,7 +589,7 @@ Partial Class frmDrucken
             Do While Not Helper.CboAutoVervollständigen(cmbSchachtS1Abschrift, True)
             Loop
             bInit = False
-            If Me.iTVPrintMode = enuMode.Original Then
+            If Me.iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                 chkAbschriftDuplexS1.Enabled = cmbSchachtS1Abschrift.Text = cmbSchachtFolgeAbschrift.Text And galvolin.common.out.Printer.Printer.IsDuplexPrinter(cmbDruckerAbschrift.Text)
             End If
         End If
@@ -601,7 +601,7 @@ Partial Class frmDrucken
             Do While Not Helper.CboAutoVervollständigen(cmbSchachtFolgeAbschrift, True)
             Loop
             bInit = False
-            If Me.iTVPrintMode = enuMode.Original Then
+            If Me.iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                 chkAbschriftDuplexS1.Enabled = cmbSchachtS1Abschrift.Text = cmbSchachtFolgeAbschrift.Text And galvolin.common.out.Printer.Printer.IsDuplexPrinter(cmbDruckerAbschrift.Text)
             End If
         End If
@@ -612,7 +612,7 @@ Partial Class frmDrucken
             Do While Not Helper.CboAutoVervollständigen(cmbSchachtS1LAbschrift, True)
             Loop
             bInit = False
-            If Me.iTVPrintMode = enuMode.Original Then
+            If Me.iTVPrintMode = TV_PrintMode.TV_PrintMode_Standard Then
                 chkLAbschriftDuplexS1.Enabled = cmbSchachtS1LAbschrift.Text = cmbSchachtFolgeLAbschrift.Text And galvolin.common.out.Printer.Printer.IsDuplexPrinter(cmbDruckerLAbschrift.Text)
             End If
         End If

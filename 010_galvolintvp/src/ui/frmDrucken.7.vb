@@ -30,7 +30,7 @@ Partial Public Class frmDrucken
             Do While Not Helper.CboAutoVervollständigen(cmbSchachtFolgeLAbschrift, True)
             Loop
             bInit = False
-            If iTVPrintMode = eTVPrintMode.GEdruck Then
+            If iTVPrintMode = TV_PrintMode.TV_PrintMode_SelvoLio Then
                 ' The first-page duplex option is offered only when first-page and following trays
                 ' match and the printer supports duplex.
                 chkLAbschriftDuplexS1.Enabled = (cmbSchachtS1LAbschrift.Text = cmbSchachtFolgeLAbschrift.Text) And Global.galvolin.common.out.Printer.Printer.IsDuplexPrinter(cmbDruckerLAbschrift.Text)

@@ -1859,7 +1859,7 @@ Partial Public Class frmEmail
 
         ' 2. Check PDF-Konversion
         If XpAnlPDF.Checked Then
-            Using oFileConvert As New FileConversion()
+            Using oFileConvert As New galvolin.common.out.FileConversion()
                 If AufParameterAktiv(20045, 0) Then
                     oFileConvert.PDFSpecification = PDFSpecification.None
                 End If
