@@ -18,6 +18,7 @@ Namespace Textbausteine
         ''' it.
         ''' </summary>
         ReadOnly Property TBSListCount() As Integer
+        ReadOnly Property TBSListe(ByVal iIndex As Integer) As clsTBSListe
 
     End Interface
 

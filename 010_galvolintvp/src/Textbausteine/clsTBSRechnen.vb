@@ -35,7 +35,7 @@ Namespace Textbausteine
         ''' <summary>
         ''' TBSList
         ''' </summary>
-        Public ReadOnly Property TBSListe(ByVal iIndex As Integer) As clsTBSListe
+        Public ReadOnly Property TBSListe(ByVal iIndex As Integer) As clsTBSListe Implements ITextbausteine.TBSListe
             Get
                 Dim oTBSListe As clsTBSListe = Nothing
                 ' An index at or above the count yields Nothing instead of throwing; a negative

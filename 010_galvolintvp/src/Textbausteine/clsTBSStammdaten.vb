@@ -12,7 +12,7 @@ Namespace Textbausteine
 
         Private oTBSListe As List(Of clsTBSListe) = Nothing
 
-        Public ReadOnly Property TBSListe(iIndex As Integer) As clsTBSListe
+        Public ReadOnly Property TBSListe(iIndex As Integer) As clsTBSListe Implements ITextbausteine.TBSListe
             Get
                 Dim oListe As clsTBSListe = Nothing
 

@@ -127,9 +127,9 @@ Public Class frmTextbausteine
         Dim i As Integer
         Dim liste As ListBox
 
-        Me.TabControl1.TabPages.Item(0).Text = iTBSListen.Item(0).Gruppe    'Objekt klonen?
+        Me.TabControl1.TabPages.Item(0).Text = iTBSListen.TBSListe(0).Gruppe    'Objekt klonen?
         For i = 0 To iTBSListen.TBSListCount - 2
-            Me.TabControl1.TabPages.Add(New TabPage(iTBSListen.Item(i + 1).Gruppe))
+            Me.TabControl1.TabPages.Add(New TabPage(iTBSListen.TBSListe(i + 1).Gruppe))
             liste = New ListBox
             Me.TabControl1.TabPages.Item(i + 1).Controls.Add(liste)
             With liste
@@ -150,7 +150,7 @@ Public Class frmTextbausteine
             ' Find searches nested pages and takes the first match. It throws if no list has the
             ' name.
             liste = CType(Me.TabControl1.Controls.Find("XpTBSListe" + i.ToString, True)(0), ListBox)
-            liste.DataSource = iTBSListen.Item(i)
+            liste.DataSource = iTBSListen.TBSListe(i)
             liste.DisplayMember = "Textbaustein"
             ' SelectedValue, which is passed to SelectionDone, is TBSName, while the text shown is
             ' Textbaustein.
