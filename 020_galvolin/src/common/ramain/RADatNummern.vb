@@ -15,6 +15,12 @@ Public Enum RAPdsFelder As Integer
     ADATLetzteConv = 0
 End Enum
 
+Public Enum RAFILE_EXIST As Integer
+    ''' <summary>RARuntime.RAFileExist gives CInt of a Boolean: 0 when the file is missing, -1 when it exists.</summary>
+    RA_FILE_NOT_EXIST = 0
+    RA_FILE_EXIST = -1
+End Enum
+
 Public Module RAStringKonstanten
     ''' <summary>Separator between the parameters of a program's command line: a space, the runtime's default fragment separator.</summary>
     Public Const RASTRING_TRENNER As Integer = 32
