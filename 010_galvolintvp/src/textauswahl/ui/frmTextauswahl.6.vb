@@ -253,7 +253,7 @@ Partial Friend Class frmTextauswahl
                 'prüfen auf Berechtigung "Aktenverfügug mit Vertrauensstellung",
                 'wenn Parameter 20365 aktiv
 
-                If Selvolio.Office.Controls.Helper.AufParameterAktiv(20365, 0) Then
+                If Helper.AufParameterAktiv(20365, 0) Then
                     Dim oVertrauen As AktenLesenMitVertrauensstellung
                     Dim sTitel As String
                     oVertrauen = New AktenLesenMitVertrauensstellung
@@ -274,7 +274,7 @@ Partial Friend Class frmTextauswahl
                         Else
                             sTitel = mksTitel
                         End If
-                        Selvolio.Office.Controls.Helper.ZeigeRAMsgBox(oVertrauen.ErrorMessageText, True, sTitel)
+                        Helper.ZeigeRAMsgBox(oVertrauen.ErrorMessageText, True, sTitel)
                         XpAktenNr_AuswahlErfolgt()
                         Exit Sub
                     End If
@@ -400,7 +400,7 @@ Partial Friend Class frmTextauswahl
                     oFrmSel.Icon = Me.Icon
                     oFrmSel.ShowDialog()
                 End Using
-                Selvolio.Office.Controls.Helper.WriteHwndForm(Me.Handle, "HWnd")
+                Helper.WriteHwndForm(Me.Handle, "HWnd")
 
                 If gblEintragsArt = "" Then
                     Return DateiZuNeuAnlegen
