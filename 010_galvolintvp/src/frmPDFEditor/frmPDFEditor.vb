@@ -4,8 +4,8 @@ Namespace frmPDFEditor
 Public Class frmPDFEditor
 
 
-    Private _DocMgrModel As DocMgrModel
-    Public Sub SetDocModel(ByVal DocMgrModel As DocMgrModel)
+    Private _DocMgrModel As elitxml.x08.DocMgrModel
+    Public Sub SetDocModel(ByVal DocMgrModel As elitxml.x08.DocMgrModel)
         _DocMgrModel = DocMgrModel
     End Sub
 

@@ -30,12 +30,12 @@ Public Class DokMgrModel
         End Set
     End Property
 
-    Private _DokumentenListe() As TVP_Dokumentliste_Eintrag
-    Public Property DokumentenListe() As TVP_Dokumentliste_Eintrag()
+    Private _DokumentenListe() As Global.galvolin.tvp.model.dokument.dokumentlisteEintrag
+    Public Property DokumentenListe() As Global.galvolin.tvp.model.dokument.dokumentlisteEintrag()
         Get
             Return _DokumentenListe
         End Get
-        Set(ByVal Value As TVP_Dokumentliste_Eintrag())
+        Set(ByVal Value As Global.galvolin.tvp.model.dokument.dokumentlisteEintrag())
             _DokumentenListe = Value
         End Set
     End Property

@@ -64,7 +64,7 @@ Public Class Document
 #End Region
 
 
-    Public Overloads Function append(ByVal element As ElitXMLDokumentenListeEintrag) As CollectionBase
+    Public Overloads Function append(ByVal element As Global.galvolin.tvp.model.dokument.dokumentlisteEintrag) As CollectionBase
         Return Nothing
     End Function
 End Class
