@@ -417,7 +417,7 @@ Namespace E_Porto
                 oXPTrace.Monitor("CheckForUpdates", "DownloadData done ok")
               End If
               sListenInfo = System.Text.Encoding.UTF8.GetString(arrListenInfoMuster)
-              If sListenInfo Is Nothing OrElse Not Contains(sListenInfo, "<addins>") Then
+              If sListenInfo Is Nothing OrElse Not Helper.Contains(sListenInfo, "<addins>") Then
                 ' Evtl. falsches Encoding
                 If oXPTrace.RADebugFlag Then
                   oXPTrace.Monitor("CheckForUpdates", "Encoding = Unicode?")
@@ -474,7 +474,7 @@ Namespace E_Porto
                 Catch ex As Exception
                   TraceErrorComplete(oXPTrace, "DownloadString", ex.Message, Err.Number)
                   sData = Nothing
-                  If Contains(ex.Message, "timeout") Then
+                  If Helper.Contains(ex.Message, "timeout") Then
                     SaveUpdateCheck(sUpdateLink)
                   End If
                 End Try
