@@ -15,6 +15,11 @@ Public Enum RAPdsFelder As Integer
     ADATLetzteConv = 0
 End Enum
 
+Public Enum RelativeDatafile As Integer
+    ''' <summary>Parameter 283: the version entry (e.g. a test marker such as "MK713t").</summary>
+    VersionGUID = 283
+End Enum
+
 Public Enum RAFILE_EXIST As Integer
     ''' <summary>RARuntime.RAFileExist gives CInt of a Boolean: 0 when the file is missing, -1 when it exists.</summary>
     RA_FILE_NOT_EXIST = 0
