@@ -2310,6 +2310,9 @@ Namespace E_Porto
     ''' <param name="sKey">Key als Param</param>
     ''' <returns>entschlüsselter Key</returns>
     ''' <remarks></remarks>
+    ''' <summary>The partner key of the postage service (Base64) is not part of the code: empty, the service refuses the signature.</summary>
+    Private Const CRYPTKEY_EPORTO As String = ""
+
     Private Function DeCryptKey(ByVal sKey As String) As String
       Return System.Text.Encoding.Default.GetString(System.Convert.FromBase64String(sKey))
     End Function
