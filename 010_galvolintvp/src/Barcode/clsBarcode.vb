@@ -426,6 +426,14 @@ Public Class clsBarcode
 
         Return tmp
     End Function
+    ''' <summary>The library draws with SkiaSharp: its bitmap as a System.Drawing bitmap (through PNG).</summary>
+    Private Shared Function ToBitmap(ByVal img As SkiaSharp.SKBitmap) As Bitmap
+        Using data As SkiaSharp.SKData = img.Encode(SkiaSharp.SKEncodedImageFormat.Png, 100), ms As New IO.MemoryStream(data.ToArray())
+            Using png As New Bitmap(ms)
+                Return New Bitmap(png)
+            End Using
+        End Using
+    End Function
     Public Shared Function BarCode128c_itextsharp(ByVal Input As String, ByVal height As Integer) As Bitmap
         Dim bar As Barcode128
         ErgaenzeGgfFuehrendeNull(Input)
@@ -438,7 +446,7 @@ Public Class clsBarcode
         Dim img = bar.CreateDrawingImage(Color.Black, Color.White)
         ' The library image is rescaled to a width based on the character count, not the symbol
         ' count, so module widths are not pixel-exact.
-        Dim bmp = New Bitmap(img, New Size(Input.Length * 11 + 2, height))
+        Dim bmp = New Bitmap(ToBitmap(img), New Size(Input.Length * 11 + 2, height))
 
         Return bmp
     End Function
@@ -453,7 +461,7 @@ Public Class clsBarcode
         bar.ChecksumText = True
         bar.GenerateChecksum = True
         bar.Code = Input
-        Dim tmp As Bitmap = New Bitmap(bar.CreateDrawingImage(Color.Black, Color.White))
+        Dim tmp As Bitmap = ToBitmap(bar.CreateDrawingImage(Color.Black, Color.White))
         Return tmp
     End Function
     ''' <summary>
