@@ -97,9 +97,11 @@ Namespace textauswahl
             Return dt.Select("MutterID = " & iMutterID.ToString, "iPosInEbene")
         End Function
 
+        ''' <summary>The row of an entry; sID is a tree node's name, the StructurID with a marker behind it or not.</summary>
         Private Shared Function GetRow(ByVal sID As String) As DataRow
-            If Struktur Is Nothing OrElse Not IsNumeric(sID) Then Return Nothing
-            Dim rows() As DataRow = Struktur.Select("StructurID = " & CInt(sID).ToString)
+            Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(If(sID, ""), "^\d+")
+            If Struktur Is Nothing OrElse Not m.Success Then Return Nothing
+            Dim rows() As DataRow = Struktur.Select("StructurID = " & m.Value)
             Return If(rows.Length > 0, rows(0), Nothing)
         End Function
 
@@ -210,11 +212,11 @@ Namespace textauswahl
         Friend Shared Sub WriteLastPosBenutzer(ByVal sID As String, ByVal iUser As Integer, ByVal oTabelle As DataTable)
             Dim dt As DataTable = If(oTabelle, clsBackendXML.Datenbank.Tables(TBL_LASTPOS))
             If dt Is Nothing Then Return
-            If Not dt.Columns.Contains("iUser") Then dt.Columns.Add("iUser", GetType(Integer))
+            If Not dt.Columns.Contains("iBenutzer") Then dt.Columns.Add("iBenutzer", GetType(Integer))
             If Not dt.Columns.Contains("StructurID") Then dt.Columns.Add("StructurID", GetType(Integer))
-            Dim rows() As DataRow = dt.Select("iUser = " & iUser.ToString)
+            Dim rows() As DataRow = dt.Select("iBenutzer = " & iUser.ToString)
             Dim row As DataRow = If(rows.Length > 0, rows(0), dt.NewRow())
-            row("iUser") = iUser
+            row("iBenutzer") = iUser
             row("StructurID") = GibItemWertInt(sID)
             If rows.Length = 0 Then dt.Rows.Add(row)
         End Sub
