@@ -376,6 +376,19 @@ Namespace saveword
     End If
   End Function   'private function getDDNrFromDocument
 
+  ''' <summary>
+  ''' The print file number to save under, as oWLL_GetDDNrFromDocument gives it ("D7\D3"): the one reserved already, else the
+  ''' next one drawn by the print file numbering of Selvolio.Office, which then stands reserved in sReserviert.
+  ''' </summary>
+  Private Function oWLL_GetNeueDruckdateiBezeichnung(ByRef sReserviert As String) As String
+    If Not String.IsNullOrEmpty(sReserviert) Then Return sReserviert
+    Dim sFilename As String = String.Empty, sShortFilename As String = String.Empty
+    Dim lDDNr As Integer, lBenutzer As Integer
+    Call New Selvolio.Office.Druckdateien.DruckdateiNummer().DDNummer_GetNextDD(sFilename, sShortFilename, lDDNr, lBenutzer)
+    sReserviert = oWLL_GetDDNrFromDocument(sFilename)
+    Return sReserviert
+  End Function
+
 
   Public Sub Init(ByVal oSaveDataInput As SpeichernParameter2017, ByVal sSammelakte As String, bAufrufArchivierung As Boolean, sGebührenBemerkung As String)
       'TEXTFELDER FÜLLEN ....
