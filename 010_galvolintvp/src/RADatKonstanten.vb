@@ -1,10 +1,12 @@
 ''' <summary>
 ''' Indexes of RARuntime.RADat that the word processing reads: 199 holds the key the customer
-''' number is made from (RAErzeuge_KdNr), 134 the licensed modules, 644 the feature monikers.
+''' number is made from (RAErzeuge_KdNr reads it as sDAT199), 644 the feature monikers (AufParameterAktiv
+''' looks for "W" there too). The index of the licensed modules is not in the code that is here: 0,
+''' which RADat reads as "", so the Essentials edition is taken from RAMAIN.INI alone.
 ''' </summary>
 Public Class RADatIndex
     Public Const BenaKeyNr As Integer = 199
-    Public Const LizenzModule As Integer = 134
+    Public Const LizenzModule As Integer = 0
     Public Const MonikerRabWorkflow As Integer = 644
 End Class
 
