@@ -19,14 +19,6 @@ Public Class RADatRLC
 End Class
 
 ''' <summary>
-''' Result of RARuntime.RAFileExist, the Boolean of FileExist as Integer.
-''' </summary>
-Public Enum FileExistResult As Integer
-    [False] = 0
-    [True] = -1
-End Enum
-
-''' <summary>
 ''' Switches of AufParameterAktiv for printing and the e-file. Their parameter numbers are not in
 ''' the code that is here: they take 7, which AufParameterAktiv always answers with False, so
 ''' print files may be saved, the e-file pool is used and vOffice takes the dialog way.

@@ -310,7 +310,7 @@ Public Class RAEBriefNeu
         If Me.WriteParamFile(sParamfile) Then
 
             Dim sAp As String = RARuntime.Instance.RAAddBackSlash(RARuntime.Instance.RAPlatz.sNETProgramDir) & "talrevik.business.apostfach.exe"
-            If Not RARuntime.Instance.RAFileExist(sAp) = FileExistResult.True Then
+            If Not RARuntime.Instance.RAFileExist(sAp) = RAFILE_EXIST.RA_FILE_EXIST Then
                 Return Nothing
             End If
 
