@@ -3,10 +3,10 @@ Namespace E_Porto
     ''' Test dialog of the e-postage requests (parameter 283 "MK713t"): shows the request text in
     ''' TextBox1 for editing; OK sends the edited text.
     ''' </summary>
-    Friend Class FormTest
+    Public Class FormTest
         Inherits Form
 
-        Friend WithEvents TextBox1 As New TextBox With {.Multiline = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .WordWrap = False}
+        Public WithEvents TextBox1 As New TextBox With {.Multiline = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .WordWrap = False}
         Private ReadOnly _buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .AutoSize = True}
         Private ReadOnly _ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
         Private ReadOnly _cancel As New Button With {.Text = "Abbrechen", .DialogResult = DialogResult.Cancel}
