@@ -173,10 +173,10 @@ Public Class frmEVersand
                                     ' grid with Auswahl set to True.
                                     Select Case VersandFuerMandantenRead(Convert.ToInt32(sAdress), sAktennummer, True)
                                         Case DocumentChannel.eMail : .Cells("Versandweg").Value = "EMail"
-                                        Case DocumentChannel.eMailCrypt : .Cells("Versandweg").Value = "EBrief"
-                                        Case DocumentChannel.RedBoxEGVP : .Cells("Versandweg").Value = "EBrief"
-                                        Case DocumentChannel.Webakte : .Cells("Versandweg").Value = "Webakte"
-                                        Case DocumentChannel.GoMandantenApp : .Cells("Versandweg").Value = "Go App"
+                                        Case DocumentChannel.ELetter : .Cells("Versandweg").Value = "EBrief"
+                                        Case DocumentChannel.ELetterDecrypted : .Cells("Versandweg").Value = "EBrief"
+                                        Case DocumentChannel.WebFile : .Cells("Versandweg").Value = "Webakte"
+                                        Case DocumentChannel.GoApp : .Cells("Versandweg").Value = "Go App"
                                         Case Else : .Visible = False
                                     End Select
                                     .Cells("Adresse").Value = sAdress
@@ -206,10 +206,10 @@ Public Class frmEVersand
                                     With row2
                                         Select Case VersandFuerMandantenRead(Convert.ToInt32(sAdress), sAktennummer, True)
                                             Case DocumentChannel.eMail : .Cells("Versandweg").Value = "EMail"
-                                            Case DocumentChannel.eMailCrypt : .Cells("Versandweg").Value = "EBrief"
-                                            Case DocumentChannel.RedBoxEGVP : .Cells("Versandweg").Value = "EBrief"
-                                            Case DocumentChannel.Webakte : .Cells("Versandweg").Value = "Webakte"
-                                            Case DocumentChannel.GoMandantenApp : .Cells("Versandweg").Value = "Go App"
+                                            Case DocumentChannel.ELetter : .Cells("Versandweg").Value = "EBrief"
+                                            Case DocumentChannel.ELetterDecrypted : .Cells("Versandweg").Value = "EBrief"
+                                            Case DocumentChannel.WebFile : .Cells("Versandweg").Value = "Webakte"
+                                            Case DocumentChannel.GoApp : .Cells("Versandweg").Value = "Go App"
                                             Case Else : .Visible = False
                                         End Select
                                         .Cells("Adresse").Value = sAdress
@@ -240,10 +240,10 @@ Public Class frmEVersand
                             With row
                                 Select Case VersandFuerMandantenRead(Convert.ToInt32(sAdress), sAktennummer, True)
                                     Case DocumentChannel.eMail : .Cells("Versandweg").Value = "EMail"
-                                    Case DocumentChannel.eMailCrypt : .Cells("Versandweg").Value = "EBrief"
-                                    Case DocumentChannel.RedBoxEGVP : .Cells("Versandweg").Value = "EBrief"
-                                    Case DocumentChannel.Webakte : .Cells("Versandweg").Value = "Webakte"
-                                    Case DocumentChannel.GoMandantenApp : .Cells("Versandweg").Value = "Go App"
+                                    Case DocumentChannel.ELetter : .Cells("Versandweg").Value = "EBrief"
+                                    Case DocumentChannel.ELetterDecrypted : .Cells("Versandweg").Value = "EBrief"
+                                    Case DocumentChannel.WebFile : .Cells("Versandweg").Value = "Webakte"
+                                    Case DocumentChannel.GoApp : .Cells("Versandweg").Value = "Go App"
                                     Case Else : .Visible = False
                                 End Select
                                 .Cells("Adresse").Value = sAdress
@@ -270,10 +270,10 @@ Public Class frmEVersand
                         With row
                             Select Case VersandFuerMandantenRead(Convert.ToInt32(sAdress), sAktennummer, True)
                                 Case DocumentChannel.eMail : .Cells("Versandweg").Value = "EMail"
-                                Case DocumentChannel.eMailCrypt : .Cells("Versandweg").Value = "EBrief"
-                                Case DocumentChannel.RedBoxEGVP : .Cells("Versandweg").Value = "EBrief"
-                                Case DocumentChannel.Webakte : .Cells("Versandweg").Value = "Webakte"
-                                Case DocumentChannel.GoMandantenApp : .Cells("Versandweg").Value = "Go App"
+                                Case DocumentChannel.ELetter : .Cells("Versandweg").Value = "EBrief"
+                                Case DocumentChannel.ELetterDecrypted : .Cells("Versandweg").Value = "EBrief"
+                                Case DocumentChannel.WebFile : .Cells("Versandweg").Value = "Webakte"
+                                Case DocumentChannel.GoApp : .Cells("Versandweg").Value = "Go App"
                                 Case Else : .Visible = False
                             End Select
                             .Cells("Adresse").Value = sAdress
@@ -675,21 +675,21 @@ Public Class frmEVersand
     ''' </summary>
     Private Function GetVersandweg(ByVal iChannel As DocumentChannel) As String
         Dim result As String = String.Empty
-        If (iChannel And DocumentChannel.RedBoxEGVP) = DocumentChannel.RedBoxEGVP Then
-            If (iChannel And DocumentChannel.GoMandantenApp) = DocumentChannel.GoMandantenApp Then
+        If (iChannel And DocumentChannel.ELetterDecrypted) = DocumentChannel.ELetterDecrypted Then
+            If (iChannel And DocumentChannel.GoApp) = DocumentChannel.GoApp Then
                 result = "Go Mandant App (E-Brief)"
             Else
                 result = "E-Brief"
             End If
-        ElseIf (iChannel And DocumentChannel.eMailCrypt) = DocumentChannel.eMailCrypt Then
+        ElseIf (iChannel And DocumentChannel.ELetter) = DocumentChannel.ELetter Then
             result = "E-Brief verschlüsselt"
         ElseIf (iChannel And DocumentChannel.eMail) = DocumentChannel.eMail Then
-            If (iChannel And DocumentChannel.GoMandantenApp) = DocumentChannel.GoMandantenApp Then
+            If (iChannel And DocumentChannel.GoApp) = DocumentChannel.GoApp Then
                 result = "Go Mandant App (E-Mail)"
             Else
                 result = "E-Mail"
             End If
-        ElseIf (iChannel And DocumentChannel.Webakte) = DocumentChannel.Webakte Then
+        ElseIf (iChannel And DocumentChannel.WebFile) = DocumentChannel.WebFile Then
             result = "WebAkte"
         End If
         Return result
@@ -719,24 +719,24 @@ Public Class frmEVersand
                 End If
                 ' Clears the Snailmail bit. The And test followed by Xor leaves all other bits
                 ' unchanged.
-                If (retch And DocumentChannel.Snailmail) = DocumentChannel.Snailmail Then retch = retch Xor DocumentChannel.Snailmail
+                If (retch And DocumentChannel.Printer) = DocumentChannel.Printer Then retch = retch Xor DocumentChannel.Printer
                 ' Order of precedence: GoMandantenApp, then Webakte, then RedBoxEGVP, then
                 ' eMailCrypt. Each branch except Webakte reduces retch to that single flag.
                 ' Webakte keeps the full value when bWebAkte is True and gives 0 otherwise. Plain
                 ' eMail is left as read.
-                If (retch And DocumentChannel.GoMandantenApp) = DocumentChannel.GoMandantenApp Then
+                If (retch And DocumentChannel.GoApp) = DocumentChannel.GoApp Then
                     'Mandantenapp
                     If mXPTrace.RADebugFlag Then Me.mXPTrace.Monitor("EVersMandtn", "Go Mandant App")
-                    retch = DocumentChannel.GoMandantenApp
-                ElseIf (retch And DocumentChannel.Webakte) = DocumentChannel.Webakte Then
+                    retch = DocumentChannel.GoApp
+                ElseIf (retch And DocumentChannel.WebFile) = DocumentChannel.WebFile Then
                     'eVersand nicht via WebAkte
                     If Not bWebAkte Then retch = 0
-                ElseIf (retch And DocumentChannel.RedBoxEGVP) = DocumentChannel.RedBoxEGVP Then
+                ElseIf (retch And DocumentChannel.ELetterDecrypted) = DocumentChannel.ELetterDecrypted Then
                     ' eEB
-                    retch = DocumentChannel.RedBoxEGVP
-                ElseIf (retch And DocumentChannel.eMailCrypt) = DocumentChannel.eMailCrypt Then
+                    retch = DocumentChannel.ELetterDecrypted
+                ElseIf (retch And DocumentChannel.ELetter) = DocumentChannel.ELetter Then
                     ' Verschlüsselte eMail
-                    retch = DocumentChannel.eMailCrypt
+                    retch = DocumentChannel.ELetter
                 End If
             Else
                 retch = 0
