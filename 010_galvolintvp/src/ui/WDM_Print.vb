@@ -222,24 +222,24 @@ Class WDM_Print
     Private Function GetPrintableType(ByVal WDMVar As WDMDatenClass) As String
         GetPrintableType = String.Empty
         If WDMVar IsNot Nothing Then
-            ' VarTyp values not listed here leave the type column empty. Currency and numeric
-            ' share "Betrag", and both date kinds share "Datum".
+            ' VarTyp values not listed here leave the type column empty. The amount type
+            ' is "Betrag", and both date kinds share "Datum".
             Select Case WDMVar.VarTyp
-                Case VARTYPES.cvInaktiv
+                Case VARTYPES.VAR_UNDEFINED
                     GetPrintableType = "nicht definiert"
-                Case VARTYPES.cvText
+                Case VARTYPES.VAR_TEXT
                     GetPrintableType = "Text"
-                Case VARTYPES.cvMehrzeiligerText
+                Case VARTYPES.VAR_TEXT_MULTILINE
                     GetPrintableType = "mehrz. Text"
-                Case VARTYPES.cvCurrency, VARTYPES.cvNumeric
+                Case VARTYPES.VAR_BETRAG
                     GetPrintableType = "Betrag"
-                Case VARTYPES.cvStichtag, VARTYPES.cvDate
+                Case VARTYPES.VAR_DATUM4, VARTYPES.VAR_DATUM
                     GetPrintableType = "Datum"
-                Case VARTYPES.cvJaNein
+                Case VARTYPES.VAR_CHECKBOX
                     GetPrintableType = "Ja/Nein-Checkbox"
-                Case VARTYPES.cvAdressnummer
+                Case VARTYPES.VAR_ADRESSE
                     GetPrintableType = "Adressnummer"
-                Case VARTYPES.cvBedingung
+                Case VARTYPES.VAR_IFBEDINGUNG
                     GetPrintableType = "Bedingung"
             End Select
         End If
