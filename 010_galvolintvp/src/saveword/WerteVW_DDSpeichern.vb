@@ -583,8 +583,8 @@ Namespace saveword
       'iNr   GGF Vertreteradresse
       Dim iNr As Integer = -1
       'gleich voreinstellen
-      cboAbsenderEmpfaenger.DefaultEingangAusgangMode = AbsenderEmpfaenger.EingangAusgangKombiModi.Empfaenger
-      cboAbsenderEmpfaenger.EingangAusgangModi = AbsenderEmpfaenger.EingangAusgangKombiModi.Empfaenger
+      cboAbsenderEmpfaenger.DefaultEingangAusgangMode = AbsenderEmpfaenger.EingangAusgangKombiModi.Ausgang
+      cboAbsenderEmpfaenger.EingangAusgangModi = AbsenderEmpfaenger.EingangAusgangKombiModi.Ausgang
 
       If Not String.IsNullOrEmpty(oSaveData.sAktennummer) AndAlso cboAbsenderEmpfaenger.Akte <> oSaveData.sAktennummer Then
         If oXPTrace.RADebugFlag() Then

@@ -281,7 +281,7 @@ Partial Class frmAktenInfoSpeichern
         Me.cboAbsenderEmpfaenger.DefaultEingangAusgangMode = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.SelectionMode
         Me.cboAbsenderEmpfaenger.DefaultEmpfaengerArt = galvolin.bu.dms.EmpfaengerArt.Keine
         Me.cboAbsenderEmpfaenger.DoNotCallDoEvents = False
-        Me.cboAbsenderEmpfaenger.EingangAusgangModi = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.AllesModi
+        Me.cboAbsenderEmpfaenger.EingangAusgangModi = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Eingang Or galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Ausgang Or galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Keine
         Me.cboAbsenderEmpfaenger.ItemHeight = 15
         Me.cboAbsenderEmpfaenger.ListIndex = -1
         Me.cboAbsenderEmpfaenger.Location = New System.Drawing.Point(158, 95)
