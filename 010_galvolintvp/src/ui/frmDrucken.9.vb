@@ -420,7 +420,7 @@ Partial Public Class frmDrucken
                             ' Only the exact value BeaSafe gets the "WebAkte" placeholder, which
                             ' keeps such a recipient in the list without a mail address. Combined
                             ' flags do not.
-                            If iRecipient = DocumentChannel.BeaSafe AndAlso String.IsNullOrEmpty(sEmail) Then
+                            If iRecipient = DocumentChannel.WebFile AndAlso String.IsNullOrEmpty(sEmail) Then
                                 sEmail = "WebAkte"
                             End If
 
@@ -461,25 +461,25 @@ Partial Public Class frmDrucken
         GetVersandweg = String.Empty
         ' Ebox is tested before EboxEncrypted and Email, and BeaSafe last. The App flag only
         ' changes the label for Ebox and Email. Zero or any other value gives an empty string.
-        If (iChannel And DocumentChannel.Ebox) = DocumentChannel.Ebox Then
-            If (iChannel And DocumentChannel.App) = DocumentChannel.App Then
+        If (iChannel And DocumentChannel.ELetter) = DocumentChannel.ELetter Then
+            If (iChannel And DocumentChannel.GoApp) = DocumentChannel.GoApp Then
                 GetVersandweg = "Go Mandant App (E-Brief)"
             Else
                 GetVersandweg = "E-Brief"
             End If
 
-        ElseIf (iChannel And DocumentChannel.EboxEncrypted) = DocumentChannel.EboxEncrypted Then
+        ElseIf (iChannel And DocumentChannel.ELetterDecrypted) = DocumentChannel.ELetterDecrypted Then
 
             GetVersandweg = "E-Brief verschlüsselt"
         ElseIf (iChannel And DocumentChannel.Email) = DocumentChannel.Email Then
-            If (iChannel And DocumentChannel.App) = DocumentChannel.App Then
+            If (iChannel And DocumentChannel.GoApp) = DocumentChannel.GoApp Then
                 GetVersandweg = "Go Mandant App (E-Mail)"
             Else
                 GetVersandweg = "E-Mail"
 
 
             End If
-        ElseIf (iChannel And DocumentChannel.BeaSafe) = DocumentChannel.BeaSafe Then
+        ElseIf (iChannel And DocumentChannel.WebFile) = DocumentChannel.WebFile Then
             GetVersandweg = "WebAkte"
         End If
     End Function
@@ -504,15 +504,15 @@ Partial Public Class frmDrucken
 
                 ' Xor runs only after the Print bit is confirmed set, so it clears that bit and
                 ' leaves the other bits unchanged.
-                If (iSettings And DocumentChannel.Print) = DocumentChannel.Print Then
+                If (iSettings And DocumentChannel.Printer) = DocumentChannel.Printer Then
                     'Drucken nicht an
-                    iSettings = iSettings Xor DocumentChannel.Print
+                    iSettings = iSettings Xor DocumentChannel.Printer
                 End If
-                If (iSettings And DocumentChannel.App) = DocumentChannel.App Then
+                If (iSettings And DocumentChannel.GoApp) = DocumentChannel.GoApp Then
                     If oXPTrace.RADebugFlag Then oXPTrace.Monitor("EVersMandtn", "Go Mandant App")
 
 
-                ElseIf (iSettings And DocumentChannel.BeaSafe) = DocumentChannel.BeaSafe Then
+                ElseIf (iSettings And DocumentChannel.WebFile) = DocumentChannel.WebFile Then
                     ' BeaSafe without App is dropped when bWebAkte is False. GetEmailAdressen
                     ' always passes True.
                     If Not (bWebAkte) Then
@@ -549,10 +549,10 @@ Partial Public Class frmDrucken
             optEBrief3.Checked = True
 
 
-        ElseIf (iChannels And DocumentChannel.EboxEncrypted) = DocumentChannel.EboxEncrypted Then
+        ElseIf (iChannels And DocumentChannel.ELetterDecrypted) = DocumentChannel.ELetterDecrypted Then
             optEBrief2.Checked = True
 
-        ElseIf (iChannels And DocumentChannel.Ebox) = DocumentChannel.Ebox Then
+        ElseIf (iChannels And DocumentChannel.ELetter) = DocumentChannel.ELetter Then
             optEBrief1.Checked = True
 
         Else
