@@ -1703,14 +1703,14 @@ goon:
 
     Private Sub optEnde_Click(sender As Object, e As EventArgs) _
         Handles optEnde.Click
-        If cmdNext <> XPSAbschluss.btnIds.Leer Then
+        If cmdNext <> Nothing Then
             If IsRMMobilBox() Then
                 CType(XpsAbschluss1.Button(cmdNext), Button).Enabled = False
             Else
                 CType(XpsAbschluss1.Button(cmdNext), Button).Enabled = optEnde.Enabled
             End If
         End If
-        If IsKurzbriefeSpeichern() AndAlso cmdNext = XPSAbschluss.btnIds.Leer Then
+        If IsKurzbriefeSpeichern() AndAlso cmdNext = Nothing Then
             If mbPapierlosesBuero Then
                 XpsAbschluss1.CheckBoxEAkteVisible = False
                 XpsAbschluss1.CheckBoxDruckenVisible = False

@@ -25,9 +25,9 @@ Partial Public Class frmKurzbriefMandant
 
         Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
 
-        ' Everything below runs only while the AufZuKommi button is enabled. Otherwise the dialog
+        ' Everything below runs only while the OK button is enabled. Otherwise the dialog
         ' stays open and nothing is saved.
-        If XpsAbschluss1.Button(XPSAbschluss.btnIds.AufZuKommi).Enabled = True Then  'Button-Enabled bezieht sich auf Qualitätstest (frmKurzbrief.vb)!!!!!!!!!!!!
+        If XpsAbschluss1.Button(galvolin.ui.XPSAbschluss.btnIds.idOK).Enabled = True Then  'Button-Enabled bezieht sich auf Qualitätstest (frmKurzbrief.vb)!!!!!!!!!!!!
             If oXPTrace.RADebugFlag() Then
                 oXPTrace.Monitor("XpsAbschl1_OKClick", "OK ausführen...")
             End If
