@@ -229,10 +229,10 @@ Friend Class DruckschemenVerwaltung
 	Public Overloads Function NeuesSchema(ByVal oSchema As DruckSchema) As Boolean
 		Dim bOK As Boolean = True
 		Dim index As Integer = oSchema.ID
-		' Schemes added here are keyed by this fixed prefix plus the ID, so a second scheme
-		' with the same ID makes Add throw; that is traced, False is returned and nothing is
+		' Schemes are keyed by their name, as FuelleListe lists them and LoescheSchema removes them, so a
+		' second scheme of the same name makes Add throw; that is traced, False is returned and nothing is
 		' written.
-		Dim sKey As String = "noiyeßShämaa" & index.ToString
+		Dim sKey As String = oSchema.GetValue(DSchemawerte.Name, False)
 		Try
 			oDruckschemata.Add(sKey, oSchema)
 		Catch ex As Exception
