@@ -140,7 +140,7 @@ Partial Public Class frmDrucken2017
             .SetValueInit(DSchemawerte.Original_DuplexE, chkOriginalDuplexS1.Checked)
             .SetValueInit(DSchemawerte.Original_DuplexF, chkOriginalDuplexF.Checked)
             '#8113
-            .SetValueInit(DSchemawerte.Original_Signatur, PictureButtonIsChecked(btnSignO))
+            .SetValueInit(DSchemawerte.Original_MitSignet, PictureButtonIsChecked(btnSignO))
 
             'Druckereinstellung: Abschrift/beglaubigte Abschrift
             .SetValueInit(DSchemawerte.Abschrift_Drucker, cmbDruckerAbschrift.Text)
@@ -152,7 +152,7 @@ Partial Public Class frmDrucken2017
             .SetValueInit(DSchemawerte.Abschrift_DuplexF, chkAbschriftDuplexF.Checked)
 
             '#8113
-            .SetValueInit(DSchemawerte.Abschrift_Signatur, PictureButtonIsChecked(btnSignA))
+            .SetValueInit(DSchemawerte.Abschrift_MitSignet, PictureButtonIsChecked(btnSignA))
 
             'Druckereinstellung: Ohne Logo (#7037 10.12.2014)
             .SetValueInit(DSchemawerte.LA_Drucker, cmbDruckerLAbschrift.Text)
@@ -163,7 +163,7 @@ Partial Public Class frmDrucken2017
             .SetValueInit(DSchemawerte.LA_DuplexE, chkLAbschriftDuplexS1.Checked)
             .SetValueInit(DSchemawerte.LA_DuplexF, chkLAbschriftDuplexF.Checked)
             '#8113
-            .SetValueInit(DSchemawerte.LA_Signatur, PictureButtonIsChecked(btnSignLA))
+            .SetValueInit(DSchemawerte.LA_MitSignet, PictureButtonIsChecked(btnSignLA))
 
             .SetValueInit(DSchemawerte.LA_Markierung, PictureButtonIsChecked(btnMarkLA))
 
