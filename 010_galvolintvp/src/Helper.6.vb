@@ -184,7 +184,7 @@ Partial Public Class Helper
                                             If oXPTrace.RADebugFlag() Then oXPTrace.Monitor("GetEAkteDokument", "lösche Eintrag")
                                             ' Delete may only mark the record; FinalDelete follows
                                             ' only when Deleted reports that mark.
-                                            If oDMSnachher.Delete(bu.dms.Data.DMSDocument.DeleteMode.Standard, False) Then
+                                            If oDMSnachher.Delete(bu.dms.Data.DMSDocument.DeleteMode.Archivieren, False) Then
                                                 lEinAkteDel = lEinAkteDel + 1
                                                 If oDMSnachher.Deleted Then
                                                     oDMSnachher.FinalDelete()

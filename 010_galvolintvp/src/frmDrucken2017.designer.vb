@@ -2429,10 +2429,10 @@ Partial Class frmDrucken2017
         Me.cboAbsenderEmpfaenger.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.cboAbsenderEmpfaenger.BackColor = System.Drawing.SystemColors.Control
-        Me.cboAbsenderEmpfaenger.DefaultEingangAusgangMode = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.KeinBeteiligter
+        Me.cboAbsenderEmpfaenger.DefaultEingangAusgangMode = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Keine
         Me.cboAbsenderEmpfaenger.DefaultEmpfaengerArt = (CType(-1, galvolin.bu.dms.EmpfaengerArt))
         Me.cboAbsenderEmpfaenger.DoNotCallDoEvents = False
-        Me.cboAbsenderEmpfaenger.EingangAusgangModi = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Alle
+        Me.cboAbsenderEmpfaenger.EingangAusgangModi = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Eingang Or galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Ausgang
         Me.cboAbsenderEmpfaenger.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cboAbsenderEmpfaenger.ItemHeight = 20
         Me.cboAbsenderEmpfaenger.ListIndex = -1

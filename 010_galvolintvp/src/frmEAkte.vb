@@ -445,13 +445,13 @@ Partial Friend Class frmEAkte
           ' wurde der Pfad der elektronischen Akte ausgewählt, lokale Sperre aufheben
           If mEAkteDocumentFields.Dateiname.ToLower.EndsWith(".msg") Then
             selectedDoc.FullName =
-                    dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.TextvPDFDocument)
+                    dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.PDF)
           Else
             selectedDoc.FullName =
-                    dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.OutputCopy)
+                    dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.OrgFileCopy)
           End If
         Else
-          selectedDoc.FullName = dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.TextvPDFDocument)
+          selectedDoc.FullName = dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.PDF)
         End If
 
         selectedDoc.Bezeichnung = mEAkteDocumentFields.Bemerkung

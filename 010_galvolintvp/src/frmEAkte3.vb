@@ -517,13 +517,13 @@ Friend Class frmEAkte3
                     ' requested.
                     If mEAkteDocumentFields.Dateiname.ToLower.EndsWith(".msg") = True Then
                         Dim sOrgFile As String
-                        sOrgFile = oDMS.GetDMSFile(DMSDocument.FileCopyType.CheckoutFileForViewing)
+                        sOrgFile = oDMS.GetDMSFile(DMSDocument.FileCopyType.OrgFileCopy)
                         oEGVP.FullName = sOrgFile
                     Else
-                        oEGVP.FullName = oDMS.GetDMSFile(DMSDocument.FileCopyType.CheckoutPDFForViewing)
+                        oEGVP.FullName = oDMS.GetDMSFile(DMSDocument.FileCopyType.PDF)
                     End If
                 Else
-                    oEGVP.FullName = oDMS.GetDMSFile(DMSDocument.FileCopyType.CheckoutFileForViewing)
+                    oEGVP.FullName = oDMS.GetDMSFile(DMSDocument.FileCopyType.OrgFileCopy)
                 End If
 
                 oEGVP.Bezeichnung = oDMS.Bemerkung
