@@ -94,7 +94,7 @@ Public Class AktenLesenMitVertrauensstellung
                 Using DMSDb As DataSources.DMSDocumentDataSourceBase = DataSources.DMSDocumentDataSourceBase.CreateNewDefaultDataSource()
                     If DMSDb.SupportsVertrauensStellung Then
                         Using DMSDocumentList As New DMSDocumentList(DMSDb)
-                            If DMSDocumentList.QueryDocuments(Dateiname) > 0 Then
+                            If DMSDocumentList.QueryDocuments(Nothing, Nothing, Dateiname) > 0 Then
                                 For Each DMSDocument As DMSDocumentFields In DMSDocumentList
                                     If DMSDocument.HasVertrauensStellung Then
                                         ' One locked document the user is not part of decides

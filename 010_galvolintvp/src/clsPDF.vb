@@ -125,7 +125,7 @@ Public Class clsPDF
         ' every case.
         Try
             dl = New DMSDocumentList
-            dl.QueryDocuments(, , vsPfad)
+            dl.QueryDocuments(Nothing, Nothing, vsPfad)
             Return dl.Count > 0
         Catch
             GenerateError("clsPDF.IstDokumentInEAkte")
