@@ -24,53 +24,6 @@ Imports galvolin.common.routines.Converter
 Imports galvolin.common.[in]
 
 Partial Public Class WDMClass
-    ''' <summary>
-    ''' Earliest file year for which a per-year store is used; see GetDaten.
-    ''' </summary>
-    Private Const MINJAHRGANG As Int32 = 2022
-
-    Private msDBBaseName As String
-
-    Private mProgMode As WDMPROGMODES
-
-#Region "static objects"
-
-    ''' <summary>
-    ''' Zur Identifizierung, daß eine WDM-Datenbank ausreichend aktuell ist
-    ''' </summary>
-    Private mbRootDBChecked As Boolean
-    Private mVNSortOrder As eVARNAMESORTORDER
-    Private RootDBName As String
-    ''' <summary>
-    ''' Es wurden Daten gelesen. Diese müssen später aus Laufzeitgründen
-    ''' als Datei geöffnet werden.
-    ''' </summary>
-    Private mbDataRead As Boolean
-    ''' <summary>
-    ''' Datum des letzten Writes in die WDM-DB
-    ''' </summary>
-    Private vLastWrite As Object
-    Private mbLicence As Boolean
-#End Region 'static objects
-
-    ''' <summary>
-    ''' Name of the store in use. Each method sets it before opening a connection and clears it
-    ''' afterwards.
-    ''' </summary>
-    Private msDBName As String
-    Private mbSQL As Boolean
-
-    Private Tracer As XPTrace
-    Friend _Tracer As clsTraceNet
-
-    Friend _DataProvider As IWDMSQLDataProvider
-
-    Public Masken As colWDMMasken
-    Public Daten As colWdmDaten
-    Public PoolList As colWdmPools
-
-    Public Event QueryDeletePool As QueryDeletePoolEventHandler
-    Public Event MaskenListeChanged As MaskenListeChangedEventHandler
 
 #Region "Creating / Deleting Pools"
 
@@ -735,11 +688,11 @@ Partial Public Class WDMClass
 
             If Not String.IsNullOrEmpty(sAktenNr) Then
                 Try
-                    Dim oAkt As stm.clsAkte
+                    Dim oAkt As galvolin.stm.clsAkte
                     ' Any failure in the year lookup is swallowed. AktenJahrgang then stays 0,
                     ' which keeps the per-year store out of play.
-                    oAkt = New stm.clsAktenroutinen().getakte_net(sAktenNr,
-                                                                  stm.clsAktenroutinen.raEnumlleseart.LESEN_NR,
+                    oAkt = New galvolin.stm.clsAktenroutinen().getakte_net(sAktenNr,
+                                                                  galvolin.stm.clsAktenroutinen.raEnumlleseart.LESEN_NR,
                                                                   True)
                     Daten.AktenJahrgang = oAkt.lAktenJahrgang
                 Catch

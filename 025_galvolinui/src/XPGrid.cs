@@ -119,6 +119,8 @@ namespace galvolin.ui
 			return Rows.Add(cells);
 		}
 
+		public int AddItem(string[] cells) => AddItem(string.Join("\t", cells));
+
 		private string _searchText = "";
 
 		/// <summary>
