@@ -24,6 +24,8 @@ Public Module Cmd024
         reg.WriteUserInformationString("Global", "Exera", Path.Combine(ra, "exe"))
         reg.WriteUserInformationString("Global", "Benutzernummer", "1")
         reg.WriteUserInformationString("Global", "Netrapath", Path.Combine(ra, "dat"))
+        ' The pool's case files are in the participant model (Konvertierungsstand.Beteiligungsmodell = 46).
+        reg.WriteUserInformationString("Global", "Konvertierungsstand", "46")
         ' The runtime reads its paths once; RARefresh makes it read them again for another folder.
         RARuntime.Instance.RARefresh()
         Dim ok = RARuntime.Instance.RAReadPlatz_Benutzerini()

@@ -55,10 +55,22 @@ Public Class clsAkte
     ''' </summary>
     Public Enum EnumAktentyp
         Nicht_Definiert = 0
+        Anwaltsakte = Rechtsanwaltsakte
+        Notariatsakte = Notarakte
+        Insolvenzakte = Insolvensakte
+        Anwalt = Rechtsanwaltsakte
+        Notariat = Notarakte
         Rechtsanwaltsakte = 1
         Notarakte = 2
         Insolvensakte = 3
         Schlichtungsakte = 4
+        taUVFallAkte = 2
+        taInsolvenzverfahren = Insolvensakte
+        Akte = Rechtsanwaltsakte
+        ' Kinds of ZV files (fee advice, PZU, to be paid).
+        enumAktentypBeratungskosten = 5
+        enumAktentypPZU = 6
+        enumAktentypZuZahlen = 7
     End Enum
 
 

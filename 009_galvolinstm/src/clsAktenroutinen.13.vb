@@ -28,6 +28,25 @@ Partial Public Class clsAktenroutinen
         RaLeseBetreff = 2 ^ 5
         RaLeseInfo = 2 ^ 6
         RaAlleDatenLesen = 2 ^ 7 - 1
+        alles_lesen = RaAlleDatenLesen
+        ' Names 007 (accounting) reads files with.
+        richtiggestellt = RaAlleDatenLesen
+        LeseSuchbegriff = RaLeseBetreff
+        Komplett = RaAlleDatenLesen
+        KompletteAkte = RaAlleDatenLesen
+        db_modusLesen = RaAlleDatenLesen
+        Netzwerk = RaAlleDatenLesen
+        nureinmal = keine
+        EinzelneAktennummerausVollsichtTabelle = keine
+        laEinträgeAktentabelle = keine
+        Beteiligte = RaLesePB
+        laBeteiligte = RaLesePB
+        raInfoDatei = RaLeseInfo
+        Sozietätsanteile = RaLeseInfo
+        lMitSoziengrafik = RaLeseInfo
+        Nur_Anzahl = 2 ^ 12
+        MitAktennummern = 2 ^ 13
+        OhneLoeschMarkiertePfadCheck = 2 ^ 14
         RALeseKeineBeteiligte = 2 ^ 8
         RALeseKeinenAktenstand = 2 ^ 9
         RALeseOnlineAufschlag = 2 ^ 10
@@ -39,11 +58,22 @@ Partial Public Class clsAktenroutinen
         ADRESSEN = 0
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
+        lng_LeseAlles = RaAlleDatenLesen
+        lsalle = RaAlleDatenLesen
+        nur_lesen = 0
+        lng_LeseAlleAktenBeteiligten = RaLesePB
+        raEnumAkteInfos_lesen = RaLeseInfo
+        lng_LeseAkteneinsatz = RaLeseInfo
         alles = RaAlleDatenLesen
         LESEN_NR = 0
         RAL_READ_ONLY = 0
         raMitBeteiligten = 0
         loadWithAbrevationOnly = RALeseKeineBeteiligte
+        getakte_ohne_einbehalt = RaLesePB
+        standartlesen = RaLeseBasisDetailPB
+        eLeseGesamt_F = RaAlleDatenLesen
+        EnumOnlyBeteiligte = RaLesePB
+        EnumReadOnly = keine
     End Enum
 
 #Region "IstUnterAkte"

@@ -410,6 +410,11 @@ Partial Public NotInheritable Class RARuntime
             End If
         End Set
     End Property
+    ' The whole text of a file, read in the system's default encoding.
+    Public Function FileToString(ByVal sFile As String) As String
+        Return System.IO.File.ReadAllText(sFile, System.Text.Encoding.Default)
+    End Function
+
 
     ''' <summary>
     ''' Diese Routine prüft, ob eine Directory existiert

@@ -10,6 +10,16 @@ Public Module StringExtensions
 		All
 		''' <summary>Contains()-Methode gibt 'true' zurück, wenn der Suchbegriff MINDESTENS EINEN der Teilbegriffe enthält</summary>
 		OneOrMore
+		''' <summary>Contains() gives True when the text starts with one of the terms.</summary>
+		StartsWith
+		''' <summary>Contains() gives True when the text equals one of the terms.</summary>
+		EqualsToAnyPattern
+		''' <summary>Contains() gives True when the text matches one of the terms, read as patterns with * and ?.</summary>
+		WildcardMatch
+		''' <summary>Same as All.</summary>
+		None = All
+		''' <summary>Same as OneOrMore.</summary>
+		Any = OneOrMore
 	End Enum
 
 	<System.Runtime.CompilerServices.Extension> _
@@ -76,6 +86,10 @@ Public Module StringExtensions
 				' Duplicate terms are each counted. An empty search array gives True for All
 				' and False for OneOrMore.
 				Return (itemsfound.Count = search.Length)
+			Case SearchCriterion.StartsWith
+				Return search.Any(Function(s) text.StartsWith(s, StringComparison.Ordinal))
+			Case SearchCriterion.EqualsToAnyPattern, SearchCriterion.WildcardMatch
+				Return Contains(text, search, criterion, StringComparison.Ordinal)
 			Case Else
 				Return (itemsfound.Count > 0)
 		End Select
@@ -102,6 +116,14 @@ Public Module StringExtensions
 		Select Case criterion
 			Case SearchCriterion.All
 				Return (itemsfound.Count = search.Length)
+			Case SearchCriterion.StartsWith
+				Return search.Any(Function(s) text.StartsWith(s, comparison))
+			Case SearchCriterion.EqualsToAnyPattern
+				Return search.Any(Function(s) String.Equals(text, s, comparison))
+			Case SearchCriterion.WildcardMatch
+				Dim options = If(comparison = StringComparison.CurrentCultureIgnoreCase OrElse comparison = StringComparison.InvariantCultureIgnoreCase OrElse comparison = StringComparison.OrdinalIgnoreCase,
+								 RegexOptions.IgnoreCase, RegexOptions.None)
+				Return search.Any(Function(s) Regex.IsMatch(text, "^" & Regex.Escape(s).Replace("\*", ".*").Replace("\?", ".") & "$", options))
 			Case Else
 				Return (itemsfound.Count > 0)
 		End Select
@@ -261,6 +283,11 @@ Public Module StringExtensions
        iOut = DefaultIfNonNumeric
      End If
      Return iOut
+   End Function
+
+   <Runtime.CompilerServices.Extension()> _
+   Public Function RAReplace(ByVal originalString As String, ByVal oldChar As Char, ByVal newValue As String) As String
+     Return originalString.Replace(New String(oldChar, 1), newValue)
    End Function
 
    <Runtime.CompilerServices.Extension()> _

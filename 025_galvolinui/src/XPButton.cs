@@ -122,7 +122,12 @@ namespace galvolin.ui
             STD_BTN_CHECK = Okay,
             msogrcoloStart = Go,
             msogrcoloAbbrechen = Abbruch,
-            msogrcoloDrucken = Drucken
+            msogrcoloDrucken = Drucken,
+            // Names the DMS (004) sets the type under: no standard picture, start, search.
+            Keiner = User,
+            btnGeneric = User,
+            Start = Go,
+            STM_SEARCH = Suchen
         }
         public enum BtnStyle
         {

@@ -33,16 +33,8 @@ Namespace Data.DataSources
 
 #Region "Properties specific to DMSDocumentSource_SQL "
 
-        ''' <summary>
-        ''' The cached write commands are created on this connection.
-        ''' </summary>
-        Friend Property Connection As System.Data.Common.DbConnection
 
 
-        ''' <summary>
-        ''' Gets / sets the relative subdir for DocumentArchives
-        ''' </summary>
-        Public Overrides Property ArchivFilesRelativeSubDir As String Implements IAkteChangeInfo.ArchivFilesRelativeSubDir
 
 
 #End Region

@@ -172,7 +172,7 @@ Namespace Data.DataSources
                 ' button. Cancel throws RADMSException with the lock message.
                 Do
                     Dim Msg As String = ""
-                    locked = m_FileLock.Lock(Settings.iConnectionTimeout)
+                    locked = m_FileLock.Lock(Main.Settings.iConnectionTimeout)
                     If Not locked Then
                         Msg = "Timeout beim Sperren der Datenbank " + System.IO.Path.Combine(DMSArchivPath, m_csDataFile) + " ist erreicht, da die Datenbank durch " + m_FileLock.LockInfo.ToString + " bereits gesperrt ist."
                         If Not MessageBox.Show(Msg, "Datenbanksperre", MessageBoxButtons.RetryCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = DialogResult.Cancel Then
@@ -499,27 +499,27 @@ Namespace Data.DataSources
             Return 0
         End Function
 
-        Friend Overrides Function WebAkteAddDMSDocument(ByVal cAkte As DMSData.Aktennummer, ByVal cWebAkteID As DMSData.WebAkte.CWebAkteID, ByVal DMSDocumentRecordID As Integer, ByVal lNodeID As Integer, ByVal sType As String, ByVal sChilds As String, ByVal sHeader As String, ByVal sIsNew As String) As Integer
+        Friend Overrides Function WebAkteAddDMSDocument(ByVal cAkte As Aktennummer, ByVal cWebAkteID As WebAkte.CWebAkteID, ByVal DMSDocumentRecordID As Integer, ByVal lNodeID As Integer, ByVal sType As String, ByVal sChilds As String, ByVal sHeader As String, ByVal sIsNew As String) As Integer
             Return 0
         End Function
 
-        Friend Overrides Function WebAkteDeleteWebAkte(ByVal WebAkteID As DMSData.WebAkte.CWebAkteID) As Boolean
+        Friend Overrides Function WebAkteDeleteWebAkte(ByVal WebAkteID As WebAkte.CWebAkteID) As Boolean
             Return False
         End Function
 
-        Friend Overrides Function WebAkteDeleteWebAkteAccess(ByVal WebAkteID As DMSData.WebAkte.CWebAkteID, ByVal User As galvolin.bu.dms.Data.WebAkteUser) As Boolean
+        Friend Overrides Function WebAkteDeleteWebAkteAccess(ByVal WebAkteID As WebAkte.CWebAkteID, ByVal User As galvolin.bu.dms.Data.WebAkteUser) As Boolean
             Return False
         End Function
 
-        Friend Overrides Function WebAkteGetWebAkte(ByVal AkteNr As DMSData.Aktennummer) As DMSData.WebAkte.CWebAkteID
+        Friend Overrides Function WebAkteGetWebAkte(ByVal AkteNr As Aktennummer) As WebAkte.CWebAkteID
             Return Nothing
         End Function
 
-        Friend Overrides Function WebAkteGetWebAkte(ByVal WebAkteID As DMSData.WebAkte.CWebAkteID) As DMSData.Aktennummer
+        Friend Overrides Function WebAkteGetWebAkte(ByVal WebAkteID As WebAkte.CWebAkteID) As Aktennummer
             Return Nothing
         End Function
 
-        Friend Overrides Function WebAkteGetWebAkteUserAccess(ByVal WebAkteID As DMSData.WebAkte.CWebAkteID) As WebAkteUserCollection
+        Friend Overrides Function WebAkteGetWebAkteUserAccess(ByVal WebAkteID As WebAkte.CWebAkteID) As WebAkteUserCollection
             Return Nothing
         End Function
 
@@ -536,7 +536,7 @@ Namespace Data.DataSources
 
 #Region "Notizen gehören nicht zur Aufgabe des XML-Dokumenten-Servers"
 
-        Friend Overrides Function SaveNotiz(ByVal notiz As DMSData.DMSDocumentNotiz) As Integer
+        Friend Overrides Function SaveNotiz(ByVal notiz As DMSDocumentNotiz) As Integer
             Return 0
         End Function
 
@@ -601,6 +601,19 @@ Namespace Data.DataSources
 
         Friend Overrides Function QueryDocuments(ByVal documentDateFrom As Date, ByVal documentDateTo As Date, ByVal quellen() As DMSDocument.EnumQuelle, ByVal RetList As DMSDocumentListBase) As Integer
             Return 0
+        End Function
+
+        ' The XML file holds no print files (DD) and no folder table.
+        Friend Overrides Function QueryDocumentsDD(ByVal cAkte As Aktennummer, ByVal userNumber As Integer?, ByVal RetList As DMSDocumentListBase) As Integer
+            Return 0
+        End Function
+
+        Friend Overrides Function DeleteFolder(ByVal folderID As String) As Boolean
+            Return False
+        End Function
+
+        Friend Overrides Function ChangeFolder(ByVal folder As DMSDocumentFolder) As Boolean
+            Return False
         End Function
 
 

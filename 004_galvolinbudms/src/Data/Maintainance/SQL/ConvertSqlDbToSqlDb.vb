@@ -56,21 +56,25 @@ Namespace Data.Maintainance.SQL
                 New Tuple(Of String, String)("VERSION", "Versionstabelle")
             }
 
-        Public Function Execute() As Boolean Implements IConvert.Execute
+        Public MustOverride ReadOnly Property Name As String Implements IMaintainanceJob.Name
+        Public MustOverride ReadOnly Property DisplayName As String Implements IMaintainanceJob.DisplayName
+        Public MustOverride ReadOnly Property CanExecute As Boolean Implements IMaintainanceJob.CanExecute
+
+        Public Function Execute() As Boolean Implements IMaintainanceJob.Execute
             Return Me.Invoke
         End Function
 
-        ReadOnly Property WhyCannotExecute As String Implements IConvert.WhyCannotExecute
+        ReadOnly Property WhyCannotExecute As String Implements IMaintainanceJob.WhyCannotExecute
             Get
                 Return _reason
             End Get
         End Property
 
-        Public Function GetProperty(propertyName As String) As Object Implements IConvert.GetProperty
+        Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
             Return Nothing
         End Function
 
-        Public Sub SetProperty(propertyName As String, value As Object) Implements IConvert.SetProperty
+        Public Sub SetProperty(propertyName As String, value As Object) Implements IMaintainanceJob.SetProperty
 
         End Sub
 
@@ -83,7 +87,7 @@ Namespace Data.Maintainance.SQL
             End Set
         End Property
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
 
         Public Event Progress As ProgressEventHandler Implements IProgressEx.Progress
 
@@ -279,7 +283,7 @@ Namespace Data.Maintainance.SQL
             End Get
         End Property
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
 
         Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
             Return Nothing
