@@ -55,6 +55,11 @@ Public Class clsAkte
     ''' </summary>
     Public Enum EnumAktentyp
         Nicht_Definiert = 0
+        Anwaltsakte = Rechtsanwaltsakte
+        Notariatsakte = Notarakte
+        Insolvenzakte = Insolvensakte
+        Anwalt = Rechtsanwaltsakte
+        Notariat = Notarakte
         Rechtsanwaltsakte = 1
         Notarakte = 2
         Insolvensakte = 3
