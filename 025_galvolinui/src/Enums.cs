@@ -34,7 +34,13 @@ namespace galvolin.ui
 		ColorByCaption,
 		Standard = Abgerundet,
 		SubFrame = Rechteckig,
-		Flat = XPFameFlat
+		Flat = XPFameFlat,
+		// Names the DMS (004) sets the style under.
+		Normal = Rechteckig,
+		Background = Transparent,
+		XPAbschlussPanel = TaskpanePanel,
+		XppLainPanel = XPFameFlat,
+		XpFrame = XP
 	}
 
 	public enum XPCaptionAlignment

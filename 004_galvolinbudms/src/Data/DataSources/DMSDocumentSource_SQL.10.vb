@@ -212,7 +212,7 @@ Partial Friend Class DMSDocumentSource_SQL
         Trace(oTrace, XPtraceSysDebug.FunctionIn, "QueryDocuments", "by DocumentsSearchOptions")
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand()
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
 
                     Dim mainCMD As String = "SELECT * FROM tblElo_Aktenarchiv WHERE "
 
@@ -349,7 +349,7 @@ Partial Friend Class DMSDocumentSource_SQL
         Trace(oTrace, XPtraceSysDebug.FunctionIn, "QueryDocumentRecordIDs", "by DMSModes,Akte")
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand()
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
 
                     Dim bIncludeDeletedDocs As Boolean = (Me.Modeflags And ModeFlagsEnum.IncludeDeletedDocs) = ModeFlagsEnum.IncludeDeletedDocs
                     Dim bIgnorePool As Boolean = (Me.Modeflags And ModeFlagsEnum.IgnorePool) = ModeFlagsEnum.IgnorePool
@@ -406,7 +406,7 @@ Partial Friend Class DMSDocumentSource_SQL
 
                         If DMSModes.HasValue Then
                             ' DMSModes None adds no Quelle condition, the same as passing no mode.
-                            If DMSModes.HasValue AndAlso Not DMSModes.Value.Equals(galvolin.bu.dms.Data.DataSources.DMSModes.None) Then
+                            If DMSModes.HasValue AndAlso Not DMSModes.Value.Equals(galvolin.bu.dms.DMSModes.None) Then
                                 If bAnd Then
                                     If bAnd Then
                                         sSQL &= " AND"
@@ -461,7 +461,7 @@ Partial Friend Class DMSDocumentSource_SQL
 
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand()
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
 
                     Dim bIncludeDeletedDocs As Boolean = (Me.Modeflags And ModeFlagsEnum.IncludeDeletedDocs) = ModeFlagsEnum.IncludeDeletedDocs
                     Dim bIgnorePool As Boolean = (Me.Modeflags And ModeFlagsEnum.IgnorePool) = ModeFlagsEnum.IgnorePool
@@ -542,7 +542,7 @@ Partial Friend Class DMSDocumentSource_SQL
 
             Dim akten = New List(Of Aktennummer)
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand
                     With cmd
                         .Parameters.Clear()
 
@@ -586,10 +586,10 @@ Partial Friend Class DMSDocumentSource_SQL
     ''' case file's PoolPath.
     ''' </summary>
     Public Overrides Function QueryDocuments(ByVal cAkte As Aktennummer, ByVal datefrom As Date, ByVal dateto As Date, ByVal RetList As DMSDocumentListBase) As Integer
-        Tracer.funcIn("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.get_Akte(False))
+        Tracer.funcIn("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.Akte(False))
         Try
             Using connCreator As IConnectionCreator = CreatConnectionCreator()
-                Using cmd As Common.DbCommand = connCreator.CreateCommand()
+                Using cmd As Global.System.Data.Common.DbCommand = connCreator.CreateCommand()
 
                     Dim sSQL As String
 
@@ -623,7 +623,7 @@ Partial Friend Class DMSDocumentSource_SQL
 
 
         Finally
-            Tracer.funcOut("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.get_Akte(False))
+            Tracer.funcOut("Von: {0} bis: {1}, Akte:{2}", datefrom.Date, dateto.Date, cAkte.Akte(False))
         End Try
     End Function
 

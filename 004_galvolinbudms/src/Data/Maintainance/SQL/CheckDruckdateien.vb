@@ -73,7 +73,7 @@ Namespace Data.Maintainance.SQL
             End Set
         End Property
 
-        Public ReadOnly Property DataSource As DMSDocumentDataSourceBase Implements IProgress.DataSource
+        Public ReadOnly Property DataSource As DMSDocumentDataSourceBase
             Get
                 Return _dataSource
             End Get
@@ -291,7 +291,7 @@ Namespace Data.Maintainance.SQL
         End Sub
 
 #Region "IProgress"
-        Public Event Progress As ProgressEventHandler
+        Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 #End Region
     End Class
 End Namespace
