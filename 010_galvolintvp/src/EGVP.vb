@@ -643,7 +643,7 @@ Partial Public Class EGVP
   End Sub
 
   Private Sub Form_Load()
-    Me.AktennrControl1.lLeseart = stm.clsAktenroutinen.raEnumlleseart.AltOderNeuBtr Or stm.clsAktenroutinen.raEnumlleseart.Gesperrt
+    Me.AktennrControl1.lLeseart = stm.clsAktenroutinen.raEnumlleseart.RaLeseBetreff
 
     With cboStatus
       .Items.Clear()
@@ -1239,6 +1239,13 @@ Partial Public Class EGVP
   ''' <summary>
   ''' Returns True at the first row with a file name, and False when the Name column is missing.
   ''' </summary>
+  ''' <summary>
+  ''' As in EGVP3, signing and writing the message is not migrated to .NET.
+  ''' </summary>
+  Private Function SignDocs() As Boolean
+    Throw New NotImplementedException("Migration unvollständig!")
+  End Function
+
   Private Function HasDocuments(ByRef grid As galvolin.ui.XPGrid) As Boolean
     Dim ret As Boolean
 
@@ -1512,7 +1519,7 @@ Partial Public Class EGVP
               Dim lDokumentDatum As Date
               ' The ID is the grid row index, so IDs follow grid order and can have gaps where
               ' rows are empty.
-              oDokument.Identifizierung.T_Identifizierung.ID = row.Index.ToString
+              oDokument.Identifizierung.get_T_Identifizierung.ID = row.Index.ToString
               oDokument.Beschreibung.Betreff = DirectCast(Me.grdDokumente.Rows(row.Index).Cells("Bemerkung").Value, String)
               ' An empty date or one that cannot be parsed leaves Date.MinValue.
               Date.TryParse(DirectCast(Me.grdDokumente.Rows(row.Index).Cells("Datum").Value, String), lDokumentDatum)

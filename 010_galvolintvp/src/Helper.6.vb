@@ -184,7 +184,7 @@ Partial Public Class Helper
                                             If oXPTrace.RADebugFlag() Then oXPTrace.Monitor("GetEAkteDokument", "lösche Eintrag")
                                             ' Delete may only mark the record; FinalDelete follows
                                             ' only when Deleted reports that mark.
-                                            If oDMSnachher.Delete(bu.dms.Data.DMSDocument.DeleteMode.Standard, False) Then
+                                            If oDMSnachher.Delete(bu.dms.Data.DMSDocument.DeleteMode.Archivieren, False) Then
                                                 lEinAkteDel = lEinAkteDel + 1
                                                 If oDMSnachher.Deleted Then
                                                     oDMSnachher.FinalDelete()
@@ -454,7 +454,7 @@ Partial Public Class Helper
                         If oLoadAkte IsNot Nothing Then
                             oUnterAkte = oLoadAkte.GetAkte(sNextAktenNr)
                         Else
-                            oUnterAkte = oAktenroutinen.getakte_net(sNextAktenNr, clsAktenroutinen.raEnumlleseart.RALeseCompleteAkte, False)
+                            oUnterAkte = oAktenroutinen.getakte_net(sNextAktenNr, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, False)
                         End If
 
                         ' Only files that load and have a number are listed.

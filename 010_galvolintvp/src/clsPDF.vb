@@ -125,7 +125,7 @@ Public Class clsPDF
         ' every case.
         Try
             dl = New DMSDocumentList
-            dl.QueryDocuments(, , vsPfad)
+            dl.QueryDocuments(Nothing, Nothing, vsPfad)
             Return dl.Count > 0
         Catch
             GenerateError("clsPDF.IstDokumentInEAkte")
@@ -190,7 +190,7 @@ Public Class clsPDF
             If File.Exists(Dateiname) Then
                 Using pdf As New common.out.Printing.PrintDocument.PDFPrintDocument
                     pdf.FileName = Dateiname
-                    pdf.PagesPerPage = common.out.Printing.PagesPerPage.One
+                    pdf.PagesPerPage = common.out.Printing.PagesPerPage.PageCount1
                     GetAnzahlSeitenPDF = pdf.CountPages
                 End Using
             End If

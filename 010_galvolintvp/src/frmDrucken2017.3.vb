@@ -54,7 +54,7 @@ Partial Public Class frmDrucken2017
         miAnzahlSeiten = oDataPrint.iSeitenanzahl
         msAktennummer = oDataPrint.sAktennummer
         '1.Verwaltung für Speicheroptionen und Modis generieren
-        oDDSpWerteVerwaltung.Init(oDataDD)
+        oDDSpWerteVerwaltung.Init(oDataDD, String.Empty, False, String.Empty)
         '2.im Objekt die Postkörbe erfragen
         If oXPTrace.RADebugFlag Then oXPTrace.Monitor("ShowAndReturnData", "lies Postkorb-Liste")
         If oDataDD.iPostkorbIN > -1 Then
@@ -92,11 +92,11 @@ Partial Public Class frmDrucken2017
         ' This and the date handling below run whether the dialog was confirmed or cancelled, so
         ' the caller's beA fields and document date are written in both cases.
         If cmbBEAvon.SelectedItem IsNot Nothing Then
-            oDataPrint.beaAbsender = CType(cmbBEAvon.SelectedItem, Absender)
+            oDataPrint.beaAbsender = CType(cmbBEAvon.SelectedItem, Selvolio.beA.Export.Absender)
         End If
 
         If cmbBEAan.SelectedItem IsNot Nothing Then
-            oDataPrint.beaEmpfaenger = CType(cmbBEAan.SelectedItem, Empfaenger)
+            oDataPrint.beaEmpfaenger = CType(cmbBEAan.SelectedItem, Selvolio.beA.Export.Empfaenger)
             oDataPrint.beaEmpfaenger.EEB = chkEB.Checked
         End If
 

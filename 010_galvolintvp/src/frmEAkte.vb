@@ -186,8 +186,8 @@ Partial Friend Class frmEAkte
 
 
     'Schalter setzen, wenn Offen und Abgelegt Buttons AUf DialogResult = Ok gesetzt werden müssen
-    XPSAbschluss1.Button(XPSAbschluss.btnIds.btnOffen).DialogResult = System.Windows.Forms.DialogResult.OK
-    XPSAbschluss1.Button(XPSAbschluss.btnIds.Abbruch).DialogResult = System.Windows.Forms.DialogResult.Cancel
+    XPSAbschluss1.Button(XPSAbschluss.btnIds.idOK).DialogResult = System.Windows.Forms.DialogResult.OK
+    XPSAbschluss1.Button(XPSAbschluss.btnIds.idAbbruch).DialogResult = System.Windows.Forms.DialogResult.Cancel
     '
     ' Forms zentrieren !!!
     ' 
@@ -445,13 +445,13 @@ Partial Friend Class frmEAkte
           ' wurde der Pfad der elektronischen Akte ausgewählt, lokale Sperre aufheben
           If mEAkteDocumentFields.Dateiname.ToLower.EndsWith(".msg") Then
             selectedDoc.FullName =
-                    dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.TextvPDFDocument)
+                    dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.PDF)
           Else
             selectedDoc.FullName =
-                    dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.OutputCopy)
+                    dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.OrgFileCopy)
           End If
         Else
-          selectedDoc.FullName = dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.TextvPDFDocument)
+          selectedDoc.FullName = dms.GetDMSFile(bu.dms.Data.DMSDocument.FileCopyType.PDF)
         End If
 
         selectedDoc.Bezeichnung = mEAkteDocumentFields.Bemerkung

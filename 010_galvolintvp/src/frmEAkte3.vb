@@ -151,7 +151,7 @@ Friend Class frmEAkte3
 
         ' With DialogResult set on the buttons, clicking them also closes a modal dialog with that
         ' result.
-        XPSAbschluss1.Button(XPSAbschluss.btnIds.btnOK).DialogResult = System.Windows.Forms.DialogResult.OK
+        XPSAbschluss1.Button(XPSAbschluss.btnIds.idOK).DialogResult = System.Windows.Forms.DialogResult.OK
         XPSAbschluss1.Button(XPSAbschluss.btnIds.btnAbbruch).DialogResult = System.Windows.Forms.DialogResult.Cancel
         panLine.Size = New System.Drawing.Size(Width - 2, 32)
         panLine.BackColor = System.Drawing.Color.DimGray
@@ -517,13 +517,13 @@ Friend Class frmEAkte3
                     ' requested.
                     If mEAkteDocumentFields.Dateiname.ToLower.EndsWith(".msg") = True Then
                         Dim sOrgFile As String
-                        sOrgFile = oDMS.GetDMSFile(DMSDocument.FileCopyType.CheckoutFileForViewing)
+                        sOrgFile = oDMS.GetDMSFile(DMSDocument.FileCopyType.OrgFileCopy)
                         oEGVP.FullName = sOrgFile
                     Else
-                        oEGVP.FullName = oDMS.GetDMSFile(DMSDocument.FileCopyType.CheckoutPDFForViewing)
+                        oEGVP.FullName = oDMS.GetDMSFile(DMSDocument.FileCopyType.PDF)
                     End If
                 Else
-                    oEGVP.FullName = oDMS.GetDMSFile(DMSDocument.FileCopyType.CheckoutFileForViewing)
+                    oEGVP.FullName = oDMS.GetDMSFile(DMSDocument.FileCopyType.OrgFileCopy)
                 End If
 
                 oEGVP.Bezeichnung = oDMS.Bemerkung

@@ -417,7 +417,7 @@ Namespace E_Porto
                 oXPTrace.Monitor("CheckForUpdates", "DownloadData done ok")
               End If
               sListenInfo = System.Text.Encoding.UTF8.GetString(arrListenInfoMuster)
-              If sListenInfo Is Nothing OrElse Not Contains(sListenInfo, "<addins>") Then
+              If sListenInfo Is Nothing OrElse Not Helper.Contains(sListenInfo, "<addins>") Then
                 ' Evtl. falsches Encoding
                 If oXPTrace.RADebugFlag Then
                   oXPTrace.Monitor("CheckForUpdates", "Encoding = Unicode?")
@@ -474,7 +474,7 @@ Namespace E_Porto
                 Catch ex As Exception
                   TraceErrorComplete(oXPTrace, "DownloadString", ex.Message, Err.Number)
                   sData = Nothing
-                  If Contains(ex.Message, "timeout") Then
+                  If Helper.Contains(ex.Message, "timeout") Then
                     SaveUpdateCheck(sUpdateLink)
                   End If
                 End Try
@@ -1972,7 +1972,7 @@ Namespace E_Porto
               bErg = True
             End If
           Catch ex As Exception
-            RARuntime.Instance.RAMsgBoxEx("Protokollierung: " + ex.Message, "E-Porto - Fehler", vbOKOnly)
+            RARuntime.Instance.RAMsgBoxEx("Protokollierung: " + ex.Message, "E-Porto - Fehler", MessageBoxButtons.OK)
           Finally
             If sw IsNot Nothing Then
               sw.Close()
@@ -2225,7 +2225,7 @@ Namespace E_Porto
           sVorschauFrankierVermerk = oProxy.VorschauFrankiervermerk
         End If
       Catch ex As Exception
-        RARuntime.Instance.RAMsgBoxEx(ex.Message, "E-Porto - Fehler", vbOKOnly)
+        RARuntime.Instance.RAMsgBoxEx(ex.Message, "E-Porto - Fehler", MessageBoxButtons.OK)
       End Try
       Return sVorschauFrankierVermerk
     End Function
@@ -2249,7 +2249,7 @@ Namespace E_Porto
           sErg = oProxy.Frankiervermerk
         End If
       Catch ex As Exception
-        RARuntime.Instance.RAMsgBoxEx(ex.Message, "E-Porto - Fehler", vbOKOnly)
+        RARuntime.Instance.RAMsgBoxEx(ex.Message, "E-Porto - Fehler", MessageBoxButtons.OK)
       End Try
       Return sErg
     End Function
@@ -2310,6 +2310,9 @@ Namespace E_Porto
     ''' <param name="sKey">Key als Param</param>
     ''' <returns>entschlüsselter Key</returns>
     ''' <remarks></remarks>
+    ''' <summary>The partner key of the postage service (Base64) is not part of the code: empty, the service refuses the signature.</summary>
+    Private Const CRYPTKEY_EPORTO As String = ""
+
     Private Function DeCryptKey(ByVal sKey As String) As String
       Return System.Text.Encoding.Default.GetString(System.Convert.FromBase64String(sKey))
     End Function

@@ -191,9 +191,9 @@ Namespace saveword
         If mbSammelmahnungsModus = True Then
           'Postkorbfunktion Sammelmahnungen aus Formular VW_Fristen ist [im Wordtemplate] DEAKTIVIERT!
           mePostkorbVerf = PostkorbVerfuegbarkeit.disabled
-        ElseIf (galvolin.tvp.saveword.Helper.IsSelvoLioOne = True And galvolin.tvp.saveword.Helper.CloudBoxAktiv() = True) Or galvolin.tvp.saveword.Helper.AufParameterAktiv(100, 0) Then
+        ElseIf (galvolin.tvp.Helper.IsSelvoLioOne = True And galvolin.tvp.Helper.CloudBoxAktiv() = True) Or galvolin.tvp.Helper.AufParameterAktiv(100, 0) Then
           mePostkorbVerf = PostkorbVerfuegbarkeit.disabled
-        ElseIf galvolin.tvp.saveword.Helper.IsRMMobilBox = True Then
+        ElseIf galvolin.tvp.Helper.IsRMMobilBox = True Then
           mePostkorbVerf = PostkorbVerfuegbarkeit.disabled_mobil
         Else
           mePostkorbVerf = PostkorbVerfuegbarkeit.enabled
@@ -375,6 +375,19 @@ Namespace saveword
         oWLL_GetDDNrFromDocument = String.Empty
     End If
   End Function   'private function getDDNrFromDocument
+
+  ''' <summary>
+  ''' The print file number to save under, as oWLL_GetDDNrFromDocument gives it ("D7\D3"): the one reserved already, else the
+  ''' next one drawn by the print file numbering of Selvolio.Office, which then stands reserved in sReserviert.
+  ''' </summary>
+  Private Function oWLL_GetNeueDruckdateiBezeichnung(ByRef sReserviert As String) As String
+    If Not String.IsNullOrEmpty(sReserviert) Then Return sReserviert
+    Dim sFilename As String = String.Empty, sShortFilename As String = String.Empty
+    Dim lDDNr As Integer, lBenutzer As Integer
+    Call New Selvolio.Office.Druckdateien.DruckdateiNummer().DDNummer_GetNextDD(sFilename, sShortFilename, lDDNr, lBenutzer)
+    sReserviert = oWLL_GetDDNrFromDocument(sFilename)
+    Return sReserviert
+  End Function
 
 
   Public Sub Init(ByVal oSaveDataInput As SpeichernParameter2017, ByVal sSammelakte As String, bAufrufArchivierung As Boolean, sGebührenBemerkung As String)
@@ -570,8 +583,8 @@ Namespace saveword
       'iNr   GGF Vertreteradresse
       Dim iNr As Integer = -1
       'gleich voreinstellen
-      cboAbsenderEmpfaenger.DefaultEingangAusgangMode = AbsenderEmpfaenger.EingangAusgangKombiModi.Empfaenger
-      cboAbsenderEmpfaenger.EingangAusgangModi = AbsenderEmpfaenger.EingangAusgangKombiModi.Empfaenger
+      cboAbsenderEmpfaenger.DefaultEingangAusgangMode = AbsenderEmpfaenger.EingangAusgangKombiModi.Ausgang
+      cboAbsenderEmpfaenger.EingangAusgangModi = AbsenderEmpfaenger.EingangAusgangKombiModi.Ausgang
 
       If Not String.IsNullOrEmpty(oSaveData.sAktennummer) AndAlso cboAbsenderEmpfaenger.Akte <> oSaveData.sAktennummer Then
         If oXPTrace.RADebugFlag() Then

@@ -57,7 +57,7 @@ Class WDM_Print
             ' Set before the dialog opens, so the dialog preselects this printer.
             printdoc1.PrinterSettings.PrinterName = common.out.Printer.Printer.GetDefaultPrinter(False)
             If PrintDalog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-                printdoc1.DocumentName = galvolin.tvp.ui.Helper.GetCurrentNameForWDM(tvp.ui.Helper.WDM_Art.eWDM_kurz) & " Variablenliste"
+                printdoc1.DocumentName = galvolin.tvp.Helper.GetCurrentNameForWDM(tvp.Helper.WDM_Art.eWDM_kurz) & " Variablenliste"
                 ' Print runs the whole job, including every page event, before returning, so the
                 ' handlers can be removed right after. Errors in this method are only traced, not
                 ' shown.
@@ -194,7 +194,7 @@ Class WDM_Print
 
             Application.DoEvents()
         Catch ex As Exception
-            tvp.ui.Helper.ZeigeRAMsgBox("Es ist ein Fehler bei der Druckausgabe aufgetreten!", False, galvolin.tvp.ui.Helper.GetCurrentNameForWDM(tvp.ui.Helper.WDM_Art.eWDM_kurz) & " Print Page")
+            tvp.Helper.ZeigeRAMsgBox("Es ist ein Fehler bei der Druckausgabe aufgetreten!", False, galvolin.tvp.Helper.GetCurrentNameForWDM(tvp.Helper.WDM_Art.eWDM_kurz) & " Print Page")
             If p_Trace.RADebugFlag(common.contracts.XPtraceSysDebug.SysPrintError) Then
                 p_Trace.Monitor("PrintPage", ex.Message)
             End If
@@ -208,7 +208,7 @@ Class WDM_Print
     ''' </summary>
     Private Sub EndPrint(sender As Object, e As PrintEventArgs)
         '****************************************************************************************
-        tvp.ui.Helper.ZeigeRAMsgBox("Der Ausdruck umfasst " & p_printedPages.ToString & " Seite(n) und wurde beendet.", False, galvolin.tvp.ui.Helper.GetCurrentNameForWDM(tvp.ui.Helper.WDM_Art.eWDM_kurz) & " Variablen drucken")
+        tvp.Helper.ZeigeRAMsgBox("Der Ausdruck umfasst " & p_printedPages.ToString & " Seite(n) und wurde beendet.", False, galvolin.tvp.Helper.GetCurrentNameForWDM(tvp.Helper.WDM_Art.eWDM_kurz) & " Variablen drucken")
     End Sub
 
     Private Function GetUsedFlag(ByVal WDMVar As WDMDatenClass) As String
@@ -222,24 +222,24 @@ Class WDM_Print
     Private Function GetPrintableType(ByVal WDMVar As WDMDatenClass) As String
         GetPrintableType = String.Empty
         If WDMVar IsNot Nothing Then
-            ' VarTyp values not listed here leave the type column empty. Currency and numeric
-            ' share "Betrag", and both date kinds share "Datum".
+            ' VarTyp values not listed here leave the type column empty. The amount type
+            ' is "Betrag", and both date kinds share "Datum".
             Select Case WDMVar.VarTyp
-                Case VARTYPES.cvInaktiv
+                Case VARTYPES.VAR_UNDEFINED
                     GetPrintableType = "nicht definiert"
-                Case VARTYPES.cvText
+                Case VARTYPES.VAR_TEXT
                     GetPrintableType = "Text"
-                Case VARTYPES.cvMehrzeiligerText
+                Case VARTYPES.VAR_TEXT_MULTILINE
                     GetPrintableType = "mehrz. Text"
-                Case VARTYPES.cvCurrency, VARTYPES.cvNumeric
+                Case VARTYPES.VAR_BETRAG
                     GetPrintableType = "Betrag"
-                Case VARTYPES.cvStichtag, VARTYPES.cvDate
+                Case VARTYPES.VAR_DATUM4, VARTYPES.VAR_DATUM
                     GetPrintableType = "Datum"
-                Case VARTYPES.cvJaNein
+                Case VARTYPES.VAR_CHECKBOX
                     GetPrintableType = "Ja/Nein-Checkbox"
-                Case VARTYPES.cvAdressnummer
+                Case VARTYPES.VAR_ADRESSE
                     GetPrintableType = "Adressnummer"
-                Case VARTYPES.cvBedingung
+                Case VARTYPES.VAR_IFBEDINGUNG
                     GetPrintableType = "Bedingung"
             End Select
         End If

@@ -281,7 +281,7 @@ Partial Class frmAktenInfoSpeichern
         Me.cboAbsenderEmpfaenger.DefaultEingangAusgangMode = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.SelectionMode
         Me.cboAbsenderEmpfaenger.DefaultEmpfaengerArt = galvolin.bu.dms.EmpfaengerArt.Keine
         Me.cboAbsenderEmpfaenger.DoNotCallDoEvents = False
-        Me.cboAbsenderEmpfaenger.EingangAusgangModi = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.AllesModi
+        Me.cboAbsenderEmpfaenger.EingangAusgangModi = galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Eingang Or galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Ausgang Or galvolin.bu.dms.ui.AbsenderEmpfaenger.EingangAusgangKombiModi.Keine
         Me.cboAbsenderEmpfaenger.ItemHeight = 15
         Me.cboAbsenderEmpfaenger.ListIndex = -1
         Me.cboAbsenderEmpfaenger.Location = New System.Drawing.Point(158, 95)
@@ -290,7 +290,7 @@ Partial Class frmAktenInfoSpeichern
         Me.cboAbsenderEmpfaenger.NODKSSupport = True
         Me.cboAbsenderEmpfaenger.SelectedEmpfaengerArt = galvolin.bu.dms.EmpfaengerArt.Keine
         Me.cboAbsenderEmpfaenger.Size = New System.Drawing.Size(381, 21)
-        Me.cboAbsenderEmpfaenger.Style = galvolin.ui.XPCombo.enumComboStyle.Einzeiler
+        Me.cboAbsenderEmpfaenger.Style = galvolin.ui.XPCombo.enumComboStyle.Dropdown_Kombinationsfeld
         Me.cboAbsenderEmpfaenger.TabIndex = 8
         Me.cboAbsenderEmpfaenger.TheDKSKeyEx = "#;$;@"
         '

@@ -47,7 +47,7 @@ Partial Class frmBeteiligtenRundschreiben
         'XpsAbschluss1
         '
         Me.XpsAbschluss1.BackColor = System.Drawing.Color.White
-        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.OK_ABBRUCH
+        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.Okay
         Me.XpsAbschluss1.CausesValidation = False
         Me.XpsAbschluss1.CheckBoxDruckenChecked = False
         Me.XpsAbschluss1.CheckBoxDruckenVisible = False
@@ -97,7 +97,7 @@ Partial Class frmBeteiligtenRundschreiben
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.ShowCaption = False
         Me.XpFrame1.Size = New System.Drawing.Size(419, 160)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Outside
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Rechteckig
         Me.XpFrame1.TabIndex = 2
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "XpFrame1"
@@ -121,7 +121,7 @@ Partial Class frmBeteiligtenRundschreiben
         Me.XpButton1.Name = "XpButton1"
         Me.XpButton1.Size = New System.Drawing.Size(25, 25)
         Me.XpButton1.StandardButtonMitText = False
-        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Suche
+        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Suchen
         Me.XpButton1.TabIndex = 9
         Me.XpButton1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
         Me.XpButton1.UseVisualStyleBackColor = True

@@ -111,8 +111,8 @@ Partial Class frmDrucken
             ToolStripDropDownButton1.ImageScaling = ToolStripItemImageScaling.None
 
             btnDruckschemaNeu.Location = New Point(btnDruckschemaNeu.Location.X, btnDruckschemaNeu.Location.Y - 4)
-            btnDruckschemaSpeichern.Style = galvolin.ui.XPButton.BtnStyle.Superfloat
-            btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Save
+            btnDruckschemaSpeichern.Style = galvolin.ui.XPButton.BtnStyle.Flat
+            btnDruckschemaSpeichern.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Diskette
             btnDruckschemaSpeichern.Image = My.Resources.speichern_32x32_Image
             btnDruckschemaSpeichern.Size = New Size(30, 30)
         End If
@@ -174,7 +174,7 @@ Partial Class frmDrucken
 
         If Helper.AufParameterAktiv(60024, 0) Then
             Me.BackColor = System.Drawing.Color.White
-            If Helper.IsRMMobilBox() Then XpToolBar1.Button(galvolin.ui.BtnIds.Help).Visible = False
+            If Helper.IsRMMobilBox() Then XpToolBar1.Button(galvolin.ui.BtnIds.idHilfe).Visible = False
         End If
 
         sAdressnummer = clsTVFunktionen.wrGetDokumentVariable("Adressnummer")

@@ -107,7 +107,7 @@ Partial Class frmKurzbrief
         Me.XpFrame0.Location = New System.Drawing.Point(5, 34)
         Me.XpFrame0.Name = "XpFrame0"
         Me.XpFrame0.Size = New System.Drawing.Size(669, 309)
-        Me.XpFrame0.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame0.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame0.TabIndex = 2
         Me.XpFrame0.TabStop = False
         Me.XpFrame0.Text = "Kurzbrief erstellen"
@@ -214,8 +214,8 @@ Partial Class frmKurzbrief
         Me.xpBtnTexte.Location = New System.Drawing.Point(510, 109)
         Me.xpBtnTexte.Name = "xpBtnTexte"
         Me.xpBtnTexte.Size = New System.Drawing.Size(21, 25)
-        Me.xpBtnTexte.StandardButtonType = galvolin.ui.XPButton.BtnStdType.btnTexte
-        Me.xpBtnTexte.Style = galvolin.ui.XPButton.BtnStyle.XPTBActive_Flat
+        Me.xpBtnTexte.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Briefdatei
+        Me.xpBtnTexte.Style = galvolin.ui.XPButton.BtnStyle.Flat
         Me.xpBtnTexte.TabIndex = 14
         Me.xpBtnTexte.TabStop = False
         Me.xpBtnTexte.Text = "..."
@@ -361,7 +361,7 @@ Partial Class frmKurzbrief
         Me.XpFrame1.Location = New System.Drawing.Point(0, 329)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(680, 121)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Standard
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 3
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "List&e"
@@ -433,7 +433,7 @@ Partial Class frmKurzbrief
         'XpsAbschluss1
         '
         Me.XpsAbschluss1.BackColor = System.Drawing.Color.White
-        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.btnOKKurzbriefe
+        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.Okay
         Me.XpsAbschluss1.CausesValidation = False
         Me.XpsAbschluss1.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.XpsAbschluss1.Location = New System.Drawing.Point(0, 450)

@@ -48,9 +48,9 @@ Namespace kurzbrief.ui
                     ' WV and into close for AB and GT.
                     If Not Helper.AufParameterAktiv(283, 0) Then
                         If StartProg = "WV" Then
-                            XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.XPSAbbrechen
+                            XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.Okay
                         Else
-                            XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.XPSSchlieszen
+                            XpsAbschluss1.ButtonOKType = XPSAbschluss.BtnStdOKType.Okay
                         End If
                     End If
                 End If
@@ -334,7 +334,7 @@ Namespace kurzbrief.ui
 NextBriefExit:
 
             AktenCtrl.Validate()
-            XpsAbschluss1.Button(XPSAbschluss.btnIds.btnFertig).Enabled = True
+            XpsAbschluss1.Button(XPSAbschluss.btnIds.idOK).Enabled = True
 
         End Sub
 
@@ -397,7 +397,7 @@ NextBriefExit:
                     ' The file is read without a record lock.
                     AktroutinenMitDLL.AktenDLL_KeinenDatensatzLock = True
 
-                    loAkte = AktroutinenMitDLL.getakte_net(sAkte, clsAktenroutinen.raEnumlleseart.raLeseAlles, True)
+                    loAkte = AktroutinenMitDLL.getakte_net(sAkte, clsAktenroutinen.raEnumlleseart.RaAlleDatenLesen, True)
 
                 End If
 

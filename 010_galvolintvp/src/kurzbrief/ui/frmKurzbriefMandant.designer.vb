@@ -100,7 +100,7 @@ Partial Class frmKurzbriefMandant
         Me.XpFrame0.Location = New System.Drawing.Point(0, 32)
         Me.XpFrame0.Name = "XpFrame0"
         Me.XpFrame0.Size = New System.Drawing.Size(674, 316)
-        Me.XpFrame0.Style = galvolin.ui.XPFameStyle.Normal
+        Me.XpFrame0.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame0.TabIndex = 2
         Me.XpFrame0.TabStop = False
         '
@@ -243,8 +243,8 @@ Partial Class frmKurzbriefMandant
         Me.xpBtnTexte.Location = New System.Drawing.Point(515, 109)
         Me.xpBtnTexte.Name = "xpBtnTexte"
         Me.xpBtnTexte.Size = New System.Drawing.Size(21, 25)
-        Me.xpBtnTexte.StandardButtonType = galvolin.ui.XPButton.BtnStdType.DOTS
-        Me.xpBtnTexte.Style = galvolin.ui.XPButton.BtnStyle.PictureBtn
+        Me.xpBtnTexte.StandardButtonType = galvolin.ui.XPButton.BtnStdType.DreiPunkte
+        Me.xpBtnTexte.Style = galvolin.ui.XPButton.BtnStyle.Flat
         Me.xpBtnTexte.TabIndex = 14
         Me.xpBtnTexte.TabStop = False
         Me.xpBtnTexte.Text = "..."
@@ -406,7 +406,7 @@ Partial Class frmKurzbriefMandant
         Me.XpFrame1.Location = New System.Drawing.Point(0, 458)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(680, 2)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Normal
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Abgerundet
         Me.XpFrame1.TabIndex = 3
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Visible = False
@@ -485,7 +485,7 @@ Partial Class frmKurzbriefMandant
         'XpsAbschluss1
         '
         Me.XpsAbschluss1.BackColor = System.Drawing.Color.White
-        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.STANDARD
+        Me.XpsAbschluss1.ButtonOKType = galvolin.ui.XPSAbschluss.BtnStdOKType.Okay
         Me.XpsAbschluss1.CausesValidation = False
         Me.XpsAbschluss1.CheckBoxDruckenChecked = False
         Me.XpsAbschluss1.CheckBoxDruckenVisible = False

@@ -40,7 +40,7 @@ Namespace textauswahl.ui
         Me.XpFrame1.Location = New System.Drawing.Point(6, 13)
         Me.XpFrame1.Name = "XpFrame1"
         Me.XpFrame1.Size = New System.Drawing.Size(337, 131)
-        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.NoStyle1
+        Me.XpFrame1.Style = galvolin.ui.XPFameStyle.Transparent
         Me.XpFrame1.TabIndex = 0
         Me.XpFrame1.TabStop = False
         Me.XpFrame1.Text = "Konvertierung"
@@ -55,7 +55,7 @@ Namespace textauswahl.ui
         Me.XpButton1.Location = New System.Drawing.Point(242, 93)
         Me.XpButton1.Name = "XpButton1"
         Me.XpButton1.Size = New System.Drawing.Size(89, 25)
-        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Abbrechen
+        Me.XpButton1.StandardButtonType = galvolin.ui.XPButton.BtnStdType.Abbruch
         Me.XpButton1.TabIndex = 2
         Me.XpButton1.Text = "Abbruch"
         Me.XpButton1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
