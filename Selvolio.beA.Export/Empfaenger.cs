@@ -25,6 +25,16 @@ namespace Selvolio.beA.Export
         /// <summary>An electronic acknowledgement of receipt (eEB) is requested.</summary>
         public bool EEB { get; set; }
 
+        /// <summary>Key of Global.PriorityList; empty for none.</summary>
+        public string Prioritaet { get; set; }
+
+        public bool Vertraulich { get; set; }
+
+        public string Bemerkung { get; set; }
+
+        /// <summary>Id of the e-file folder the sent message is filed in.</summary>
+        public string Ordner { get; set; }
+
         public Empfaenger(int adressennummer, string empfaengerkurzel, string mail, string id, string anrede, string beteiligtenart, bool isSelected, bool validID)
         {
             Adressnummer = adressennummer;

@@ -19,6 +19,10 @@ namespace Selvolio.beA.Export
                 { "Absender", beaAbsender.BEAID },
                 { "Empfaenger", beaEmpfaenger.BEAID },
                 { "EEB", beaEmpfaenger.EEB.ToString() },
+                { "Prioritaet", beaEmpfaenger.Prioritaet },
+                { "Vertraulich", beaEmpfaenger.Vertraulich.ToString() },
+                { "Bemerkung", beaEmpfaenger.Bemerkung },
+                { "Ordner", beaEmpfaenger.Ordner },
                 { "Betreff", string.IsNullOrEmpty(betreff) ? beaEmpfaenger.Betreff : betreff },
                 { "Nachricht", body },
                 { "AnlagenSignieren", forceAttachmentSignature.ToString() }
