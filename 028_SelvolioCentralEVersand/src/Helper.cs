@@ -272,7 +272,7 @@ namespace Selvolio.Central.EVersand
                 {
                     result = string.Join(keyValueSeperator, items, 1, items.Length - 1);
                 }
-                else if (items.Length == 1)
+                else if (items.Length == 1 && !keyValuePair.TrimEnd().EndsWith(keyValueSeperator))
                 {
                     result = items[0];
                 }

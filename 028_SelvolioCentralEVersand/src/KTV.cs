@@ -252,7 +252,8 @@ namespace Selvolio.Central.EVersand
         }
       }
 
-      // attachmentList is never cleared, so a second call would add the documents again.
+      // Rebuilt on every call, so a second call sends the documents once, not twice.
+      attachmentList.Clear();
       foreach (EGVPDocumentsItem egvpDocumentsItem in druckParameter2017.oAnlagen)
       {
         if (attachmentList.Count() == 0)

@@ -123,7 +123,7 @@ namespace Selvolio.Central.EVersand
                     akte = null;
                 }
             }
-            msg.Send(aktennummer: aktennummer, aktenbezeichnung: aktenbezeichnung, beaAbsender: beaAbsender, beaEmpfaenger: beaEmpfaenger, beaAnlagenliste: beaAnlagenliste, betreff: betreff);
+            msg.Send(aktennummer: aktennummer, aktenbezeichnung: aktenbezeichnung, beaAbsender: beaAbsender, beaEmpfaenger: beaEmpfaenger, beaAnlagenliste: beaAnlagenliste, betreff: betreff, body: body);
         }
         /// <summary>
         /// Diese Methode versendet eine BeA-Nachricht mit den übergebenen Parametern. Sofern der Anhang nicht signatur-gesichert werden kann, wird der gesamte Vorgang abgebrochen. Eine entsprechende Warnung wird im Debuglog vermerkt.
@@ -161,9 +161,8 @@ namespace Selvolio.Central.EVersand
                 }
             }
 
-            // The body parameter is not forwarded here; Send always receives an empty string.
             msg.Send(aktennummer: aktennummer, aktenbezeichnung: aktenbezeichnung, beaAbsender: beaAbsender, beaEmpfaenger: beaEmpfaenger, beaAnlagenliste: beaAnlagenliste, betreff: betreff, 
-                body: string.Empty, forceAttachmentSignature: forceAttachmentSignature);
+                body: body, forceAttachmentSignature: forceAttachmentSignature);
         }
         #endregion
 

@@ -54,7 +54,7 @@ namespace Selvolio.Central.EVersand
       if (!string.IsNullOrEmpty(this.startParams.BodyFile) && File.Exists(this.startParams.BodyFile))
         this.startParams.BodyText = File.ReadAllText(this.startParams.BodyFile);
       if (!string.IsNullOrEmpty(this.startParams.BodyText))
-        this.startParams.BodyText = this.startParams.BodyText.Replace("##br##", Environment.NewLine);
+        this.startParams.BodyText = this.startParams.BodyText.Replace("##br##", Environment.NewLine).Replace("##BR##", Environment.NewLine);
       this.Init(this.startParams.AktenNr, this.startParams.AdressNr, this.startParams.Gerichtskennzeichen, this.startParams.DocumentList, this.startParams.DeleteFiles, this.startParams.Subject, this.startParams.BodyText, this.startParams.Title, this.startParams.AnspList);
     }
 
@@ -742,7 +742,7 @@ namespace Selvolio.Central.EVersand
                 {
                   // The OCR choice is written into each beA PDF as a tag. "0" means OCR is wanted
                   // and "1" means the file is excluded from OCR.
-                  if (anlage.Typ == AnlagenTyp.PDF_Datei && Path.GetExtension(anlage.Dateipfad).ToLower() == ".pdf")
+                  if (Path.GetExtension(anlage.Dateipfad).ToLower() == ".pdf")
                     FileConversion.SetStringTagIntoFile(anlage.Dateipfad, "ExcludeFromOCR", this.rbOCR.IsChecked.Value ? "0" : "1");
                 }
                 Absender absender = this.vm.Absenderliste.Where<Absender>((Func<Absender, bool>) (x => x.BEAID == this.cmbAbsender.SelectedValue.ToString())).First<Absender>();
