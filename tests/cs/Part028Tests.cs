@@ -5,7 +5,7 @@ namespace Tests.Cs
 {
     /// <summary>028 E-Versand: the recipient of a dispatch (Adressat) with the channel read for its address
     /// (CommunicationChannel; the addresses used here have no delivery flags, so the channel is None).</summary>
-    public class Part028Tests
+    public partial class Part028Tests
     {
         private static Adressat Recipient(string kuerzel, string mail, string beaId, bool selected = true)
             => new Adressat(0, "Empfänger", "", kuerzel, "", mail, "", beaId, selected, "", "", "");
