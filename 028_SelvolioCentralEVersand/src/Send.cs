@@ -7,6 +7,9 @@ using System.Linq;
 using System.Text;
 using System.Xml;
 using Selvolio.beA.Export;
+// galvolin.tvp declares an Absender and an Empfaenger of its own (xdomea); the beA ones are meant here.
+using Absender = Selvolio.beA.Export.Absender;
+using Empfaenger = Selvolio.beA.Export.Empfaenger;
 using Selvolio.Rmo.OnlineMandantenportal.Client;
 using Selvolio.Rmo.OnlineMandantenportal.Interface.Data;
 using galvolin.bu.dms.Data;

@@ -3,6 +3,9 @@ using Infragistics.Windows;
 using Infragistics.Windows.DataPresenter;
 using Infragistics.Windows.DataPresenter.Events;
 using Selvolio.beA.Export;
+// galvolin.tvp declares an Absender and an Empfaenger of its own (xdomea); the beA ones are meant here.
+using Absender = Selvolio.beA.Export.Absender;
+using Empfaenger = Selvolio.beA.Export.Empfaenger;
 using Selvolio.Central.Ui.Dialogs;
 using Selvolio.Common.AssemblyResolveHelper;
 using Selvolio.EAkte.Shared.Views.Controls;

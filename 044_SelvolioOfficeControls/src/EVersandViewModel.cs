@@ -6,6 +6,9 @@ using galvolin.common.ramain;
 using galvolin.stm;
 using galvolin.tvp;
 using Selvolio.beA.Export;
+// galvolin.tvp declares an Absender and an Empfaenger of its own (xdomea); the beA ones are meant here.
+using Absender = Selvolio.beA.Export.Absender;
+using Empfaenger = Selvolio.beA.Export.Empfaenger;
 using Selvolio.Central.EVersand;
 using Selvolio.Office.Controls.Classes;
 
