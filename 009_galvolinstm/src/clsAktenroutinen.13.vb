@@ -39,6 +39,15 @@ Partial Public Class clsAktenroutinen
         ADRESSEN = 0
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
+        ' The names the E-Versand (028 Send/VersandWindowViewModel, 044) reads a case file with.
+        alle = RaAlleDatenLesen
+        kompLesenAlleNichtAbgelegte = RaAlleDatenLesen
+        ohnedateisystem_open = 2 ^ 21
+        ObjektKopf = 2 ^ 22
+        Beteiligte = 2 ^ 23
+        Rechtsgrundlagen = 2 ^ 24
+        Verantwortliche = 2 ^ 25
+        Verfahrensrechtsverhaeltnis = 2 ^ 26
     End Enum
 
 #Region "IstUnterAkte"

@@ -252,6 +252,20 @@ Partial Public Class clsAktenroutinen
         End Try
 
     End Function
+
+    ''' <summary>
+    ''' getakte_net with the record lock chosen by the caller (the E-Versand reads with blockierenAktivieren:=False):
+    ''' False reads the case file without locking it, as AktenDLL_KeinenDatensatzLock does; the setting is restored.
+    ''' </summary>
+    Public Function getakte_net(ByVal sAktennummer As String, ByVal lleseart As raEnumlleseart, ByVal blockierenAktivieren As Boolean, Optional bMitMeldung As Boolean = True) As clsAkte
+        Dim bOhneLock As Boolean = AktenDLL_KeinenDatensatzLock
+        AktenDLL_KeinenDatensatzLock = Not blockierenAktivieren
+        Try
+            Return getakte_net(sAktennummer, lleseart, bMitMeldung)
+        Finally
+            AktenDLL_KeinenDatensatzLock = bOhneLock
+        End Try
+    End Function
     Private Function lese_pr(ByRef clsAkte As clsAkte, ByVal saktennummer As String, ByVal sPath As String) As Boolean
         Dim i As Integer
         Dim j As Integer
