@@ -35,8 +35,12 @@ namespace Selvolio.beA.Export
         /// <summary>Id of the e-file folder the sent message is filed in.</summary>
         public string Ordner { get; set; }
 
-        public Empfaenger(int adressennummer, string empfaengerkurzel, string mail, string id, string anrede, string beteiligtenart, bool isSelected, bool validID)
+        /// <summary>Code of the document code system (DKS) the sent message is filed under.</summary>
+        public string DksKuerzel { get; set; }
+
+        public Empfaenger(int adressennummer, string empfaengerkurzel, string mail, string id, string anrede, string beteiligtenart, bool isSelected, bool validID, string dksKuerzel = "")
         {
+            DksKuerzel = dksKuerzel;
             Adressnummer = adressennummer;
             Anzeigename = empfaengerkurzel;
             EMail = mail;

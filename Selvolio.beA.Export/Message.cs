@@ -23,6 +23,7 @@ namespace Selvolio.beA.Export
                 { "Vertraulich", beaEmpfaenger.Vertraulich.ToString() },
                 { "Bemerkung", beaEmpfaenger.Bemerkung },
                 { "Ordner", beaEmpfaenger.Ordner },
+                { "DKS", beaEmpfaenger.DksKuerzel },
                 { "Betreff", string.IsNullOrEmpty(betreff) ? beaEmpfaenger.Betreff : betreff },
                 { "Nachricht", body },
                 { "AnlagenSignieren", forceAttachmentSignature.ToString() }

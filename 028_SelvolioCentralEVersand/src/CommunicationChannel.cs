@@ -34,7 +34,19 @@ namespace Selvolio.Central.EVersand
             MeinRechtAppNoEncryption,
             MeinRechtAppStandardEncryption,
             MeinRechtAppPasswordEncryption,
-            MeinRechtAppAdobeEncryption
+            MeinRechtAppAdobeEncryption,
+            // Further kinds the E-Versand window of 044 tells apart (route offers, lock picture).
+            Client,
+            Signatur,
+            Karteikasten,
+            Kastengruppe,
+            UserGroups,
+            EComAkten,
+            EComAnderer,
+            EComMandanten,
+            EComSachbearbeiter,
+            TelefaxServer,
+            Telefax
         }
         private ChannelType type;
         private string password;

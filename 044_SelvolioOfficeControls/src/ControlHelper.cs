@@ -34,7 +34,7 @@ namespace Selvolio.Office.Controls
         /// <summary>The text folder (parameter 236); a relative one lies in the pool.</summary>
         public static string GetTextverzeichnisRA()
         {
-            string verzeichnis = RARuntime.Instance.RADat(236).Trim();
+            string verzeichnis = RARuntime.Instance.get_RADat(236).Trim();
             return Path.IsPathRooted(verzeichnis) ? verzeichnis : Path.Combine(RARuntime.Instance.RAPlatz.sPoolPath, verzeichnis);
         }
 

@@ -2470,7 +2470,7 @@ namespace Selvolio.Office.Controls
                 {
                     var answer = QuestionDialog.Show("Es wurde bereits eine Sprachnachricht aufgenommen. Diese wird durch die Neuaufnahme gelöscht." + Environment.NewLine + Environment.NewLine + "Dennoch fortfahren?", "E-Versand - Sprachaufnahme");
 
-                    if (answer == DialogButtons.Ok)
+                    if (answer == DialogButtons.OK)
                     {
                         File.Delete(sclipFileName);
                         exportWindowFooter.ButtonSaveImageSource = new BitmapImage(new Uri(@"/Selvolio.Office.Controls;component/Resources/Sclip.png", UriKind.Relative));

@@ -92,7 +92,7 @@ namespace Selvolio.Office.Controls
             AdressenClass adressen = new AdressenClass();
             if (!string.IsNullOrEmpty(Aktennummer))
             {
-                Akte = ((dynamic)new clsAktenroutinen()).getakte_net(Aktennummer, clsAktenroutinen.raEnumlleseart.ohnedateisystem_open);
+                Akte = new clsAktenroutinen().getakte_net(Aktennummer, clsAktenroutinen.raEnumlleseart.ohnedateisystem_open);
                 foreach (clsAktenbeteiligter beteiligter in Akte.colAktenbeteiligte)
                 {
                     Adresse a = new Adresse();

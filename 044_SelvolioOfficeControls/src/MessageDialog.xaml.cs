@@ -72,5 +72,11 @@ namespace Selvolio.Office.Controls
         }
 
         public IntPtr OwnerHwnd;
+
+        /// <summary>Shows an information message without owner window (as the E-Versand window's hints do).</summary>
+        public static bool? Show(string messageText, string title)
+        {
+            return new MessageDialog(IntPtr.Zero, DialogType.Info, title, messageText).ShowDialog();
+        }
     }
 }
