@@ -190,10 +190,13 @@ namespace Selvolio.Central.EVersand
             Adresse address = new Adresse();
             ac.AdressDLL_NeuerDatenPath = RARuntime.Instance.RAPlatz.sDatPath;
 
+            // GetAdresse fills address and returns nothing; the read is wrapped so the query can run it.
+            bool Read(string adressNr) { ac.GetAdresse(adressNr, ref address, "", "", false, true); return true; }
+
             // The query is deferred and reuses one Adresse instance for every user. All UserInfo
             // objects created with an address share that same object.
             return from u in RARuntime.Instance.RABenutzer.Users
-                   let emptyAddress = (ac.GetAdresse(u.AdressNr, ref address, "", "", false, true) != null && string.IsNullOrEmpty(address.Nr))
+                   let emptyAddress = (Read(u.AdressNr) && string.IsNullOrEmpty(address.Nr))
                    select new UserInfo { User = u, Address = emptyAddress ? null : address };
         }
 

@@ -8,6 +8,10 @@ using Absender = Selvolio.beA.Export.Absender;
 using Empfaenger = Selvolio.beA.Export.Empfaenger;
 using Selvolio.Central.Ui.Dialogs;
 using Selvolio.Common.AssemblyResolveHelper;
+// 031 (Selvolio.Central.Ui.Dialogs) has an AssemblyResolver too; the program's one is meant.
+using AssemblyResolver = Selvolio.Common.AssemblyResolveHelper.AssemblyResolver;
+// Refresh of a grid, from the office dialogs (044).
+using ExtensionMethods = Selvolio.Office.Controls.ExtensionMethods;
 using Selvolio.EAkte.Shared.Views.Controls;
 using Selvolio.EAkte.Shared.Views.Model;
 using Selvolio.RaComfoBox.View.Controls;
@@ -1232,7 +1236,7 @@ namespace Selvolio.Central.EVersand
         this.rbOCR.IsChecked = new bool?(false);
         this.rbNoOCR.IsChecked = new bool?(true);
         bool flag = false;
-        foreach (Anlage anlage in this.vm.Anlagenliste.Where<Anlage>((Func<Anlage, bool>) (x => x.Typ == AnlagenTyp.PDF_Datei && Path.GetExtension(x.Dateipfad).ToLower() == ".pdf")))
+        foreach (Anlage anlage in this.vm.Anlagenliste.Where<Anlage>((Func<Anlage, bool>) (x => Path.GetExtension(x.Dateipfad).ToLower() == ".pdf")))
         {
           flag = true;
           CbeAConformance.EnumbeAConformanceFlags pdfPure = CbeAConformance.checkPDFPure(anlage.Dateipfad, "");

@@ -178,7 +178,7 @@ namespace Selvolio.Central.EVersand
                     // senders wins.
                     if (selectedAbsenderIndex == -1)
                     {
-                        foreach (var sachbearbeiter in new galvolin.stm.Sachbearbeiter.colSachbearbeiter())
+                        foreach (galvolin.stm.Sachbearbeiter.clsSachbearbeiter sachbearbeiter in new galvolin.stm.Sachbearbeiter.colSachbearbeiter())
                         {
                             if (akte.colSBsZurAkte.Count > 0)
                             {
@@ -239,7 +239,7 @@ namespace Selvolio.Central.EVersand
                     // that collection, not to Benutzerliste.
                     if (selectedBenutzerIndex == -1)
                     {
-                        foreach (var sachbearbeiter in new galvolin.stm.Sachbearbeiter.colSachbearbeiter())
+                        foreach (galvolin.stm.Sachbearbeiter.clsSachbearbeiter sachbearbeiter in new galvolin.stm.Sachbearbeiter.colSachbearbeiter())
                         {
                             if (akte.colSBsZurAkte.Count > 0)
                             {
