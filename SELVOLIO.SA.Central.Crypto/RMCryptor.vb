@@ -13,6 +13,8 @@ Public Class RMCryptor
 
     Public Const HEADER_VERSION As Byte = 4
     Public Const FLAG_DEFAULT As Byte = 1
+    ''' <summary>The password is the default one of the attachment's file name (CreateDefaultPasswordForEncryption; E-Versand 028).</summary>
+    Public Const FLAG_AP As Byte = 2
 
     Private Const ITERATIONS As Integer = 10000
     Private Shared ReadOnly MAGIC As Byte() = Encoding.ASCII.GetBytes("RMC")
@@ -76,12 +78,19 @@ Public Class RMCryptor
     End Function
 
     Public Shared Function IsDefaultEncryptionUsed(file As String) As Boolean
-        Return (ReadHeader(file).Item2 And FLAG_DEFAULT) <> 0
+        Return (ReadHeader(file).Item2 And (FLAG_DEFAULT Or FLAG_AP)) <> 0
+    End Function
+
+    ''' <summary>The default password of an attachment, from its file name, which the recipient knows too
+    ''' (the encrypted copy is the name plus ".rmc").</summary>
+    Public Shared Function CreateDefaultPasswordForEncryption(file As String) As String
+        Return CreateDefaultPassword(IO.Path.GetFileName(file), "", 2)
     End Function
 
     ''' <summary>The default password from the envelope in the file's header.</summary>
     Public Shared Function CreateDefaultPasswordForDecryption(file As String) As String
         Dim header = ReadHeader(file)
+        If (header.Item2 And FLAG_AP) <> 0 Then Return CreateDefaultPasswordForEncryption(IO.Path.ChangeExtension(file, Nothing))
         Return CreateDefaultPassword(header.Item3, header.Item4, 1)
     End Function
 
