@@ -9,3 +9,5 @@ namespace Selvolio.VOffice.Interface.Controls { }
 namespace talrevik.central.Mail.MailAccount { }
 namespace galvolin.win.ap.txt { }
 namespace galvolin.business.textverarbeitung { }
+// DraggingData.cs imports 027's namespace but uses none of its types.
+namespace Selvolio.Central.Documents.Channels { }
