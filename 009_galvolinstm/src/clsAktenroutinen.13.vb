@@ -39,6 +39,11 @@ Partial Public Class clsAktenroutinen
         ADRESSEN = 0
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
+        alles = RaAlleDatenLesen
+        LESEN_NR = 0
+        RAL_READ_ONLY = 0
+        raMitBeteiligten = 0
+        loadWithAbrevationOnly = RALeseKeineBeteiligte
         ' The names the E-Versand (028 Send/VersandWindowViewModel, 044) reads a case file with.
         alle = RaAlleDatenLesen
         kompLesenAlleNichtAbgelegte = RaAlleDatenLesen
