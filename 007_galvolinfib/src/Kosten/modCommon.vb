@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 
 Namespace Kosten
-Module modCommon
+Public Module modCommon
     Public Const APP_INI_NAME As String = "Kosten.ini"
 
     Public FileLock As galvolin.stm.SperrenClass
@@ -14,6 +14,12 @@ Module modCommon
         dsSQLServer
         dsCloud
         dsSQLite
+    End Enum
+    ' Result of SaveToZHII, added by the callers to their count of saved records.
+    Public Enum eDBErrors
+        spSuccess = 1
+        spNoResult = 0
+        spNoSBFound = spNoResult
     End Enum
     Public RAMain As galvolin.common.ramain.RARuntime = galvolin.common.ramain.RARuntime.Instance
 
