@@ -68,7 +68,6 @@ Partial Public Class clsAktenroutinen
         kompLesenAlleNichtAbgelegte = RaAlleDatenLesen
         ohnedateisystem_open = 2 ^ 21
         ObjektKopf = 2 ^ 22
-        Beteiligte = 2 ^ 23
         Rechtsgrundlagen = 2 ^ 24
         Verantwortliche = 2 ^ 25
         Verfahrensrechtsverhaeltnis = 2 ^ 26
