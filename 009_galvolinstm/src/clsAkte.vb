@@ -64,6 +64,9 @@ Public Class clsAkte
         Notarakte = 2
         Insolvensakte = 3
         Schlichtungsakte = 4
+        taUVFallAkte = 2
+        taInsolvenzverfahren = Insolvensakte
+        Akte = Rechtsanwaltsakte
     End Enum
 
 

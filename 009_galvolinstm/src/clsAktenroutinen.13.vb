@@ -63,6 +63,11 @@ Partial Public Class clsAktenroutinen
         RAL_READ_ONLY = 0
         raMitBeteiligten = 0
         loadWithAbrevationOnly = RALeseKeineBeteiligte
+        getakte_ohne_einbehalt = RaLesePB
+        standartlesen = RaLeseBasisDetailPB
+        eLeseGesamt_F = RaAlleDatenLesen
+        EnumOnlyBeteiligte = RaLesePB
+        EnumReadOnly = keine
         ' The names the E-Versand (028 Send/VersandWindowViewModel, 044) reads a case file with.
         alle = RaAlleDatenLesen
         kompLesenAlleNichtAbgelegte = RaAlleDatenLesen

@@ -474,7 +474,7 @@ Namespace Data.DataSources
             Return _GetEncryption(Me.GetAktenDummyDoc(casefile))
         End Function
 
-        Public Overridable Function shouldUseNewFS2022(AktenNr As Aktennummer) As Boolean
+        Public Overridable Function shouldUseNewFS2022(AktenNr As Aktennummer) As Boolean Implements IAkteChangeInfo.shouldUseNewFS2022
             Dim cai As TCacheableAktenInfo = getCacheableAktenInfo(AktenNr)
             ' From year 2023 on, with the 2022 file structure switched on, the flag is set and
             ' saved once. It is never switched back off here; e.g. a 2022 case file keeps its
@@ -597,8 +597,8 @@ Namespace Data.DataSources
                 ' defaults to Settings.iCommandTimeout; if the ini holds 0, it is read again on
                 ' every call.
                 If _iCacheLifeTimeSec = 0 Then
-                    _iCacheLifeTimeSec = Settings.RAGetProfileInteger("DB", "AktenInfoDocCacheLTSec",
-                                                                      Settings.iCommandTimeout, Settings.IniName_PP_32EloAkt)
+                    _iCacheLifeTimeSec = Main.Settings.RAGetProfileInteger("DB", "AktenInfoDocCacheLTSec",
+                                                                      Main.Settings.iCommandTimeout, Main.Settings.IniName_PP_32EloAkt)
                 End If
                 Return _iCacheLifeTimeSec
             End Get

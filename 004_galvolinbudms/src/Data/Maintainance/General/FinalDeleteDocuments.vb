@@ -20,7 +20,7 @@ Namespace Data.Maintainance.General
 
         Friend Const _NAME As String = "FinalDeleteDocuments"
 
-        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler Implements IMaintainanceJob.WaitingForLock
+        Public Event WaitingForLock As System.ComponentModel.CancelEventHandler
 
         Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 
@@ -71,7 +71,7 @@ Namespace Data.Maintainance.General
 
         End Sub
 
-        Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel, IProgress.Cancel
+        Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
             Get
                 Return _Cancel.Value
             End Get

@@ -37,7 +37,7 @@ Public Class MoveFilesToNewFileSystemStructure
     Private _dataSource As DataSources.DMSDocumentDataSourceBase
     Private Const REASON As String = "Dienst ist bereits durch einen anderen Prozess gesperrt"
     Private _logger As Logger
-    Private _tracer As Global.talrevik.central.trace.utility.clsTraceNet
+    Private _tracer As clsTraceNet
     Private _HandleFileLock As DMSSystemLock
     Private _Cancel As New SyncValue(Of Boolean)()
     Private _directoriesToCheck As HashSet(Of String)
@@ -46,11 +46,11 @@ Public Class MoveFilesToNewFileSystemStructure
 
     Friend Const _NAME As String = "MoveFilesToNewFileSystemStructure"
 
-    Public Event DocumentProgress As ProgressEventHandler Implements IProgress.DocumentProgress
-    Public Event AktenProgress As ProgressEventHandler Implements IProgress.AktenProgress
-    Public Event FileMovedProgress As InfoEventHandler Implements IProgress.FileMovedProgress
-    Public Event ErrorInfo As ErrorEventHandler Implements IProgress.ErrorInfo
-    Public Event Progress As ProgressEventHandler Implements IMaintainanceJob.Progress
+    Public Event DocumentProgress As ProgressEventHandler
+    Public Event AktenProgress As ProgressEventHandler
+    Public Event FileMovedProgress As InfoEventHandler
+    Public Event ErrorInfo As ErrorEventHandler
+    Public Event Progress As ProgressEventHandler Implements IProgress.Progress
 
 #Region "--- IMaintainanceJob impl. ---"
     Public ReadOnly Property CanExecute As Boolean Implements IMaintainanceJob.CanExecute
@@ -77,17 +77,17 @@ Public Class MoveFilesToNewFileSystemStructure
         End Get
     End Property
 
-    Public ReadOnly Property WhyCannotExecute As String Implements galvolin.bu.dms.Data.Maintainance.General.IMaintainanceJob.WhyCannotExecute
+    Public ReadOnly Property WhyCannotExecute As String Implements IMaintainanceJob.WhyCannotExecute
         Get
             Return _reason
         End Get
     End Property
 
-    Public Function GetProperty(propertyName As String) As Object
+    Public Function GetProperty(propertyName As String) As Object Implements IMaintainanceJob.GetProperty
         Return Nothing
     End Function
 
-    Public Sub SetProperty(propertyName As String, value As Object)
+    Public Sub SetProperty(propertyName As String, value As Object) Implements IMaintainanceJob.SetProperty
     End Sub
 #End Region
 
@@ -1133,7 +1133,7 @@ Public Class MoveFilesToNewFileSystemStructure
 #End Region
 
 
-    Public Property Cancel As Boolean Implements galvolin.bu.dms.Data.Maintainance.General.IProgress.Cancel
+    Public Property Cancel As Boolean Implements IMaintainanceJob.Cancel
         Get
             Return _Cancel.Value
         End Get
