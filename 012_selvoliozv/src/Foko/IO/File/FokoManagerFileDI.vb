@@ -901,7 +901,8 @@ Friend Class FokoManagerFileDI
 				End If
 			Else
 				Directory.CreateDirectory(Path.GetDirectoryName(filePath))
-				System.IO.File.WriteAllLines(filePath, foko2write, _defaultEncoding)
+				' The lines end in CR LF, as the size estimate and the readers expect, on every platform.
+				System.IO.File.WriteAllText(filePath, String.Join(vbCrLf, foko2write) & vbCrLf, _defaultEncoding)
 				Dim writtenFile As New FileInfo(filePath)
 				' The written file must have exactly the estimated byte count. Any difference is
 				' reported as a write error.
@@ -1149,7 +1150,7 @@ Friend Class FokoManagerFileDI
 		Directory.CreateDirectory(ZvDataPath)
 
 		Dim infos As FileInfo() = New DirectoryInfo(ZvDataPath).GetFiles("*z*")
-		For Each info In infos
+		For Each info As FileInfo In infos
 			' In the ZVT layout, every file in the data path whose name contains "z" and no dot is
 			' deleted.
 			If Not info.Name.Contains(".") Then
@@ -1164,7 +1165,7 @@ Friend Class FokoManagerFileDI
 
 		Dim numParsed As Integer
 		Dim infos As DirectoryInfo() = New DirectoryInfo(ZvDataPath).GetDirectories()
-		For Each info In infos
+		For Each info As DirectoryInfo In infos
 			' In the new layout, only subdirectories with numeric names are deleted, together with
 			' their contents.
 			If Integer.TryParse(info.Name, numParsed) Then
