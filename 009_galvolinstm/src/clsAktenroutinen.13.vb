@@ -85,6 +85,14 @@ Partial Public Class clsAktenroutinen
         AF = 0
         ' The EAkte save dialog (038) reads the case file to show it only.
         AnzeigeReadOnly = RAL_READ_ONLY
+        ' The names the E-Versand (028 Send/VersandWindowViewModel, 044) reads a case file with.
+        alle = RaAlleDatenLesen
+        kompLesenAlleNichtAbgelegte = RaAlleDatenLesen
+        ohnedateisystem_open = 2 ^ 21
+        ObjektKopf = 2 ^ 22
+        Rechtsgrundlagen = 2 ^ 24
+        Verantwortliche = 2 ^ 25
+        Verfahrensrechtsverhaeltnis = 2 ^ 26
     End Enum
 
 #Region "IstUnterAkte"

@@ -3,8 +3,15 @@ using Infragistics.Windows;
 using Infragistics.Windows.DataPresenter;
 using Infragistics.Windows.DataPresenter.Events;
 using Selvolio.beA.Export;
+// galvolin.tvp declares an Absender and an Empfaenger of its own (xdomea); the beA ones are meant here.
+using Absender = Selvolio.beA.Export.Absender;
+using Empfaenger = Selvolio.beA.Export.Empfaenger;
 using Selvolio.Central.Ui.Dialogs;
 using Selvolio.Common.AssemblyResolveHelper;
+// 031 (Selvolio.Central.Ui.Dialogs) has an AssemblyResolver too; the program's one is meant.
+using AssemblyResolver = Selvolio.Common.AssemblyResolveHelper.AssemblyResolver;
+// Refresh of a grid, from the office dialogs (044).
+using ExtensionMethods = Selvolio.Office.Controls.ExtensionMethods;
 using Selvolio.EAkte.Shared.Views.Controls;
 using Selvolio.EAkte.Shared.Views.Model;
 using Selvolio.RaComfoBox.View.Controls;
@@ -54,7 +61,7 @@ namespace Selvolio.Central.EVersand
       if (!string.IsNullOrEmpty(this.startParams.BodyFile) && File.Exists(this.startParams.BodyFile))
         this.startParams.BodyText = File.ReadAllText(this.startParams.BodyFile);
       if (!string.IsNullOrEmpty(this.startParams.BodyText))
-        this.startParams.BodyText = this.startParams.BodyText.Replace("##br##", Environment.NewLine);
+        this.startParams.BodyText = this.startParams.BodyText.Replace("##br##", Environment.NewLine).Replace("##BR##", Environment.NewLine);
       this.Init(this.startParams.AktenNr, this.startParams.AdressNr, this.startParams.Gerichtskennzeichen, this.startParams.DocumentList, this.startParams.DeleteFiles, this.startParams.Subject, this.startParams.BodyText, this.startParams.Title, this.startParams.AnspList);
     }
 
@@ -742,7 +749,7 @@ namespace Selvolio.Central.EVersand
                 {
                   // The OCR choice is written into each beA PDF as a tag. "0" means OCR is wanted
                   // and "1" means the file is excluded from OCR.
-                  if (anlage.Typ == AnlagenTyp.PDF_Datei && Path.GetExtension(anlage.Dateipfad).ToLower() == ".pdf")
+                  if (Path.GetExtension(anlage.Dateipfad).ToLower() == ".pdf")
                     FileConversion.SetStringTagIntoFile(anlage.Dateipfad, "ExcludeFromOCR", this.rbOCR.IsChecked.Value ? "0" : "1");
                 }
                 Absender absender = this.vm.Absenderliste.Where<Absender>((Func<Absender, bool>) (x => x.BEAID == this.cmbAbsender.SelectedValue.ToString())).First<Absender>();
@@ -1229,7 +1236,7 @@ namespace Selvolio.Central.EVersand
         this.rbOCR.IsChecked = new bool?(false);
         this.rbNoOCR.IsChecked = new bool?(true);
         bool flag = false;
-        foreach (Anlage anlage in this.vm.Anlagenliste.Where<Anlage>((Func<Anlage, bool>) (x => x.Typ == AnlagenTyp.PDF_Datei && Path.GetExtension(x.Dateipfad).ToLower() == ".pdf")))
+        foreach (Anlage anlage in this.vm.Anlagenliste.Where<Anlage>((Func<Anlage, bool>) (x => Path.GetExtension(x.Dateipfad).ToLower() == ".pdf")))
         {
           flag = true;
           CbeAConformance.EnumbeAConformanceFlags pdfPure = CbeAConformance.checkPDFPure(anlage.Dateipfad, "");
