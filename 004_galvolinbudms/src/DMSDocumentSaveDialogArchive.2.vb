@@ -185,7 +185,7 @@ Partial Class DMSDocumentSaveDialogArchive
             ' An empty Dateiname falls back to DateinameOrg, but only for the file type check.
             ' Conversion itself goes through createPDFIfNecessary.
             If String.IsNullOrEmpty(doc.Dateiname) Then sActualFilename = doc.DateinameOrg
-            If FileConversion.ConversionSupported(sActualFilename, contracts.PreviewType.PDF) Then
+            If galvolin.common.out.FileConversion.ConversionSupported(sActualFilename, contracts.PreviewType.PDF) Then
                 Dim pdfFileIn As String = Nothing
                 pdfFileIn = createPDFIfNecessary(doc)
                 If String.IsNullOrWhiteSpace(pdfFileIn) Then
@@ -271,7 +271,7 @@ Partial Class DMSDocumentSaveDialogArchive
 
         Dim sActualFilename = doc.Dateiname
         If String.IsNullOrEmpty(doc.Dateiname) Then sActualFilename = doc.DateinameOrg
-        If FileConversion.ConversionSupported(sActualFilename, contracts.PreviewType.PDF) Then   'nicht nur Bilddateien, sondern auch office dokumente konvertieren
+        If galvolin.common.out.FileConversion.ConversionSupported(sActualFilename, contracts.PreviewType.PDF) Then   'nicht nur Bilddateien, sondern auch office dokumente konvertieren
             Dim pdffile As String = createPDFIfNecessary(doc)
             If String.IsNullOrWhiteSpace(pdffile) Then
                 RARuntime.Instance.RAMsgBoxEx("Es ist ein Problem bei der Erstellung des Stempels aufgetreten.", Me.Text, MessageBoxIcon.Hand, MessageBoxButtons.OK)
@@ -475,7 +475,7 @@ Partial Class DMSDocumentSaveDialogArchive
 
                             ' keine pdf an dialog übergeben worden -> hole pdf
                             _tracer.logInfo("No pdf file for {0}-> creating new", datei)
-                            Using fc As New FileConversion
+                            Using fc As New galvolin.common.out.FileConversion
                                 sPdfFile = fc.Convert(datei, contracts.PreviewType.PDF)
                             End Using
                         Else

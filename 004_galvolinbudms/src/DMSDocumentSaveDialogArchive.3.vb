@@ -157,8 +157,8 @@ Partial Friend Class DMSDocumentSaveDialogArchive
             EA_DeBug("OnLoad", "End: Me.AktNummer.Is50LogicEnabled = true...")
 
             ' Übergabeparameter auslesen Save-As-PDF vorhanden
-            m_EAkteAlsPDF = ((m_SaveFormat And DMSDocument.DMSSaveFormat.doc_Saveas_PDF) = DMSDocument.DMSSaveFormat.doc_Saveas_PDF)
-            m_EAkteAlsText = ((m_SaveFormat And DMSDocument.DMSSaveFormat.doc_Saveas_TXT) = DMSDocument.DMSSaveFormat.doc_Saveas_TXT)
+            m_EAkteAlsPDF = ((m_SaveFormat And DMSDocument.EnumSaveFormat.doc_Saveas_PDF) = DMSDocument.EnumSaveFormat.doc_Saveas_PDF)
+            m_EAkteAlsText = ((m_SaveFormat And DMSDocument.EnumSaveFormat.doc_Saveas_TXT) = DMSDocument.EnumSaveFormat.doc_Saveas_TXT)
 
             EA_DeBug("OnLoad", "Beginn: AktenNr-Ctrl -> Aktennr. setzen...")
             AktNummer.Aktennummer = m_DMSDocumentFields_Extern.Aktennummer

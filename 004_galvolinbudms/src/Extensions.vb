@@ -264,6 +264,7 @@ Friend Module Extensions
     End Function
 
 
+    <Extension>
     Public Function MakeFileSystemFriendly(ByVal text As String, additionalCharsNotToUse As IEnumerable(Of Char)) As String
         Return MakeFileSystemFriendly(text, additionalCharsNotToUse, "_"c)
     End Function
@@ -746,4 +747,31 @@ Friend Module Extensions
             idx += 1
         Loop While idx < sliceSize AndAlso enumerator.MoveNext()
     End Function
+    ''' <summary>The file name without its extension (RARuntime's rule).</summary>
+    <Extension>
+    Public Function RAStripExtension(ByVal sFileName As String) As String
+        Return RARuntime.Instance.RAStripExtension(sFileName)
+    End Function
+
+    <Extension>
+    Public Function GetFileExtensionLCase(ByVal sFileName As String) As String
+        Return RAFileHelper.GetFileExtensionLCase(sFileName)
+    End Function
+
+    <Extension>
+    Public Sub KillDirectoryOnProcessEnd(ByVal sDir As String)
+        Global.galvolin.common.out.General.FileSystem.KillDirectoryOnProcessEnd(sDir)
+    End Sub
+
+    <Extension>
+    Public Function ToChar(ByVal b As Byte) As Char
+        Return ChrW(b)
+    End Function
+
+    <Extension>
+    Public Sub SetBold(ByVal cell As DataGridViewColumnHeaderCell, ByVal bOn As Boolean)
+        Dim f As Font = If(cell.Style.Font, If(cell.DataGridView IsNot Nothing, cell.DataGridView.ColumnHeadersDefaultCellStyle.Font, Nothing))
+        If f IsNot Nothing Then cell.Style.Font = f.SetBold(bOn)
+    End Sub
+
 End Module

@@ -649,7 +649,7 @@ Public Class CProAktePreviewCreator
                                 evargs1.InfoText = exceptionInfoText
                                 evargs1.DMSDocumentFields = Nothing
                                 Me.postEvent(AddressOf ErrorEventRaiser, evargs1)
-                            ElseIf FileConversion.ConversionSupported(dmsFilePath,
+                            ElseIf galvolin.common.out.FileConversion.ConversionSupported(dmsFilePath,
                                                                       galvolin.common.contracts.PreviewType.PDF) = False Then
                                 exceptionInfoText = String.Format("Keine PDF-Konvertierung für {0}-Dateien. Datum: {1} Pfad: {2}", extension, Now.ToString(), originalFilePath)
                                 Me._tracer.logInfo(exceptionInfoText)

@@ -463,7 +463,7 @@ Partial Public Class DMSDocument
 
             ' Documents that cannot be converted to PDF are archived the same way as the
             ' non-indexable ones above.
-            If (Not FileConversion.ConversionSupported(sOrg, PreviewType.PDF)) Then
+            If (Not galvolin.common.out.FileConversion.ConversionSupported(sOrg, PreviewType.PDF)) Then
                 'BUG 49951 - Status- und Fehlermeldung bei Archivieren von Dokumenten, die nicht in PDF konvertiert werden können
                 Quelle = _GetNewQuelleForArchive_Text()
                 Dateiname = sOrg

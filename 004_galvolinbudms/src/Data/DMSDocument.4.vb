@@ -475,7 +475,7 @@ Namespace Data
                                 Decrypt(sTempFilePath)
                                 ft = RAFileHelper.GetFileType(sTempFilePath, "")
                                 Dim sTempDPF As String = Tools.GetTempFile(".pdf", "$ea")
-                                If FileConversion.ConversionSupported(ft, PreviewType.EinzeldateiPDF) Then
+                                If galvolin.common.out.FileConversion.ConversionSupported(ft, PreviewType.EinzeldateiPDF) Then
                                     newFile = createPDF(sTempFilePath, sTempDPF, RunConvertInTheCallerProcessIfPossible, PreviewType.EinzeldateiPDF)
                                 ElseIf galvolin.common.ramain.RAFileHelper.IsSecuredOfficeFileType(ft) Then
                                     'workaround: verschlüsselte Office-Dateien sind nicht in PDF umwandelbar, daher wird ein Ersatz-PDF mit der Originaldatei als Anhang erstellt
@@ -615,7 +615,7 @@ Namespace Data
                         alt = CStr(DateinameDruck.Clone())
                         Dim TempFile As String = m_DataSource.CopyFileFromArchiv(alt, Tools.GetTempFile(RAFileHelper.GetFileExtensionLCase(alt), "$ea"))
                         ' The searchable check runs on a temp copy, which is deleted right after.
-                        If FileConversion.IsPDFTaggedAsSearchable(TempFile) Then OriginFileNeedOCR = False
+                        If galvolin.common.out.FileConversion.IsPDFTaggedAsSearchable(TempFile) Then OriginFileNeedOCR = False
                         galvolin.common.[out].General.FileSystem.KillFile(TempFile, False)
                         If (1 = 1) Then
                             ' The PDF print file becomes the main file and the print name is

@@ -202,7 +202,7 @@ Partial Public Class DMSDocument
                 ' A PDF already tagged as searchable counts as done: no OCR runs, only the record
                 ' is refreshed.
                 If ggfIsPDF(sTmpFileOCR) Then
-                    bAlreadyOCRd = FileConversion.IsPDFTaggedAsSearchable(sTmpFileOCR)
+                    bAlreadyOCRd = galvolin.common.out.FileConversion.IsPDFTaggedAsSearchable(sTmpFileOCR)
                 End If
                 If Not bAlreadyOCRd Then
                     _tracer.logInfo("OCR using input file copy: {0}", sTmpFileOCR)
@@ -511,7 +511,7 @@ Partial Public Class DMSDocument
                 _tracer.logInfo("file for OCR copied: {0}", sTmpFileOCR)
                 Dim bAlreadyOCRd As Boolean = False
                 If ggfIsPDF(sTmpFileOCR) Then
-                    bAlreadyOCRd = FileConversion.IsPDFTaggedAsSearchable(sTmpFileOCR)
+                    bAlreadyOCRd = galvolin.common.out.FileConversion.IsPDFTaggedAsSearchable(sTmpFileOCR)
                 End If
                 If Not bAlreadyOCRd Then
                     _tracer.logInfo("runOCRTaskFor() ...")

@@ -251,67 +251,6 @@ Namespace Data
             TypeChanged
         End Enum
 
-        Public Enum EnumQuelle As Short
-            Ausdruck = 1
-            Fax_Eingang = 2
-            Scan = 3
-            WebAkteText = 4
-            LostAndFound = 5
-            Datei = 6
-            Scan2 = 7
-            KTV_Archiviert = 9
-            EMail_oder_EMailAnlage = 11
-            Word_Archiviert = 12
-            EingefügteDatei = 14
-            Memo_Kurznotizen = 15
-            Archivierungsübersicht = 18
-            Aktennotiz = 19
-            KTV_Druckdatei = 20
-            Word_Druckdatei = 21
-            Insolvenz_Druckdatei = 22
-            Briefdatei_Neu = 30
-            Briefdatei_Gedruckt = 31
-            Briefdatei_Gelesen = 32
-            WDM = 37
-            ERVuSig = 41
-            ERVSig1 = 42
-            ERVSig2 = 43
-            AdobePDF = 45
-            Eingang_beA = 50
-            Eingang_beA_KSW = 51
-            Insolvenz_Archiviert = 61
-            LotusNotes = 62
-            Audio = 63
-            Word_Entwurf_PDF = 65
-            KTV_Entwurf_PDF = 66
-            KTV_Entwurf_Text = 69
-            Word_Entwurf_Text = 70
-            Word_Entwurf_PDF_Text = 71
-            KTV_Entwurf_PDF_Text = 72
-            Word_Endfassung_PDF_Text = 73
-            KTV_Endfassung_PDF_Text = 74
-            TelefonNotiz = 75
-            Direktdruck_PDF = 76
-            Memo_ENachricht = 77
-            Gerichtsbriefkasten = 78
-            SMS = 79
-            Excel = 80
-            RAE_Post = 81
-            RAE_Post_Anlage = 83
-            Lesebestaetigung = 84
-            Empfangsbestaetigung = 85
-            Sendebestaetigung = 86
-            Empfangsbekenntnis = 87
-            OpenOffice_Entwurf_PDF = 88
-            OpenOffice_Entwurf_Text = 89
-            OpenOffice_Entwurf_PDF_Text = 90
-            OpenOffice_Endfassung_PDF_Text = 91
-            OpenOffice_Archiviert = 92
-            OpenOffice_Druckdatei = 93
-            EVS = 94
-            SuperCheck = 95
-            Terminevorblatt = 96
-        End Enum
 
         Public Enum FileCopyType
             ArchivFile = 0

@@ -286,7 +286,7 @@ Partial Public Class DMSDocument
 
                 Using dmsFile = New MyFile(PreviewFileCopy)
 
-                    If FileConversion.ConversionSupported(ftCopyOrg, PreviewType.PDF) Then
+                    If galvolin.common.out.FileConversion.ConversionSupported(ftCopyOrg, PreviewType.PDF) Then
                         ' Without a checker every supported type is converted. A rejected file
                         ' yields a replacement PDF with the original attached.
                         If fileChecker IsNot Nothing Then

@@ -2784,6 +2784,19 @@ Namespace Data
       EVS = 94
       SuperCheck = 95
       Terminevorblatt = 96
+      ' Other names the callers use (values not in the first commit: Webakte_An/Von are the obsolete
+      ' WebAkte sources, the others are free numbers).
+      _Unbekannt = 0
+      POSTIN = 8
+      Veraltet_EWF_Archiv = 33
+      Webakte_An = 35
+      Webakte_Von = 36
+      AnRechtsschutz = 38
+      AnKfzVersicherung = 39
+      WebAkteSonstige = 40
+      PapierArchiv = 27
+      MissingArchiv = 28
+      Aktenabschnitt = 82
     End Enum
 
     ''' <summary>

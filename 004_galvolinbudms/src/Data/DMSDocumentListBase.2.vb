@@ -1485,7 +1485,7 @@ Namespace Data
 
                 For Each objDMSDocumentFields As DMSDocumentFields In Me     ' Count should never greate MaxInt = 2,147.483.647
 
-                    If objDMSDocumentFields.WebAkte <> enuWebAkten.Kein_WA Then iWA += 1
+                    If objDMSDocumentFields.WebAkte <> DMSDocumentFields.StatusWebAkte.Keine Then iWA += 1
 
                     If objDMSDocumentFields.IsQuelleDDOrText Then
 

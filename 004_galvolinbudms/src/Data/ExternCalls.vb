@@ -718,7 +718,7 @@ Public Class ExternCalls
             ' Conversion errors are reported here and leave retVal empty, as with any other
             ' failure.
             Try
-                Using conversion = New FileConversion()
+                Using conversion = New galvolin.common.out.FileConversion()
                     conversion.RunConvertInTheCallerProcessIfPossible = True
                     conversion.PDFSpecification = PDFSpecification.PDF_14
                     retVal = (conversion.Convert(sTmpTxtFile, sDestFile,

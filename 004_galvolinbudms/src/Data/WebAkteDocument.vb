@@ -1232,7 +1232,7 @@ Namespace Data
 
                 'Datei aus webDocument.Body speichern
                 Dim sTempDatei As String = Tools.GetTempFile(".rtf", "$ea")
-                File.WriteAllText(sTempDatei, TextVerarbeitung.TextConversion.TextToRTF(WebDocument.sBody))
+                File.WriteAllText(sTempDatei, TextConversion.TextToRTF(WebDocument.sBody))
 
                 'Akte "Aktennummer" ermitteln
                 Dim WebAkteID = New WebAkte.CWebAkteID(WebDocument.lRoomID, WebDocument.lRootNodeID)
@@ -1694,7 +1694,7 @@ Namespace Data
                 Case EnumManagerMode.WebAkte, EnumManagerMode.WebAkte_Text
                     ' bEingang matters only in the WebAkte modes. Manager modes always mark the
                     ' document as sent.
-                    EADoc.WebAkte = If(bEingang, DMSDocumentFields.StatusWebAkte.VonWebAkte_GesendetAn, DMSDocumentFields.StatusWebAkte.GesendetAn_WebAkte)
+                    EADoc.WebAkte = If(bEingang, DMSDocumentFields.StatusWebAkte.EmpfangenVon_WebAkte, DMSDocumentFields.StatusWebAkte.GesendetAn_WebAkte)
             End Select
 
             EADoc.WebAkteAbgeholtGesendetVonBenutzer = RuntimeCommon.RARuntime.Instance.RABenutzer.lNummer

@@ -331,7 +331,7 @@ Namespace View
                 Case ScanSaveFormat.Original
                     result = file
                 Case ScanSaveFormat.PDF
-                    Using conversion As New FileConversion
+                    Using conversion As New galvolin.common.out.FileConversion
                         result = GetTempFile(".pdf", "$ea")
                         ' The path from GetTempFile is replaced by whatever Convert returns.
                         result = conversion.Convert(file, result, PreviewType.PDF)

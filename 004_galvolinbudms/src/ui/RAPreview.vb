@@ -153,7 +153,7 @@ Public Class RAPreview
     Private ReadOnly Property FileConversion As Global.galvolin.common.out.FileConversion
         Get
             If _FileConversion Is Nothing Then
-                _FileConversion = New FileConversion
+                _FileConversion = New galvolin.common.out.FileConversion
             End If
             Return _FileConversion
         End Get

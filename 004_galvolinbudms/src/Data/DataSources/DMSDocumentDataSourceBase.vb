@@ -670,7 +670,7 @@ Namespace Data.DataSources
                         ' and rethrown on the calling thread.
                         Dim createPreviewThread = New Threading.Thread(Sub()
                                                                            Try
-                                                                               Using fc As New FileConversion
+                                                                               Using fc As New galvolin.common.out.FileConversion
                                                                                    fc.RunConvertInTheCallerProcessIfPossible = RunConvertInPlace
 
                                                                                    Trace(oTrace, "CreatePreview", "passing Date to Word if possible")

@@ -187,7 +187,7 @@ Namespace Data.Deleter
         ''' </summary>
         Public Overrides Sub Delete(doc As DMSDocument)
             If doc.DataSource.SupportsWebAkte Then
-                If doc.Deleted AndAlso doc.WebAkte <> DMSWebAkteUploadMode.Ohne Then
+                If doc.Deleted AndAlso doc.WebAkte <> DMSDocumentFields.StatusWebAkte.Keine Then
                     Using wa As New WebAkte(doc.DataSource)
                         wa.DeleteDocument(doc.RecordID, True)
                     End Using

@@ -1207,7 +1207,7 @@ Public Class FulltextQueue
             Extensions.Trace(Tools.clsDebug, "QueryFullText...File(1)", "Mime")
             Dim outpath As String = filename & ".images"
             Dim emlText As New StringBuilder
-            Using converter As New FileConversion
+            Using converter As New galvolin.common.out.FileConversion
               ' The mail parts are extracted to a folder next to the file and read one by one,
               ' with OCR allowed if the caller allows it. If no part yields text, Found stays
               ' FileDoesNotExist from above.
@@ -1236,7 +1236,7 @@ Public Class FulltextQueue
             Return emlText.ToString()
           Case FileType.pdf
             Extensions.Trace(Tools.clsDebug, "QueryFullText...File(1)", "PDF")
-            Using Conv As New FileConversion
+            Using Conv As New galvolin.common.out.FileConversion
               Try
                 Dim Content As String = Conv.ExtractTextFromPDF(filename).Trim.RAReplace(Main.Chars0To31, "")
                 ' When the PDF has no text layer, OCR is tried next. If PDF extraction throws, the
@@ -1339,14 +1339,14 @@ Public Class FulltextQueue
                   Found = QueryFullTextFromFileFound.Exists
                   Return result
                 Case FileType.msg
-                  Using Conv As New FileConversion
+                  Using Conv As New galvolin.common.out.FileConversion
                     tmpFileName = Conv.ConvertMsgToTxt(lxbfile.File, Tools.GetTempFile(".txt", "$ea"))
                   End Using
                   result = File.ReadAllText(tmpFileName)
                   Found = QueryFullTextFromFileFound.Exists
                   Return result
                 Case Else
-                  Using Conv As New FileConversion
+                  Using Conv As New galvolin.common.out.FileConversion
                     tmpFileName = Tools.GetTempFile(".txt", "$ea")
                     tmpFileName = Conv.ConvertTextTo(lxbfile.File, tmpFileName, StreamType.txt)
                   End Using
