@@ -85,7 +85,83 @@ Public Module Main
         End If
     End Sub
 
+    ''' <summary>RADat parameter of the "#nnnnn" feature switches (#39620: full-text search in the search control).</summary>
+    Public Const RunTimeEkteFeatureFtUse As Integer = 283
+
+    ''' <summary>Trace flag of the forms' load and show traces.</summary>
+    Public Const DEBUG_FORM As galvolin.common.contracts.XPtraceSysDebug = galvolin.common.contracts.XPtraceSysDebug.Debugfn
+
+    ''' <summary>A data source trace line with its sub flag; bEnter False marks the function's end.</summary>
+    <System.Runtime.CompilerServices.Extension>
+    Public Sub Trace(ByVal clsDebug As galvolin.common.xptrace.XPTrace, ByVal flag As galvolin.common.contracts.XPtraceSysDebug, ByVal subFlag As XPsubTraceDbmCommands, ByVal functionname As String, Optional ByVal bEnter As Boolean = True)
+        clsDebug.Trace(flag, functionname, subFlag.ToString() & If(bEnter, " Enter", " Leave"))
+    End Sub
+
+    ''' <summary>
+    ''' True when the files the document names (Dateiname, DateinameOrg, DateinameDruck) exist where they
+    ''' are given with a full path; else the missing ones are shown in a message box and False comes back.
+    ''' </summary>
+    Friend Function checkFilesExistWithHint(doc As Data.DMSDocumentFields, tracer As clsTraceNet) As Boolean
+        Dim missing = (From f In {doc.Dateiname, doc.DateinameOrg, doc.DateinameDruck}
+                       Where Not String.IsNullOrEmpty(f) AndAlso IO.Path.IsPathRooted(f) AndAlso Not File.Exists(f)
+                       Select f).Distinct().ToList()
+        If missing.Count = 0 Then Return True
+        If tracer IsNot Nothing Then tracer.logInfo("Missing files: {0}", String.Join("; ", missing))
+        RARuntime.Instance.RAMsgBoxEx("Die Datei wurde nicht gefunden:" & vbCrLf & String.Join(vbCrLf, missing), "E-Akte Speicherdialog", MessageBoxButtons.OK)
+        Return False
+    End Function
+
+    ''' <summary>The same check from the save dialog itself.</summary>
+    Friend Function checkFilesExistWithSlider(doc As Data.DMSDocumentFields, tracer As clsTraceNet) As Boolean
+        Return checkFilesExistWithHint(doc, tracer)
+    End Function
+
 End Module
+
+''' <summary>
+''' RADat parameter numbers under the names the DMS reads them by. 283 (the "#nnnnn" and "*SPLIT*"
+''' switches) and 607 (ELO workflow) are read under their numbers elsewhere; 659 (RA-Box parts,
+''' "rab"), 664 (package additions) and 272 (trace settings) are guesses.
+''' </summary>
+Public Enum etPasswords
+    pKonvFullText = 283
+    pWorkflowConfig = 607
+End Enum
+
+Public Enum RADatEnum
+    EWF_Beschreibung = 283
+    PackageAdditionsModules = 664
+End Enum
+
+Public Enum RARuntimeDataParameters
+    StartupIniTraceReferenzFiles = 272
+End Enum
+
+Public Enum RAFileNrTypes
+    EA_RAZugriff_Messages = 659
+End Enum
+
+''' <summary>Who sees a document in the personal in-tray (DMSDocumentFields.BenPostfach).</summary>
+Public Enum eBenPostfach As Short
+    eWeder = 0
+End Enum
+
+''' <summary>Section and entries of the DMS in the global ini.</summary>
+Public Class DMSEntry
+    Public Const DMSSection As String = "DMS"
+    ''' <summary>Index (140 to 143) of the label of the in-tray.</summary>
+    Public Const PENameIdx As String = "PENameIdx"
+End Class
+
+''' <summary>Processing status of the status dropdown (DMSDocumentBearbeitungsstatus2); 0 is none.</summary>
+Public Enum TDMSBearbeitungStatus
+    Unbekannt = 0
+End Enum
+
+''' <summary>Sub flags of the data source traces (SQL command building).</summary>
+Public Enum XPsubTraceDbmCommands As Long
+    TE_DmsDataSource_CreateParams = 1
+End Enum
 
 #Region "Delegates"
 Public Delegate Sub ProgressEventHandler(sender As Object, e As ProgressEventArgs)
@@ -281,3 +357,9 @@ Public Enum EnumProgrammMode
     EAkte = 0
 End Enum
 #End Region
+
+''' <summary>Parts of the save format beside EAkteDocumentType's bits (the value is a guess: a bit EAkteDocumentType leaves free).</summary>
+<Flags>
+Public Enum DMSFileNameFields
+    OriginalExtension = 256
+End Enum

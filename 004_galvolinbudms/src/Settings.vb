@@ -269,7 +269,9 @@ Class Settings
         Return RAMain.RARuntime.Instance.RAGetProfileBoolean(sSection, sEntry, bDefault, sIniDatei)
     End Function
 
-    Public Function RAGetProfile(ByVal sSection As String, ByVal sEntry As String, ByVal sDefault As String, ByVal sIniDatei As String) As String
+    Public Function RAGetProfile(ByVal sSection As String, ByVal sEntry As String, ByVal sDefault As String, Optional ByVal sIniDatei As String = Nothing) As String
+        ' Without an ini the DMS's own 32EloAkt.INI is read.
+        If sIniDatei Is Nothing Then sIniDatei = IniName_PP_32EloAkt
         Checkfile(sSection, sIniDatei)
         Return RAMain.RARuntime.Instance.RAGetProfile(sSection, sEntry, sDefault, sIniDatei)
     End Function

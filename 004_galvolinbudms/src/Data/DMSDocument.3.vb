@@ -148,7 +148,7 @@ Partial Public Class DMSDocument : Inherits DMSDocumentFields : Implements IDisp
             Dim yy = String.Empty
 
             Dim theParts = Me.DataSource.GetDMSFileParts(sARFile)
-            If theParts.FileType <> ArchivMasterFiletyp.Unknown Then
+            If theParts.FileType <> DMSFileType.Undefined Then
                 dd = theParts.DD : mm = theParts.MM : yy = theParts.YY
             End If
             ' Parsed with the current culture. For an unknown file type the string is "..", which

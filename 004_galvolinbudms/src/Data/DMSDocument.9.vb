@@ -252,6 +252,14 @@ Namespace Data
         End Enum
 
 
+        ''' <summary>Bits of the e-file save format (SaveFormatEAkte, EAkteDocumentType) the dialogs test.</summary>
+        <Flags>
+        Public Enum EnumSaveFormat
+            doc_Saveas_TXT = EAkteDocumentType.Text
+            doc_Saveas_PDF = EAkteDocumentType.Pdf
+            SaveOnlyTifAndPDF = EAkteDocumentType.Grafik Or EAkteDocumentType.Pdf
+        End Enum
+
         Public Enum FileCopyType
             ArchivFile = 0
             OrgFileCopy = 1

@@ -575,6 +575,7 @@ Public Class AbsenderEmpfaenger
         Eingang = 1
         Ausgang = 2
         Keine = 4
+        DefaultSetting = Unknown
     End Enum
 
 

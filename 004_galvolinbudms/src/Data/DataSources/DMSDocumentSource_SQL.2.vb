@@ -221,6 +221,7 @@ Namespace Data.DataSources
                                                                                                              Return If(a?.GetChildren(Me).IsNullOrEmpty(), Nothing, a?.GetChildren(Me))
                                                                                                          End Function).Where(Function(item) item IsNot Nothing)
                 Dim lVerwendeteFields As New List(Of Integer)
+                _folderTextIDs = lVerwendeteFields
                 Dim paramIDNode As New CommandBuilder.CommandParameter("IDNode", 0)
 
                 AddHandler RowToBeCopied, AddressOf OnRowToBeCopied_ForFolders

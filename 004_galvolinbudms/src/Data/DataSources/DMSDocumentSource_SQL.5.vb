@@ -122,7 +122,7 @@ Namespace Data.DataSources
                 If DMSSettings.useFileStructure2022 Then
                     Dim fp As DMSDocumentDataSourceBase.tFileParts = GetDMSFileParts(filepath)
 
-                    If fp.FileType <> DMSDocumentFileType.eUnknown Then
+                    If fp.FileType <> DMSFileType.Undefined Then
                         Dim yy As Integer = StringExtensions.RAToInteger(fp.YY, 0)
                         ' Two-digit years pivot at 50. "00" to "50" become 2000 to 2050, and "51"
                         ' to "99" become 1951 to 1999. A part that does not parse becomes 0. For
@@ -289,7 +289,7 @@ Namespace Data.DataSources
 
                 Dim fp As DMSDocumentDataSourceBase.tFileParts = GetDMSFileParts(doc.Dateiname)
 
-                If fp.FileType <> DMSDocumentFileType.eUnknown Then
+                If fp.FileType <> DMSFileType.Undefined Then
                     dd = fp.DD
                     mm = fp.MM
                     yy = fp.YY

@@ -270,6 +270,13 @@ Namespace Data.DataSources
             DMSDocumentFields.Sachbearbeiter = DMSDocumentFields.Akte.AktenSachbearbeiter
         End Sub
 
+        ''' <summary>The list a running query fills; its BeforeDMSDocumentAdded handlers decide on each row read into the temporary list.</summary>
+        <ThreadStatic> Private Shared _queryTarget As DMSDocumentListBase
+
+        Protected Overridable Sub OnBeforeDMSDocumentAdded(sender As Object, e As DMSDocumentChangedEventArgs)
+            If _queryTarget IsNot Nothing Then _queryTarget.OnBeforeDMSDocumentAdded(e)
+        End Sub
+
         Protected Friend Function tblElo_Aktenarchiv_GetData(ByVal Cmd As DbCommand, ByVal RetList As DMSDocumentListBase) As Integer
             Return tblElo_Aktenarchiv_GetData(Cmd, Nothing, RetList)
         End Function
@@ -291,6 +298,7 @@ Namespace Data.DataSources
                         ' passes through OnBeforeDMSDocumentAdded once, there.
                         AddHandler lstTemp.BeforeDMSDocumentAdded,
                                 AddressOf OnBeforeDMSDocumentAdded
+                        _queryTarget = RetList
                         Using dr As DbDataReader = Cmd.ExecuteReader
 
                             Dim newItem As DMSDocumentFields = Nothing
@@ -301,7 +309,7 @@ Namespace Data.DataSources
                                     ' A cancellation request is checked on every row. Because of
                                     ' the Catch below, it reaches the caller wrapped in
                                     ' RADMSException.
-                                    ProcessCancelationToken.ThrowIfCancellationRequested()
+                                    ExternCalls.ProcessCancelationToken.ThrowIfCancellationRequested()
                                     newItem = RetList.CreateItemInstance
                                     Fill(dr, newItem)
                                     If filter IsNot Nothing Then
