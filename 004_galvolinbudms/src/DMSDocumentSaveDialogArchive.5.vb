@@ -454,10 +454,10 @@ Partial Friend Class DMSDocumentSaveDialogArchive
 
             If m_EAkteAlsText Then
                 ' Textview in Orginalgröße anzeigen.
-                Settings.RAPutProfile(Main.Settings.sRABenutzer, "TV", "ORG", Main.Settings(_poolpath))
+                Main.Settings.RAPutProfile(Main.Settings.sRABenutzer, "TV", "ORG", Main.Settings(_poolpath))
                 m_SaveFormat = EAkteDocumentType.RODTextGesamt
             Else
-                Settings.RAPutProfile(Main.Settings.sRABenutzer, "TV", "PDF", Main.Settings(_poolpath))
+                Main.Settings.RAPutProfile(Main.Settings.sRABenutzer, "TV", "PDF", Main.Settings(_poolpath))
                 m_SaveFormat = EAkteDocumentType.RODPDF
             End If
             ' When both text and PDF are requested, this format overrides the one chosen above.
@@ -472,7 +472,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
                 If cmbBenutzer.Text.RANoNothing.RALeft(3).RAToInteger(0) = 0 Then
                     If cmbBenutzer.Text.RANoNothing.ToLower.Contains("zentral") Then
                         m_DMSDocumentFields_Intern.BenPostfach = 0
-                        Settings.RAPutProfile(Main.Settings.sRABenutzer, "VerschiebenNach", "ZPE", Main.Settings(_poolpath))
+                        Main.Settings.RAPutProfile(Main.Settings.sRABenutzer, "VerschiebenNach", "ZPE", Main.Settings(_poolpath))
                         EA_DeBug("ButtonOkClick", "Postkorb: zentral")
                     Else
                         m_DMSDocumentFields_Intern.BenPostfach = -1
@@ -557,7 +557,7 @@ Partial Friend Class DMSDocumentSaveDialogArchive
             If EnumExtensions.Contains(m_DialogFlags, DMSDocumentSaveDialog.DMSDocumentSaveDialogFlags.ShowPrintControls) Then
                 ' DMSS-2511
                 If chkEMailDelete.Visible AndAlso chkEMailDelete.Checked Then
-                    Settings.RAPutProfile(Main.Settings.sRABenutzer, "MailLoeschen", "1", Main.Settings(_poolpath))
+                    Main.Settings.RAPutProfile(Main.Settings.sRABenutzer, "MailLoeschen", "1", Main.Settings(_poolpath))
                 End If
             End If
 

@@ -91,12 +91,6 @@ Public Module Main
     ''' <summary>Trace flag of the forms' load and show traces.</summary>
     Public Const DEBUG_FORM As galvolin.common.contracts.XPtraceSysDebug = galvolin.common.contracts.XPtraceSysDebug.Debugfn
 
-    ''' <summary>A data source trace line with its sub flag; bEnter False marks the function's end.</summary>
-    <System.Runtime.CompilerServices.Extension>
-    Public Sub Trace(ByVal clsDebug As galvolin.common.xptrace.XPTrace, ByVal flag As galvolin.common.contracts.XPtraceSysDebug, ByVal subFlag As XPsubTraceDbmCommands, ByVal functionname As String, Optional ByVal bEnter As Boolean = True)
-        clsDebug.Trace(flag, functionname, subFlag.ToString() & If(bEnter, " Enter", " Leave"))
-    End Sub
-
     ''' <summary>
     ''' True when the files the document names (Dateiname, DateinameOrg, DateinameDruck) exist where they
     ''' are given with a full path; else the missing ones are shown in a message box and False comes back.
@@ -115,6 +109,9 @@ Public Module Main
     Friend Function checkFilesExistWithSlider(doc As Data.DMSDocumentFields, tracer As clsTraceNet) As Boolean
         Return checkFilesExistWithHint(doc, tracer)
     End Function
+
+    ''' <summary>Whether documents are locked (DMSDocumentFields.Lock) while they are changed; on by default.</summary>
+    Public Property ActivateDSLock As Boolean = True
 
 End Module
 

@@ -36,7 +36,7 @@ Namespace Data
     Protected _hashAttrFileAutoDelete As HashSet(Of DMSDocument.TAttributeFileType) = Nothing
     Private _bThisIsACopyInstance As Boolean = False
 
-    Private _Lock As FileLock = Nothing
+    Private _Lock As galvolin.common.out.Locks.FileLock = Nothing
     Private _SyncObject As New Object
     Private Const _LOCK_MASK As String = "DMSDocumentLock_RecordID_{0}"
     Protected Const _LOCK_TIMEOUT_MILLISECONDS As Integer = 60000
@@ -2152,7 +2152,7 @@ Namespace Data
     ''' Only records with RecordID &gt; 0 are locked; RecordID 0 and negative IDs return True
     ''' without a lock. When ActivateDSLock is off, any lock held is released and True is returned.
     ''' </summary>
-    Public Function Lock(ByVal timeout_milliseconds As Integer) As Boolean
+    Public Function Lock(Optional ByVal timeout_milliseconds As Integer = _LOCK_TIMEOUT_MILLISECONDS) As Boolean
       timeout_milliseconds = _LOCK_TIMEOUT_MILLISECONDS
 
       Dim bret As Boolean = False
@@ -2686,6 +2686,7 @@ Namespace Data
       Festplatte = 1
       CD_DVD = 2
       ArchivLW = 3
+      LocalWorkDir = 4
     End Enum
 
     Public Enum DocumentEncryption As Short

@@ -132,6 +132,8 @@ Namespace Data.DataSources
 
         Inherits DMSDocumentSource_Default_MDB
 
+        Protected Shared _tracer As New clsTraceNet("MDB_Source4FileInSource")
+
 #Region "Constructor"
 
         Public Sub New()
@@ -168,11 +170,11 @@ Namespace Data.DataSources
 
             DMSDocumentFields.Ausgelagert = galvolin.bu.dms.Data.DMSDocumentFields.Auslagerungstyp.Keine
 
-            Dim lArchivId As Long = CLng(DMSDocumentFields.DataSourceDependentProperty(mcs_DSProp_ArchivID))
+            Dim lArchivId As Long = CLng(DMSDocumentFields.DataSourceDependentProperty_Long(mcs_DSProp_ArchivID))
 
             lArchivId = (lArchivId And Not (1 << CInt(DMSDocumentFields.Auslagerungstyp.Keine)))
 
-            DMSDocumentFields.DataSourceDependentProperty(mcs_DSProp_ArchivID) = CLng(lArchivId)
+            DMSDocumentFields.DataSourceDependentProperty_Long(mcs_DSProp_ArchivID) = CLng(lArchivId)
 
             Return fRet
         End Function
@@ -467,9 +469,9 @@ Namespace Data.DataSources
             Dim fRet As Boolean = MyBase.PrepareForSaving(DMSDocumentFields)
 
             DMSDocumentFields.Ausgelagert = galvolin.bu.dms.Data.DMSDocumentFields.Auslagerungstyp.Keine
-            Dim lArchivId As Long = CLng(DMSDocumentFields.DataSourceDependentProperty(mcs_DSProp_ArchivID))
+            Dim lArchivId As Long = CLng(DMSDocumentFields.DataSourceDependentProperty_Long(mcs_DSProp_ArchivID))
             lArchivId = (lArchivId And Not (1 << CInt(DMSDocumentFields.Auslagerungstyp.Keine)))
-            DMSDocumentFields.DataSourceDependentProperty(mcs_DSProp_ArchivID) = CLng(lArchivId)
+            DMSDocumentFields.DataSourceDependentProperty_Long(mcs_DSProp_ArchivID) = CLng(lArchivId)
 
 
             Return fRet
@@ -634,11 +636,11 @@ Namespace Data.DataSources
 
             DMSDocumentFields.Ausgelagert = galvolin.bu.dms.Data.DMSDocumentFields.Auslagerungstyp.Keine
 
-            Dim lArchivId As Long = CLng(DMSDocumentFields.DataSourceDependentProperty(mcs_DSProp_ArchivID))
+            Dim lArchivId As Long = CLng(DMSDocumentFields.DataSourceDependentProperty_Long(mcs_DSProp_ArchivID))
 
             lArchivId = (lArchivId And Not ((1 << CInt(DMSDocumentFields.Auslagerungstyp.LocalWorkDir)) Or (1 << CInt(DMSDocumentFields.Auslagerungstyp.Keine))))
 
-            DMSDocumentFields.DataSourceDependentProperty(mcs_DSProp_ArchivID) = CLng(lArchivId)
+            DMSDocumentFields.DataSourceDependentProperty_Long(mcs_DSProp_ArchivID) = CLng(lArchivId)
 
             Return fRet
         End Function

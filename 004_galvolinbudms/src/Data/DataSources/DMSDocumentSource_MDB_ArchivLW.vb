@@ -278,9 +278,9 @@ Namespace Data.DataSources
             ' Every saved document is marked as moved to ArchivLW. The Or keeps any flags already
             ' set in ArchivID and adds Abgelegt_ArchivLW.
             DMSDocumentFields.Ausgelagert = DMSDocumentFields.Auslagerungstyp.ArchivLW
-            Dim ArchivID = DMSDocumentFields.DataSourceDependentProperty_Long(DMSDocumentSource_SQL.DataSourceDependentProperty.mcs_DSProp_ArchivID)
+            Dim ArchivID = DMSDocumentFields.DataSourceDependentProperty_Long(DMSDocumentSource_SQL.mcs_DSProp_ArchivID)
             ArchivID = ArchivID Or DMSDocumentSource_SQL.EnumArchivID.Abgelegt_ArchivLW
-            DMSDocumentFields.DataSourceDependentProperty_Long(DMSDocumentSource_SQL.DataSourceDependentProperty.mcs_DSProp_ArchivID) = ArchivID
+            DMSDocumentFields.DataSourceDependentProperty_Long(DMSDocumentSource_SQL.mcs_DSProp_ArchivID) = ArchivID
 
             Return res
         End Function

@@ -768,13 +768,13 @@ RetryConnection:
     ''' <param name="parameters">The upddateables with Name=SourceColumn and Value=value</param>
     Protected Friend Function CreateUpdateCommand(tableName As String,
                                                   parameters() As CommandBuilder.CommandParameter,
-                                                  whereParameter() As CommandBuilder.CommandParameter) As DbCommand
+                                                  ParamArray whereParameter() As CommandBuilder.CommandParameter) As DbCommand
         Return CommandBuilder.CreateUpdateCommand(Me.Connection, Me.m_Transaction, tableName, parameters, whereParameter, "")
     End Function
 
     ''' <param name="tableName"></param>
     ''' <param name="whereParameter">The wherables with Name=SourceColumn and Value=value</param>
-    Protected Friend Function CreateDeleteCommand(tableName As String, whereParameter() As CommandBuilder.CommandParameter) As DbCommand
+    Protected Friend Function CreateDeleteCommand(tableName As String, ParamArray whereParameter() As CommandBuilder.CommandParameter) As DbCommand
         Return CommandBuilder.CreateDeleteCommand(Connection, m_Transaction, tableName, whereParameter, "")
     End Function
     ''' <summary>

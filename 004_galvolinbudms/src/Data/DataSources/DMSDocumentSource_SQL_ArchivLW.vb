@@ -93,12 +93,11 @@ Namespace Data.DataSources
 
 #End Region
 
-        ''' <summary>
-        ''' The setter discards the value; the getter always returns hv.
-        ''' </summary>
+        ''' <summary>The archive root (hv unless a derived source sets another); the setter discards the value.</summary>
+        Protected _sDMSArchivPath As String = hv
         Public Overrides Property DMSArchivPath As String
             Get
-                Return hv
+                Return _sDMSArchivPath
             End Get
             Set(value As String)
 
