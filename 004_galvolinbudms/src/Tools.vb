@@ -461,6 +461,28 @@ Namespace Global.galvolin.bu
             frm.Bounds = b
         End Sub
 
+        ''' <summary>
+        ''' Sets the document's flag of open Verfügungen after its Verfügungen (those it holds, else the
+        ''' stored ones): set while one is neither done nor deleted.
+        ''' </summary>
+        Public Sub checkVerfuegungConsistency(doc As DMSDocument)
+            Dim verf As IEnumerable(Of DMSDocumentVefuegungFields) = If(doc.VerfuegungCollection, doc.QueryVerfuegungen())
+            If verf Is Nothing Then Return
+            Dim hasOpen = verf.Any(Function(v) Not v.Erledigt AndAlso Not v.IsDeleted)
+            If doc.HatUnerledigteVerfugungen <> hasOpen Then doc.HatUnerledigteVerfugungen = hasOpen
+        End Sub
+
+        ''' <summary>
+        ''' Leaves the document as an instant message for user toBenNr: its fields as XML in the user's
+        ''' folder benutzer\[n]\Sofortnachrichten of the data path, where the user's client picks it up.
+        ''' </summary>
+        Public Sub SaveSofortnachricht(doc As DMSDocumentFields, toBenNr As Integer)
+            Dim dir = Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "benutzer", toBenNr.ToString(), "Sofortnachrichten")
+            Directory.CreateDirectory(dir)
+            XMLFileSerialization.SerializeType(Of DMSDocumentFields)(New DMSDocumentFields(doc), Path.Combine(dir, Guid.NewGuid().ToString("N") & ".xml"))
+            doc.GesendetAls_SofortNachricht = True
+        End Sub
+
         Public Sub ShowInfoMessage(text As String, caption As String)
             MessageBox.Show(text, caption, MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Sub

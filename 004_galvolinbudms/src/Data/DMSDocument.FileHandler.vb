@@ -196,14 +196,14 @@ Partial Public Class DMSDocument
                 If Me.Signiert Then
                     ' A signed PDF original is not made its own preview. A copy is stored as the
                     ' preview file instead.
-                    If Me.ggfIsPDF(Me.Dateiname) AndAlso String.IsNullOrEmpty(Me.DateinameDruck) AndAlso Not String.IsNullOrEmpty(DMSDocument.CheckForFile(Me.Dateiname)) Then
+                    If Me.ggfIsPDF(Me.Dateiname) AndAlso String.IsNullOrEmpty(Me.DateinameDruck) AndAlso Not String.IsNullOrEmpty(CheckForFile(Me.Dateiname)) Then
                         PreviewFileCopy = GetFileCopy(Me.Dateiname, ftCopyOrg)
                         SaveACopyOfOrigAsPreview(PreviewFileCopy)
                         Trace(oTrace, "_GetDMSFile_PDF_WithNoDummy", "Signiert, return copy: " & Me.DateinameDruck)
                         Return PreviewFileCopy
                     End If
                 Else
-                    If Me.ggfIsPDF(Me.Dateiname) AndAlso String.IsNullOrEmpty(Me.DateinameDruck) AndAlso Not String.IsNullOrEmpty(DMSDocument.CheckForFile(Me.Dateiname)) Then
+                    If Me.ggfIsPDF(Me.Dateiname) AndAlso String.IsNullOrEmpty(Me.DateinameDruck) AndAlso Not String.IsNullOrEmpty(CheckForFile(Me.Dateiname)) Then
                         ' An unsigned PDF original becomes its own print file, and the record is
                         ' saved.
                         Me.DateinameDruck = Me.Dateiname
@@ -220,7 +220,7 @@ Partial Public Class DMSDocument
             ' names.
             For i As Integer = 0 To 1
                 Dim ft As FileType = Nothing
-                File = DMSDocument.CheckForFile(Me.DateinameDruck)
+                File = CheckForFile(Me.DateinameDruck)
 
                 If Not String.IsNullOrEmpty(File) Then
                     File = Me.GetFileCopy(File, ft)
@@ -259,7 +259,7 @@ Partial Public Class DMSDocument
                 End If
 
                 If ft = Nothing Then
-                    PreviewFileCopy = DMSDocument.CheckForFile(Me.Dateiname)
+                    PreviewFileCopy = CheckForFile(Me.Dateiname)
 
                     If Not String.IsNullOrEmpty(PreviewFileCopy) Then
                         PreviewFileCopy = GetFileCopy(PreviewFileCopy, ftCopyOrg)

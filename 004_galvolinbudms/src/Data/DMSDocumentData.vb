@@ -47,6 +47,8 @@ Namespace Data
             Wiedervorlage
             Kurzbrief
             Zusatz
+            ' The query's marker for every entry kind (Art -499 in tblElo_Verfuegt).
+            All = -499
         End Enum
         Private _Type As EnumType
 

@@ -2535,7 +2535,7 @@ Namespace Data
     ''' <remarks></remarks>
     <XmlIgnore()>
     <Browsable(False)>
-    Public ReadOnly Property PDFbeAConformanceFlags() As CbeAConformance.EnumbeAConformanceFlags
+    Public Property PDFbeAConformanceFlags() As CbeAConformance.EnumbeAConformanceFlags
       Get
         Dim strFlags As String = taggedAppStringValue(C_PDF_beA_CONFORMANCE_FLAG)
         Dim tmpFlags As CbeAConformance.EnumbeAConformanceFlags = CType(0, CbeAConformance.EnumbeAConformanceFlags)
@@ -2550,6 +2550,10 @@ Namespace Data
         End If
         Return tmpFlags
       End Get
+      Set(ByVal value As CbeAConformance.EnumbeAConformanceFlags)
+        ' Stored as the unsigned number the getter parses.
+        taggedAppStringValue(C_PDF_beA_CONFORMANCE_FLAG) = CUInt(value).ToString()
+      End Set
     End Property
     Const C_PDF_beA_CONFORMANCE_FLAG As String = "PDFbeAConformanceFlag"
 
