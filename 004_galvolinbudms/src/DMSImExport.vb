@@ -200,7 +200,7 @@ Friend Class DMSImExport
                         Dim akt = DirectCast(subNode.Tag, Data.Aktennummer)
                         Using lstDocs = New Data.DMSDocumentList(m_DataSource_Source)
                           ' Files without documents are skipped and do not move the progress bar.
-                          If (lstDocs.QueryDocuments(Nothing, akt, Nothing) > 0) Then
+                          If (lstDocs.QueryDocuments(Nothing, akt, CStr(Nothing)) > 0) Then
                             Dim iCount = lstDocs.Export(m_DataSource_Destination)
                             Tools.EA_DeBug("Start", "DMSImExport", "Akte=" & akt.ToString(), "Exported=" & iCount)
 

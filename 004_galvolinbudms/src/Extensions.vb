@@ -774,4 +774,10 @@ Friend Module Extensions
         If f IsNot Nothing Then cell.Style.Font = f.SetBold(bOn)
     End Sub
 
+    ''' <summary>The requested document modes; without a request (Nothing) AlleDokumente, which every document holds.</summary>
+    <Extension>
+    Public Function NothingOrAllModes(ByVal modes As DMSModes?) As DMSModes
+        Return If(modes.HasValue, modes.Value, DMSModes.AlleDokumente)
+    End Function
+
 End Module

@@ -113,7 +113,33 @@ Public Module Main
     ''' <summary>Whether documents are locked (DMSDocumentFields.Lock) while they are changed; on by default.</summary>
     Public Property ActivateDSLock As Boolean = True
 
+    ''' <summary>
+    ''' Whether the decimal digit at position digitPos (0 = ones, 2 = hundreds) of value has the bits
+    ''' of bitMask: the stored source numbers carry flags in their hundreds (n+100, n+200 ...).
+    ''' </summary>
+    Friend Function IsBitInDecimalDigitSet(value As Long, digitPos As Integer, bitMask As Integer) As Boolean
+        Dim digit = CInt((Math.Abs(value) \ CLng(10 ^ digitPos)) Mod 10)
+        Return (digit And bitMask) = bitMask
+    End Function
+
+    ''' <summary>The DMS's texts by their resource names.</summary>
+    Friend ReadOnly Property RM As New DMSTexts()
+
 End Module
+
+''' <summary>
+''' The DMS's captions by resource name (and text number); a name without a text comes back as
+''' "#number name", so that a missing text shows which one it is.
+''' </summary>
+Friend NotInheritable Class DMSTexts
+    Private ReadOnly _texts As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+        {"dms_main_caption_checkdruckdateien", "Druckdateien prüfen"}}
+
+    Public Function GetString(name As String, number As Integer) As String
+        Dim text As String = Nothing
+        Return If(_texts.TryGetValue(name, text), text, $"#{number} {name}")
+    End Function
+End Class
 
 ''' <summary>
 ''' RADat parameter numbers under the names the DMS reads them by. 283 (the "#nnnnn" and "*SPLIT*"

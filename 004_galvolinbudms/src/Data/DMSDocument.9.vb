@@ -365,7 +365,7 @@ Namespace Data
                                 Dim RecId As Integer = Me.RecordID
 
                                 ' Entries tagged WebAkteCopy are never adopted or deleted here.
-                                For Each akte In lAkte
+                                For Each akte As DMSDocumentFields In lAkte
                                     If akte.taggedAppStringValue("WebAkteCopy").ToLower() = "true" Then
                                         Continue For
                                     End If

@@ -304,7 +304,7 @@ Partial Public Class DMSDocument
                                 Try
                                     Dim fl As String = StringExtensions.CombinePath(pathIsolate, Path.GetFileName(Dateiname))
                                     RAFileHelper.CopyFile(dmsFile.File, fl)
-                                    DMSDocument._EmbedFile(sDateiname, fl)
+                                    _EmbedFile(sDateiname, fl)
                                     fileWasEmbeded = True
                                 Finally
                                     Try

@@ -2557,6 +2557,11 @@ Namespace Data
     End Property
     Const C_PDF_beA_CONFORMANCE_FLAG As String = "PDFbeAConformanceFlag"
 
+    ''' <summary>The record's id in the target source after a copy between data sources.</summary>
+    <XmlIgnore()>
+    <Browsable(False)>
+    Friend Property RecordIDAfterCopy As Integer
+
 #End Region
 
 #Region " Aktennummer Changed"

@@ -145,6 +145,11 @@ Public Class ExternCalls
     ''' <summary>
     ''' Sleeps only when the operation continues, so a stop request returns at once.
     ''' </summary>
+    ''' <summary>Waits of ShouldStopCurrentOperation by what is waited for (milliseconds; a DB lock as in the full-text export).</summary>
+    Friend Enum Operations
+        DbLock = 1000
+    End Enum
+
     Friend Shared Function ShouldStopCurrentOperation(ByVal sleepMilliseconds As Integer) As Boolean
         Dim retVal As Boolean = _ShouldStopCurrentOperation_()
         If Not retVal AndAlso sleepMilliseconds > 0 Then
@@ -336,7 +341,7 @@ Public Class ExternCalls
                 ' skipped silently.
                 If iRecId > 0 Then
                     If doc.Load(iRecId) Then
-                        Dim FullText As String = doc.Fulltext.RAReplace(Chars0To31(), String.Empty)
+                        Dim FullText As String = doc.Fulltext.RAReplace(Chars0To31, String.Empty)
 
                         ' Encoding.Default is the system ANSI code page.
                         IO.File.WriteAllText(RARuntime.Instance.RATempPath.CombinePath($"$ea&vt_{iRecId}.txt"), FullText, System.Text.Encoding.Default)

@@ -109,7 +109,7 @@ Friend Class SimpleDMSDocumentCryptorEx
                 End Using
 
             Catch ex1 As Exception
-                Tracer.LogErr(ex1, sFileName)
+                Tracer.LogError(ex1, sFileName)
                 Throw
             End Try
         End If

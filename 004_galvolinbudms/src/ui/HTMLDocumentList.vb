@@ -214,7 +214,7 @@ Public Class HTMLDocumentList
                             DMSDocument.Copy(_ExtViewDMSDocumentFields.Item(DocumentID).ViewDMSDocumentFields)
                             ' Control characters in the full text become spaces before the text
                             ' goes into the XML snapshot.
-                            textToSearch = DMSDocument.Fulltext.RAReplace(Chars0To31(), " ")
+                            textToSearch = DMSDocument.Fulltext.RAReplace(Chars0To31, " ")
                         Else
                             pn.InnerText = ""
                             textToSearch = "Keine Berechtigung für die Akte"

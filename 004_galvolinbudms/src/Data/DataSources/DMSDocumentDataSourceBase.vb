@@ -3035,7 +3035,7 @@ Namespace Data.DataSources
             Dim foldersZumSpeichern As DMSDocumentFolderCollection = rootFolder.GetChildren()
 
             ' Alle Ordner rekursiv speichern.
-            Dim foldersToSaveFlat = foldersZumSpeichern.Flatten(Of DMSDocumentFolder)(Function(parent As DMSDocumentFolder) As IEnumerable(Of DMSDocumentFolder)
+            Dim foldersToSaveFlat = foldersZumSpeichern.Flatten(Function(parent As DMSDocumentFolder) As IEnumerable(Of DMSDocumentFolder)
                                                                                            Dim children As DMSDocumentFolderCollection = parent.GetChildren()
                                                                                            Return If(children.IsNullOrEmpty(), Nothing, children)
                                                                                        End Function)

@@ -565,7 +565,7 @@ Namespace Data.DataSources
                             "INDEX {0} ON {1} ({2}) ",
                             index.Name,
                             tablename,
-                            String.Join(",", (From item In index.Columns Select item.ToString()).ToArray())
+                            String.Join(",", (From item In index.Columns Select s = item.ToString()).ToArray())
                         )
 
                         If index.PrimaryKey Then

@@ -301,7 +301,7 @@ Namespace Data.DataSources
 
                 ' A file already present at extractName is used as is, and the zip is not opened.
                 If Not IO.File.Exists(extractName) Then
-                    Dim oZip As New razip.RAZip
+                    Dim oZip As New galvolin.common.razip.RAZip
                     ' An empty return signals that extraction failed. EnsureFileCanBeAccessed
                     ' relies on this.
                     If Not oZip.UnZip(ExtractList, sZipFile, DestinationPath) Then

@@ -629,7 +629,7 @@ RetryConnection:
     ''' <summary>
     ''' Implemented to ensure ra7webakte allows to work with new dmsapplication
     ''' </summary>
-    Friend Function CheckDataUpdate(ByRef sVersionData As String, bSet As Boolean, Optional sScriptName As String = "Data") As Boolean
+    Friend Function CheckDataUpdate(ByRef sVersionData As String, Optional bSet As Boolean = False, Optional sScriptName As String = "Data") As Boolean
 
         oTrace.Trace(XPtraceSysDebug.TE_FunctionIn, "CheckDataUpdate", bSet.ToString())
 

@@ -57,7 +57,7 @@ Namespace Data.DataSources
         Function shouldBeOutsourced(aktenNr As Aktennummer) As Boolean
         Function shouldUseNewFS2022(AktenNr As Aktennummer) As Boolean
         Sub setOutsource(aktenNr As Aktennummer, bSet As Boolean)
-        Property OutSourcedFileChecked(aktenNr As Aktennummer) As Boolean
+        Default Property OutSourcedFileChecked(aktenNr As Aktennummer) As Boolean
     End Interface
 
     ''' <summary>Fills document fields from a row of the old (VB6) table layout.</summary>
@@ -88,8 +88,9 @@ End Namespace
 
 Namespace Data.DataSources.SQL
 
+    ''' <summary>An open connection of a source; while it lives, the source's commands share it (ISharedConnection).</summary>
     Public Interface IConnectionCreator
-        Inherits IDisposable
+        Inherits ISharedConnection
         ReadOnly Property Connection As System.Data.Common.DbConnection
         Function CreateCommand() As System.Data.Common.DbCommand
     End Interface

@@ -301,7 +301,7 @@ Namespace Data.Fulltext
 					_ewfProt.Write(C_Action_DeleteFulltextData, ProtocollApllicationSource, ProtocollDestination, cmd.MsgOk, "OK")
 					_tracer.LogInfo(cmd.MsgOk)
 				Catch ex As Exception
-					_tracer.LogErr(ex, cmd.MsgErr)
+					_tracer.LogError(ex, cmd.MsgErr)
 					_ewfProt.Write(C_Action_DeleteFulltextData, ProtocollApllicationSource, ProtocollDestination, cmd.MsgErr, "Fehler")
 					Throw
 				End Try

@@ -80,13 +80,13 @@ Namespace Data.HelperServiceClient
             Try
                 ' If another process holds the start mutex, this process skips the start and ok
                 ' stays False.
-                If mutex.TryEnter Then
+                If mutex.TryEnter(0) Then
                     _serviceTrace.Monitor("StartServer", "Trying to start server")
                     Try
                         Try
                             ' A free mutex2 means no process holds it, so the server counts as not
                             ' running. It is released at once because only the check matters.
-                            If mutex2.TryEnter Then
+                            If mutex2.TryEnter(0) Then
                                 mutex2.ReleaseMutex()
                                 ok = True
                             End If

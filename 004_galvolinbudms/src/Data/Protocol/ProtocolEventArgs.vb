@@ -61,5 +61,19 @@ Namespace Data.Protocol
       End Set
     End Property
     Private _State As String
+
+    ''' <summary>The parts of the entry, each with its weight; a listener may lower it (e.g. to Warning).</summary>
+    Public ReadOnly Property Components As New List(Of Component)
+
+    Public Class Component
+      Public Enum ComponentType
+        Info
+        Warning
+        [Error]
+      End Enum
+
+      Public Property Type As ComponentType
+      Public Property Text As String
+    End Class
   End Class
 End Namespace

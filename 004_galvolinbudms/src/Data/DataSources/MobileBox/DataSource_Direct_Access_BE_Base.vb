@@ -72,7 +72,7 @@ Namespace Data.DataSources.MobileBox
         End Function
         Protected Overrides Function _BuildInsertParameter() As Object()
             ' Insert passes RecordID first and then the fields.
-            Return {RecordID}.Concat(_InsertParameters).ToArray()
+            Return {CObj(RecordID)}.Concat(_InsertParameters).ToArray()
         End Function
 
         Protected Overrides Function _BuildUpdateParameter() As Object()
@@ -98,11 +98,11 @@ Namespace Data.DataSources.MobileBox
         Private _InsertParameters() As Object
         Protected Overrides Function _BuildUpdateParameter() As Object()
             ' Unlike the archive inserter, update here passes RecordID first, the same as insert.
-            Return {RecordID}.Concat(_InsertParameters).ToArray()
+            Return {CObj(RecordID)}.Concat(_InsertParameters).ToArray()
         End Function
 
         Protected Overrides Function _BuildInsertParameter() As Object()
-            Return {RecordID}.Concat(_InsertParameters).ToArray()
+            Return {CObj(RecordID)}.Concat(_InsertParameters).ToArray()
         End Function
 
         Protected Overrides Function _ItemExists_(ByVal ds As TDS) As Boolean
@@ -235,7 +235,7 @@ Namespace Data.DataSources
             ' as archived. An existing container means LXB, and otherwise ArchivLW.
             If AktenNr.IstAbgelegt = True AndAlso AktenNr.clsAkte.dtEAkteArchivierung >= AktenNr.clsAkte.dtAblagedatum Then
                 Using ds = CreateNewDefaultDataSource()
-                    If GoZips.GoContainerFile.HasZip(ds, AktenNrA:=AktenNr) Then
+                    If GoZips.GoContainerFile.HasZip(ds, aktennummer:=AktenNr) Then
                         IstAkteArchiviert = eAktenArchivierungsArt.LXB
                     Else
                         IstAkteArchiviert = eAktenArchivierungsArt.ArchivLW
@@ -423,7 +423,7 @@ Namespace Data.DataSources
             IstAkteArchiviert = eAktenArchivierungsArt.None
             If AktenNr.IstAbgelegt = True AndAlso AktenNr.clsAkte.dtEAkteArchivierung >= AktenNr.clsAkte.dtAblagedatum Then
                 Using ds = CreateNewDefaultDataSource()
-                    If GoZips.GoContainerFile.HasZip(ds, AktenNrA:=AktenNr) Then
+                    If GoZips.GoContainerFile.HasZip(ds, aktennummer:=AktenNr) Then
                         IstAkteArchiviert = eAktenArchivierungsArt.LXB
                     Else
                         IstAkteArchiviert = eAktenArchivierungsArt.ArchivLW

@@ -54,6 +54,12 @@ Namespace Data.DataSources.SQL
             Return _row.GetValue(name, [default])
         End Function
 
+        ''' <summary>Reads the given row from now on (DataRow's setter); returns this reader.</summary>
+        Public Function AttachToRecord(ByVal row As DataRow) As DataRowReaderForDataRow
+            _row = row
+            Return Me
+        End Function
+
         Public Property DataRow() As DataRow
             Get
                 Return _row

@@ -507,7 +507,7 @@ Namespace Data.Maintainance.General
             End Try
         End Sub
         Private Function IsAttributeFile(ByVal [file] As String) As Boolean
-            Return DMSDocument.getAttributeFileType([file]) <> DMSDocument.AttributeFileType.Unknown
+            Return DMSDocument.getAttributeFileType([file]) <> DMSDocument.TAttributeFileType.Unknown
         End Function
         Private Sub FileNotFoundProcWithVersioning(state As Object)
             Dim tempFile As String = Nothing

@@ -158,7 +158,7 @@ Public Class MoveFilesToNewFileSystemStructure
         ' The tracer is created before the logger because the Log helpers always call it. A logger
         ' that fails to open is only traced, and the job continues with trace output alone.
         Dim logFile As String = Tools.LogfilePath.CombinePath(_Logfile)
-        _tracer = New Global.talrevik.central.trace.utility.clsTraceNet("MoveFilesToNewFSS")
+        _tracer = New clsTraceNet("MoveFilesToNewFSS")
         Try
             _logger = New Logger(logFile)
         Catch ex As Exception

@@ -91,7 +91,7 @@ Namespace Data.Maintainance.MDB
 
                             ' File.Move throws if the target exists, so any history file with the
                             ' same name is deleted first.
-                            FileSystem.KillFile(historySaveDB, True)
+                            galvolin.common.out.General.FileSystem.KillFile(historySaveDB, True)
                             ' The old backup must be moved away before the copy, because File.Copy
                             ' without overwrite throws when the destination exists.
                             System.IO.File.Move(destinationDB, historySaveDB)
@@ -138,7 +138,7 @@ Namespace Data.Maintainance.MDB
                     ' At most one online user is tolerated. Any more and the job is refused, and
                     ' the count goes into the message.
                     Using ba As New RABenutzerListe(True)
-                        Dim number = ba.Count(Function(b As IRABenutzer) b.IsBenutzerOnline)
+                        Dim number = ba.Where(Function(b As IRABenutzer) b.IsBenutzerOnline).Count()
                         If number <= 1 Then
                             If DataSources.JetEngine.IsDatabaseLocked(databaseFile) Then
                                 _WhyCannotExecute = DBISLOCKED
@@ -235,7 +235,7 @@ Namespace Data.Maintainance.MDB
                 End If
                 If System.IO.File.Exists(databaseFile) Then
                     Using ba As New RABenutzerListe(True)
-                        Dim number = ba.Count(Function(b As IRABenutzer) b.IsBenutzerOnline)
+                        Dim number = ba.Where(Function(b As IRABenutzer) b.IsBenutzerOnline).Count()
                         If number <= 1 Then
                             If DataSources.JetEngine.IsDatabaseLocked(databaseFile) Then
                                 _WhyCannotExecute = DBISLOCKED
