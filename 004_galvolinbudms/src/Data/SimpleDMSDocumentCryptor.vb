@@ -17,7 +17,7 @@ Friend Class SimpleDMSDocumentCryptor
 
         Dim info As DMSCryptFileInfo = Nothing
 
-        If clsFileProperties.FileExist(sFileName) = 0 Then
+        If RARuntime.Instance.RAFileExist(sFileName) = 0 Then
             Return Nothing
         End If
 

@@ -325,7 +325,7 @@ Public Class RAPreview
 
                         If (firstPage <= lastPage) Then
                             'Load first page
-                            pan.Tag = New PanelInfo(firstPage, DirectCast(_PrintDocument, IDocumentInfo).GetPageSizeInPoints(firstPage))
+                            pan.Tag = New PanelInfo(firstPage, DirectCast(_PrintDocument, galvolin.common.out.Printing.IDocumentInfo).GetPageSizeInPoints(firstPage))
 
                             Dim pi = CType(pan.Tag, PanelInfo)
                             If (pi.PageSize.Width > pi.PageSize.Height) Then
@@ -627,7 +627,7 @@ Public Class RAPreview
                     If _PrintDocument IsNot Nothing Then _PrintDocument.Dispose()
                     _PrintDocument = printdoc
                     If _PrintDocument IsNot Nothing Then
-                        m_CountPages = DirectCast(_PrintDocument, IDocumentInfo).CountPages
+                        m_CountPages = DirectCast(_PrintDocument, galvolin.common.out.Printing.IDocumentInfo).CountPages
                         ActivePage = 0
                     End If
                 End If

@@ -556,9 +556,9 @@ Namespace Data.DataSources
 
 
         Friend Overrides Function GetAktenWithDocuments() As List(Of Aktennummer)
-            Dim rows = From row In m_ds.DMSDocuments Select New With {.Akte = row.Akte, .Datenpool = row.Datenpool} Order By Akte Ascending
+            Dim rows = From row In m_ds.DMSDocuments Select Akte = row.Akte, Datenpool = row.Datenpool Order By Akte Ascending
             Dim lastTup As Pair(Of String, String) = Nothing
-            Dim Ret As New List(Of DMSData.Aktennummer)
+            Dim Ret As New List(Of Aktennummer)
             For Each row In rows
                 Dim tup = New Pair(Of String, String)(Main.GetPoolPathFromShort(row.Datenpool), row.Akte)
                 If lastTup Is Nothing OrElse Not lastTup.Equals(tup) Then

@@ -369,14 +369,14 @@ Namespace Data.Maintainance.SQL
                     sigDoc.VerfuegungCollection = Nothing
                     sigDoc.NotizenCollection = Nothing
                     sigDoc.Deleted = True
-                    sigDoc.Delete(deleteMode:=DMSDocument.DeleteMode.DBEintragUndDateiloeschen, preserveLock:=False)
+                    sigDoc.Delete(DMSDocument.DeleteMode.DBEintragUndDateiloeschen, bAskBeforeDel:=False)
                     LogInfo("Signaturdatensatz {0} wurde gelöscht", sigDoc.RecordID)
 
                     ' Set only when _lock loaded this parent and it lies within the time window of
                     ' both documents.
                     If parentDoc IsNot Nothing Then
                         parentDoc.IsContainerOfSignedDocs = True
-                        parentDoc.Save(docData:=False, files:=False, DoNotSaveFiles:=False)
+                        parentDoc.Save(bInElo:=False, bcopyfiles:=False)
                         LogInfo("Haupdokument {0} wurde als Container einer Signatur gekennzeichnet", parentDoc.RecordID)
                     End If
                 End If
