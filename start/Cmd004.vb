@@ -1,5 +1,7 @@
 Imports galvolin.bu.dms.DMSData
 Imports galvolin.bu.dms.RAM
+Imports DMSCrypt = galvolin.bu.dms.Data
+Imports galvolin.bu.dms.Data.DataSources
 
 ''' <summary>Commands of the DMS (004/005 galvolin.bu.dms): case numbers (Aktennummer), pools (CDatenPool), E-Akte rights (CRechteEWF, RECHTE.INI).</summary>
 Public Module Cmd004
@@ -43,6 +45,21 @@ Public Module Cmd004
         Console.WriteLine("Postkorb " & args(3) & ": " & CRechteEWF.hasPostkorbRightX(ben, args(3)))
         Console.WriteLine("In Postkorb senden " & args(3) & ": " & CRechteEWF.HasRightToSendToPostBasket(ben, CInt(args(3))))
         Return 0
+    End Function
+
+    <Command("dms-crypt", "<datei> <nummer/jj>  encrypts a document file in place as the DMS stores it (DMSDocumentCryptionFactory), then decrypts it again")>
+    Public Function Crypt(args As String()) As Integer
+        Need(args, 2, "dms-crypt brief.txt 123/23")
+        Dim before = IO.File.ReadAllBytes(args(0))
+        Using ds = DMSDocumentDataSourceBase.CreateNewDataSource(DataSourceModel.XML)
+            Dim cryptor = DMSCrypt.DMSDocumentCryptionFactory.GetDefaultCryptor()
+            Dim ok = cryptor.Encrypt(ds, args(0), New DMSCrypt.DMSCryptFileInfo With {.Akte = New DMSCrypt.Aktennummer(args(1)), .DMSDocumentRecordID = 1})
+            Console.WriteLine("Verschlüsselt: " & ok & "  erkannt: " & cryptor.IsEncrypted(ds, args(0)) & "  Bytes: " & before.Length & " -> " & New IO.FileInfo(args(0)).Length)
+            Dim info = cryptor.Decrypt(ds, args(0))
+            Dim same = before.SequenceEqual(IO.File.ReadAllBytes(args(0)))
+            Console.WriteLine("Entschlüsselt: " & If(info Is Nothing, "-", info.ToString()) & "  wie vorher: " & same)
+            Return If(ok AndAlso same, 0, 1)
+        End Using
     End Function
 
 End Module

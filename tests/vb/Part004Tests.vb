@@ -3,6 +3,8 @@ Imports galvolin.common.ramain
 Imports galvolin.bu.dms.DMSData
 Imports galvolin.bu.dms.RAM
 Imports Xunit
+Imports DMS = galvolin.bu.dms.Data
+Imports galvolin.bu.dms.Data.DataSources
 
 ''' <summary>004/005 galvolin.bu.dms (DMS): case numbers, pools, (runtime on a copy of start/data).</summary>
 Public Class Part004Tests
@@ -57,6 +59,38 @@ Public Class Part004Tests
         Assert.Equal(" ", CDatenPool.GetShortPool(RARuntime.Instance.RAPlatz.sDatPath))
         Assert.False(CDatenPool.IsExternalPool(p01))
         Assert.True(CDatenPool.IsExternalPool(Path.Combine(Path.GetTempPath(), "anderer-pool")))
+    End Sub
+
+    ''' <summary>A document file encrypted as the DMS stores it, told apart, and restored with its case number.</summary>
+    <Fact>
+    Public Sub DocumentFileIsEncryptedAndRestoredWithItsCaseNumber()
+        Dim file = Path.GetTempFileName()
+        Dim plain = Text.Encoding.UTF8.GetBytes(String.Concat(Enumerable.Repeat("Brief in der Akte. ", 40)))
+        IO.File.WriteAllBytes(file, plain)
+        Using ds = DMSDocumentDataSourceBase.CreateNewDataSource(DataSourceModel.XML)
+            Dim cryptor = DMS.DMSDocumentCryptionFactory.GetDefaultCryptor()
+            Assert.True(cryptor.Encrypt(ds, file, New DMS.DMSCryptFileInfo With {.Akte = New DMS.Aktennummer("123/23")}))
+            Assert.True(cryptor.IsEncrypted(ds, file))
+            Assert.NotEqual(plain, IO.File.ReadAllBytes(file))
+            Dim info = cryptor.Decrypt(ds, file)
+            Assert.Equal("123/23", info.Akte.Akte)
+            Assert.Equal(plain, IO.File.ReadAllBytes(file))
+            Assert.False(cryptor.IsEncrypted(ds, file))
+        End Using
+    End Sub
+
+    ''' <summary>Files under 200 bytes are left plain, and a plain file gives no crypt info.</summary>
+    <Fact>
+    Public Sub SmallFilesStayPlain()
+        Dim file = Path.GetTempFileName()
+        IO.File.WriteAllText(file, "kurz")
+        Using ds = DMSDocumentDataSourceBase.CreateNewDataSource(DataSourceModel.XML)
+            Dim cryptor = DMS.DMSDocumentCryptionFactory.GetDefaultCryptor()
+            Assert.True(cryptor.Encrypt(ds, file, New DMS.DMSCryptFileInfo With {.Akte = New DMS.Aktennummer("1/24")}))
+            Assert.False(cryptor.IsEncrypted(ds, file))
+            Assert.Equal("kurz", IO.File.ReadAllText(file))
+            Assert.Null(cryptor.Decrypt(ds, file))
+        End Using
     End Sub
 
 End Class
