@@ -159,7 +159,7 @@ Public Class clsEMandantenAkteInterf
     ''' The values stay in effect for every later send until reset or changed. Both fields are
     ''' overwritten on each send.
     ''' </summary>
-    Private Sub fillExtendedParam(ByVal omkDoc As Document)
+    Private Sub fillExtendedParam(ByVal omkDoc As Selvolio.Rmo.OnlineMandantenportal.Interface.Data.Document)
         omkDoc.ParentDocumentName = getExtendedSendParam("ParentDocumentName").RANoNothing
         omkDoc.ParentId = getExtendedSendParam("ParentId").RANoNothing
     End Sub
@@ -196,7 +196,7 @@ Public Class clsEMandantenAkteInterf
             Dim sDocID As String = sID
 
             ' The same Document instance is sent to all recipients.
-            Dim omkDoc = New Document(sDocID, _aktenNr.Akte, sBemerkung, sDocContent)
+            Dim omkDoc = New Selvolio.Rmo.OnlineMandantenportal.Interface.Data.Document(sDocID, _aktenNr.Akte, sBemerkung, sDocContent)
             fillExtendedParam(omkDoc)
             _tracer.logInfo("ParentDocID: {0}, ParentDocName: {1}", omkDoc.ParentId, omkDoc.ParentDocumentName)
             ' Starts True so a single refusal in the loop turns the result False.
@@ -267,7 +267,7 @@ Public Class clsEMandantenAkteInterf
 
             Dim sDocID As String = sID
 
-            Dim omkDoc = New Document(sDocID, _aktenNr.Akte, sBemerkung, sBase64FileContent)
+            Dim omkDoc = New Selvolio.Rmo.OnlineMandantenportal.Interface.Data.Document(sDocID, _aktenNr.Akte, sBemerkung, sBase64FileContent)
             fillExtendedParam(omkDoc)
             _tracer.logInfo("ParentDocID: {0}, ParentDocName: {1}", omkDoc.ParentId, omkDoc.ParentDocumentName)
 

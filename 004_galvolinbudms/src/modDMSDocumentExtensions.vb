@@ -776,7 +776,7 @@ Public Module modDMSDocumentExtensions
         If (doc._eAkteDocumentWF Is Nothing) Then
             ' An existing document keeps its lists. Only the case file, record id, remark and date
             ' are overwritten on every call.
-            doc._eAkteDocumentWF = New Document(CType(doc.Akte, DMSData.Aktennummer))
+            doc._eAkteDocumentWF = New Selvolio.EAkte.Library.WF.Data.Document(CType(doc.Akte, DMSData.Aktennummer))
         Else
             ' Es kann sein dass die Aktennummer in der Zwischenzeit noch gemappt wurde.
             doc._eAkteDocumentWF.oAktennummer = CType(doc.Akte, DMSData.Aktennummer)
@@ -797,7 +797,7 @@ Public Module modDMSDocumentExtensions
             If (doc._eAkteDocumentWF.Attachment.IsNullOrEmpty) Then
 
                 If (doc._eAkteDocumentWF.Attachment Is Nothing) Then
-                    doc._eAkteDocumentWF.Attachment = New List(Of Document)
+                    doc._eAkteDocumentWF.Attachment = New List(Of Selvolio.EAkte.Library.WF.Data.Document)
                 End If
 
                 For Each att As DMSDocument.Attachment In attLst

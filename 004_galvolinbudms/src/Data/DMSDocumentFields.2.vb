@@ -2567,7 +2567,7 @@ Namespace Data
 #Region " Aktennummer Changed"
 
     <XmlIgnore()>
-    Friend WithEvents _eAkteDocumentWF As Document = Nothing
+    Friend WithEvents _eAkteDocumentWF As Selvolio.EAkte.Library.WF.Data.Document = Nothing
 
     ''' <summary>
     ''' Runs after every Akte assignment that leaves the instance dirty.
