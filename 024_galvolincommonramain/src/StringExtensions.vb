@@ -285,18 +285,6 @@ Public Module StringExtensions
      Return iOut
    End Function
 
-   ''' <summary>RAFileHelper.GetFileExtensionLCase in the extension form callers use (e.g. file.GetFileExtensionLCase).</summary>
-   <Runtime.CompilerServices.Extension()> _
-   Public Function GetFileExtensionLCase(ByVal fileName As String) As String
-     Return RAFileHelper.GetFileExtensionLCase(fileName)
-   End Function
-
-   ''' <summary>RARuntime.RAStripExtension in the extension form callers use.</summary>
-   <Runtime.CompilerServices.Extension()> _
-   Public Function RAStripExtension(ByVal fileName As String) As String
-     Return RARuntime.Instance.RAStripExtension(fileName)
-   End Function
-
    <Runtime.CompilerServices.Extension()> _
    Public Function RAReplace(ByVal originalString As String, ByVal oldChar As Char, ByVal newValue As String) As String
      Return originalString.Replace(New String(oldChar, 1), newValue)
