@@ -132,6 +132,12 @@ Public Class Tracer
         ProcessLogger.LogError(ex)
     End Sub
 
+    ''' <summary>LogError(ex, message) under the name the DMS (004) calls.</summary>
+    Public Sub LogErr(ByVal ex As Exception, ByVal message As String)
+        If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, $"{message}: {ex.ToString}")
+        ProcessLogger.LogError(ex, shortCallerName() & " " & message)
+    End Sub
+
     Public Sub LogErr(ByVal sErr As String) Implements ILogger.LogError
         If _oTrace.RADebugFlag(XPtraceSysDebug.clsERR) Then _oTrace.Trace(XPtraceSysDebug.clsERR, shortCallerName, sErr)
         ProcessLogger.LogError(shortCallerName() & " " & sErr)
