@@ -629,7 +629,7 @@ RetryConnection:
     ''' <summary>
     ''' Implemented to ensure ra7webakte allows to work with new dmsapplication
     ''' </summary>
-    Friend Function CheckDataUpdate(ByRef sVersionData As String, bSet As Boolean, Optional sScriptName As String = "Data") As Boolean
+    Friend Function CheckDataUpdate(ByRef sVersionData As String, Optional bSet As Boolean = False, Optional sScriptName As String = "Data") As Boolean
 
         oTrace.Trace(XPtraceSysDebug.TE_FunctionIn, "CheckDataUpdate", bSet.ToString())
 
@@ -768,13 +768,13 @@ RetryConnection:
     ''' <param name="parameters">The upddateables with Name=SourceColumn and Value=value</param>
     Protected Friend Function CreateUpdateCommand(tableName As String,
                                                   parameters() As CommandBuilder.CommandParameter,
-                                                  whereParameter() As CommandBuilder.CommandParameter) As DbCommand
+                                                  ParamArray whereParameter() As CommandBuilder.CommandParameter) As DbCommand
         Return CommandBuilder.CreateUpdateCommand(Me.Connection, Me.m_Transaction, tableName, parameters, whereParameter, "")
     End Function
 
     ''' <param name="tableName"></param>
     ''' <param name="whereParameter">The wherables with Name=SourceColumn and Value=value</param>
-    Protected Friend Function CreateDeleteCommand(tableName As String, whereParameter() As CommandBuilder.CommandParameter) As DbCommand
+    Protected Friend Function CreateDeleteCommand(tableName As String, ParamArray whereParameter() As CommandBuilder.CommandParameter) As DbCommand
         Return CommandBuilder.CreateDeleteCommand(Connection, m_Transaction, tableName, whereParameter, "")
     End Function
     ''' <summary>
