@@ -37,6 +37,7 @@ Public Class AdrInAkte
     ''' </summary>
     Public Enum Beteiligtenposition
         eNichtdefiniert = 0
+        eBeteiligungEgal = 0
         eMandant = 1
         eRechtschutz = 2
         eGegner_Vertreter = 3
@@ -69,6 +70,7 @@ Public Class AdrInAkte
         eInstanz_Behoerde = 30
         eVertreter = 31
         eSonstigerUnterbeteiligterWeitererBeteiligter = 35 ' seit 2022-01-01
+        Mandant = eMandant
     End Enum
     ''' <summary>
     ''' Chooses the position group that Delete_OldData removes.
@@ -85,8 +87,12 @@ Public Class AdrInAkte
     Public Enum eAktenstatus
         aktiv = eLaufendeAkten
         eLaufendeAkten = 0
+        ' The names SELVOLIO.Central (030) reads case files by.
+        Opened = eLaufendeAkten
+        Both = eAlleAkten
         eAbgelegteAkten = -1
         eAlleAkten = 2
+        aktenstatus_alle = 2
     End Enum
     ''' <summary>
     ''' When True, Insert_Relation_AkteAdr writes without taking the "adrrel" lock.

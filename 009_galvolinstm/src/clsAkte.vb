@@ -67,6 +67,10 @@ Public Class clsAkte
         taUVFallAkte = 2
         taInsolvenzverfahren = Insolvensakte
         Akte = Rechtsanwaltsakte
+        ' Kinds of ZV files (fee advice, PZU, to be paid).
+        enumAktentypBeratungskosten = 5
+        enumAktentypPZU = 6
+        enumAktentypZuZahlen = 7
     End Enum
 
 

@@ -58,6 +58,12 @@ Partial Public Class clsAktenroutinen
         ADRESSEN = 0
         bolDaten = RaAlleDatenLesen
         bolSQL_Daten = RaAlleDatenLesen
+        lng_LeseAlles = RaAlleDatenLesen
+        lsalle = RaAlleDatenLesen
+        nur_lesen = 0
+        lng_LeseAlleAktenBeteiligten = RaLesePB
+        raEnumAkteInfos_lesen = RaLeseInfo
+        lng_LeseAkteneinsatz = RaLeseInfo
         alles = RaAlleDatenLesen
         LESEN_NR = 0
         RAL_READ_ONLY = 0
@@ -68,6 +74,17 @@ Partial Public Class clsAktenroutinen
         eLeseGesamt_F = RaAlleDatenLesen
         EnumOnlyBeteiligte = RaLesePB
         EnumReadOnly = keine
+        ' The names SELVOLIO.Central (030) reads with: parties, the creator's dictation mark, or no parties.
+        lese_beteso = RaLesePB
+        lese_personencodes = RALeseDiktatzeichenErsteller
+        lese_fuellverfolgte = RALeseKeineBeteiligte
+        ' The modules the EAkte file browser (032) names for its case file box: the base data serve them.
+        TDV = 0
+        ELO = 0
+        AMR = 0
+        AF = 0
+        ' The EAkte save dialog (038) reads the case file to show it only.
+        AnzeigeReadOnly = RAL_READ_ONLY
     End Enum
 
 #Region "IstUnterAkte"

@@ -7,6 +7,7 @@ Namespace Akten
         ''' AkteVon and AkteBis must be set, because both are read without a check. The list fields
         ''' of filter are cleared first, so nothing from a previous filter remains.
         ''' </summary>
+        <Runtime.CompilerServices.Extension()>
         Public Sub Assign(filter As clsFilter, quelle As FokoFilter)
             filter.sVonAktennummer = quelle.AkteVon.AsAktennummer
             filter.sBisAktennummer = quelle.AkteBis.AsAktennummer
@@ -19,7 +20,7 @@ Namespace Akten
             Next
             filter.Sachbearbeiter.Clear()
             If quelle.Aktensachbearbeiter.Any() Then
-                For Each sachbearbeiter In quelle.Aktensachbearbeiter
+                For Each sachbearbeiter As String In quelle.Aktensachbearbeiter
                     filter.Sachbearbeiter.Add(sachbearbeiter)
                 Next
             End If
@@ -39,7 +40,7 @@ Namespace Akten
             If quelle.Akteninfos.Any() Then
                 ' Only adds the bit for reading file infos; bits already set in lLeseArt are kept.
                 filter.lLeseArt = filter.lLeseArt Or clsAktenroutinen.raEnumlleseart.raEnumAkteInfos_lesen
-                For Each info In quelle.Akteninfos
+                For Each info As Integer In quelle.Akteninfos
                     filter.Infos.Add(info)
                 Next
             End If

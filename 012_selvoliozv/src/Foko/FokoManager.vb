@@ -325,7 +325,7 @@ Namespace Foko
             End If
 
             Dim fokos As IList(Of Forderungskonto) = _ioManager.LoadFokosFromList({zvAktennummer}, inklusiveUnterkonten, galvolin.stm.clsAktenroutinen.raEnumlleseart.lng_LeseAlleAktenBeteiligten)
-            For Each foko In fokos
+            For Each foko As Forderungskonto In fokos
                 ' Accounts whose Recalc fails are left out of the sum. errorText then holds the
                 ' message of the last failure only.
                 If foko.Recalc(ZvTypes.FokoStatusEnum.FokoAnzeigen, Date.Today, errorText) Then
@@ -537,7 +537,7 @@ Namespace Foko
 
             ' Anm: verwende zahlungstypen als whitelist, damit instabile eingaben auf der foko (datum eingabe, aber leerer buchungstext) nicht beachtet werden müssen
 
-            For Each foko In fokos
+            For Each foko As Forderungskonto In fokos
                 If cancelToken.IsCancellationRequested Then Exit For
 
                 'Bedingung, ob überhaupt eine sichtbare Buchung vorliegt.
@@ -1411,7 +1411,7 @@ Namespace Foko
             If retval Then
                 res.Result = FunctionResultType.AllRead
                 res.FokoCount = fokos.Count()
-                For Each val In values
+                For Each val As KeyValuePair(Of String, Double()) In values
                     ' Column 3 is a percentage of paid over initial: 400 paid of 1000 gives 40.
                     ' Unlike GetZahlungsquote, it does not use the open amount, so forgiven
                     ' amounts do not raise it.
@@ -1468,7 +1468,7 @@ Namespace Foko
                     New ZvUi.UiColumn(value.Key, HorizontalAlignment.Left)
                 }
 
-                For Each val In value.Value
+                For Each val As Double In value.Value
                     Dim str As String = String.Format("{0:0.00}", val)
                     wertecolumns.Add(New ZvUi.UiColumn(str, HorizontalAlignment.Right))
                 Next

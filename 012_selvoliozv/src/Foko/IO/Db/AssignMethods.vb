@@ -12,6 +12,10 @@ Namespace Foko.IO.Db
 ''' </summary>
 Module AssignMethods
 
+    ''' <summary>Kinds of party in a case (client, opponent).</summary>
+    Private Const _lMandant As Integer = galvolin.stm.RABeteiligtenArt.RAMandant
+    Private Const _lGegner As Integer = galvolin.stm.RABeteiligtenArt.RAGegner
+
     Public Sub Assign(ByVal dest As ZvFokoBeteiligte, ByVal source As ClsFokoBeteiligter)
         source.ThrowIfNull(NameOf(source))
         dest.ThrowIfNull(NameOf(dest))
@@ -214,6 +218,21 @@ Module AssignMethods
         dest.TzvRaGebühr = CDbl(source.TzvRaGebuehr.GetValueOrDefault())
         dest.TzvRaQuote = CDbl(source.TzvRaQuote.GetValueOrDefault())
         dest.Zehntelsatz = CDbl(source.Zehntelsatz.GetValueOrDefault())
+    End Sub
+
+    Public Sub Assign(ByVal dest As ZvZinsdetails, ByVal source As ClsFokoBuchung)
+        source.ThrowIfNull(NameOf(source))
+        dest.ThrowIfNull(NameOf(dest))
+
+        Dim info = source.GetZinsinfo()
+        dest.Zinssatz = CDec(source.Zinssatz)
+        dest.Minimalzins = CDec(source.Mindestzins)
+        dest.Maximalzins = CDec(source.Maximalzins)
+        dest.Zinsbeginntyp = CByte(source.Zinsbeginn)
+        dest.Zinsbeginndatum = source.Zinsdatum
+        dest.Zinsenddatum = source.Enddatum
+        dest.Zinszyklus = CByte(info.Zinszyklus)
+        dest.Zinsart = CByte(info.Zinsart)
     End Sub
 
     Public Sub Assign(ByVal dest As ClsFokoBuchung, ByVal source As ZvZinsdetails)
