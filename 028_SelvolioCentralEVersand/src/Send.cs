@@ -7,6 +7,9 @@ using System.Linq;
 using System.Text;
 using System.Xml;
 using Selvolio.beA.Export;
+// galvolin.tvp declares an Absender and an Empfaenger of its own (xdomea); the beA ones are meant here.
+using Absender = Selvolio.beA.Export.Absender;
+using Empfaenger = Selvolio.beA.Export.Empfaenger;
 using Selvolio.Rmo.OnlineMandantenportal.Client;
 using Selvolio.Rmo.OnlineMandantenportal.Interface.Data;
 using galvolin.bu.dms.Data;
@@ -123,7 +126,7 @@ namespace Selvolio.Central.EVersand
                     akte = null;
                 }
             }
-            msg.Send(aktennummer: aktennummer, aktenbezeichnung: aktenbezeichnung, beaAbsender: beaAbsender, beaEmpfaenger: beaEmpfaenger, beaAnlagenliste: beaAnlagenliste, betreff: betreff);
+            msg.Send(aktennummer: aktennummer, aktenbezeichnung: aktenbezeichnung, beaAbsender: beaAbsender, beaEmpfaenger: beaEmpfaenger, beaAnlagenliste: beaAnlagenliste, betreff: betreff, body: body);
         }
         /// <summary>
         /// Diese Methode versendet eine BeA-Nachricht mit den übergebenen Parametern. Sofern der Anhang nicht signatur-gesichert werden kann, wird der gesamte Vorgang abgebrochen. Eine entsprechende Warnung wird im Debuglog vermerkt.
@@ -161,9 +164,8 @@ namespace Selvolio.Central.EVersand
                 }
             }
 
-            // The body parameter is not forwarded here; Send always receives an empty string.
             msg.Send(aktennummer: aktennummer, aktenbezeichnung: aktenbezeichnung, beaAbsender: beaAbsender, beaEmpfaenger: beaEmpfaenger, beaAnlagenliste: beaAnlagenliste, betreff: betreff, 
-                body: string.Empty, forceAttachmentSignature: forceAttachmentSignature);
+                body: body, forceAttachmentSignature: forceAttachmentSignature);
         }
         #endregion
 

@@ -36,7 +36,7 @@ Namespace Data
     Protected _hashAttrFileAutoDelete As HashSet(Of DMSDocument.TAttributeFileType) = Nothing
     Private _bThisIsACopyInstance As Boolean = False
 
-    Private _Lock As FileLock = Nothing
+    Private _Lock As galvolin.common.out.Locks.FileLock = Nothing
     Private _SyncObject As New Object
     Private Const _LOCK_MASK As String = "DMSDocumentLock_RecordID_{0}"
     Protected Const _LOCK_TIMEOUT_MILLISECONDS As Integer = 60000
@@ -2152,7 +2152,7 @@ Namespace Data
     ''' Only records with RecordID &gt; 0 are locked; RecordID 0 and negative IDs return True
     ''' without a lock. When ActivateDSLock is off, any lock held is released and True is returned.
     ''' </summary>
-    Public Function Lock(ByVal timeout_milliseconds As Integer) As Boolean
+    Public Function Lock(Optional ByVal timeout_milliseconds As Integer = _LOCK_TIMEOUT_MILLISECONDS) As Boolean
       timeout_milliseconds = _LOCK_TIMEOUT_MILLISECONDS
 
       Dim bret As Boolean = False
@@ -2535,7 +2535,7 @@ Namespace Data
     ''' <remarks></remarks>
     <XmlIgnore()>
     <Browsable(False)>
-    Public ReadOnly Property PDFbeAConformanceFlags() As CbeAConformance.EnumbeAConformanceFlags
+    Public Property PDFbeAConformanceFlags() As CbeAConformance.EnumbeAConformanceFlags
       Get
         Dim strFlags As String = taggedAppStringValue(C_PDF_beA_CONFORMANCE_FLAG)
         Dim tmpFlags As CbeAConformance.EnumbeAConformanceFlags = CType(0, CbeAConformance.EnumbeAConformanceFlags)
@@ -2550,15 +2550,24 @@ Namespace Data
         End If
         Return tmpFlags
       End Get
+      Set(ByVal value As CbeAConformance.EnumbeAConformanceFlags)
+        ' Stored as the unsigned number the getter parses.
+        taggedAppStringValue(C_PDF_beA_CONFORMANCE_FLAG) = CUInt(value).ToString()
+      End Set
     End Property
     Const C_PDF_beA_CONFORMANCE_FLAG As String = "PDFbeAConformanceFlag"
+
+    ''' <summary>The record's id in the target source after a copy between data sources.</summary>
+    <XmlIgnore()>
+    <Browsable(False)>
+    Friend Property RecordIDAfterCopy As Integer
 
 #End Region
 
 #Region " Aktennummer Changed"
 
     <XmlIgnore()>
-    Friend WithEvents _eAkteDocumentWF As Document = Nothing
+    Friend WithEvents _eAkteDocumentWF As Selvolio.EAkte.Library.WF.Data.Document = Nothing
 
     ''' <summary>
     ''' Runs after every Akte assignment that leaves the instance dirty.
@@ -2686,6 +2695,7 @@ Namespace Data
       Festplatte = 1
       CD_DVD = 2
       ArchivLW = 3
+      LocalWorkDir = 4
     End Enum
 
     Public Enum DocumentEncryption As Short
@@ -2784,6 +2794,19 @@ Namespace Data
       EVS = 94
       SuperCheck = 95
       Terminevorblatt = 96
+      ' Other names the callers use (values not in the first commit: Webakte_An/Von are the obsolete
+      ' WebAkte sources, the others are free numbers).
+      _Unbekannt = 0
+      POSTIN = 8
+      Veraltet_EWF_Archiv = 33
+      Webakte_An = 35
+      Webakte_Von = 36
+      AnRechtsschutz = 38
+      AnKfzVersicherung = 39
+      WebAkteSonstige = 40
+      PapierArchiv = 27
+      MissingArchiv = 28
+      Aktenabschnitt = 82
     End Enum
 
     ''' <summary>

@@ -670,7 +670,7 @@ Namespace Data.DataSources
                         ' and rethrown on the calling thread.
                         Dim createPreviewThread = New Threading.Thread(Sub()
                                                                            Try
-                                                                               Using fc As New FileConversion
+                                                                               Using fc As New galvolin.common.out.FileConversion
                                                                                    fc.RunConvertInTheCallerProcessIfPossible = RunConvertInPlace
 
                                                                                    Trace(oTrace, "CreatePreview", "passing Date to Word if possible")
@@ -3035,7 +3035,7 @@ Namespace Data.DataSources
             Dim foldersZumSpeichern As DMSDocumentFolderCollection = rootFolder.GetChildren()
 
             ' Alle Ordner rekursiv speichern.
-            Dim foldersToSaveFlat = foldersZumSpeichern.Flatten(Of DMSDocumentFolder)(Function(parent As DMSDocumentFolder) As IEnumerable(Of DMSDocumentFolder)
+            Dim foldersToSaveFlat = foldersZumSpeichern.Flatten(Function(parent As DMSDocumentFolder) As IEnumerable(Of DMSDocumentFolder)
                                                                                            Dim children As DMSDocumentFolderCollection = parent.GetChildren()
                                                                                            Return If(children.IsNullOrEmpty(), Nothing, children)
                                                                                        End Function)
