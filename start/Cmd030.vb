@@ -36,7 +36,7 @@ Public Module Cmd030
         Dim akte = RMReferenceHelper.GetBufferedReference(pool, args(0))
         Console.WriteLine("Exists:    " & RMReferenceHelper.Check(akte))
         Console.WriteLine("Short:     " & RMReferenceHelper.GetReferenceShortDescription(akte, "<none>"))
-        Console.WriteLine("SB:        " & RMReferenceHelper.GetReferenceSB(akte))
+        Console.WriteLine("SB:        " & String.Join(", ", RMReferenceHelper.GetReferenceSBs(akte)))
         Console.WriteLine("May view:  " & RMRightHelper.CanViewOrEditReference(user, RMHelper.GetDatPath(), pool, args(0)))
         Console.WriteLine("Protected: " & RMConfidentiality.IsProtectedReference(pool, args(0), user))
         Return 0
