@@ -65,6 +65,7 @@ Partial Public Class clsAktenroutinen
         raEnumAkteInfos_lesen = RaLeseInfo
         lng_LeseAkteneinsatz = RaLeseInfo
         alles = RaAlleDatenLesen
+        loadall = RaAlleDatenLesen
         LESEN_NR = 0
         RAL_READ_ONLY = 0
         raMitBeteiligten = 0
