@@ -2807,6 +2807,8 @@ Namespace Data
       PapierArchiv = 27
       MissingArchiv = 28
       Aktenabschnitt = 82
+      eqSonstigesProgramm = 97
+      eqPostmellQRCodeOutput = 98
     End Enum
 
     ''' <summary>

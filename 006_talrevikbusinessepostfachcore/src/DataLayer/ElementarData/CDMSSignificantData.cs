@@ -1031,7 +1031,7 @@ namespace talrevik.business.epostfach.core.DataLayer.ElementarData
         {
             // This dereferences _theAktenInfo without a null check, so CAktenInfo.getAktenInfo has
             // to return an object even for an empty or unknown case number.
-            this._theDMSDocumentFields.Akte = new Aktennummer(this._theAktenInfo.AktenNr);
+            this._theDMSDocumentFields.Akte = new galvolin.bu.dms.Data.Aktennummer(this._theAktenInfo.AktenNr);
             // Whenever the case file or pool changes, the sub-folder is cleared, because a
             // sub-folder belongs to one case file. Any caller that sets sUnterordner must
             // therefore do it after sPool and sAkte, or the value is wiped.
