@@ -242,6 +242,9 @@ Namespace Data
             DDNurInDDV = 5
             ZusatzOption_DateiNICHTInsGeloeschtVerzeichnis = 10000
             ForOutsourceOnly = 10 'Wird nur für Outsource als Flag verwendet
+            ' Names 045 uses: a final delete of entry and file; entry only (its caller removes it finally afterwards).
+            [Finally] = DBEintragUndDateiloeschen
+            PredecessorAndSuccessor = DBEintragloeschen
         End Enum
 
         Private Enum HowToDelete

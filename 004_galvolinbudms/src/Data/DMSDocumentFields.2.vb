@@ -2807,6 +2807,20 @@ Namespace Data
       PapierArchiv = 27
       MissingArchiv = 28
       Aktenabschnitt = 82
+      ' Sources of 045's print files (temporary entries and the archive sources they turn into; free numbers).
+      tmpDruckdatei_pdf = 97
+      tmpDruckVorlage_pdf = 98
+      tmpWFDoc_Archiv = 99
+      WFDoc_Archiv = 100
+      tmpWFLink_Archiv = 101
+      WFLink = 102
+      tmpFDDoc_Archiv = 103
+      tmpFDLink_Archiv = 104
+      WFLink_Archiv = 105
+      tmpSCAN_Archiv = 106
+      eMailopz_Archiv = 107
+      tmpMailLink_Archiv = 108
+      Archiv_Link = 109
     End Enum
 
     ''' <summary>
