@@ -134,7 +134,12 @@ Public Module modVariablen
         lpszDst = Text.Encoding.GetEncoding(1252).GetString(Text.Encoding.GetEncoding(850).GetBytes(lpszSrc.Split(ChrW(0))(0)))
         Return 1
     End Function
-    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+    ''' <summary>kernel32's WritePrivateProfileStringA, which Mono lacks: the entry is set and the file saved through the runtime's IniReader.</summary>
+    Public Function WritePrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+        Using ini As New IniReader(lpFileName)
+            Return If(ini.SetEntry(lpApplicationName, lpKeyName, lpString) AndAlso ini.Save(), 1, 0)
+        End Using
+    End Function
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As String) As Integer
     Public Declare Function GetModuleFileName Lib "kernel32" Alias "GetModuleFileNameA" (ByVal hModule As IntPtr, ByVal lpFileName As String, ByVal nSize As Integer) As Integer
     Public Declare Function GetWindow Lib "user32" (ByVal hWnd As Integer, ByVal wCmd As Integer) As Integer
