@@ -134,10 +134,12 @@ Public Module modVariablen
         lpszDst = Text.Encoding.GetEncoding(1252).GetString(Text.Encoding.GetEncoding(850).GetBytes(lpszSrc.Split(ChrW(0))(0)))
         Return 1
     End Function
-    ''' <summary>kernel32's WritePrivateProfileStringA, which Mono lacks: the entry is set and the file saved through the runtime's IniReader.</summary>
+    ''' <summary>kernel32's WritePrivateProfileStringA, which Mono lacks, through the runtime's IniReader: no key deletes the section, no value the key.</summary>
     Public Function WritePrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
         Using ini As New IniReader(lpFileName)
-            Return If(ini.SetEntry(lpApplicationName, lpKeyName, lpString) AndAlso ini.Save(), 1, 0)
+            Dim ok As Boolean = If(lpKeyName Is Nothing, ini.DeleteSection(lpApplicationName),
+                                   If(lpString Is Nothing, ini.DeleteEntry(lpApplicationName, lpKeyName), ini.SetEntry(lpApplicationName, lpKeyName, lpString)))
+            Return If(ok AndAlso ini.Save(), 1, 0)
         End Using
     End Function
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As String) As Integer
