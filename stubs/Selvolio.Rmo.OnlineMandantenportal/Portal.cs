@@ -15,6 +15,8 @@ namespace Selvolio.Rmo.OnlineMandantenportal.Interface.Data
         /// <summary>The document this one is an attachment of; empty for a main document.</summary>
         public string ParentId { get; set; }
         public string Bemerkung { get; set; }
+        /// <summary>The file name of the document this one is an attachment of.</summary>
+        public string ParentDocumentName { get; set; }
 
         public Document(string id, string aktennummer, string dateiname, string base64Data)
             : this(id, aktennummer, dateiname, base64Data, string.Empty, string.Empty)
@@ -30,6 +32,19 @@ namespace Selvolio.Rmo.OnlineMandantenportal.Interface.Data
             ParentId = parentId;
             Bemerkung = bemerkung;
         }
+    }
+}
+
+namespace Selvolio.Rmo.OnlineMandantenportal.Interface.Data.Enum
+{
+    /// <summary>
+    /// How a participant takes deliveries; "elektronisch" is the address's delivery flag for the
+    /// electronic client file (galvolin.stm AdressenClass.RAADRZUSTELLUNG_E_MANDATENAKTE).
+    /// </summary>
+    public enum enZustellungsart
+    {
+        keine = 0,
+        elektronisch = 16384
     }
 }
 
