@@ -76,6 +76,12 @@ namespace Infragistics.Win.Misc
             Controls.Add(ClientArea);
         }
         public Panel ClientArea { get; }
+        /// <summary>The client area takes the panel's size at once, also while layout is suspended, so the anchors of what it holds count from that size.</summary>
+        protected override void OnClientSizeChanged(EventArgs e)
+        {
+            ClientArea.Bounds = DisplayRectangle;
+            base.OnClientSizeChanged(e);
+        }
         public Appearance Appearance
         {
             get => _appearance;
