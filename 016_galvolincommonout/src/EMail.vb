@@ -13,6 +13,15 @@ Public Class EMail
         MAPI = 3
         EBRIEF = 4
         TOBIT = 5
+        ' CDO (Collaboration Data Objects) sends through MAPI.
+        CDO = MAPI
+    End Enum
+
+    ''' <summary>
+    ''' Result codes of SendMailDirect (0 = sent, as the mail components return it).
+    ''' </summary>
+    Public Enum ERR_EMAIL
+        neo_nE_Success = 0
     End Enum
 
     Private _iModus As MAIL_KOMPONENTE = MAIL_KOMPONENTE.AUTO_DETECT

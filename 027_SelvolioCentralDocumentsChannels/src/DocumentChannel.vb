@@ -39,4 +39,20 @@ Public Enum DocumentChannel
     ''' so the next free bit is 128.
     ''' </summary>
     GoApp = 64
+    ' German names 012 (selvolio.zv) uses for the same channels.
+    EBrief = ELetter
+    EBriefDechiffriert = ELetterDecrypted
+    WebAkte = WebFile
+    Drucker = Printer
+    GoMandantApp = GoApp
+    GO = GoApp
+    ''' <summary>
+    ''' No channel determined yet (the start value before a send returns one).
+    ''' </summary>
+    Unresolved = None
+    ' Channels 012's SendManager hands to SendFile besides those above (free bits).
+    EPost = 128
+    Bea = 256
+    EWebport = 512
+    RichText = 1024
 End Enum

@@ -2824,6 +2824,9 @@ Namespace Data
       ' Sources 006's E-Postfach documents name (free numbers).
       eqSonstigesProgramm = 110
       eqPostmellQRCodeOutput = 111
+      ' Names 012 (selvolio.zv) uses for its e-file sources.
+      DirektdruckPdf = Direktdruck_PDF
+      Briefdatei = Briefdatei_Neu
     End Enum
 
     ''' <summary>

@@ -270,7 +270,7 @@ Namespace EAkte
         Public Shared Function GetAllDmsSubFolderInfos(aktennummer As Selvolio.ZV.Akten.Aktennummer) As IEnumerable(Of DmsFolderInfo)
             ' ToArray materialises the recursive walk once, so enumerating the result again does
             ' not query the DMS again.
-            Return GetAllDmsSubFoldersInfos(New DMSDocumentFolder(New Data.Aktennummer(aktennummer.ToString()))).ToArray()
+            Return GetAllDmsSubFoldersInfos(New DMSDocumentFolder(New galvolin.bu.dms.Data.Aktennummer(aktennummer.ToString()))).ToArray()
         End Function
 
         Public Shared Function GetFilteredDmsSubFolderInfos(aktennummer As Selvolio.ZV.Akten.Aktennummer, foldersToIgnore As IEnumerable(Of String)) As IEnumerable(Of DmsFolderInfo)
@@ -278,7 +278,7 @@ Namespace EAkte
             If IsNothing(foldersToIgnore) OrElse foldersToIgnore.Count = 0 Then
                 Return GetAllDmsSubFolderInfos(aktennummer)
             Else
-                Return GetFilteredDmsSubFolderInfos(New DMSDocumentFolder(New Data.Aktennummer(aktennummer.ToString())), foldersToIgnore)
+                Return GetFilteredDmsSubFolderInfos(New DMSDocumentFolder(New galvolin.bu.dms.Data.Aktennummer(aktennummer.ToString())), foldersToIgnore)
             End If
         End Function
 
@@ -287,7 +287,7 @@ Namespace EAkte
         End Function
 
         Public Shared Function GetSubFolderInfoTrees(aktennummer As Selvolio.ZV.Akten.Aktennummer, foldersToIgnore As IEnumerable(Of String)) As IEnumerable(Of DmsFolderInfoTree)
-            Return GetSubFolderInfoTrees(New DMSDocumentFolder(New Data.Aktennummer(aktennummer.ToString())), foldersToIgnore)
+            Return GetSubFolderInfoTrees(New DMSDocumentFolder(New galvolin.bu.dms.Data.Aktennummer(aktennummer.ToString())), foldersToIgnore)
         End Function
 
         ''' <summary>
@@ -547,7 +547,7 @@ Namespace EAkte
             Dim pdfFilenameFull As String = Path.Combine(destfolder, pdfFilename)
 
             Dim dd As New galvolin.bu.dms.Data.DMSDocument(dmsfields)
-            Dim result As String = dd.GetDMSFile(Data.DMSDocument.FileCopyType.Pdf, pdfFilenameFull)
+            Dim result As String = dd.GetDMSFile(galvolin.bu.dms.Data.DMSDocument.FileCopyType.Pdf, pdfFilenameFull)
             _logger.Debug(String.Format("PDF-Kopie erzeugt, Dateiname = {0}", result))
             dd.Dispose()
 
@@ -567,7 +567,7 @@ Namespace EAkte
         Private Shared Function SaveDmsDocumentIntern(dp As DocumentProperties, ByRef errorText As String) As Integer
             Try
                 ' Using disposes the document on every return path, including the dialog branches.
-                Using dmsDoc As New Data.DMSDocument
+                Using dmsDoc As New galvolin.bu.dms.Data.DMSDocument
 
                     dmsDoc.Akte = New galvolin.bu.dms.Data.Aktennummer(dp.ZvAktennummer.AsAktennummer())
                     dmsDoc.AbsenderEmpfaenger = dp.AbsenderEmpfänger

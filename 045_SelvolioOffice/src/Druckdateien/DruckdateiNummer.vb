@@ -22,6 +22,8 @@ Public Class DruckdateiNummer
         eDT_DOCX          'immer X'e
         eDT_alle
         eDT_ODT
+        ' Name 012 (selvolio.zv) uses: its print files are RTF.
+        eDDNumType_Druckdatei = eDT_RTF
     End Enum
 
     '-----------------------------------------------------------------------------
@@ -40,6 +42,8 @@ Public Class DruckdateiNummer
         eDC_CLEAR = 1
         eDT_RESTORE
         eDT_SAVE
+        ' Name 012 (selvolio.zv) uses before it asks for a new number.
+        eDDCache_NewCache = eDC_CLEAR
 
     End Enum
 
