@@ -61,6 +61,8 @@ Public Module ZvTypes
     Public Enum ZvDatenSpeicherOrtEnum
         Standard
         [Default] = Standard
+        ' Name 007 (galvolin.fib) uses for the place the settings choose.
+        Aktuell = Standard
         ZVT
         ZVTneu
         DB
@@ -174,6 +176,10 @@ Public Module ZvTypes
         EvGebührLoeschung = 97
         EvGebührReduzierung = 98
         MerkpostenEvGebühr = 99
+        ' Names 007 (galvolin.fib) books a claim from the accounts under: a claim is other costs,
+        ' a cost-neutral claim is only noted.
+        Forderung = SonstigeKosten
+        Forderung_kosten_neutral = MerkpostenSonstigeKosten
     End Enum
 
     <Obsolete("Use Collection in BuchungsartHelper or Extension in Core.Extension.BuchungsartExtensions", True)>
@@ -238,6 +244,8 @@ Public Module ZvTypes
         StatusNormal = 0
         StatusBuchungNeu = 1
         StatusBuchungGeändert = 2
+        ' Name 007 (galvolin.fib) uses for a booking it adds.
+        Ok = StatusNormal
     End Enum
 
     <Obsolete("Use Selvolio.ZV.Core.Zinsart in Selvolio.ZV.Definitions.dll", True)>
@@ -318,6 +326,10 @@ Public Module ZvTypes
         MahngebührRvg2013 = 248
         MbGebührRvg2013 = 249
         VbGebührRvg2013 = 250
+        ' Bases 007 (galvolin.fib) gives bookings from the accounts: a fee with 7 % VAT and
+        ' expenses at 100 % (free numbers).
+        Honorar_MWST7 = 1
+        StandardAuslagen100 = 2
     End Enum
 
     <Obsolete("Use BerechnungsartHelper or Extensions in Core.Extension.BerechnungsartExtensions", True)>

@@ -14,11 +14,13 @@ Namespace Settings
         Public ReadOnly Property Values As ZvSettingValues
         Public ReadOnly Property Allgemein As AllgemeinGroup
         Public ReadOnly Property Bescheide As BescheideGroup
+        Public ReadOnly Property Foko As SettingsFoko
 
         Public Sub New(values As ZvSettingValues)
             Me.Values = values
             Allgemein = New AllgemeinGroup(values)
             Bescheide = New BescheideGroup(values)
+            Foko = New SettingsFoko(values)
         End Sub
 
         Public Class AllgemeinGroup
@@ -51,6 +53,25 @@ Namespace Settings
 
         Public Class AnrechnungSettings
             Public Property GebuehrKuerzen As ISetting
+        End Class
+
+        ''' <summary>
+        ''' The claim account's interest settings (read by 007's default interest).
+        ''' </summary>
+        Public Class SettingsFoko
+            Public ReadOnly Property Zinsen As SettingsZinsen
+            Friend Sub New(values As ZvSettingValues)
+                Zinsen = New SettingsZinsen With {
+                    .Bankenmethode = New ZvSetting(Of Boolean)("Bankenmethode", values.FokoZinsenBankenmethode),
+                    .Februar30Tage = New ZvSetting(Of Boolean)("Februar30Tage", values.FokoZinsenFebruar30Tage),
+                    .ZinstagZusaetzlich = New ZvSetting(Of Boolean)("ZinstagZusaetzlich", values.FokoZinstagZusaetzlich)}
+            End Sub
+
+            Public Class SettingsZinsen
+                Public Property Bankenmethode As Setting(Of Boolean)
+                Public Property Februar30Tage As Setting(Of Boolean)
+                Public Property ZinstagZusaetzlich As Setting(Of Boolean)
+            End Class
         End Class
     End Class
 
