@@ -153,4 +153,15 @@ Public Module Cmd007
         Return If(ok, 0, 1)
     End Function
 
+    <Command("fib-foko", "<nr/jj> <schlüssel> <betrag> <datum> [wohin]  posts a booking of the accounts to the case's claim account (clsFokoFunktionen.ForderungskontoBuchen; 5 payment, 3 claim, 9 expenses) and prints its total claim")>
+    Public Function Foko(args As String()) As Integer
+        Need(args, 4, "fib-foko 17/24 5 300,00 01.07.2024")
+        Deutsch()
+        Dim b As New clsZVBuchung With {.ZVAktennummer = args(0), .buchSchlZV = CInt(args(1)), .BuchungsbetragZV = CDec(args(2)),
+            .dtBuchungsdatumZV = CDate(args(3)), .buchwohinzv = If(args.Length > 4, CInt(args(4)), 0), .ZVBuchungstext = "Buchung aus der Fibu"}
+        If Not clsFokoFunktionen.ForderungskontoBuchen(b, False) Then Console.WriteLine("Das Forderungskonto " & args(0) & " konnte nicht geladen werden.") : Return 1
+        Console.WriteLine("Gesamtforderung: " & New clsFokoFunktionen().GetFokoStand(args(0)).ToString("N2"))
+        Return 0
+    End Function
+
 End Module

@@ -168,4 +168,30 @@ Public Class Part007Tests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub BookingsOfTheAccountsArePostedToTheClaimAccount()
+        Dim reg As New RAclsRegistry()
+        Dim stand As String = Nothing
+        ' The case files are read only in the participant model (conversion state 46).
+        reg.QueryUserInformationString("Global", "Konvertierungsstand", stand)
+        reg.WriteUserInformationString("Global", "Konvertierungsstand", "46")
+        Try
+            Dim fm = selvolio.zv.LibFactory.GetFokoManager()
+            Dim foko As selvolio.zv.Foko.Forderungskonto = Nothing
+            Dim fehler = ""
+            Assert.True(fm.CreateFoko(selvolio.zv.Akten.ZvAktennummer.GetFromFileControlFormat("18/24"), foko, fehler), fehler)
+            foko.Buchungen.Add(New selvolio.zv.ClsFokoBuchung With {.Buchungsart = selvolio.zv.Core.ZvTypes.BuchungsartEnum.Hauptforderung,
+                               .Buchungstext = "Hauptforderung", .Buchungsdatum = New Date(2024, 1, 1), .Betrag = 1000})
+            Assert.True(DirectCast(fm, selvolio.zv.Foko.IFokoManagerIO).Save(foko, fehler), fehler)
+            For Each b In {(5, 300D), (3, 100D), (9, 20D)}
+                Assert.True(clsFokoFunktionen.ForderungskontoBuchen(New clsZVBuchung With {.ZVAktennummer = "18/24", .buchSchlZV = b.Item1,
+                            .BuchungsbetragZV = b.Item2, .dtBuchungsdatumZV = New Date(2024, 7, 1), .ZVBuchungstext = "Fibu"}, False))
+            Next
+            Assert.Equal(820D, New clsFokoFunktionen().GetFokoStand("18/24"))
+            Assert.False(clsFokoFunktionen.ForderungskontoBuchen(New clsZVBuchung With {.ZVAktennummer = "19/24", .buchSchlZV = 5, .BuchungsbetragZV = 1}, False))
+        Finally
+            reg.WriteUserInformationString("Global", "Konvertierungsstand", If(stand, ""))
+        End Try
+    End Sub
+
 End Class
