@@ -36,7 +36,7 @@ Public Enum DocumentChannel
     Other = 16
     ''' <summary>
     ''' Each value must be its own unused power of two. Values are listed out of numeric order,
-    ''' so the next free bit is 128.
+    ''' so the next free bit is 2048.
     ''' </summary>
     GoApp = 64
     ' German names 012 (selvolio.zv) uses for the same channels.
