@@ -5,8 +5,10 @@ Imports Selvolio.Office.Druckdateien
 Imports Xunit
 
 ''' <summary>
-''' 045_SelvolioOffice: print file numbers from the pool's year counters (also in the mobile box's
-''' local cache) and the word processor's start, with the runtime on a copy of start/data.
+''' 045_SelvolioOffice: print file numbers from the pool's year counters and the word processor's start,
+''' with the runtime on a copy of start/data. The mobile box's numbering is not tested: it names its
+''' local cache folder after the box (002's CloudBoxNameProvider, a kernel32 call) and shows a message box
+''' when that fails, as it always does here.
 ''' </summary>
 Public Class Part045Tests
 
@@ -29,20 +31,18 @@ Public Class Part045Tests
             If String.IsNullOrEmpty(v.Value) Then reg.DeleteUserInformationValue("Global", v.Key) Else reg.WriteUserInformationString("Global", v.Key, v.Value)
         Next
         Dat = Path.Combine(ra, "dat")
-        ' The mobile box's local cache lies under LocalApplicationData: kept inside the copy.
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Directory.CreateDirectory(Path.Combine(ra, "local")).FullName)
     End Sub
 
     ''' <summary>Sets parameters (283 none, 108/280/642 as given) for one test.</summary>
-    Private Shared Sub Parameters(p108 As String, p280 As String, p642 As String, Optional p283 As String = "")
+    Private Shared Sub Parameters(p108 As String, p280 As String, p642 As String)
         Assert.NotNull(Dat)
         With RARuntime.Instance
-            .RAWriteDatDollar(108, p108) : .RAWriteDatDollar(280, p280) : .RAWriteDatDollar(642, p642) : .RAWriteDatDollar(283, p283)
+            .RAWriteDatDollar(108, p108) : .RAWriteDatDollar(280, p280) : .RAWriteDatDollar(642, p642) : .RAWriteDatDollar(283, "")
         End With
     End Sub
 
     Private Shared Function NewFolder() As String
-        ' Joined with a backslash as the suite's pool paths are (the mobile cache splits at it).
+        ' Joined with a backslash as the suite's pool paths are.
         Dim folder = RARuntime.Instance.RAAddBackSlash(Dat) & "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Directory.CreateDirectory(folder)
         Return folder
@@ -96,22 +96,6 @@ Public Class Part045Tests
         Assert.Equal("41", sDDnr)
         Assert.Equal("000041", File.ReadAllText(Path.Combine(folder, "24.dat")))
         Assert.Equal("", dd.DDNummer_GetDDBody(folder, "2007", sDDnr))
-    End Sub
-
-    <Fact>
-    Public Sub AMobileBoxCountsInItsLocalCacheAndCopiesItForSync()
-        Parameters("", "", "", "rmm")
-        Dim folder = NewFolder()
-        File.WriteAllText(Path.Combine(folder, YY & ".dat"), "000005")
-        Dim dd As New DruckdateiNummer()
-        Dim sDDnr As String = Nothing
-        Assert.Equal("d6-" & YY, dd.DDNummer_GetDDBody(folder, "", sDDnr))
-        ' The shared counter is only read; the cache takes the new value, and the larger value wins next time.
-        Assert.Equal("000005", File.ReadAllText(Path.Combine(folder, YY & ".dat")))
-        Assert.Equal("d7-" & YY, dd.DDNummer_GetDDBody(folder, "", sDDnr))
-        Dim sync = Path.Combine(Dat, "de-sync", "imp", "schriftverkehr", folder.Substring(folder.LastIndexOf("\"c) + 1), YY & ".dat")
-        Assert.Equal("000007", File.ReadAllText(sync))
-        Parameters("", "", "")
     End Sub
 
     <Fact>

@@ -1,7 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
-using galvolin.common.ramain;
+using System.Threading;
 using talrevik.business.epostfach.core.DataLayer;
 using talrevik.business.epostfach.core.DataLayer.Document;
 using talrevik.business.epostfach.core.Framework;
@@ -13,7 +13,7 @@ using Xunit;
 namespace Tests.Cs
 {
     /// <summary>
-    /// 006's E-Postfach core on a copy of start/data (E-Postfach below ra/dat/EPostfach), the runtime pointed at it as the start does.
+    /// 006's E-Postfach core on a copy of start/data/ra (E-Postfach below dat/EPostfach), the runtime pointed at it as the start does.
     /// </summary>
     public class Part006Tests
     {
@@ -22,25 +22,16 @@ namespace Tests.Cs
 
         private static string Setup()
         {
-            var source = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "start", "data");
-            var target = Path.Combine(Path.GetTempPath(), "enterprise-test-" + Guid.NewGuid().ToString("N"));
-            foreach (var f in Directory.GetFiles(source, "*", SearchOption.AllDirectories))
-            {
-                var dest = Path.Combine(target, f.Substring(source.Length + 1));
-                Directory.CreateDirectory(Path.GetDirectoryName(dest));
-                File.Copy(f, dest);
-            }
-            var dat = Path.Combine(target, "ra", "dat");
-            var reg = new RAclsRegistry();
-            reg.WriteUserInformationString("Global", "DatPath", dat);
-            reg.WriteUserInformationString("Global", "ExePath", Path.Combine(target, "ra", "exe"));
-            reg.WriteUserInformationString("Global", "NetRAPath", dat);
-            reg.WriteUserInformationString("Global", "ExeRA", Path.Combine(target, "ra", "exe"));
-            reg.WriteUserInformationString("Global", "BenutzerNummer", "1");
-            RARuntime.Instance.RARefresh();
-            Assert.True(RARuntime.Instance.RAReadPlatz_Benutzerini());
+            Part039Tests.StartRuntimeOnCopyOfStartData();
             return CEPFDataConvention.CEPFDocDirectoryDef.TheEPFRootDir;
         }
+
+        /// <summary>
+        /// The start runs its commands on a thread without a synchronization context. xunit's own context
+        /// waits at the end of a test for every AsyncOperation begun in it, and the framework's events
+        /// (CAsyncCall) begin one each that nothing completes: the test would never end.
+        /// </summary>
+        private static void AsTheStartRunsIt() => SynchronizationContext.SetSynchronizationContext(null);
 
         [Fact]
         public void Subject_CaseNumberWithMarkerFillsAkteAndBetreff()
@@ -79,6 +70,7 @@ namespace Tests.Cs
         [Fact]
         public void AddFile_CopiesIntoTheInboxFolderUnderAFreeName()
         {
+            AsTheStartRunsIt();
             var src = Path.Combine(Path.GetTempPath(), "Fax-" + Guid.NewGuid().ToString("N") + ".txt");
             File.WriteAllText(src, "Fax");
             Assert.True(CEPFFrameWork.getInstance().simpleAddFileToEFach(src, "03"));
@@ -115,6 +107,7 @@ namespace Tests.Cs
         [Fact]
         public void Pop3_ListsAccountsWithTheirAssignment()
         {
+            AsTheStartRunsIt();
             using (var man = new CRAPop3AccountMan(_root))
             {
                 Assert.Equal(3, man.Count);                    // "[Alle]" first
@@ -129,6 +122,7 @@ namespace Tests.Cs
         [Fact]
         public void Factory_MakesRegisteredClassesAndNothingForUnknownIds()
         {
+            AsTheStartRunsIt();
             var fm = CEPFFrameWork.getInstance().theFactoryMan;
             Assert.IsType<CSelvoLioEnvironment>(fm.createInstance("DefaultSelvoLioEnvironment", new CXMLTag()));
             Assert.Null(fm.createInstance("KeineKlasse", new CXMLTag()));
@@ -137,6 +131,7 @@ namespace Tests.Cs
         [Fact]
         public void Cleaner_RemovesSettingsOfMissingInboxFoldersOnly()
         {
+            AsTheStartRunsIt();
             var data = Path.Combine(_root, "_data");
             File.WriteAllText(Path.Combine(data, "SETTINGS_07.INI"), "[x]\r\n");
             File.WriteAllText(Path.Combine(data, "SETTINGS_00.INI"), "[x]\r\n");
@@ -148,6 +143,7 @@ namespace Tests.Cs
         [Fact]
         public void Document_AttachmentIsCopiedIntoItsFolder()
         {
+            AsTheStartRunsIt();
             var file = Path.Combine(_root, "00", "Brief-" + Guid.NewGuid().ToString("N") + ".txt");
             File.WriteAllText(file, "Brief");
             var att = Path.Combine(Path.GetTempPath(), "Anlage-" + Guid.NewGuid().ToString("N") + ".txt");
