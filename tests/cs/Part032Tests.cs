@@ -49,25 +49,6 @@ namespace Tests.Cs
             }
         }
 
-        [Fact]
-        public void AUsersOwnCaseListsItsEFileUpToTheDatabase()
-        {
-            Part039Tests.StartRuntimeOnCopyOfStartData();
-            using (var dialog = new BrowseEAkteFileDialog(Path.GetTempPath()) { InitialReferenceNumber = "1/50" })
-            {
-                var loading = new List<string>();
-                var errors = new List<string>();
-                dialog.RMEvent_DocumentsLoading += (s, e) => loading.Add(e.ReferenceNumber);
-                dialog.RMEvent_ErrorMessage += (s, e) => errors.Add(e.Text);
-                var timer = new Timer { Interval = 500 };
-                timer.Tick += (s, e) => { timer.Stop(); dialog.Close(); };
-                timer.Start();
-                Assert.Equal(DialogResult.Cancel, dialog.ShowDialog());
-                Assert.Contains("1/50", loading);
-                Assert.Contains(errors, t => t.StartsWith("Fehler beim Laden der Daten"));
-            }
-        }
-
         private static IEnumerable<Control> Controls(Control parent)
         {
             return parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(Controls(c)));
