@@ -202,4 +202,16 @@ Public Class Part024Tests
         Assert.Equal(FileType.PDF, RAFileHelper.GetFileType(file))
         Assert.Equal(".pdf", RAFileHelper.GetFileExtension(FileType.PDF).ToLower())
     End Sub
+
+    <Fact>
+    Public Sub PutProfileWritesEntriesAndWithoutAKeyClearsTheSection()
+        RT.RAPutProfile("MRU", "Key1", "7/24", "AKTE.INI")
+        RT.RAPutProfile("Rest", "x", "1", "AKTE.INI")
+        Dim file = Path.Combine(Dat, "Benutzer", "1", "AKTE.INI")
+        Assert.Equal("7/24", New IniReader(file).GetEntries("MRU")("Key1"))
+        RT.RAPutProfile("MRU", Nothing, Nothing, "AKTE.INI")
+        Dim again As New IniReader(file)
+        Assert.False(again.SectionExists("MRU"))
+        Assert.Equal("1", again.GetEntries("Rest")("x"))
+    End Sub
 End Class
