@@ -45,6 +45,14 @@ Public Class clsErvVersand
         _DestinationRootDir = Path.Combine(_RaMain.RAPlatz.sPoolPath, "EGVP_Ausgang\Nachrichten\")
     End Sub
 
+    ''' <summary>
+    ''' For a client and user (versand.ErvVersand, the COM class): the outbox follows RAPlatz, which the runtime
+    ''' has set up for the user who is logged in.
+    ''' </summary>
+    Public Sub New(ByVal lMandantID As Long, ByVal lUserID As Long)
+        Me.New()
+    End Sub
+
     Public Sub New(ByVal destinationRootDir As String)
         ' Runs the logger setup and sets the default root first, then the given root overrides it.
         Me.New()

@@ -669,7 +669,8 @@ Partial Public Class frmDrucken2017
 #Region "Anlagen"
 
   Private Sub picAddAttachment_Click(sender As Object, e As EventArgs) Handles picAddAttachment.Click
-    Dim oAnlageDialog As AttachmentDialog
+    ' Selvolio.Office.Controls.AttachmentDialog (044), which builds on this library: bound late.
+    Dim oAnlageDialog As Object
     Dim sRaWordIniFile As String
 
     'Wird der Anlagen-Dialog das erste Mal aufgerufen, so muss eine Liste instantiiert werden
@@ -686,7 +687,7 @@ Partial Public Class frmDrucken2017
     ' Created on first use. The dialog receives this list and returns the edited one, with one
     ' entry per attachment.
     If listAnlagen Is Nothing Then listAnlagen = New List(Of EGVPDocumentsItem)
-    oAnlageDialog = New AttachmentDialog(Me.Handle, listAnlagen)
+    oAnlageDialog = Activator.CreateInstance(Type.GetType("Selvolio.Office.Controls.AttachmentDialog, Selvolio.Office.Controls", True), Me.Handle, listAnlagen)
     oAnlageDialog.Title = "SELVOLIO Drucken Anlagen-Dialog"
     oAnlageDialog.Anlagestempel = chkAnlagestempelBemerkung.Checked
     oAnlageDialog.PdfZusammengefasst = chkAnlageGesammelt.Checked
@@ -704,10 +705,10 @@ Partial Public Class frmDrucken2017
     oAnlageDialog.ShowDialog()
 
     ' Ausgabewerte verarbeiten
-    If oAnlageDialog.DialogResult.Value = True Then
+    If oAnlageDialog.DialogResult = True Then
       ' The list and settings are copied back only on a positive result, so cancelling keeps the
       ' previous attachments and settings.
-      listAnlagen = oAnlageDialog.Anlageliste.ToList()
+      listAnlagen = CType(oAnlageDialog.Anlageliste, IEnumerable(Of EGVPDocumentsItem)).ToList()
 
       lblAnlagen.Text = "Anlagen (" & listAnlagen.Count.ToString & ")"
 

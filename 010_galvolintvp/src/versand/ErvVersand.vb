@@ -13,7 +13,7 @@ Namespace versand
 <System.Runtime.InteropServices.Guid("12ae2747-1385-48af-939e-cecf7a7689bc")>
 <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.AutoDispatch)>
 Public Class ErvVersand
-    Inherits talrevik.business.tvp.versand.ErvVersand
+    Inherits clsErvVersand
 #Region "Deklarationen Deklarationen Deklarationen Deklarationen Deklarationen Deklarationen Deklarationen Deklarationen Deklarationen "
 #End Region
 
