@@ -31,3 +31,28 @@ End Enum
 Public Enum EAKTEPARAM As Integer
     EAkteDatenpoolNichtnutzen = 7
 End Enum
+
+''' <summary>
+''' Indexes of RARuntime.RADat for the word processing's folders: RAReghorch holds the alias folder of the
+''' texts (a relative sub-folder of the pool, or an absolute path). Its index is not in the code that is here: 0,
+''' which RADat reads as "", so the texts are looked for in the pool and data folders themselves.
+''' </summary>
+Public Class RAWin
+    Public Const RAReghorch As Integer = 0
+End Class
+
+''' <summary>
+''' Switches of AufParameterAktiv for the print dialog. The parameter number is not in the code that is
+''' here: 7, which AufParameterAktiv answers with False, so a gender-ending box keeps the focus it has.
+''' </summary>
+Public Enum eParameterTVPrint As Integer
+    GenderKeydownSetFocus = 7
+End Enum
+
+''' <summary>
+''' The short codes of the opponent and the client among the kinds of parties (RABeteiligtenArt RAGegner and RAMandant).
+''' </summary>
+Public Module RAKid
+    Public Const RAKidGegnerKurz As galvolin.stm.RABeteiligtenArt = galvolin.stm.RABeteiligtenArt.RAGegner
+    Public Const RAKidMandantKurz As galvolin.stm.RABeteiligtenArt = galvolin.stm.RABeteiligtenArt.RAMandant
+End Module

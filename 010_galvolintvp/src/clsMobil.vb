@@ -165,7 +165,7 @@ Public Class clsMobil
 
             ' Neu: FileOptions Argument FileOptions.WriteThrough gesetzt => erzwingt das direkte Schreiben, ohne zu caching/delayed write
             ' dadurch sofort zugreifbar. 
-            oStream = bu.dms.Streams.CreateFileStream(sFile, 4096, FileAccess.Write, FileShare.None, FileOptions.WriteThrough, sFile, "Speichern ohne zu speichern")
+            oStream = common.Streams.CreateFileStream(sFile, 4096, FileAccess.Write, FileShare.None, FileOptions.WriteThrough, sFile, "Speichern ohne zu speichern")
 
             Dim serialize As XmlSerializer = New XmlSerializer(data.GetType())
             Dim xmlWriter As XmlTextWriter = New XmlTextWriter(oStream, Encoding.UTF8)
@@ -189,7 +189,7 @@ Public Class clsMobil
         DeserializeType = Nothing
         Try
             ' Others may read or delete the XML while it is open.
-            Using stream As FileStream = bu.dms.Streams.CreateReadOnlyFileStream(path, 4096, FileShare.Read Or FileShare.Delete, FileOptions.SequentialScan, path, "Lesen aus XML-Datei")
+            Using stream As FileStream = common.Streams.CreateReadOnlyFileStream(path, 4096, FileShare.Read Or FileShare.Delete, FileOptions.SequentialScan, path, "Lesen aus XML-Datei")
                 DeserializeType = DeserializeType(Of T)(CType(stream, Stream), sFehler)
             End Using
         Catch ex As Exception

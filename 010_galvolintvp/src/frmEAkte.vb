@@ -125,7 +125,7 @@ Partial Friend Class frmEAkte
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
             DMSAktenNummer = New bu.dms.Data.Aktennummer(AktennrControl1.Aktennummer)
-            dms.QueryDocuments(bu.dms.DMSModes.classic, DMSAktenNummer, Nothing)
+            dms.QueryDocuments(bu.dms.DMSModes.classic, DMSAktenNummer, CType(Nothing, String()))
             mDocumentNr = 0
 
             If dms.Count = 0 Then

@@ -96,7 +96,7 @@ Friend Class frmEAkte3
 					System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 
 					oAkte = New galvolin.bu.dms.Data.Aktennummer(AktennrControl1.Aktennummer)
-					documents.QueryDocuments(DMSModes.Active, oAkte, Nothing)
+					documents.QueryDocuments(DMSModes.Active, oAkte, CType(Nothing, String()))
 
                     ' From here on, FillGridWithDocuments compares each RecordID against 0, not
                     ' against a caller-set DocumentNr.

@@ -44,6 +44,10 @@ Namespace Global.galvolin.bu.dms
         File = &H800
         Dokumente = File
         Container = &H1000
+        ' The names the save options of the word processing (010) test for: e-file, print file, text file.
+        DMSEakte = EAkte
+        DMSPapierformat = Druckdatei
+        DMSTextformat = File
         dmsBriefDirect = &H2000
         ' Which documents a query of a case file returns.
         Akte = &H4000

@@ -14,7 +14,9 @@ namespace galvolin.ui
 	/// Count stays after the standard button ids so its value equals their number, here 8.
 	/// </summary>
 	public enum BtnIds
-	{	idInfo, idHilfe, idSuchen, idKurzfilm, idClip, idBenutzer, idAbbruch, idOK, Count, den_Neue_Seite }
+	{	idInfo, idHilfe, idSuchen, idKurzfilm, idClip, idBenutzer, idAbbruch, idOK, Count, den_Neue_Seite,
+		// A form's first own tool (the place after the standard buttons), under the names 010's forms hide it by.
+		btnExtern = Count, Drucken = Count, btnAusdruck = Count, IdRueckg = Count, btnAendern = Count, Neu = Count }
 	public enum BoxStyle { Round, Rect }
 	public enum ComfoBoxColorShape { Rectangle, FilledCircle, Hinterlegt = Rectangle, Bounce = FilledCircle }
 

@@ -22,6 +22,8 @@ namespace galvolin.ui
 
 		public void SetPrintDoc(PrintDocument printDocument) { }
 		public void SetDefaultFont(Font font) { _printFont = font; }
+		/// <summary>The font of the box's title, as the designer sets it.</summary>
+		public Font TitleFont { get; set; }
 		public void SetSelectionOnly(bool bSelectionOnly) { _selectionOnly = bSelectionOnly; }
 		public SubArea GetSubArea() { return null; }
 		public int GetBottom() { return _bottom; }

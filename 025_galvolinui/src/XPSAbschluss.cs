@@ -1113,7 +1113,9 @@ namespace galvolin.ui
 		public enum btnIds {
 			idAbbruch, idOK, idMaximize, idMinimize, idUEbernehmen, idDrucker, idClipboard, idEBrief, idEMail, idExcelExport, idSMS,
 			idPfeilRechts, idPfeilLinks, idChkDrucken, idChkEAkte, idTouch, idEVersand,
-			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch, btnSpeich = idOK, Abbruch = idAbbruch, btnCancel = idAbbruch
+			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch, btnSpeich = idOK, Abbruch = idAbbruch, btnCancel = idAbbruch,
+			// A form's first own button (the one Add puts after the standard buttons), under the names 010's forms use.
+			cmdLÖschen = idEVersand + 1, FensterWaehlen = idEVersand + 1
 		}
 		public enum BtnStdOKType {
 			Okay = 1, 

@@ -576,6 +576,8 @@ Public Class AbsenderEmpfaenger
         Ausgang = 2
         Keine = 4
         DefaultSetting = Unknown
+        ' The start mode 010's save dialog gives the box (as EingangAusgangModi.SelectionMode).
+        SelectionMode = DefaultSetting
     End Enum
 
 

@@ -140,13 +140,13 @@ Partial Class frmPagePool
         'MenuItemZoom_in
         '
         Me.MenuItemZoom_in.Index = 0
-        Me.MenuItemZoom_in.Shortcut = System.Windows.Forms.Shortcut.CtrlPlus
+        Me.MenuItemZoom_in.Shortcut = CType(System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.Oemplus, System.Windows.Forms.Shortcut)
         Me.MenuItemZoom_in.Text = "Seite vergrößern"
         '
         'MenuItemZoom_out
         '
         Me.MenuItemZoom_out.Index = 1
-        Me.MenuItemZoom_out.Shortcut = System.Windows.Forms.Shortcut.CtrlMinus
+        Me.MenuItemZoom_out.Shortcut = CType(System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.OemMinus, System.Windows.Forms.Shortcut)
         Me.MenuItemZoom_out.Text = "Seite verkleinern"
         '
         'MenuItemCLoudImporteA

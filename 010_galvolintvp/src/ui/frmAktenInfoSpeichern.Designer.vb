@@ -32,7 +32,7 @@ Partial Class frmAktenInfoSpeichern
         Me.XpToolBar1 = New galvolin.ui.XPToolBar()
         Me.XpsAbschluss1 = New galvolin.ui.XPSAbschluss()
         Me.lblAkteKurzbez = New System.Windows.Forms.Label()
-        Me.cboSachbearbeiter = New galvolin.stm.ui.OBSOLETE_XPSachbearbeiterCombo()
+        Me.cboSachbearbeiter = New talrevik.stm.ui.XPSachbearbeiterCombo()
         Me.lblUnterordner = New System.Windows.Forms.Label()
         Me.cboUnterordner = New galvolin.bu.dms.ui.EATreeCombo()
         Me.cboRubrik = New galvolin.ui.XPComfo()
@@ -109,9 +109,9 @@ Partial Class frmAktenInfoSpeichern
         Me.cboSachbearbeiter.NoEdit = False
         Me.cboSachbearbeiter.NoInsert = False
         Me.cboSachbearbeiter.NoMove = False
-        Me.cboSachbearbeiter.SachbearbeiterArt = galvolin.stm.ui.OBSOLETE_XPSachbearbeiterCombo.EnumSachbearbeiterArt.NormalerSachbearbeiter
+        Me.cboSachbearbeiter.SachbearbeiterArt = talrevik.stm.ui.EnumSachbearbeiterArt.Bearbeiter
         Me.cboSachbearbeiter.Size = New System.Drawing.Size(53, 21)
-        Me.cboSachbearbeiter.SortOrder = galvolin.stm.ui.OBSOLETE_XPSachbearbeiterCombo.EnumSachbearbeiterSortOrder.SBKuerzel
+        Me.cboSachbearbeiter.SortOrder = talrevik.stm.ui.EnumSachbearbeiterSortOrder.Code
         Me.cboSachbearbeiter.TabIndex = 4
         '
         'lblUnterordner
@@ -423,7 +423,7 @@ Partial Class frmAktenInfoSpeichern
     Friend WithEvents XpToolBar1 As galvolin.ui.XPToolBar
     Friend WithEvents XpsAbschluss1 As galvolin.ui.XPSAbschluss
     Friend WithEvents lblAkteKurzbez As System.Windows.Forms.Label
-    Friend WithEvents cboSachbearbeiter As galvolin.stm.ui.OBSOLETE_XPSachbearbeiterCombo
+    Friend WithEvents cboSachbearbeiter As talrevik.stm.ui.XPSachbearbeiterCombo
     Friend WithEvents lblUnterordner As System.Windows.Forms.Label
     Friend WithEvents cboUnterordner As galvolin.bu.dms.ui.EATreeCombo
     Friend WithEvents cboRubrik As galvolin.ui.XPComfo
