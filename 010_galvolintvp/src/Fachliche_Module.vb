@@ -270,6 +270,7 @@ Public Class WLT_Gerichte
     End Property
 
     ''' <remarks/>
+    <System.Xml.Serialization.XmlIgnore()> _
     Public Overloads Property Gerichtskennzahl() As String Implements _WLT_Gerichte.Gerichtskennzahl
         Get
             Return CType(__Gerichtskennzahl, String)
