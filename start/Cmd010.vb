@@ -63,4 +63,21 @@ Public Module Cmd010
         Console.WriteLine("Gelesen: " & (rc = 0))
         Return rc
     End Function
+
+    <Command("tvp-egvp", "<outbox> <Nachricht.xml> <govello-id> <betreff> [anlage...]  writes an EGVP message, its attachments and govello.txt into a new folder of the outbox (clsErvVersand)")>
+    Public Function Egvp(args As String()) As Integer
+        Need(args, 4, "tvp-egvp ausgang Nachricht.xml gov:4711 ""Klage"" klage.pdf")
+        Dim docs As New EGVPDocuments()
+        For Each f In args.Skip(4)
+            docs.Add(New clsEGVPDocument(New FileInfo(Path.GetFullPath(f))))
+        Next
+        Dim root = Directory.CreateDirectory(args(0)).FullName & Path.DirectorySeparatorChar
+        Dim fehler As String = Nothing
+        Dim ok = EgvpWriterFactory.CreateWriter(root).EgvpExport(Path.GetFullPath(args(1)), docs, args(2), args(3), SignaturLevel.Fortgeschritten, fehler)
+        Console.WriteLine(If(ok, "Exportiert:", "Fehler: " & fehler))
+        For Each f In Directory.GetFiles(root, "*", SearchOption.AllDirectories).OrderBy(Function(x) x)
+            Console.WriteLine("  " & f.Substring(root.Length))
+        Next
+        Return If(ok, 0, 1)
+    End Function
 End Module

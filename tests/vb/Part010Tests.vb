@@ -84,4 +84,28 @@ Public Class Part010Tests
     Public Sub MailTextBecomesHtmlWithBreaksAndSpaces()
         Assert.Equal("a&lt;b<br>" & vbCrLf & "c &nbsp;d", Helper.TextToHtml("a<b" & vbCrLf & "c  d"))
     End Sub
+
+    <Fact>
+    Public Sub EgvpMessageIsWrittenIntoTheOutboxWithItsControlFile()
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Dim nachricht = Path.Combine(dir, "Nachricht.xml"), anlage = Path.Combine(dir, "Klage.pdf")
+        File.WriteAllText(nachricht, "<Nachricht/>")
+        File.WriteAllText(anlage, "%PDF")
+        Dim docs As New EGVPDocuments From {New clsEGVPDocument(New FileInfo(anlage))}
+        Dim root = Path.Combine(dir, "ausgang") & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(root)
+        Dim fehler As String = Nothing
+        Dim writer = EgvpWriterFactory.CreateWriter(root)
+        Assert.True(writer.EgvpExport(nachricht, docs, "gov:4711", "Klage", SignaturLevel.Qualifiziert, fehler), fehler)
+        Dim ordner = Directory.GetDirectories(root).Single()
+        Assert.True(File.Exists(Path.Combine(ordner, "Nachricht.xml")))
+        Assert.True(File.Exists(Path.Combine(ordner, "Nachricht.xsl")))
+        Assert.True(File.Exists(Path.Combine(ordner, "attachments", "Klage.pdf")))
+        Dim govello = File.ReadAllText(Path.Combine(ordner, "govello.txt"))
+        Assert.Contains("id=gov:4711", govello)
+        Assert.EndsWith("signiveau=q", govello)
+        ' The control file always names Nachricht.xml, so another message file name is refused.
+        Assert.False(writer.EgvpExport(anlage, docs, "gov:4711", "Klage", SignaturLevel.Qualifiziert, fehler))
+        Assert.Contains("Nachricht.xml", fehler)
+    End Sub
 End Class
