@@ -80,4 +80,35 @@ Public Module Cmd010
         Next
         Return If(ok, 0, 1)
     End Function
+
+    <Command("tvp-drucker", "[close-ms]  central printer settings (frmZentraleDruckerEinstellungen): reads the installed printers and saves the list (PrinterSettings.xml)")>
+    Public Function Drucker(args As String()) As Integer
+        Dim ms = If(args.Length > 0, CInt(args(0)), 1500)
+        Dim ablage = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "SELVOLIO", "Word")
+        Directory.CreateDirectory(ablage)
+        Using dlg As New galvolin.tvp.MSWord.ui.frmZentraleDruckerEinstellungen(Nothing, Nothing)
+            ' After ms: "refresh" reads the installed printers, then OK saves them.
+            Dim timer As New Timer With {.Interval = ms}
+            AddHandler timer.Tick, Sub()
+                                       timer.Dispose()
+                                       dlg.btnRefreshPrinter.PerformClick()
+                                       Dim bar = Descendants010(dlg).OfType(Of galvolin.ui.XPSAbschluss)().First()
+                                       bar.Button(galvolin.ui.XPSAbschluss.btnIds.idOK).PerformClick()
+                                       If dlg.Visible Then dlg.Close()
+                                   End Sub
+            timer.Start()
+            Dim result = dlg.ShowDialog()
+            Console.WriteLine("Ergebnis: " & result.ToString())
+            For Each name In dlg.PrinterCacheNew.Keys
+                Console.WriteLine("  Drucker: " & name & " (" & dlg.PrinterCacheNew(name).Trays.Count & " Schächte)")
+            Next
+            Dim datei = Path.Combine(ablage, "PrinterSettings.xml")
+            If File.Exists(datei) Then Console.WriteLine(File.ReadAllText(datei))
+            Return If(result = DialogResult.OK, 0, 1)
+        End Using
+    End Function
+
+    Private Function Descendants010(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants010(c)))
+    End Function
 End Module
