@@ -340,7 +340,7 @@ End Enum
 Public Enum EAkteDocumentType
     ea = 0
     Text = 1
-    Pdf = 2
+    pdf = 2
     Grafik = 4
     TextArchiv = 8
     MSG = 16

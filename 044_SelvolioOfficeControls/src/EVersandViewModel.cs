@@ -5,6 +5,7 @@ using System.Linq;
 using galvolin.common.ramain;
 using galvolin.stm;
 using galvolin.tvp;
+using galvolin.tvp.printword;
 using Selvolio.beA.Export;
 // galvolin.tvp declares an Absender and an Empfaenger of its own (xdomea); the beA ones are meant here.
 using Absender = Selvolio.beA.Export.Absender;

@@ -9,6 +9,9 @@ namespace Selvolio.Web.Applications
         public static Task VOfficeOneCall(object owner, object options) => Task.CompletedTask;
 
         public static LegacyApplications.VOfficeOneCallOptions VOfficeOneCallDialog(object owner, object options) => null;
+
+        /// <summary>The dialog that sets up a video call for the case and party; no meeting service here, so no invitation.</summary>
+        public static Selvolio.Online.VOffice.Interface.Data.WaitingRoomInvitation VOfficeOneCallSelvolioDialog(string beteiligter, string aktennummer, Selvolio.Online.VOffice.Interface.Data.VOfficeOneCallWindowMode mode) => null;
     }
 }
 
@@ -21,5 +24,18 @@ namespace Selvolio.Web.Applications.LegacyApplications
         public string Subject { get; set; }
         public System.DateTime? DateTime { get; set; }
         public System.DateTime? ExpirationDate { get; set; }
+    }
+}
+
+namespace Selvolio.Online.VOffice.Interface.Data
+{
+    /// <summary>How the one-call dialog is shown.</summary>
+    public enum VOfficeOneCallWindowMode { Modal, NonModal }
+
+    /// <summary>The invitation to a waiting room: its text and link.</summary>
+    public class WaitingRoomInvitation
+    {
+        public string InviteText { get; set; }
+        public string InviteLink { get; set; }
     }
 }

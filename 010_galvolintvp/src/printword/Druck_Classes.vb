@@ -18,6 +18,14 @@ Public Enum SaveFormat As Short
     FORMAT_ENDFASSUNG_PDF = 7
     FORMAT_ENDFASSUNG_DOC = 8
     FORMAT_ENDFASSUNG_DOCPDF = 9
+    ' The names the E-Versand window (044) gives the formats.
+    word_nur_formatiert = FORMAT_TEXT
+    PDF_nicht_archiviert = FORMAT_PDF
+    word_verlinkt = FORMAT_DOCLINK
+    word_formatiert_blau_gelb_gemischt_verlinkt = FORMAT_DOCPDFLINK
+    word = FORMAT_DOCARCH
+    word_formatiert_blau_gelb_gemischt_unverlinkt = FORMAT_DOCPDFARCH
+    PDF_archiviert_Endfassung = FORMAT_ENDFASSUNG_PDF
 End Enum
 
 ''' <summary>

@@ -8,8 +8,11 @@ Public Class Verwaltung_SpeicherOptionenUndModi
     Public Enum SaveOptions
         none = 0
         EAkte = 1
-        Druckdatei = 2
+        druckdatei = 2
         Text = 4
+        ' The names the E-Versand window (044) asks for (druckdatei above in its spelling).
+        ekakte = EAkte
+        textverzeichnis = Text
     End Enum
 
     <Flags()>
@@ -23,6 +26,10 @@ Public Class Verwaltung_SpeicherOptionenUndModi
         ELOzusaetzlich = 32     ' In ELO zusätzlich zur eigenen eAkte archivieren?
         Postkorb = 64
         WebAkteKlassisch = 128
+        ' The names the E-Versand window (044) asks for.
+        eAkte_Unterordner = Unterordner
+        eAkte_Schlagwort = Schlagwort
+        eAkte_Rubrik = Rubrik
     End Enum
 
     Private MoeglicheSpeicheroptionen As SaveOptions = SaveOptions.none

@@ -28,6 +28,11 @@ Public Class frmFristPH
     I_FORMAT_KURSIV = (1 << 1)
     I_FORMAT_UNTERSTRICHEN = (1 << 2)
     I_FORMAT_ZENTRIERT = (1 << 3)
+    ' The names the deadline placeholder dialog (044) reads the flags by.
+    ISBOLD = I_FORMAT_FETT
+    ISITALIC = I_FORMAT_KURSIV
+    ISUNDERLINED = I_FORMAT_UNTERSTRICHEN
+    ISCENTERED = I_FORMAT_ZENTRIERT
 
   End Enum
 
