@@ -25,6 +25,8 @@ Namespace saveword
       DD_POSTKORB
       DD_POSTKORB_VERFUEGUNG_UNERLEDIGT
       DD_ABER_READONLY
+      ''' <summary>The name the E-Versand program (028) tests for: the document has no print file yet.</summary>
+      Document_Initialized = KEINE_DD
     End Enum
 
     ''' <summary>
