@@ -111,4 +111,13 @@ Public Module Cmd010
     Private Function Descendants010(parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants010(c)))
     End Function
+
+    <Command("tvp-parteirolle", "<aktiv 1-4> <passiv 1-4> <text>  fills the party-role placeholders (<@A1A> article, <@PP1A> pronoun, Mandant<@S1A> ending...) for the roles: 1 he, 2 she, 3 they, 4 they (female) (clsPartrollenplatzhalter)")>
+    Public Function Parteirolle(args As String()) As Integer
+        Need(args, 3, "tvp-parteirolle 2 3 ""<@A1A> Mandant<@S1A> verklagt <@a4P> Gegner. <@PP1A> fordert Zahlung.""")
+        Dim text = args(2)
+        clsPartrollenplatzhalter.tartikel(CInt(args(0)), CInt(args(1)), text, False)
+        Console.WriteLine(text)
+        Return 0
+    End Function
 End Module

@@ -108,4 +108,18 @@ Public Class Part010Tests
         Assert.False(writer.EgvpExport(anlage, docs, "gov:4711", "Klage", SignaturLevel.Qualifiziert, fehler))
         Assert.Contains("Nachricht.xml", fehler)
     End Sub
+
+    <Fact>
+    Public Sub PartyRolePlaceholdersFollowTheRolesOfBothParties()
+        Dim text = "<@A1A> Mandant<@S1A> verklagt <@a4P> Gegner. <@PP1A> fordert Zahlung."
+        clsPartrollenplatzhalter.tartikel(2, 3, text, False)
+        Assert.Equal("Die Mandantin verklagt die Gegner. Sie fordert Zahlung.", text)
+        text = "<@A1A> Mandant<@S1A> verklagt <@a4P> Gegner."
+        clsPartrollenplatzhalter.tartikel(4, 1, text, False)
+        Assert.Equal("Die Mandantinnen verklagt den Gegner.", text)
+        ' An unknown role has no article: it shows as "??".
+        text = "<@A1A> Mandant"
+        clsPartrollenplatzhalter.tartikel(0, 1, text, False)
+        Assert.Equal("?? Mandant", text)
+    End Sub
 End Class
