@@ -25,9 +25,9 @@ Public Module Cmd010
         Return 0
     End Function
 
-    <Command("tvp-rechne", "<text>  computes the calculations in a text block and puts in the results (TKalk)")>
+    <Command("tvp-rechne", "<text>  computes the calculations in a text block from ""&&"" on, e.g. (100+20), and puts in the results (TKalk)")>
     Public Function Rechne(args As String()) As Integer
-        Need(args, 1, "tvp-rechne ""<text, calculated from && on>""")
+        Need(args, 1, "tvp-rechne ""&&a Betrag (100+20) EUR""")
         Dim k As New galvolin.tvp.tkalk.TKalk()
         Dim fehler = k.BerechneUndErsetze(args(0))
         Console.WriteLine(k.BerechneterStrRTF)

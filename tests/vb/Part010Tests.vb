@@ -122,4 +122,18 @@ Public Class Part010Tests
         clsPartrollenplatzhalter.tartikel(0, 1, text, False)
         Assert.Equal("?? Mandant", text)
     End Sub
+
+    <Fact>
+    Public Sub CalculationsInATextBlockAreReplacedByTheirResults()
+        Dim k As New tkalk.TKalk()
+        Assert.Equal(0, k.BerechneUndErsetze("&&a Betrag (100+20) EUR"))
+        Assert.Matches("^&&a Betrag 120[.,]00 EUR$", k.BerechneterStrRTF)
+        ' A division by zero is counted as an error and leaves no number.
+        Dim fehler As New tkalk.TKalk()
+        Assert.Equal(1, fehler.BerechneUndErsetze("&&a Quote (1/0)"))
+        Assert.DoesNotMatch("[0-9]", fehler.BerechneterStrRTF)
+        ' Without "&&" nothing is calculated.
+        k.BerechneUndErsetze("Betrag (100+20) EUR")
+        Assert.Equal("Betrag (100+20) EUR", k.BerechneterStrRTF)
+    End Sub
 End Class
