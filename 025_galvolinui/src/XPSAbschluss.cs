@@ -1114,8 +1114,9 @@ namespace galvolin.ui
 			idAbbruch, idOK, idMaximize, idMinimize, idUEbernehmen, idDrucker, idClipboard, idEBrief, idEMail, idExcelExport, idSMS,
 			idPfeilRechts, idPfeilLinks, idChkDrucken, idChkEAkte, idTouch, idEVersand,
 			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch, btnSpeich = idOK, Abbruch = idAbbruch, btnCancel = idAbbruch,
-			// A form's first own button (the one Add puts after the standard buttons), under the names 010's forms use.
-			cmdLÖschen = idEVersand + 1, FensterWaehlen = idEVersand + 1
+			// Buttons 010's forms name (delete, choose window) that their bars do not hold here: they stand for the minimize
+			// button, which the bar never shows (ButtonMinimizeVisible), so enabling or disabling them changes nothing.
+			cmdLÖschen = idMinimize, FensterWaehlen = idMinimize
 		}
 		public enum BtnStdOKType {
 			Okay = 1, 
