@@ -15,8 +15,9 @@ namespace galvolin.ui
 	/// </summary>
 	public enum BtnIds
 	{	idInfo, idHilfe, idSuchen, idKurzfilm, idClip, idBenutzer, idAbbruch, idOK, Count, den_Neue_Seite,
-		// A form's first own tool (the place after the standard buttons), under the names 010's forms hide it by.
-		btnExtern = Count, Drucken = Count, btnAusdruck = Count, IdRueckg = Count, btnAendern = Count, Neu = Count }
+		// Tools 010's forms hide on the mobile box that their toolbars do not hold here: they stand for the clip button,
+		// which the toolbar adds hidden and nothing shows, so hiding them changes nothing.
+		btnExtern = idClip, Drucken = idClip, btnAusdruck = idClip, IdRueckg = idClip, btnAendern = idClip, Neu = idClip }
 	public enum BoxStyle { Round, Rect }
 	public enum ComfoBoxColorShape { Rectangle, FilledCircle, Hinterlegt = Rectangle, Bounce = FilledCircle }
 
