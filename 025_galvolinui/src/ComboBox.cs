@@ -14,7 +14,10 @@ namespace galvolin.ui
 	/// Count stays after the standard button ids so its value equals their number, here 8.
 	/// </summary>
 	public enum BtnIds
-	{	idInfo, idHilfe, idSuchen, idKurzfilm, idClip, idBenutzer, idAbbruch, idOK, Count, den_Neue_Seite }
+	{	idInfo, idHilfe, idSuchen, idKurzfilm, idClip, idBenutzer, idAbbruch, idOK, Count, den_Neue_Seite,
+		// Tools 010's forms hide on the mobile box that their toolbars do not hold here: they stand for the clip button,
+		// which the toolbar adds hidden and nothing shows, so hiding them changes nothing.
+		btnExtern = idClip, Drucken = idClip, btnAusdruck = idClip, IdRueckg = idClip, btnAendern = idClip, Neu = idClip }
 	public enum BoxStyle { Round, Rect }
 	public enum ComfoBoxColorShape { Rectangle, FilledCircle, Hinterlegt = Rectangle, Bounce = FilledCircle }
 

@@ -1113,7 +1113,10 @@ namespace galvolin.ui
 		public enum btnIds {
 			idAbbruch, idOK, idMaximize, idMinimize, idUEbernehmen, idDrucker, idClipboard, idEBrief, idEMail, idExcelExport, idSMS,
 			idPfeilRechts, idPfeilLinks, idChkDrucken, idChkEAkte, idTouch, idEVersand,
-			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch, btnSpeich = idOK, Abbruch = idAbbruch, btnCancel = idAbbruch
+			btnAbbruch = idAbbruch, Ok = idOK, btnOK = idOK, btnIdCancel = idAbbruch, btnSpeich = idOK, Abbruch = idAbbruch, btnCancel = idAbbruch,
+			// Buttons 010's forms name (delete, choose window) that their bars do not hold here: they stand for the minimize
+			// button, which the bar never shows (ButtonMinimizeVisible), so enabling or disabling them changes nothing.
+			cmdLÖschen = idMinimize, FensterWaehlen = idMinimize
 		}
 		public enum BtnStdOKType {
 			Okay = 1, 

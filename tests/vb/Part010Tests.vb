@@ -84,4 +84,56 @@ Public Class Part010Tests
     Public Sub MailTextBecomesHtmlWithBreaksAndSpaces()
         Assert.Equal("a&lt;b<br>" & vbCrLf & "c &nbsp;d", Helper.TextToHtml("a<b" & vbCrLf & "c  d"))
     End Sub
+
+    <Fact>
+    Public Sub EgvpMessageIsWrittenIntoTheOutboxWithItsControlFile()
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Dim nachricht = Path.Combine(dir, "Nachricht.xml"), anlage = Path.Combine(dir, "Klage.pdf")
+        File.WriteAllText(nachricht, "<Nachricht/>")
+        File.WriteAllText(anlage, "%PDF")
+        Dim docs As New EGVPDocuments From {New clsEGVPDocument(New FileInfo(anlage))}
+        Dim root = Path.Combine(dir, "ausgang") & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(root)
+        Dim fehler As String = Nothing
+        Dim writer = EgvpWriterFactory.CreateWriter(root)
+        Assert.True(writer.EgvpExport(nachricht, docs, "gov:4711", "Klage", SignaturLevel.Qualifiziert, fehler), fehler)
+        Dim ordner = Directory.GetDirectories(root).Single()
+        Assert.True(File.Exists(Path.Combine(ordner, "Nachricht.xml")))
+        Assert.True(File.Exists(Path.Combine(ordner, "Nachricht.xsl")))
+        Assert.True(File.Exists(Path.Combine(ordner, "attachments", "Klage.pdf")))
+        Dim govello = File.ReadAllText(Path.Combine(ordner, "govello.txt"))
+        Assert.Contains("id=gov:4711", govello)
+        Assert.EndsWith("signiveau=q", govello)
+        ' The control file always names Nachricht.xml, so another message file name is refused.
+        Assert.False(writer.EgvpExport(anlage, docs, "gov:4711", "Klage", SignaturLevel.Qualifiziert, fehler))
+        Assert.Contains("Nachricht.xml", fehler)
+    End Sub
+
+    <Fact>
+    Public Sub PartyRolePlaceholdersFollowTheRolesOfBothParties()
+        Dim text = "<@A1A> Mandant<@S1A> verklagt <@a4P> Gegner. <@PP1A> fordert Zahlung."
+        clsPartrollenplatzhalter.tartikel(2, 3, text, False)
+        Assert.Equal("Die Mandantin verklagt die Gegner. Sie fordert Zahlung.", text)
+        text = "<@A1A> Mandant<@S1A> verklagt <@a4P> Gegner."
+        clsPartrollenplatzhalter.tartikel(4, 1, text, False)
+        Assert.Equal("Die Mandantinnen verklagt den Gegner.", text)
+        ' An unknown role has no article: it shows as "??".
+        text = "<@A1A> Mandant"
+        clsPartrollenplatzhalter.tartikel(0, 1, text, False)
+        Assert.Equal("?? Mandant", text)
+    End Sub
+
+    <Fact>
+    Public Sub CalculationsInATextBlockAreReplacedByTheirResults()
+        Dim k As New tkalk.TKalk()
+        Assert.Equal(0, k.BerechneUndErsetze("&&a Betrag (100+20) EUR"))
+        Assert.Matches("^&&a Betrag 120[.,]00 EUR$", k.BerechneterStrRTF)
+        ' A division by zero is counted as an error and leaves no number.
+        Dim fehler As New tkalk.TKalk()
+        Assert.Equal(1, fehler.BerechneUndErsetze("&&a Quote (1/0)"))
+        Assert.DoesNotMatch("[0-9]", fehler.BerechneterStrRTF)
+        ' Without "&&" nothing is calculated.
+        k.BerechneUndErsetze("Betrag (100+20) EUR")
+        Assert.Equal("Betrag (100+20) EUR", k.BerechneterStrRTF)
+    End Sub
 End Class
