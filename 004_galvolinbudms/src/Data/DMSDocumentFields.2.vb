@@ -2827,6 +2827,10 @@ Namespace Data
       ' Names 012 (selvolio.zv) uses for its e-file sources.
       DirektdruckPdf = Direktdruck_PDF
       Briefdatei = Briefdatei_Neu
+      ' The source 010 gives an archived document saved again as the PDF copy it points to (free number).
+      Vorlage = 112
+      ' Documents the E-Versand program (028) files into the e-file (free number).
+      Eversand = 113
     End Enum
 
     ''' <summary>
