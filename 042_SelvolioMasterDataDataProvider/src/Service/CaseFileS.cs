@@ -25,8 +25,16 @@ namespace Selvolio.MasterData.DataProvider.Service
 	{
 	    private ICaseFileService _data;
 
-		[DllImport("kernel32.dll")]
-		private static extern bool WritePrivateProfileSection(string lpAppName, string lpString, string lpFileName);
+		/// <summary>
+		/// kernel32's WritePrivateProfileSection, which Mono lacks, as this class calls it (no entries):
+		/// deletes the section through the runtime's IniReader.
+		/// </summary>
+		private static bool WritePrivateProfileSection(string lpAppName, string lpString, string lpFileName)
+		{
+			var ini = new IniReader(lpFileName);
+			ini.DeleteSection(lpAppName);
+			return ini.Save();
+		}
 
         public event EventHandler LoadAsyncCompleted;
 
