@@ -36,7 +36,23 @@ Public Enum DocumentChannel
     Other = 16
     ''' <summary>
     ''' Each value must be its own unused power of two. Values are listed out of numeric order,
-    ''' so the next free bit is 128.
+    ''' so the next free bit is 2048.
     ''' </summary>
     GoApp = 64
+    ' German names 012 (selvolio.zv) uses for the same channels.
+    EBrief = ELetter
+    EBriefDechiffriert = ELetterDecrypted
+    WebAkte = WebFile
+    Drucker = Printer
+    GoMandantApp = GoApp
+    GO = GoApp
+    ''' <summary>
+    ''' No channel determined yet (the start value before a send returns one).
+    ''' </summary>
+    Unresolved = None
+    ' Channels 012's SendManager hands to SendFile besides those above (free bits).
+    EPost = 128
+    Bea = 256
+    EWebport = 512
+    RichText = 1024
 End Enum
