@@ -562,7 +562,7 @@ namespace Selvolio.MasterData.DataProvider.Service
             {
                 var sect = i.ToString(CultureInfo.InvariantCulture);
                 var name = RARuntime.Instance.RAGetProfile(sect, "Name", string.Empty, RARuntime.Instance.RAPlatz.sDatPath + @"\benutzer\benutzer.ini");
-                if (System.IO.Directory.Exists(RARuntime.Instance.RAAddBackSlash(RARuntime.Instance.RAPlatz.sDatPath) + "benutzer\\" + sect))
+                if (System.IO.Directory.Exists(System.IO.Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "Benutzer", sect)))
                 {
                     Add(new AppUserM { Number = i, Name = name });
                 }
