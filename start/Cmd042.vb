@@ -78,12 +78,13 @@ Public Module Cmd042
         Return 0
     End Function
 
-    <Command("md-remove-relations", "<address no> <case file no>...  remove the address from the participants of the case files (AddressRelationsFromCaseFileRemover)")>
+    <Command("md-remove-relations", "<address no> [case file no...]  remove the address's relations: from the participants of the given case files (AddressRelationsFromCaseFileRemover), else from the addresses that name it (AddressRelationsFromAddressesRemover)")>
     Public Function RemoveRelations(args As String()) As Integer
-        Need(args, 2, "md-remove-relations <address no> <case file no>...")
+        Need(args, 1, "md-remove-relations <address no> [case file no...]")
         Dim param As New RemoveAddressRelationsParams()
         param.AddressInfos = {New AddressInfo() With {.AddressNr = args(0), .RelatedCaseFileNrs = args.Skip(1).ToArray()}}
-        Console.WriteLine("changed: " & New AddressRelationsFromCaseFileRemover().RemoveAddressRelations(param).ChangedDatasetsCount)
+        Dim remover As IAddressRelationsRemover = If(args.Length > 1, CType(New AddressRelationsFromCaseFileRemover(), IAddressRelationsRemover), New AddressRelationsFromAddressesRemover())
+        Console.WriteLine("changed: " & remover.RemoveAddressRelations(param).ChangedDatasetsCount)
         Return 0
     End Function
 
