@@ -80,7 +80,7 @@ namespace Selvolio.MasterData.View.Controls
            typeof(clsAkte), typeof(RaPartyTree), new PropertyMetadata((object)null,
            new PropertyChangedCallback(RaAkteChanged)));
 
-        public static readonly DependencyProperty ExpandAllOnInitProperty = DependencyProperty.Register(nameof(ExpandAllOnInit),typeof(bool), typeof(bool));
+        public static readonly DependencyProperty ExpandAllOnInitProperty = DependencyProperty.Register(nameof(ExpandAllOnInit),typeof(bool), typeof(RaPartyTree));
 
 
         public static readonly DependencyProperty ParticipantProperty = DependencyProperty.Register(nameof(Participant), 
