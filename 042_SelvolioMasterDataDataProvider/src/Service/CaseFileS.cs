@@ -25,8 +25,16 @@ namespace Selvolio.MasterData.DataProvider.Service
 	{
 	    private ICaseFileService _data;
 
-		[DllImport("kernel32.dll")]
-		private static extern bool WritePrivateProfileSection(string lpAppName, string lpString, string lpFileName);
+		/// <summary>
+		/// kernel32's WritePrivateProfileSection, which Mono lacks, as this class calls it (no entries):
+		/// deletes the section through the runtime's IniReader.
+		/// </summary>
+		private static bool WritePrivateProfileSection(string lpAppName, string lpString, string lpFileName)
+		{
+			var ini = new IniReader(lpFileName);
+			ini.DeleteSection(lpAppName);
+			return ini.Save();
+		}
 
         public event EventHandler LoadAsyncCompleted;
 
@@ -554,7 +562,7 @@ namespace Selvolio.MasterData.DataProvider.Service
             {
                 var sect = i.ToString(CultureInfo.InvariantCulture);
                 var name = RARuntime.Instance.RAGetProfile(sect, "Name", string.Empty, RARuntime.Instance.RAPlatz.sDatPath + @"\benutzer\benutzer.ini");
-                if (System.IO.Directory.Exists(RARuntime.Instance.RAAddBackSlash(RARuntime.Instance.RAPlatz.sDatPath) + "benutzer\\" + sect))
+                if (System.IO.Directory.Exists(System.IO.Path.Combine(RARuntime.Instance.RAPlatz.sDatPath, "Benutzer", sect)))
                 {
                     Add(new AppUserM { Number = i, Name = name });
                 }

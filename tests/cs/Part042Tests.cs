@@ -24,7 +24,7 @@ namespace Tests.Cs
             Assert.Equal(new[] { "1/50 Anna" }, service.LoadAllRecentRaw());
 
             service.SaveRecent(new CaseFileM { Number = "2/50", ShortDescription = "Bernd" });
-            Assert.Equal(2, RARuntime.Instance.RAGetProfileInteger("AktenMRU", "ItemCount", 0, ini));
+            Assert.Contains("ItemCount=2", File.ReadAllText(ini));
             Assert.Contains("2/50 Bernd", service.LoadAllRecentRaw());
         }
 
@@ -42,8 +42,13 @@ namespace Tests.Cs
             Assert.Equal(Color.FromArgb(255, 255, 255, 208), new CaseFileS().CaseFileBrush(3).Color);
 
             Part039Tests.WriteParameter(Path.Combine(_dat, "datum"), 137, "G");
+            var reg = new RAclsRegistry();
+            string old = null;
+            reg.QueryUserInformationString("Global", "DatPath", ref old);
+            reg.WriteUserInformationString("Global", "DatPath", _dat);
             RARuntime.Instance.RARefresh();
             RARuntime.Instance.RAReadPlatz_Benutzerini();
+            reg.WriteUserInformationString("Global", "DatPath", old ?? "");
             var service = new CaseFileS();
             Assert.Equal(Colors.Gold, service.CaseFileBrush(1).Color);
             Assert.Equal(Colors.Orange, service.CaseFileBrush(2).Color);
