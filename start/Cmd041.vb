@@ -42,6 +42,22 @@ Public Module Cmd041
         Return 0
     End Function
 
+    <Command("riskvm-print", "<kostensatz|quoten> <zivil|arbeit|familie> <streitwert> [--quer] [--pdf <file>] " & Optionen & "  print the sheet (or its quota table) on the default printer through KostensatzPrinter, or as PDF")>
+    Public Function Print(args As String()) As Integer
+        Need(args, 3, "riskvm-print kostensatz zivil 10000 --instanzen 1,2")
+        Dim vm = NewViewModel(args.Skip(1).ToArray())
+        Dim quer = args.Contains("--quer")
+        Dim n = Array.IndexOf(args, "--pdf")
+        Dim pdf = If(n > 0, args(n + 1), Nothing)
+        Select Case args(0)
+            Case "kostensatz" : If pdf Is Nothing Then KostensatzPrinter.PrintKostensatz(vm, quer) Else KostensatzPrinter.CreateKostensatzPdf(pdf, vm, quer)
+            Case "quoten" : If pdf Is Nothing Then KostensatzPrinter.PrintQuotentabelle(vm.QuotentabelleVM) Else KostensatzPrinter.CreateQuotentabellePdf(pdf, vm.QuotentabelleVM)
+            Case Else : Throw New ArgumentException("kostensatz or quoten: " & args(0))
+        End Select
+        Console.WriteLine(If(pdf, "Printed on " & New Drawing.Printing.PrinterSettings().PrinterName))
+        Return 0
+    End Function
+
     ''' <summary>The view model of a new sheet of the chosen law field; the inputs are then set as a user enters them in the window.</summary>
     Private Function NewViewModel(args As String()) As KostensatzViewModel
         Dim k As Kostensatz

@@ -68,6 +68,33 @@ namespace Tests.Cs
         }
 
         [Fact]
+        public void Environment_PathsAndPoolsComeFromTheRuntime()
+        {
+            AsTheStartRunsIt();
+            var env = CEPFFrameWork.getInstance().theSelvoLioEnv;
+            Assert.True(Directory.Exists(env.RADatPath));
+            Assert.Equal("Hauptpool", env.RAPoolName);
+            Assert.Equal(Path.Combine(env.RADatPath, "EPostfach"), _root);
+            Assert.Equal(Path.Combine(env.RADatPath, "p01"), env.getAbsolutePoolPath("p01"));
+            Assert.Equal(2, env.getDatenPools().Count);
+            Assert.Contains("hauptpool", env.getDatenPools().Keys);
+        }
+
+        [Fact]
+        public void Counter_CountsTheDocumentsOfAnInboxFolderIntoItsCache()
+        {
+            AsTheStartRunsIt();
+            Directory.CreateDirectory(Path.Combine(_root, "06"));
+            File.WriteAllText(Path.Combine(_root, "06", "Brief.txt"), "Brief");
+            File.WriteAllText(Path.Combine(_root, "06", "Fax.txt"), "Fax");
+            int count = 0;
+            for (int i = 0; i < 50 && count != 2; i++, Thread.Sleep(200))
+                count = CEPFGeneralHelper.getFileCountContainingIn("06", false);
+            Assert.Equal(2, count);
+            Assert.True(File.Exists(Path.Combine(CEPFDataConvention.CEPFDocDirectoryDef.TheEPFDataSubDir, "EPFCounterCache.xml")));
+        }
+
+        [Fact]
         public void AddFile_CopiesIntoTheInboxFolderUnderAFreeName()
         {
             AsTheStartRunsIt();

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using SELVOLIO.Central;
 using SELVOLIO.Central.Masks;
 using Xunit;
@@ -38,6 +39,43 @@ namespace Tests.Cs
             Assert.Equal(RMHelper.GetDatPath(), RMHelper.GetPoolPath("0"));
             Assert.Equal(RMHelper.GetDatPath() + "p01\\", RMHelper.GetPoolPath(" P01\\ "));
             Assert.Equal(1, RMHelper.GetRMCurrentUserNumber());
+        }
+
+        [Fact]
+        public void UsersClerksAndSqlSettingsComeFromTheRuntimesData()
+        {
+            Part039Tests.StartRuntimeOnCopyOfStartData();
+            Assert.Equal(new[] { "Anna Muster", "Bernd Beispiel" }, RMHelper.GetRMUserShortInfoList().Select(u => u.Name));
+            Assert.Equal(new[] { "(A) Anna Muster", "(B) Bernd Beispiel" }, RMHelper.GetRMSBShortInfoList().Select(sb => sb.ToString()));
+            var sql = RMSQLServerInfo.Load();
+            Assert.Equal(("localhost", "RA001"), (sql.DataSource, sql.UserName));
+        }
+
+        [Fact]
+        public void DeadlinesOfTheClerkDueInThePeriodGiveTheirCaseFilesOnce()
+        {
+            string dir = Path.Combine(Part039Tests.StartRuntimeOnCopyOfStartData(), "Kalender2", "xdata2", "Fristen");
+            Directory.CreateDirectory(dir);
+            Func<string, string, string, string> frist = (ablauf, akte, sb) =>
+                $"<Frist><Fristbeginn>2025-03-01</Fristbeginn><Fristablauf>{ablauf}</Fristablauf><Aktennummer>{akte}</Aktennummer><Aktenkurzbezeichnung>K {akte}</Aktenkurzbezeichnung><SB>{sb}</SB></Frist>";
+            File.WriteAllText(Path.Combine(dir, "Frist-all.xml"), "<FristenDokument><Fristen>" + frist("2025-03-15T12:00:00", "12/24", "A") +
+                frist("2025-03-31T18:00:00", "12/24", "a") + frist("2025-03-20", "13/24", "B") + frist("2025-04-01", "14/24", "A") + "</Fristen></FristenDokument>");
+
+            var found = RMCalendarHelper.FindDeadlineReferences("A", "p01", new DateTime(2025, 3, 1), new DateTime(2025, 3, 31));
+
+            Assert.Equal(new[] { "12/24 K 12/24" }, found.Select(r => r.ParsedReferenceNumber + " " + r.ShortDescription));
+        }
+
+        [Fact]
+        public void TextBlockIsReadAsPlainTextAndHtml()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "part030-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(Path.Combine(dir, "gruss.rtf"), @"{\rtf1\ansi{\fonttbl{\f0 Arial;}}\f0 Sehr geehrte \b Damen\b0  und Herren\par}");
+            var phrase = new RMPhrase();
+            Assert.True(phrase.Load(dir + Path.DirectorySeparatorChar, "gruss.rtf"));
+            Assert.Equal("Sehr geehrte Damen und Herren", phrase.ToText().Trim());
+            Assert.StartsWith("<p>Sehr geehrte Damen und Herren</p>", phrase.ToHtml());
         }
 
         [Fact]

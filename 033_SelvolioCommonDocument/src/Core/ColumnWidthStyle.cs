@@ -13,7 +13,8 @@ namespace Selvolio.Common.Document.Core
 
         Auto,
 
-        Proportional = Relative,
+        // The cost sheet's printer (041) gives no ratios: its columns share the width evenly.
+        Proportional = None,
 
         // The printing part names these so: the default column shares the rest evenly, a relative one by its ratio.
         Default = None,
