@@ -35,6 +35,19 @@ Public Module Cmd012
         Return 0
     End Function
 
+    <Command("zv-katalog", "<normal|mb> [katalognummer...]  claim catalogue numbers (KatalognummerManager via LibFactory.GetKatalog/GetMbKatalog): text, validity, claim name")>
+    Public Function Katalognummern(args As String()) As Integer
+        Need(args, 1, "zv-katalog normal 24 71 99")
+        Dim mb = args(0) = "mb"
+        Dim katalog = If(mb, LibFactory.GetMbKatalog(), LibFactory.GetKatalog())
+        Dim man As New KatalognummerManager(mb)
+        Console.WriteLine(katalog.Count & " Katalognummern")
+        For Each nr In If(args.Length > 1, args.Skip(1).Select(Function(a) CInt(a)), katalog.Keys)
+            Console.WriteLine(nr & ": " & If(katalog.ContainsKey(nr), katalog(nr), "(keine)") & " | gültig " & man.IsValid(nr) & ", katalogisierbar " & man.IsKatalogisierbarerAnspruch(nr) & ", Anspruch """ & man.GetAnspruchsbezeichnung(nr) & """")
+        Next
+        Return 0
+    End Function
+
     <Command("zv-court", "<gerichtsnummer>  check digit of a court number (GerichteManager)")>
     Public Function Court(args As String()) As Integer
         Need(args, 1, "zv-court 1234567")

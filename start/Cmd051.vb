@@ -92,6 +92,17 @@ Public Module Cmd051
         Return 0
     End Function
 
+    <Command("core-accel", "[key] [days]  AppStartAccelerator.Start: this program's start profile in %TEMP%\SELVOLIO\StartAccelerator (old or other versions' profiles are deleted)")>
+    Public Function Accel(args As String()) As Integer
+        AppStartAccelerator.Start(If(args.Length > 1, CInt(args(1)), 30), If(args.Length > 0, args(0), ""))
+        Dim dir = Util.GetTempDirectory("SELVOLIO\StartAccelerator\", False)
+        Console.WriteLine("Profile folder: " & dir)
+        For Each f In Directory.GetFiles(dir)
+            Console.WriteLine("  " & Path.GetFileName(f))
+        Next
+        Return 0
+    End Function
+
     <Command("core-lock", "<file> <content>  Locker: lock, check, read, lock again, unlock")>
     Public Function Lock(args As String()) As Integer
         Need(args, 2, "core-lock <file> <content>")

@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Printing;
+using System.IO;
+using System.Threading;
 using Selvolio.Common.Document;
 using Selvolio.Common.Document.Document;
 using Selvolio.Common.Document.Printing;
@@ -94,7 +96,20 @@ namespace Tests.Cs
         [Fact]
         public void PrintsADocumentOnThePrinter()
         {
-            DocumentPrinter.PrintDocument(NewDocument(3), new Selvolio.Common.Document.Printing.Core.PrinterSettings { PrinterName = "Datei", NumberOfCopies = 2 });
+            string printed = PrintedOnTheFilePrinter(() => DocumentPrinter.PrintDocument(NewDocument(3), new Selvolio.Common.Document.Printing.Core.PrinterSettings { PrinterName = "Datei", NumberOfCopies = 2 }));
+
+            Assert.Matches(@"%%Pages: [1-9]", printed);
+        }
+
+        /// <summary>What the CUPS file printer "Datei" (printer/cups.sh, CUPS_SERVER) wrote for the print job.</summary>
+        internal static string PrintedOnTheFilePrinter(Action print)
+        {
+            string output = Path.Combine(Path.GetDirectoryName(Environment.GetEnvironmentVariable("CUPS_SERVER")), "out", "print.ps");
+            DateTime before = DateTime.UtcNow.AddSeconds(-1);
+            print();
+            for (int i = 0; i < 100 && !(File.Exists(output) && File.GetLastWriteTimeUtc(output) > before && File.ReadAllText(output).Contains("%%EOF")); i++) Thread.Sleep(200);
+            Assert.True(File.GetLastWriteTimeUtc(output) > before, "nothing printed");
+            return File.ReadAllText(output);
         }
 
         [Fact]

@@ -42,15 +42,10 @@ namespace Tests.Cs
         [Fact]
         public void CostSheetIsPrintedOnTheDefaultPrinter()
         {
-            // The default printer is 034's CUPS file printer "Datei" (CUPS_SERVER): its output file gets the pages.
-            string output = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Environment.GetEnvironmentVariable("CUPS_SERVER")), "out", "print.ps");
-            DateTime before = DateTime.UtcNow.AddSeconds(-1);
+            // The default printer is 034's CUPS file printer "Datei".
+            string printed = Part034Tests.PrintedOnTheFilePrinter(() => KostensatzPrinter.PrintKostensatz(ViewModel(true, true, true), false));
 
-            KostensatzPrinter.PrintKostensatz(ViewModel(true, true, true), false);
-
-            for (int i = 0; i < 100 && !(System.IO.File.Exists(output) && System.IO.File.GetLastWriteTimeUtc(output) > before && System.IO.File.ReadAllText(output).Contains("%%EOF")); i++) Thread.Sleep(200);
-            Assert.True(System.IO.File.GetLastWriteTimeUtc(output) > before);
-            Assert.Matches(@"%%Pages: [1-9]", System.IO.File.ReadAllText(output));
+            Assert.Matches(@"%%Pages: [1-9]", printed);
         }
 
         [Fact]

@@ -128,6 +128,23 @@ namespace Tests.Cs
         }
 
         [Fact]
+        public void AppStartAcceleratorDeletesTheProfileOfAnotherVersionOfTheProgram()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "SELVOLIO", "StartAccelerator");
+            Directory.CreateDirectory(dir);
+            string exe = Path.GetFileNameWithoutExtension(System.Windows.Forms.Application.ExecutablePath);
+            foreach (string f in Directory.GetFiles(dir, exe + ".*")) File.Delete(f);
+            string stale = Path.Combine(dir, exe + ".0.0.0.1.Start.acc"), other = Path.Combine(dir, "anderes.0.0.0.1.Start.acc");
+            File.WriteAllText(stale, "");
+            File.WriteAllText(other, "");
+
+            AppStartAccelerator.Start();
+
+            Assert.False(File.Exists(stale));
+            Assert.True(File.Exists(other));
+        }
+
+        [Fact]
         public void XmlSerializerEncryptsAndAWrongPasswordThrows()
         {
             string file = _dir + "d.xml";

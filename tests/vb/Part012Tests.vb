@@ -90,6 +90,16 @@ Public Class Part012Tests
     End Sub
 
     <Fact>
+    Public Sub ClaimCatalogueNumbersOfTheDunningCatalogueAndTheDefaultOne()
+        Assert.Equal("Rechtsanwalts-/Rechtsbeistandshonorar", LibFactory.GetKatalog()(24))
+        Assert.Equal("- Nicht festgelegt -", LibFactory.GetMbKatalog()(0))
+        Dim normal As New Core.KatalognummerManager(), mb As New Core.KatalognummerManager(True)
+        Assert.True(normal.IsValid(99) AndAlso Not normal.IsKatalogisierbarerAnspruch(99))
+        Assert.False(mb.IsValid(99) OrElse mb.IsValid(0))
+        Assert.Equal({"Rechnung", "Zahlungsaufforderung", ""}, {43, 71, 3}.Select(Function(n) normal.GetAnspruchsbezeichnung(n)))
+    End Sub
+
+    <Fact>
     Public Sub WorkingDaysSkipWeekendsAndHolidays()
         Assert.Equal(#3/31/2024#, DateUtils.ErmittleOstersonntag(2024))
         Assert.Equal(#12/27/2024#, DateUtils.GetNextWerktag(#12/25/2024#))
