@@ -35,6 +35,22 @@ Public Module Cmd012
         Return 0
     End Function
 
+    <Command("zv-salden", "<nr/jj> [datum]  balance list of a claim account saved in the pool (IFokoManager.CreateSaldenlisteFromZvAktennummer), e.g. after zv-foko")>
+    Public Function Salden(args As String()) As Integer
+        Need(args, 1, "zv-salden 17/24 31.12.2024")
+        Deutsch()
+        Dim liste As UI.SaldenView = Nothing
+        Dim gesamt As Decimal, fehler As String = ""
+        Dim datum As Date? = If(args.Length > 1, DeDate(args(1)), CType(Nothing, Date?))
+        Dim r = LibFactory.GetFokoManager().CreateSaldenlisteFromZvAktennummer(ZvAktennummer.GetFromFileControlFormat(args(0)), datum, liste, gesamt, fehler)
+        Console.WriteLine("Ergebnis: " & r.ToString() & If(fehler = "", "", " " & fehler))
+        For Each row In liste.Fokos.Concat(liste.Summen)
+            Console.WriteLine(row.ToString())
+        Next
+        Console.WriteLine("Gesamtsaldo: " & gesamt.ToString("0.00"))
+        Return If(fehler = "", 0, 1)
+    End Function
+
     <Command("zv-katalog", "<normal|mb> [katalognummer...]  claim catalogue numbers (KatalognummerManager via LibFactory.GetKatalog/GetMbKatalog): text, validity, claim name")>
     Public Function Katalognummern(args As String()) As Integer
         Need(args, 1, "zv-katalog normal 24 71 99")
@@ -70,6 +86,7 @@ Public Module Cmd012
     <Command("zv-foko", "<nr/jj> <hauptforderung> <zinssatz> <datum> [zahlung] [zahldatum]  claim account: creates it with a claim (and a payment), saves it as legacy file in the pool, loads it again and recalculates")>
     Public Function FokoJob(args As String()) As Integer
         Need(args, 4, "zv-foko 17/24 1000 5 01.01.2024 300 01.07.2024")
+        Deutsch()
         ' Case files are read only in the participant model (conversion state 46); before it the
         ' case routines stop with a message box.
         If Not galvolin.common.ramain.RARuntime.Instance.RAbWelcherKonvertierungsStand(galvolin.common.contracts.Konvertierungsstand.Beteiligungsmodell) Then
@@ -102,6 +119,11 @@ Public Module Cmd012
     End Function
 
     ''' <summary>Dates as the suite writes them (dd.MM.yyyy).</summary>
+    ' The legacy claim-account files hold German dates (dd.MM.yy) that the reader takes with CDate, as on the office's machines.
+    Private Sub Deutsch()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+    End Sub
+
     Private Function DeDate(text As String) As Date
         Return Date.Parse(text, Globalization.CultureInfo.GetCultureInfo("de-DE"))
     End Function

@@ -130,6 +130,35 @@ Public Class Part012Tests
     End Sub
 
     <Fact>
+    Public Sub BalanceListOfASavedAccountReadsItsGermanBookingDates()
+        Assert.NotNull(Dat)
+        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE") ' as the start runs zv-foko and zv-salden
+        Try
+            Dim nummer = ZvAktennummer.GetFromFileControlFormat("20/24")
+            Dim fm = LibFactory.GetFokoManager()
+            Dim foko As Forderungskonto = Nothing
+            Dim fehler As String = ""
+            Assert.True(fm.CreateFoko(nummer, foko, fehler), fehler)
+            foko.Buchungen.Add(New ClsFokoBuchung With {.Buchungsart = ZvTypes.BuchungsartEnum.Hauptforderung, .Buchungstext = "Hauptforderung",
+                               .Buchungsdatum = #1/1/2024#, .Betrag = 1000, .Zinssatz = 5, .Zinsbeginn = Zinsbeginn.AbDatum, .Zinsdatum = #1/1/2024#})
+            foko.Buchungen.Add(New ClsFokoBuchung With {.Buchungsart = ZvTypes.BuchungsartEnum.ZahlungAllgemein, .Buchungstext = "Zahlung",
+                               .Buchungsdatum = #7/1/2024#, .Betrag = 300, .Zahlungsverteilung = Zahlungsverteilung.NACHBGB})
+            Assert.True(DirectCast(fm, IFokoManagerIO).Save(foko, fehler), fehler)
+
+            Dim liste As Foko.UI.SaldenView = Nothing
+            Dim gesamt As Decimal
+            fm.CreateSaldenlisteFromZvAktennummer(nummer, #12/31/2024#, liste, gesamt, fehler)
+
+            Assert.Equal("", fehler)
+            Assert.Contains("01.07.2024 Zahlung", liste.Fokos.Last().ToString())
+            Assert.Equal(743.61D, gesamt)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = kultur
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CaseNumbersInFileControlFormat()
         Dim nummer As ZvAktennummer = Nothing
         Assert.True(ZvAktennummer.TryParse("123/21+2-5", nummer))
