@@ -153,6 +153,26 @@ Public Module Cmd007
         Return If(ok, 0, 1)
     End Function
 
+    <Command("fib-ebrief", "<akte> <e-mail> <betreff> <text> [datei]  sends an eBrief (clsSenden.SendeEBrief): writes the property file into the temp folder and starts the eBrief program (runs up to that start; its error box closes after 2 s)")>
+    Public Function EBrief(args As String()) As Integer
+        Need(args, 4, "fib-ebrief 12/24 mandant@example.test Rechnung ""anbei die Rechnung""")
+        ' The error box about the missing eBrief program is closed as a user would close it.
+        Dim timer As New Timer With {.Interval = 2000}
+        AddHandler timer.Tick, Sub()
+                                   Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault()
+                                   If f IsNot Nothing Then Console.WriteLine("Meldung: " & f.Text) : f.Close()
+                               End Sub
+        timer.Start()
+        Dim gesendet = New clsSenden().SendeEBrief(args(0), "", args(1), If(args.Length > 4, args(4), ""), args(2), args(3))
+        timer.Dispose()
+        For Each f In IO.Directory.GetFiles(RARuntime.Instance.RATempPath, "fibu_raebriefproxy*.txt")
+            Console.WriteLine(IO.Path.GetFileName(f) & ":")
+            Console.WriteLine(IO.File.ReadAllText(f, System.Text.Encoding.Default))
+        Next
+        Console.WriteLine("SendeEBrief: " & gesendet)
+        Return 0
+    End Function
+
     <Command("fib-foko", "<nr/jj> <schlüssel> <betrag> <datum> [wohin]  posts a booking of the accounts to the case's claim account (clsFokoFunktionen.ForderungskontoBuchen; 5 payment, 3 claim, 9 expenses) and prints its total claim")>
     Public Function Foko(args As String()) As Integer
         Need(args, 4, "fib-foko 17/24 5 300,00 01.07.2024")

@@ -194,4 +194,23 @@ Public Class Part007Tests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub EBriefWritesThePropertyFileAndStartsTheEBriefProgram()
+        Dim closed As String = Nothing
+        ' The eBrief program is not installed: its start fails with an error box, closed here as a user would.
+        Dim timer As New Timer With {.Interval = 1000}
+        AddHandler timer.Tick, Sub()
+                                   Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault()
+                                   If f IsNot Nothing Then closed = f.Text : f.Close()
+                               End Sub
+        timer.Start()
+        Assert.True(New clsSenden().SendeEBrief("12/24", "", "mandant@example.test", "", "Rechnung", "anbei"))
+        timer.Dispose()
+
+        Dim text = File.ReadAllText(Directory.GetFiles(RARuntime.Instance.RATempPath, "fibu_raebriefproxy*.txt").Single()).Replace(vbCr, "")
+        Assert.Contains("to=<mandant@example.test>" & vbLf & "FolderKey=Outbox" & vbLf & "{FromReference}=12/24", text)
+        Assert.Contains("BodyText=anbei", text)
+        Assert.Equal("Funktion eBrief senden", closed)
+    End Sub
+
 End Class
