@@ -142,6 +142,7 @@ namespace Tests.Cs
 
             Assert.False(File.Exists(stale));
             Assert.True(File.Exists(other));
+            File.Delete(other);
         }
 
         [Fact]
