@@ -40,6 +40,15 @@ namespace Tests.Cs
         }
 
         [Fact]
+        public void CostSheetIsPrintedOnTheDefaultPrinter()
+        {
+            // The default printer is 034's CUPS file printer "Datei".
+            string printed = Part034Tests.PrintedOnTheFilePrinter(() => KostensatzPrinter.PrintKostensatz(ViewModel(true, true, true), false));
+
+            Assert.Matches(@"%%Pages: [1-9]", printed);
+        }
+
+        [Fact]
         public void ViewModelsLinkSwitchesAcrossInstancesAndCaptionThem()
         {
             var vm = ViewModel(false, true, true, einigung: true);

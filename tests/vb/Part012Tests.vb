@@ -90,6 +90,16 @@ Public Class Part012Tests
     End Sub
 
     <Fact>
+    Public Sub ClaimCatalogueNumbersOfTheDunningCatalogueAndTheDefaultOne()
+        Assert.Equal("Rechtsanwalts-/Rechtsbeistandshonorar", LibFactory.GetKatalog()(24))
+        Assert.Equal("- Nicht festgelegt -", LibFactory.GetMbKatalog()(0))
+        Dim normal As New Core.KatalognummerManager(), mb As New Core.KatalognummerManager(True)
+        Assert.True(normal.IsValid(99) AndAlso Not normal.IsKatalogisierbarerAnspruch(99))
+        Assert.False(mb.IsValid(99) OrElse mb.IsValid(0))
+        Assert.Equal({"Rechnung", "Zahlungsaufforderung", ""}, {43, 71, 3}.Select(Function(n) normal.GetAnspruchsbezeichnung(n)))
+    End Sub
+
+    <Fact>
     Public Sub WorkingDaysSkipWeekendsAndHolidays()
         Assert.Equal(#3/31/2024#, DateUtils.ErmittleOstersonntag(2024))
         Assert.Equal(#12/27/2024#, DateUtils.GetNextWerktag(#12/25/2024#))
@@ -117,6 +127,35 @@ Public Class Part012Tests
         Assert.True(geladen.Recalc(ZvTypes.FokoStatusEnum.FokoAnzeigen, #12/31/2024#, fehler), fehler)
         Assert.Equal(1000.0, geladen.Summe.SummeHauptforderungen)
         Assert.Equal(50.56, Math.Round(geladen.Summe.SummeHauptforderungszinsen, 2))
+    End Sub
+
+    <Fact>
+    Public Sub BalanceListOfASavedAccountReadsItsGermanBookingDates()
+        Assert.NotNull(Dat)
+        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE") ' as the start runs zv-foko and zv-salden
+        Try
+            Dim nummer = ZvAktennummer.GetFromFileControlFormat("20/24")
+            Dim fm = LibFactory.GetFokoManager()
+            Dim foko As Forderungskonto = Nothing
+            Dim fehler As String = ""
+            Assert.True(fm.CreateFoko(nummer, foko, fehler), fehler)
+            foko.Buchungen.Add(New ClsFokoBuchung With {.Buchungsart = ZvTypes.BuchungsartEnum.Hauptforderung, .Buchungstext = "Hauptforderung",
+                               .Buchungsdatum = #1/1/2024#, .Betrag = 1000, .Zinssatz = 5, .Zinsbeginn = Zinsbeginn.AbDatum, .Zinsdatum = #1/1/2024#})
+            foko.Buchungen.Add(New ClsFokoBuchung With {.Buchungsart = ZvTypes.BuchungsartEnum.ZahlungAllgemein, .Buchungstext = "Zahlung",
+                               .Buchungsdatum = #7/1/2024#, .Betrag = 300, .Zahlungsverteilung = Zahlungsverteilung.NACHBGB})
+            Assert.True(DirectCast(fm, IFokoManagerIO).Save(foko, fehler), fehler)
+
+            Dim liste As Foko.UI.SaldenView = Nothing
+            Dim gesamt As Decimal
+            fm.CreateSaldenlisteFromZvAktennummer(nummer, #12/31/2024#, liste, gesamt, fehler)
+
+            Assert.Equal("", fehler)
+            Assert.Contains("01.07.2024 Zahlung", liste.Fokos.Last().ToString())
+            Assert.Equal(743.61D, gesamt)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = kultur
+        End Try
     End Sub
 
     <Fact>
