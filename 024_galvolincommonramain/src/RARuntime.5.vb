@@ -487,6 +487,7 @@ Partial Public NotInheritable Class RARuntime
     End Function
 
     Private Function IsFileNewer(compareFile As String, compareDate As Date) As Boolean
+        compareFile = RAclsPublic.ResolvePath(compareFile)
         If File.Exists(compareFile) Then
             Return File.GetLastWriteTimeUtc(compareFile) > compareDate
         End If
