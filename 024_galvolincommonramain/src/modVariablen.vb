@@ -158,10 +158,7 @@ Public Module modVariablen
     Public Declare Function GetComputerNameA Lib "kernel32" (ByVal lpBuffer As String, ByRef nSize As Integer) As Integer
     Public Declare Function GetDiskFreeSpace Lib "kernel32" Alias "GetDiskFreeSpaceA" (ByVal lpRootPathName As String, ByRef lpSectorsPerCluster As Integer, ByRef lpBytesPerSector As Integer, ByRef lpNumberOfFreeClusters As Integer, ByRef lpTotalNumberOfClusters As Integer) As Integer
     Public Declare Function GetDiskFreeSpaceEx Lib "kernel32" Alias "GetDiskFreeSpaceExA" (ByVal lpDirectoryName As String, ByRef lpFreeBytesAvailable As Long, ByRef lpTotalNumberOfBytes As Long, ByRef lpTotalNumberOfFreeBytes As Long) As Boolean
-    ''' <summary>kernel32's Sleep, which Mono lacks.</summary>
-    Public Sub Sleep(ByVal dwMilliseconds As Integer)
-        Threading.Thread.Sleep(dwMilliseconds)
-    End Sub
+    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
     ''' <summary>A value of an INI file, read through the runtime's IniReader.</summary>
     Friend Function GetPrivateProfileStringEx(section As String, key As String, defaultValue As String, fileName As String) As String

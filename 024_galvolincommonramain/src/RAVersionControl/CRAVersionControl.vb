@@ -1082,19 +1082,21 @@ Namespace RAVersionControl
 #Region "INI File"
 
         ''' <summary>
-        ''' A missing key or file gives nDefault.
+        ''' A missing key or file gives nDefault. (kernel32's profile functions, which Mono lacks, through the runtime's IniReader.)
         ''' </summary>
-        <DllImport("kernel32.dll", EntryPoint:="GetPrivateProfileIntA", SetLastError:=True)>
         Public Shared Function GetPrivateProfileInt(lpApplicationName As String, lpKeyName As String, nDefault As Integer, lpFileName As String) As Integer
-
+            Dim value As Integer
+            Return If(Integer.TryParse(GetPrivateProfileStringEx(lpApplicationName, lpKeyName, String.Empty, lpFileName), value), value, nDefault)
         End Function
 
-        <DllImport("kernel32.dll", EntryPoint:="GetPrivateProfileString", SetLastError:=True)>
         Private Shared Function GetPrivateProfileString(lpAppName As String, lpKeyName As String, lpDefault As String, lpReturnedString As StringBuilder, nSize As Integer, lpFileName As String) As Integer
+            Dim value As String = If(GetPrivateProfileStringEx(lpAppName, lpKeyName, lpDefault, lpFileName), String.Empty)
+            lpReturnedString.Clear().Append(If(value.Length < nSize, value, value.Substring(0, nSize - 1)))
+            Return lpReturnedString.Length
         End Function
 
-        <DllImport("kernel32.dll", EntryPoint:="WritePrivateProfileString", SetLastError:=True)>
         Private Shared Function WritePrivateProfileString(lpAppName As String, lpKeyName As String, lpString As String, lpFileName As String) As Boolean
+            Return modVariablen.WritePrivateProfileString(lpAppName, lpKeyName, lpString, lpFileName) <> 0
         End Function
 
 #End Region
