@@ -2,7 +2,7 @@ Imports System.IO
 Imports galvolin.common.out
 Imports galvolin.common.ramain
 
-''' <summary>Commands of 016/017_galvolincommonout: TIFF merge, image conversion (017's converter), PDF split by bookmarks.</summary>
+''' <summary>Commands of 016/017_galvolincommonout: TIFF merge, image conversion (017's converter), PDF split by bookmarks, scan split/merge, page preview.</summary>
 Public Module Cmd016
 
     Private Function Frames(file As String) As Integer
@@ -61,6 +61,48 @@ Public Module Cmd016
         For Each f In Directory.GetFiles(args(1), "*.pdf").OrderBy(Function(x) x)
             Console.WriteLine("  " & Path.GetFileName(f))
         Next
+        Return 0
+    End Function
+
+    <Command("out-scan-split", "<image|pdf> <dir>  PageToFileSplitter.splitFileLT: one file a page (images through 017's splitter, as TIFF)")>
+    Public Function ScanSplit(args As String()) As Integer
+        Need(args, 2, "out-scan-split <image|pdf> <dir>")
+        Dim splitter As New SplitAndMerge.PageToFileSplitter() With {.TheDestinationPath = Path.GetFullPath(args(1)), .ShouldDeleteAfterSplit = False}
+        Console.WriteLine("pages: " & splitter.splitFileLT(Path.GetFullPath(args(0))))
+        For Each f In splitter.TheSplittedFileList
+            Console.WriteLine("  " & Path.GetFileName(f))
+        Next
+        Return If(splitter.TheSplittedFileList.Count > 0, 0, 1)
+    End Function
+
+    <Command("out-scan-merge", "<dir> <page-file>...  AutoPageFileMerger: pages into documents of the pages' type, a black separator page (or a dummy separator file) closes one")>
+    Public Function ScanMerge(args As String()) As Integer
+        Need(args, 2, "out-scan-merge <dir> <page-file>...")
+        Using merger As New SplitAndMerge.AutoPageFileMerger() With {.TheDestinationPath = Path.GetFullPath(args(0)), .ShouldDeleteAfterMerge = False}
+            For Each f In args.Skip(1)
+                Dim r = merger.addPageFile(Path.GetFullPath(f))
+                Console.WriteLine(Path.GetFileName(f) & ": " & r.ToString() & If(r = SplitAndMerge.AutoPageFileMerger.TAddPageFileReturn.Finalized, " -> " & Path.GetFileName(merger.TheLastFinalizedFilename), ""))
+            Next
+            Console.WriteLine("finalize: " & merger.finalizeFileNow() & " -> " & Path.GetFileName(merger.TheLastFinalizedFilename))
+        End Using
+        Return 0
+    End Function
+
+    <Command("out-image-preview", "<image> <out.png>  017's image renderer (ImageFilesRenderer): pages, page 1 size, page 1 drawn into a PNG")>
+    Public Function Preview(args As String()) As Integer
+        Need(args, 2, "out-image-preview <image> <out.png>")
+        ' 017 is built into galvolin.common.out, which PreviewRendererFactory's plug-in scan (talrevik.central.generic.output.fileconversion.*.dll) does not take.
+        Dim r = New ImageFilesRendererFactory().GetInstance()
+        r.Filename = Path.GetFullPath(args(0))
+        ' As the preview does: draw page 1 (RenderPage waits for the background load), then ask for its size.
+        Using bmp As New Drawing.Bitmap(210, 297), g = Drawing.Graphics.FromImage(bmp)
+            g.Clear(Drawing.Color.White)
+            r.RenderPage(0, g, New Drawing.Rectangle(0, 0, bmp.Width, bmp.Height))
+            bmp.Save(args(1), Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Dim size = r.GetPageSizePoints(0)
+        Console.WriteLine(r.GetType().Name & ": " & r.CountPages & " page(s), page 1 " & size.Width & "x" & size.Height & " pt -> " & args(1))
+        r.ReleaseInstance()
         Return 0
     End Function
 End Module

@@ -58,4 +58,14 @@ Public Module Cmd027
         Return 0
     End Function
 
+    <Command("chan-lxb", "<file[|file]> [password]  packs the files into an LXB archive in the temp folder (ConvertToLxb); with a password it is then encrypted (EncryptLxbFile)")>
+    Public Function Lxb(args As String()) As Integer
+        Need(args, 1, "chan-lxb <file[|file]> [password]")
+        ' modCommon is a Friend module and nothing in the program calls these two yet: reached by reflection.
+        Dim m = GetType(Functions).Assembly.GetType("Selvolio.Central.Documents.Channels.modCommon")
+        Dim archive = CStr(m.GetMethod("ConvertToLxb").Invoke(Nothing, {args(0)}))
+        Console.WriteLine("LXB: " & archive & " (" & New FileInfo(archive).Length & " bytes)")
+        If args.Length > 1 Then Console.WriteLine("encrypted: " & CStr(m.GetMethod("EncryptLxbFile").Invoke(Nothing, {archive, args(1)})) & " (" & New FileInfo(archive).Length & " bytes)")
+        Return 0
+    End Function
 End Module

@@ -9,8 +9,6 @@ Public Enum PreviewType As Integer
     ' Named by callers in other parts.
     [Default]
     EinzeldateiPDF
-    Grafik
-    Graphics
     ImagePrintDocument
     none
     Normal
@@ -19,10 +17,14 @@ Public Enum PreviewType As Integer
     PdfPrintdocument
     Preview
     PreviewPDF
-    ptPDF
-    Text
     Thumbnail
-    tif
-    TypeTIFF
+    ' The callers' other names of the two types: image (TIFF) documents of the scan split and the TIFF
+    ' conversion, PDF documents (Text in the scan split, ptPDF in the presentation export).
+    Grafik = Tiff
+    Graphics = Tiff
+    tif = Tiff
+    TypeTIFF = Tiff
+    Text = PDF
+    ptPDF = PDF
 End Enum
 End Namespace
