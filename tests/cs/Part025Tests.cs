@@ -164,5 +164,17 @@ namespace Tests.Cs
                 Assert.True(box.Text.IndexOf("Erster Teil") >= 0);
             }
         }
+
+        [Fact]
+        public void Ean13BarCodeCellDrawsTheStandardBarsWithTheCheckDigit()
+        {
+            // 400638133393 with check digit 1: guards, left half in the parity of the leading 4, right half; 5 px quiet zone.
+            const string bars = "10100011010100111010111101111010001001011001101010100001010000101000010111010010000101100110101";
+            using (var image = new galvolin.ui.barcode.EAN13().Encode("400638133393", 1))
+            {
+                var row = new string(Enumerable.Range(5, bars.Length).Select(x => image.GetPixel(x, 5).GetBrightness() < 0.5f ? '1' : '0').ToArray());
+                Assert.Equal(bars, row);
+            }
+        }
     }
 }

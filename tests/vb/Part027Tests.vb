@@ -85,4 +85,24 @@ Public Class Part027Tests
         Assert.Equal(DocumentChannel.Printer, fn.SendFile(""))
         Assert.False(Directory.Exists(Path.Combine(DatDir, "go", "tmp")) AndAlso Directory.GetFiles(Path.Combine(DatDir, "go", "tmp"), "fehlt*").Any())
     End Sub
+
+    ''' <summary>modCommon's LXB pair (Friend, called by nothing yet; the start's chan-lxb reaches it the same way).</summary>
+    <Fact>
+    Public Sub LxbArchiveHoldsTheFilesAndIsEncryptedWithTheKeyOfThePassword()
+        Dim m = GetType(Functions).Assembly.GetType("Selvolio.Central.Documents.Channels.modCommon")
+        Dim a = Path.Combine(DatDir, "brief.txt"), b = Path.Combine(DatDir, "anlage.txt")
+        File.WriteAllText(a, "Brief") : File.WriteAllText(b, "Anlage")
+        Dim lxb = CStr(m.GetMethod("ConvertToLxb").Invoke(Nothing, {a & "|" & b}))
+        Dim plain = File.ReadAllBytes(lxb)
+        Dim text = Encoding.ASCII.GetString(plain)
+        Assert.StartsWith("PK", text)
+        Assert.Contains("001_brief.txt", text)
+        Assert.Contains("002_anlage.txt", text)
+        Assert.Equal(lxb, m.GetMethod("EncryptLxbFile").Invoke(Nothing, {lxb, "geheim123"}))
+        Dim back As New MemoryStream(), err As Exception = Nothing
+        Using input = File.OpenRead(lxb)
+            Assert.True(New Cryptor().DecryptUnclosedStream(input, back, PasswordHelper.GetNewKey("geheim123"), err))
+        End Using
+        Assert.Equal(plain, back.ToArray())
+    End Sub
 End Class
