@@ -1,5 +1,6 @@
 Imports galvolin.bu.dms.DMSData
 Imports galvolin.bu.dms.RAM
+Imports galvolin.bu.dms.DMSData.VersionControl
 Imports DMSCrypt = galvolin.bu.dms.Data
 Imports galvolin.bu.dms.Data.DataSources
 
@@ -60,6 +61,24 @@ Public Module Cmd004
             Console.WriteLine("Entschlüsselt: " & If(info Is Nothing, "-", info.ToString()) & "  wie vorher: " & same)
             Return If(ok AndAlso same, 0, 1)
         End Using
+    End Function
+
+    <Command("dms-version", "<feature> [migrate]  the E-Akte feature's version gate (DMSVersionControl.beginRunning/endRunning); with migrate its migration (DMSVersionControlManager), e.g. FileStructure")>
+    Public Function Version(args As String()) As Integer
+        Need(args, 1, "dms-version FileStructure [migrate]")
+        Dim info = DMSVersionControlManager.getVersionInfo(args(0))
+        Console.WriteLine(info.ModuleName & "/" & info.sFeatureName & "  Version: " & info.iVersionNr & "  Fallback: " & info.iFallBackVersionNr & "  Stufe: " & info.sFeatureLevel)
+        If args.Length > 1 Then
+            Using m As New DMSVersionControlManager(args(0))
+                Console.WriteLine("beginMigration: " & m.beginMigration() & " (" & m.LastMigrationRequestStatus.ToString() & ")  endMigration: " & m.endMigration(True) & "  freigegeben: " & m.IsReleased)
+            End Using
+        Else
+            Using v As New DMSVersionControlManager.DMSVersionControl(args(0))
+                Console.WriteLine("beginRunning: " & v.beginRunning() & " (" & v.LastRunningStatus.ToString() & ", " & v.LastVersionStatusActionFlags.ToString() & ")  freigegeben: " & v.IsReleased)
+                v.endRunning()
+            End Using
+        End If
+        Return 0
     End Function
 
 End Module
