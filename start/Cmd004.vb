@@ -63,7 +63,7 @@ Public Module Cmd004
         End Using
     End Function
 
-    <Command("dms-version", "<feature> [migrate]  the E-Akte feature's version gate (DMSVersionControl.beginRunning/endRunning); with migrate its migration (DMSVersionControlManager), e.g. FileStructure")>
+    <Command("dms-version", "<feature> [migrate]  the E-Akte feature's version gate (DMSVersionControl.beginRunning/endRunning); with migrate its migration (DMSVersionControlManager), e.g. Major; runs up to 024's kernel32 INI calls")>
     Public Function Version(args As String()) As Integer
         Need(args, 1, "dms-version FileStructure [migrate]")
         Dim info = DMSVersionControlManager.getVersionInfo(args(0))
