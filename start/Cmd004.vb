@@ -81,4 +81,12 @@ Public Module Cmd004
         Return 0
     End Function
 
+    <Command("dms-rubriken", "  the E-Akte's rubrics (RubrikCollection from mas\Rubrik.msk of the pool, else of the data folder): key, text, colour")>
+    Public Function Rubriken(args As String()) As Integer
+        For Each kv In DMSCrypt.RubrikCollection.Instance
+            Console.WriteLine("'" & kv.Key & "'  " & kv.Value.Text & "  " & If(kv.Value.Color.IsEmpty, "-", kv.Value.Color.R & "," & kv.Value.Color.G & "," & kv.Value.Color.B))
+        Next
+        Return 0
+    End Function
+
 End Module
