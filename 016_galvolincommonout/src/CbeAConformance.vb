@@ -27,6 +27,8 @@ Public Class CbeAConformance
         HasText = 512
         HasDigitalSignature = 1024
         RAM_PDF_A_Conformed = 2048
+        e009_2_1_0_Das_Dokument_im_Textspeicher_ist_nicht_OCR_konform_Erkennung_wird_empfohlen = 4096
+        e018_2_1_5_1_1_Das_Dokument_im_Textspeicher_ist_nicht_OCR_konform_Erkennung_wird_empfohlen = 8192
         ' Names the DMS (004) reads the result under.
         isPDFA = PDF_A
         checkError = Failed

@@ -13,6 +13,8 @@ Public Class EMail
         MAPI = 3
         EBRIEF = 4
         TOBIT = 5
+        ' The mail component the E-Versand program (028 Send.EMail) names as the trigger of a mail.
+        EMail_VERSAND = 6
         ' CDO (Collaboration Data Objects) sends through MAPI.
         CDO = MAPI
     End Enum

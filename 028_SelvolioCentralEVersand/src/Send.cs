@@ -486,7 +486,7 @@ namespace Selvolio.Central.EVersand
         public void EMail(string aktennummer, string aktenbezeichnung, int adressnummer, string betreff, List<Anlage> anlagenliste, string eMail, bool encrypted, string body)
         {
             // Silent mode is on during setup. SilentMode is switched off just before SendMail.
-            using (frmEmail emailVersand = new galvolin.tvp.ui.frmEmail(fileIxWen: string.Empty, fileIxWas: string.Empty, bSilentMode: true, call: "E-Versand", ausloeser: galvolin.common.@out.EMail.MAIL_KOMPONENTE.EMail_VERSAND))
+            using (frmEmail emailVersand = new galvolin.tvp.ui.frmEmail(sIniDatei: string.Empty, sHilfedatei: string.Empty, bDocxOK: true, sAufrufInstanz: "E-Versand", iTechnik: galvolin.common.@out.EMail.MAIL_KOMPONENTE.EMail_VERSAND) { SilentMode = true })
             {
                 emailVersand.Absender = String.Format("<{0}>", MailAcounts.GetStandardMailAccount());
                 emailVersand.Empfänger.Add(new galvolin.tvp.Helper.WerteListe(eMail, eMail, 0, 0));
