@@ -7,7 +7,7 @@ Public Module Cmd028Main
     <Command("ev-params", "<parameterfile>  the dispatch a parameter file of 012 (key=value lines) hands the E-Versand program (StartParams)")>
     Public Function EvParams(args As String()) As Integer
         Need(args, 1, "ev-params eversand.dat")
-        Dim p = Selvolio.Central.EVersand.Program.ReadStartParams(File.ReadAllLines(args(0), Text.Encoding.Default))
+        Dim p = Selvolio.Central.EVersand.Program.ReadStartParams(File.ReadAllLines(args(0), System.Text.Encoding.Default))
         Console.WriteLine("Akte: " & p.AktenNr & "  Adresse: " & p.AdressNr & "  Betreff: " & p.Subject & "  Dateien löschen: " & p.DeleteFiles)
         For Each a In p.DocumentList
             Console.WriteLine("  " & a.Typ.ToString() & ": " & a.Dateipfad)

@@ -15,7 +15,7 @@ namespace Tests.Cs
             StartParams p = Program.ReadStartParams(new[] { "AktenNr=12/26", "AdressNr=5", "Subject=", "MainFiles=/t/brief.pdf|/t/anlage.pdf", "KeepFiles=True", "{EAkteNote}=" });
             // An empty value is empty, not the key's name; KeepFiles=True keeps the files.
             Assert.Equal(("12/26", 5, "", false), (p.AktenNr, p.AdressNr, p.Subject, p.DeleteFiles));
-            Assert.Equal(new[] { Anlage.AnlagenTyp.Schriftsatz, Anlage.AnlagenTyp.Anlage }, p.DocumentList.Select(a => a.Typ));
+            Assert.Equal("Schriftsatz Anlage", string.Join(" ", p.DocumentList.Select(a => a.Typ)));
             Assert.True(Program.ReadStartParams(new[] { "AktenNr=1/26" }).DeleteFiles);
         }
 
