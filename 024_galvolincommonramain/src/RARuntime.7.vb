@@ -16,9 +16,9 @@ Partial Public NotInheritable Class RARuntime
         Dim sBenutzerPfad As String
 
         ' Sicherstellen das bestimmte Inis (die sich RABenutzerabhängig im Pfad unterscheiden) vollständig aufgelöst werden
-        If String.IsNullOrEmpty(sIniName) OrElse (sIniName.IndexOf(":") = -1 AndAlso sIniName.IndexOf("\") = -1) Then
+        If String.IsNullOrEmpty(sIniName) OrElse (sIniName.IndexOf(":") = -1 AndAlso sIniName.IndexOf("\") = -1 AndAlso Not IO.Path.IsPathRooted(sIniName)) Then
 
-            ' Names that already contain a drive or a backslash skip this mapping and are only
+            ' Names that already contain a drive or a backslash, or are rooted, skip this mapping and are only
             ' upper-cased.
             sSignatur = "BENUTZER\"
             sBenutzerPfad = sSignatur & Me.RABenutzer.lNummer & "\"
