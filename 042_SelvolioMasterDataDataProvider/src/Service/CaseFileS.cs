@@ -27,13 +27,11 @@ namespace Selvolio.MasterData.DataProvider.Service
 
 		/// <summary>
 		/// kernel32's WritePrivateProfileSection, which Mono lacks, as this class calls it (no entries):
-		/// deletes the section through the runtime's IniReader.
+		/// deletes the section through the runtime's WritePrivateProfileString (no key deletes the section).
 		/// </summary>
 		private static bool WritePrivateProfileSection(string lpAppName, string lpString, string lpFileName)
 		{
-			var ini = new IniReader(lpFileName);
-			ini.DeleteSection(lpAppName);
-			return ini.Save();
+			return modVariablen.WritePrivateProfileString(lpAppName, null, null, lpFileName) != 0;
 		}
 
         public event EventHandler LoadAsyncCompleted;
